@@ -1,0 +1,4 @@
+Partial Class Accueil
+    Inherits System.Windows.Window
+
+End Class

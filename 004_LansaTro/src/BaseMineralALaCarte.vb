@@ -1,0 +1,2 @@
+Partial Class BaseMineralALaCarte
+End Class

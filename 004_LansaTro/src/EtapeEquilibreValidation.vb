@@ -1,0 +1,23 @@
+''' <summary>
+''' Wizard step that only carries its code, built from the previous step.
+''' </summary>
+Public Class EtapeEquilibreValidation
+    Inherits EtapeEnCoursViewModel
+#Region "Propriétés"
+    Public Overrides ReadOnly Property CodeEtape() As CodesEtapesCalcul
+        Get
+            ' Identifies this step as etape55, distinct from the edition step's etape5.
+            Return CodesEtapesCalcul.etape55
+        End Get
+    End Property
+#End Region
+
+#Region "Constructeurs"
+    Public Sub New(etapePrecedent As EtapeEnCoursViewModel)
+        ConstructEtape(etapePrecedent)
+    End Sub
+#End Region
+
+#Region "Méthodes"
+#End Region
+End Class

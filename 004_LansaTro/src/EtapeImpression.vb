@@ -1,0 +1,32 @@
+Imports LansaTro.Declarations
+
+''' <summary>
+''' Wizard step that only carries its code, built from the previous step.
+''' </summary>
+Public Class EtapeImpression
+    Inherits EtapeEnCoursViewModel
+
+#Region "Variables"
+
+
+#End Region
+
+#Region "Propriétés"
+    Public Overrides ReadOnly Property CodeEtape() As CodesEtapesCalcul
+        Get
+            ' Identifies this step as etape9, the highest code among the shown steps.
+            Return CodesEtapesCalcul.etape9
+        End Get
+    End Property
+#End Region
+
+#Region "Constructeurs"
+    Public Sub New(etapePrecedent As EtapeEnCoursViewModel)
+        ConstructEtape(etapePrecedent)
+    End Sub
+#End Region
+
+#Region "Méthodes"
+#End Region
+
+End Class

@@ -1,0 +1,4 @@
+Namespace Evremex.Repository
+
+
+End Namespace

@@ -1,0 +1,3 @@
+Partial Public Class EvremexParamProduitQuantity
+
+End Class

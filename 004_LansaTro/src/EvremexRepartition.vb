@@ -1,0 +1,4 @@
+Partial Public Class EvremexRepartition
+    Inherits EvremexRepartitionEtapeDB
+
+End Class

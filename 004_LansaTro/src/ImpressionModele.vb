@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members; nothing in this file produces output.
+''' </summary>
+Public Class ImpressionModele
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members and neither inherits nor implements anything.
+''' </summary>
+Public Class MethodeCalculMinerauxCristalSystem
+
+End Class

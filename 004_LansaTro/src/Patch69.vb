@@ -1,0 +1,25 @@
+Public Class Patch69
+
+    Inherits PatchCommun
+    Public Overrides Function GetNumeroPatch() As Integer
+        Return 69
+    End Function
+
+    Public Overrides Function GetNomPatch() As String
+        Return "Calcul de posologie"
+    End Function
+
+    ''' <summary>
+    ''' Applying this patch changes no data; it always reports success.
+    ''' </summary>
+    Public Overrides Function AppliquerPatch() As Boolean
+
+        Try
+            Return True
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return False
+        End Try
+
+    End Function
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class ProduitCommun
+    Inherits LinqCommun
+
+
+End Class

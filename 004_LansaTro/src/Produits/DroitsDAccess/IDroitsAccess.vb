@@ -1,0 +1,10 @@
+Imports LansaTro.EnumsApplication
+Namespace Produits.DroitsDAccess
+Public Interface IDroitsAccess
+    ''' <summary>
+    ''' Write and read rights are checked separately for each Location.
+    ''' </summary>
+    Function PeutEcrire(location As Location) As Boolean
+    Function PeutLire(location As Location) As Boolean
+End Interface
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Produits.View
+''' <summary>
+''' This code-behind adds no members of its own.
+''' </summary>
+Public Class ChoixRegionsTransfert
+
+End Class
+End Namespace

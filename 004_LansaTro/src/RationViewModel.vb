@@ -1,0 +1,7 @@
+''' <summary>
+''' Declares no members and neither inherits nor implements anything.
+''' </summary>
+Public Class RationViewModel
+
+
+End Class

@@ -1,0 +1,6 @@
+Namespace Rations.Parametres.View
+Partial Public Class ChoixAffichageComplementation
+
+
+End Class
+End Namespace

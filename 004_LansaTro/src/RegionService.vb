@@ -1,0 +1,6 @@
+''' <summary>
+''' This declaration adds no members, fields or handlers of its own.
+''' </summary>
+Public Class RegionService
+
+End Class

@@ -1,0 +1,33 @@
+''' <summary>
+''' Fills PRODUIT_NATIONAL_TYPE_FOURRAGE. Code_pays is part of the key, so a product's forage type
+''' links are held per country.
+''' </summary>
+Public Class RepositoryProduitNationalTypeFourrage
+    Implements IRepositoryTypesFourrage
+    Private nomTable As String = "PRODUIT_NATIONAL_TYPE_FOURRAGE"
+
+    Public Sub Create(source As Object) Implements IRepositoryTypesFourrage.Create
+        Dim builder = New RepositoryBuilder()
+        Dim repoPresentation As Repository = builder.SetListeInt(GetListeInt()).SetListeByte(GetListeByte())
+        repoPresentation.Create(nomTable, source)
+    End Sub
+
+    Private Function GetListeInt() As String()
+        ' Union keeps the key columns first and drops any name found in both lists.
+        Return GetListeIntKey().Union(GetListeIntNonKey).ToArray
+    End Function
+
+    Private Function GetListeByte() As String()
+        Return {"Statut"}
+    End Function
+
+    Private Function GetListeIntKey() As String()
+        Return {"Code_type_fourrage",
+        "Code_produit_national",
+        "Code_pays"}
+    End Function
+
+    Private Function GetListeIntNonKey() As String()
+        Return {}
+    End Function
+End Class

@@ -1,0 +1,9 @@
+Namespace Services
+Public Enum ApplicationType As Integer
+    ''' <summary>
+    ''' Starts at 1, so Renommer is 2 and zero matches neither type.
+    ''' </summary>
+    Sandifeed = 1
+    Renommer
+End Enum
+End Namespace

@@ -1,0 +1,7 @@
+Public Enum SuppressionCalculEnum
+    ''' <summary>
+    ''' Presents is 0 and Archive is 1; these are the only two values.
+    ''' </summary>
+    Presents
+    Archive
+End Enum

@@ -1,0 +1,16 @@
+Imports System.Windows
+
+Public Class TransfertEleveurButtonsView
+    Inherits ButtonsView
+
+    Public Property TooltipSuivant As String = Traduire("Transférer des éleveurs sélectionnés")
+
+    Public Overrides Sub MiseAJourAffichageBoutonAction()
+        ' Reset first so that only Suivant and Fermer remain visible.
+        CacherTousLesBoutonsAction()
+
+        'affichage des boutons Suivant et Fermer
+        AfficheBtnFermer = Visibility.Visible
+        AfficheBtnSuivant = Visibility.Visible
+    End Sub
+End Class
