@@ -8,6 +8,21 @@ Namespace Services.Config
 Public Class SecuritySection
     Inherits ConfigurationSection
 
+    Private Shared _lecture As Boolean
+    ''' <summary>
+    ''' A new section takes its values from the "security" section of the program's .config. The
+    ''' configuration system builds that section with this same constructor, hence the flag.
+    ''' </summary>
+    Public Sub New()
+        If _lecture Then Return
+        _lecture = True
+        Try
+            Reset(ConfigurationManager.GetSection("security"))
+        Finally
+            _lecture = False
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Name is the only attribute marked required, so loading a section without a "name" attribute
     ''' fails.
