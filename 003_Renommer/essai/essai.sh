@@ -25,9 +25,10 @@ for i in $(seq 20); do [ -f "$prog/demarre.txt" ] && break; sleep 1; done
 
 set -x
 [ "$(cat "$prog/demarre.txt")" = 2.0.0.0 ]
-[ "$(cat "$prog/nouveau.txt")" = nouveau ] && [ "$(cat "$prog/plugins/module.txt")" = nouveau ]
-[ "$(cat "$prog/ApplicationOld/ancien.txt")" = ancien ] && [ "$(cat "$prog/ApplicationOld/plugins/module.txt")" = ancien ]
+[ "$(cat "$prog/nouveau.txt" "$prog/plugins/module.txt")" = $'nouveau\nnouveau' ]
+[ "$(cat "$prog/ApplicationOld/ancien.txt" "$prog/ApplicationOld/plugins/module.txt")" = $'ancien\nancien' ]
 [ -f "$prog/ApplicationOld/Caltalin_a_supprimer.exe" ]
 envoi=$(ls "$w/depot/clients/LogInstallation/")
 cmp "$prog/temp/$envoi" "$w/depot/clients/LogInstallation/$envoi"
 grep -q "HttpUploader : ParseResult" "$prog/temp/err.txt"
+set +x; echo "Renommer: run checked"
