@@ -1,7 +1,5 @@
 ' Renommer's own Logger: only the member that the linked HttpUploader and URLParser call, writing
 ' the same line as LansaTro's (date, time, declaring type and method name) to the trace log.
-Imports System.Reflection
-
 Public Class Logger
 
     Public Shared Sub EcritFunctionName(m As System.Reflection.MethodBase)
