@@ -1,7 +1,7 @@
 #!/bin/bash
 # Tries Renommer as a new user would: a program folder with an old Caltalin.exe, temp/, a staged
 # ApplicationTemp/ (also answering as applicationtemp) and renommerapplication/Renommer.exe; the
-# UploadServer stand-in runs on 127.0.0.1:8765. Usage: bash 003_Renommer/essai/essai.sh [folder]
+# UploadServer stand-in runs on 127.0.0.1:8765. Usage: bash tests/RenommerRun/essai.sh [folder]
 set -e
 ici=$(cd "$(dirname "$0")" && pwd); racine=$(cd "$ici/../.." && pwd)
 w=${1:-$(mktemp -d)}; prog=$w/programme
