@@ -623,6 +623,10 @@ Public Module Declarations
 
     Public URL_APPLI As String
     Public URL_DATA_FTP As String
+    Public PUBLICATION_FTPS As Boolean = False
+    Public GESTION_PORT As Boolean = False
+    Public PORT_SFTP As Integer = 22
+    Public PORT_FTP As Integer = 21
 
     'JB Avril 2013 Gestion des melanges en cartes
     Public GESTION_MELANGE_CARTE As Boolean

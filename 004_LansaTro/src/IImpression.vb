@@ -19,10 +19,10 @@ Public MustInherit Class IImpression
     Friend stamper As PdfStamper
 
 
-    Friend helveticaBold As New Font(Font.FontFamily.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
-    Friend helvetica As New Font(Font.FontFamily.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
-    Friend helveticaItalic As New Font(Font.FontFamily.HELVETICA, 10, Font.ITALIC, BaseColor.BLACK)
-    Friend helveticaBoldItalic As New Font(Font.FontFamily.HELVETICA, 10, Font.BOLDITALIC, BaseColor.BLACK)
+    Friend helveticaBold As New Font(Font.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
+    Friend helvetica As New Font(Font.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
+    Friend helveticaItalic As New Font(Font.HELVETICA, 10, Font.ITALIC, BaseColor.BLACK)
+    Friend helveticaBoldItalic As New Font(Font.HELVETICA, 10, Font.BOLDITALIC, BaseColor.BLACK)
 
     ''' <summary>
     ''' Field initializers run in declaration order, so the Font fields above must stay declared
@@ -235,20 +235,20 @@ Public MustInherit Class IImpression
         helvetica.Size = 8
         helveticaBold.Size = 8
         Dim cell As PdfPCell = New PdfPCell(New Phrase(Traduire("Composition en kg MB", False, False, ""), helveticaBold))
-        cell.HorizontalAlignment = Element.ALIGN_LEFT
-        cell.VerticalAlignment = Element.ALIGN_CENTER
+        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
         table.AddCell(cell)
 
         cell = New PdfPCell(New Phrase(Traduire("Mélange", False, False, ""), helveticaBold))
-        cell.HorizontalAlignment = Element.ALIGN_LEFT
-        cell.VerticalAlignment = Element.ALIGN_CENTER
+        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
         table.AddCell(cell)
 
         For Each ligne In _tableauRationnement.ListeLignes
             Dim de As String = ligne.Poids & Traduire("kgPV", False, False, "")
             cell = New PdfPCell(New Phrase(de, helveticaBold))
-            cell.HorizontalAlignment = Element.ALIGN_MIDDLE
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             table.AddCell(cell)
 
 
@@ -259,13 +259,13 @@ Public MustInherit Class IImpression
 
 
             cell = New PdfPCell(New Phrase(bilan.Nom, helveticaBold))
-            cell.HorizontalAlignment = Element.ALIGN_RIGHT
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             table.AddCell(cell)
 
             cell = New PdfPCell(New Phrase(Format(bilan.QuantiteMelange, "#0.#"), helvetica))
-            cell.HorizontalAlignment = Element.ALIGN_RIGHT
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             table.AddCell(cell)
 
 
@@ -278,15 +278,15 @@ Public MustInherit Class IImpression
                     End If
 
                     cell = New PdfPCell(New Phrase(Format(el, chaine), helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                    cell.VerticalAlignment = Element.ALIGN_CENTER
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                     table.AddCell(cell)
                 Else
                     ' A missing value still gets a blank cell so the following cells stay in their
                     ' columns.
                     cell = New PdfPCell(New Phrase(" ", helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                    cell.VerticalAlignment = Element.ALIGN_CENTER
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                     table.AddCell(cell)
                 End If
 

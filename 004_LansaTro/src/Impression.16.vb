@@ -10,6 +10,10 @@ Imports LansaTro.FunctionsApplication
 
 Partial Module Impression
 
+    Public Enum CAlign
+        Left = PdfContentByte.ALIGN_LEFT
+    End Enum
+
 #Region "partie Impression Indicateurs Calculés"
 
     ''' <summary>
@@ -250,7 +254,7 @@ Partial Module Impression
                                 , ConvertX(startX + width - 7 * myBouton.Ech) _
                                 , ConvertY(startY + (maxValeur - myMaxMax) / ratio))
         rect.BorderWidth = 2 * myBouton.Ech
-        rect.BorderColor = BaseColor.LIGHT_GRAY
+        rect.BorderColor = BaseColor.LightGray
         rect.Border = iTextSharp.text.Rectangle.BOX
         doc.Add(rect)
         ' A zero-width rectangle draws a vertical stem from the Max tick down to the top of the
@@ -260,7 +264,7 @@ Partial Module Impression
                                 , ConvertX(startX + width / 2) _
                                 , ConvertY(startY + (maxValeur - myMinMax) / ratio))
         rect.BorderWidth = 2 * myBouton.Ech
-        rect.BorderColor = BaseColor.LIGHT_GRAY
+        rect.BorderColor = BaseColor.LightGray
         rect.Border = iTextSharp.text.Rectangle.BOX
         doc.Add(rect)
         rect = New iTextSharp.text.Rectangle(ConvertX(startX + 7 * myBouton.Ech) _
@@ -268,7 +272,7 @@ Partial Module Impression
                                 , ConvertX(startX + width - 7 * myBouton.Ech) _
                                 , ConvertY(startY + (maxValeur - myMaxMin) / ratio))
         rect.BorderWidth = 2 * myBouton.Ech
-        rect.BorderColor = BaseColor.LIGHT_GRAY
+        rect.BorderColor = BaseColor.LightGray
         rect.Border = iTextSharp.text.Rectangle.BOX
         doc.Add(rect)
         ' Stem from the Min tick up to the bottom of the band.
@@ -277,7 +281,7 @@ Partial Module Impression
                                 , ConvertX(startX + width / 2) _
                                 , ConvertY(startY + (maxValeur - myMinMin) / ratio))
         rect.BorderWidth = 2 * myBouton.Ech
-        rect.BorderColor = BaseColor.LIGHT_GRAY
+        rect.BorderColor = BaseColor.LightGray
         rect.Border = iTextSharp.text.Rectangle.BOX
         doc.Add(rect)
     End Sub

@@ -154,8 +154,8 @@ Partial Module Impression
 
             'définition
             cellule = New PdfPCell(New Phrase(Traduire("NOM"), helveticaBold))
-            cellule.HorizontalAlignment = Element.ALIGN_LEFT
-            cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             ' Borders draw one box: top on the first row, left and right on every row, bottom only
             ' on the posology row. Without posology the box stays open at the bottom.
             cellule.Border = PdfPCell.TOP_BORDER Or PdfPCell.LEFT_BORDER
@@ -163,8 +163,8 @@ Partial Module Impression
             cellule.PaddingBottom = 5
             tablePrev.AddCell(cellule)
             cellule = New PdfPCell(New Phrase(produit.Nom, helvetica))
-            cellule.HorizontalAlignment = Element.ALIGN_LEFT
-            cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             cellule.Border = PdfPCell.TOP_BORDER Or PdfPCell.RIGHT_BORDER
             cellule.PaddingTop = 5
             cellule.PaddingBottom = 5
@@ -173,15 +173,15 @@ Partial Module Impression
             If typeProduit = Declarations.Location.ELEVEUR Then
                 If Not IsNothing(produit.EleveurX) Then
                     cellule = New PdfPCell(New Phrase(Traduire("ELEVEUR"), helveticaBold))
-                    cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                    cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                    cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                    cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                     cellule.Border = PdfPCell.LEFT_BORDER
                     cellule.PaddingTop = 5
                     cellule.PaddingBottom = 5
                     tablePrev.AddCell(cellule)
                     cellule = New PdfPCell(New Phrase(produit.EleveurX.Nom_exploitation, helvetica))
-                    cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                    cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                    cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                    cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                     cellule.Border = PdfPCell.RIGHT_BORDER
                     cellule.PaddingTop = 5
                     cellule.PaddingBottom = 5
@@ -205,8 +205,8 @@ Partial Module Impression
                     cellule = New PdfPCell(New Phrase(Traduire("PRIX/kg MB"), helveticaBold))
                 End If
 
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.LEFT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
@@ -214,8 +214,8 @@ Partial Module Impression
                 ' Val reads the leading number and gives 0 for text; 1.23456 prints as "1.235"
                 ' followed by the currency symbol.
                 cellule = New PdfPCell(New Phrase(Format(Math.Round(Val(produit.Prix_affichage), 3), "0.000") & " " & SYMBOLE_MONETAIRE, helvetica))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.RIGHT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
@@ -226,13 +226,13 @@ Partial Module Impression
                 If produit.CategorieX.Ingestibilite Then
                     If Not IsNothing(produit.IngestibiliteX) Then
                         cellule = New PdfPCell(New Phrase(Traduire("INGESTIBILITE"), helveticaBold))
-                        cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                        cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                        cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         cellule.Border = PdfPCell.LEFT_BORDER
                         tablePrev.AddCell(cellule)
                         cellule = New PdfPCell(New Phrase(produit.IngestibiliteX.Nom, helvetica))
-                        cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                        cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                        cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         cellule.Border = PdfPCell.RIGHT_BORDER
                         cellule.PaddingTop = 5
                         cellule.PaddingBottom = 5
@@ -241,15 +241,15 @@ Partial Module Impression
                 End If
 
                 cellule = New PdfPCell(New Phrase(Traduire("CATEGORIE"), helveticaBold))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.LEFT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
                 tablePrev.AddCell(cellule)
                 cellule = New PdfPCell(New Phrase(produit.CategorieX.Nom, helvetica))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.RIGHT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
@@ -258,15 +258,15 @@ Partial Module Impression
 
             If typeProduit <> Declarations.Location.MONDIAL Then
                 cellule = New PdfPCell(New Phrase(Traduire("COMMENTAIRE"), helveticaBold))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.LEFT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
                 tablePrev.AddCell(cellule)
                 cellule = New PdfPCell(New Phrase(produit.Conseil_incorporation, helvetica))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.RIGHT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
@@ -277,15 +277,15 @@ Partial Module Impression
             ' products.
             If (typeProduit = Declarations.Location.ELEVEUR AndAlso produit.Mineral_carte AndAlso Not IsNothing(produit.Posologie)) Then
                 cellule = New PdfPCell(New Phrase(Traduire("POSOLOGIE") & " " & Traduire("g"), helveticaBold))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.BOTTOM_BORDER Or PdfPCell.LEFT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
                 tablePrev.AddCell(cellule)
                 cellule = New PdfPCell(New Phrase(produit.Posologie, helvetica))
-                cellule.HorizontalAlignment = Element.ALIGN_LEFT
-                cellule.VerticalAlignment = Element.ALIGN_MIDDLE
+                cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cellule.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cellule.Border = PdfPCell.BOTTOM_BORDER Or PdfPCell.RIGHT_BORDER
                 cellule.PaddingTop = 5
                 cellule.PaddingBottom = 5
@@ -310,21 +310,21 @@ Partial Module Impression
 
             'définition
             cellulePrevNut = New PdfPCell(New Phrase(Traduire("Nutriment"), helveticaBold))
-            cellulePrevNut.HorizontalAlignment = Element.ALIGN_LEFT
-            cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             tablePrevNut.AddCell(cellulePrevNut)
             ' The header of the column that shows "X" for dry-matter values.
             cellulePrevNut = New PdfPCell(New Phrase(RenvoieNom(1, "NUTRIMENT", "", "", "", False, True, False, "ABBREVIATION"), helveticaBold))
-            cellulePrevNut.HorizontalAlignment = Element.ALIGN_LEFT
-            cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             tablePrevNut.AddCell(cellulePrevNut)
             cellulePrevNut = New PdfPCell(New Phrase(Traduire("Valeur"), helveticaBold))
-            cellulePrevNut.HorizontalAlignment = Element.ALIGN_LEFT
-            cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             tablePrevNut.AddCell(cellulePrevNut)
             cellulePrevNut = New PdfPCell(New Phrase(Traduire("Unité/kg"), helveticaBold))
-            cellulePrevNut.HorizontalAlignment = Element.ALIGN_LEFT
-            cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+            cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             tablePrevNut.AddCell(cellulePrevNut)
             ' Header rows use 10 points and nutrient rows 7 points.
             helvetica.Size = 7
@@ -337,8 +337,8 @@ Partial Module Impression
 
                     If nutriment.Etat.Visible = Windows.Visibility.Visible Then
                         cellulePrevNut = New PdfPCell(New Phrase(nutriment.NutrimentX.NomTraduction, helveticaBold))
-                        cellulePrevNut.HorizontalAlignment = Element.ALIGN_LEFT
-                        cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                        cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         tablePrevNut.AddCell(cellulePrevNut)
                         Dim texteMsMb As String = String.Empty
                         If IsNothing(nutriment.ms) Then
@@ -351,12 +351,12 @@ Partial Module Impression
                         End If
 
                         cellulePrevNut = New PdfPCell(New Phrase(texteMsMb, helvetica))
-                        cellulePrevNut.HorizontalAlignment = Element.ALIGN_MIDDLE
-                        cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
+                        cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         tablePrevNut.AddCell(cellulePrevNut)
                         cellulePrevNut = New PdfPCell(New Phrase(Arrondi(Val(nutriment.Valeur)), helvetica))
-                        cellulePrevNut.HorizontalAlignment = Element.ALIGN_RIGHT
-                        cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                        cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         tablePrevNut.AddCell(cellulePrevNut)
 
                         ' A blank cell is still added when there is no unit, because PdfPTable
@@ -368,8 +368,8 @@ Partial Module Impression
                             cellulePrevNut = New PdfPCell(New Phrase("", helvetica))
                         End If
 
-                        cellulePrevNut.HorizontalAlignment = Element.ALIGN_RIGHT
-                        cellulePrevNut.VerticalAlignment = Element.ALIGN_MIDDLE
+                        cellulePrevNut.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                        cellulePrevNut.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         tablePrevNut.AddCell(cellulePrevNut)
 
                     End If

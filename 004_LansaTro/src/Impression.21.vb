@@ -16,7 +16,7 @@ Partial Module Impression
             ' baseline one line down.
             canvas.SetFontAndSize(bf_helv_bold_italic, 14 * myBouton.Ech)
             Dim tailleTexte As Single = Utilities.PointsToMillimeters(14 * myBouton.Ech)
-            AddTextAligned(Element.ALIGN_LEFT, texte, ConvertX(CSng(myBouton.Xpos + (2.5 * myBouton.Ech))), ConvertY(CSng(myBouton.Ypos + 0 * myBouton.Ech + tailleTexte)), 0)
+            AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, texte, ConvertX(CSng(myBouton.Xpos + (2.5 * myBouton.Ech))), ConvertY(CSng(myBouton.Ypos + 0 * myBouton.Ech + tailleTexte)), 0)
 
             'Initialisation
             Dim etapeTmp As EtapeCalcul = etape
@@ -68,11 +68,11 @@ Partial Module Impression
                 tableau_3_Colonnes.AddCell(New PdfPCell(New Phrase(produitX.ProduitX.Nom, helvetica)))
                 'Quantité de matière brute
                 Dim cellule_3_Colonnes As New PdfPCell(New Phrase(Format(Val(produitX.Quantite_MB), "###0." & formatDecimales), helvetica))
-                cellule_3_Colonnes.HorizontalAlignment = Element.ALIGN_RIGHT
+                cellule_3_Colonnes.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                 tableau_3_Colonnes.AddCell(cellule_3_Colonnes)
                 'Quantité de matière sèche (MS)
                 cellule_3_Colonnes = New PdfPCell(New Phrase(Format(Val(produitX.Quantite_MS), "###0." & formatDecimales), helvetica))
-                cellule_3_Colonnes.HorizontalAlignment = Element.ALIGN_RIGHT
+                cellule_3_Colonnes.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                 tableau_3_Colonnes.AddCell(cellule_3_Colonnes)
                 masseMSTotale += Val(produitX.Quantite_MS)
             Next
@@ -90,7 +90,7 @@ Partial Module Impression
                 cellule_totale_kg_MB_MS = New PdfPCell(New Phrase(Format(quantite_Mb_Totale, "###0.0"), helvetica))
             End If
 
-            cellule_totale_kg_MB_MS.HorizontalAlignment = Element.ALIGN_RIGHT
+            cellule_totale_kg_MB_MS.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
             tableau_3_Colonnes.AddCell(cellule_totale_kg_MB_MS)
 
             If masseMSTotale < 1 Then
@@ -99,7 +99,7 @@ Partial Module Impression
                 cellule_totale_kg_MB_MS = New PdfPCell(New Phrase(Format(masseMSTotale, "###0.0"), helvetica))
             End If
 
-            cellule_totale_kg_MB_MS.HorizontalAlignment = Element.ALIGN_RIGHT
+            cellule_totale_kg_MB_MS.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
             tableau_3_Colonnes.AddCell(cellule_totale_kg_MB_MS)
 
             'Affichage du contenu du tableau
@@ -176,7 +176,7 @@ Partial Module Impression
         End If
         Dim largeur As Single = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(texte, True))
         ' The x is chosen so the text ends 5 mm from the right edge of the page.
-        AddTextAligned(Element.ALIGN_LEFT, texte, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur - 5), ConvertY(5 + taille), 0)
+        AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, texte, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur - 5), ConvertY(5 + taille), 0)
 
         'Affichage du titre
         canvas.SetFontAndSize(bf_helv_bold, 16)
@@ -184,14 +184,14 @@ Partial Module Impression
         texte = TraitementChaines.Traduire("BILAN RATIONNEMENT", False, False, "")
         largeur = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(texte, True))
         ' This centres the title using the page width minus the text width, halved.
-        AddTextAligned(Element.ALIGN_LEFT, texte, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur) / 2), ConvertY(10 + taille), 0)
+        AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, texte, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur) / 2), ConvertY(10 + taille), 0)
 
         'Affichage du poids
         canvas.SetFontAndSize(bf_helv, 14)
         taille = Utilities.PointsToMillimeters(14)
         texte = TraitementChaines.Traduire("Poids référence : ", False, False, "") & poids
         largeur = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(texte, True))
-        AddTextAligned(Element.ALIGN_LEFT, texte, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur) / 2), ConvertY(18 + taille), 0)
+        AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, texte, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - largeur) / 2), ConvertY(18 + taille), 0)
 
 
         Dim tableau As New PdfPTable(qteColonnes)
@@ -216,14 +216,14 @@ Partial Module Impression
 
         'Affichage du titre en kg MB
         Dim cell As New PdfPCell(New Phrase(TraitementChaines.Traduire("Composition en kg MB", False, False, ""), helveticaBold))
-        cell.HorizontalAlignment = Element.ALIGN_LEFT
-        cell.VerticalAlignment = Element.ALIGN_CENTER
+        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
         tableau.AddCell(cell)
 
         'Affichage des entêtes de colonne 
         cell = New PdfPCell(New Phrase(TraitementChaines.Traduire("Mélange", False, False, ""), helveticaBold))
-        cell.HorizontalAlignment = Element.ALIGN_LEFT
-        cell.VerticalAlignment = Element.ALIGN_CENTER
+        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
         tableau.AddCell(cell)
 
         ' Cells fill the table left to right and wrap by count. The headers add 2 plus the number
@@ -231,60 +231,60 @@ Partial Module Impression
         ' qteColonnes or values slide into the next row.
         For Each titre In listeTitres
             cell = New PdfPCell(New Phrase(titre, helveticaBold))
-            cell.HorizontalAlignment = Element.ALIGN_MIDDLE
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             tableau.AddCell(cell)
         Next
 
         'Affichage du tableau
         For Each ligneDeTableau As BilanRationnement In tableauRationnement
             cell = New PdfPCell(New Phrase(ligneDeTableau.Nom, helveticaBold))
-            cell.HorizontalAlignment = Element.ALIGN_RIGHT
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             tableau.AddCell(cell)
 
             cell = New PdfPCell(New Phrase(Format(ligneDeTableau.QuantiteMelange, "#0.#"), helvetica))
-            cell.HorizontalAlignment = Element.ALIGN_RIGHT
-            cell.VerticalAlignment = Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
             tableau.AddCell(cell)
 
             'Valeur 1
             If IsNothing(ligneDeTableau.Valeur1) = False Then
                 cell = New PdfPCell(New Phrase(Format(ligneDeTableau.Valeur1, "#0.#"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                cell.VerticalAlignment = Element.ALIGN_CENTER
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                 tableau.AddCell(cell)
             End If
 
             'Valeur 2
             If IsNothing(ligneDeTableau.Valeur2) = False Then
                 cell = New PdfPCell(New Phrase(Format(ligneDeTableau.Valeur2, "#0.#"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                cell.VerticalAlignment = Element.ALIGN_CENTER
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                 tableau.AddCell(cell)
             End If
 
             'Valeur 3
             If IsNothing(ligneDeTableau.Valeur3) = False Then
                 cell = New PdfPCell(New Phrase(Format(ligneDeTableau.Valeur3, "#0.#"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                cell.VerticalAlignment = Element.ALIGN_CENTER
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                 tableau.AddCell(cell)
             End If
 
             'Valeur 4
             If IsNothing(ligneDeTableau.Valeur4) = False Then
                 cell = New PdfPCell(New Phrase(Format(ligneDeTableau.Valeur4, "#0.#"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                cell.VerticalAlignment = Element.ALIGN_CENTER
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                 tableau.AddCell(cell)
             End If
 
             'Valeur 5
             If IsNothing(ligneDeTableau.Valeur5) = False Then
                 cell = New PdfPCell(New Phrase(Format(ligneDeTableau.Valeur5, "#0.#"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_RIGHT
-                cell.VerticalAlignment = Element.ALIGN_CENTER
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                 tableau.AddCell(cell)
             End If
         Next

@@ -135,7 +135,7 @@ Partial Module Impression
                     Else
                         valeurNutr = New PdfPCell(New Phrase(Format(nutriment.Valeur, "###0.0"), helvetica))
                     End If
-                    valeurNutr.HorizontalAlignment = Element.ALIGN_RIGHT
+                    valeurNutr.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                     tableau.AddCell(valeurNutr)
                     compteur += 1
                 End If
@@ -154,7 +154,7 @@ Partial Module Impression
                     Else
                         valeurNutr = New PdfPCell(New Phrase(Format(nutriment1.Valeur, "###0.0"), helvetica))
                     End If
-                    valeurNutr.HorizontalAlignment = Element.ALIGN_RIGHT
+                    valeurNutr.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                     tableau.AddCell(valeurNutr)
                 End If
 
@@ -169,7 +169,7 @@ Partial Module Impression
                     Else
                         valeurNutr = New PdfPCell(New Phrase(Format(nutriment2.Valeur, "###0.0"), helvetica))
                     End If
-                    valeurNutr.HorizontalAlignment = Element.ALIGN_RIGHT
+                    valeurNutr.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                     tableau.AddCell(valeurNutr)
                 End If
                 If nbColonnes = 2 Then tableau.AddCell("")
@@ -178,7 +178,7 @@ Partial Module Impression
             If CBool(affichePrix) Then
                 tableau.AddCell(New PdfPCell(New Phrase(TraitementChaines.Traduire("Prix en ", False, False, "") & SYMBOLE_MONETAIRE & TraitementChaines.Traduire("/kg MS", False, False, ""), helvetica)))
 
-                Dim valeurNutr1 As New PdfPCell(New Phrase(Format(etapeNumero.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques.Cout, "###0.00"), helvetica)) With {.HorizontalAlignment = Element.ALIGN_RIGHT}
+                Dim valeurNutr1 As New PdfPCell(New Phrase(Format(etapeNumero.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques.Cout, "###0.00"), helvetica)) With {.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT}
                 tableau.AddCell(valeurNutr1)
 
                 If nbColonnes = 2 Then tableau.AddCell("")

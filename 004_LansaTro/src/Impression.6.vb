@@ -34,7 +34,7 @@ Partial Module Impression
             If IsNothing(myTable) = False Then
                 helvetica.Size = 10 * myBouton.Ech
                 ' The title spans all qteColonnes + 4 columns.
-                Dim cellMatiereSecheCI As New PdfPCell(New Phrase(texte, helvetica)) With {.Colspan = qteColonnes + 4, .HorizontalAlignment = Element.ALIGN_CENTER}
+                Dim cellMatiereSecheCI As New PdfPCell(New Phrase(texte, helvetica)) With {.Colspan = qteColonnes + 4, .HorizontalAlignment = iTextSharp.text.Element.ALIGN_CENTER}
                 myTable.AddCell(cellMatiereSecheCI)
                 helvetica.Size = 8 * myBouton.Ech
                 myTable.AddCell(New PdfPCell(New Phrase(Traduire("Niv.prod.", False, False, ""), helvetica)))
@@ -74,7 +74,7 @@ Partial Module Impression
                     ' only when PlageHorDe equals hdt exactly.
                     Dim rationCInbJours As Object = rationCI.ListeNiveauCI.Where(Function(niv) niv.PlageHorDe = hdt).Select(Function(niv) niv).SingleOrDefault
                     'Ecriture de la cellule du jour.
-                    Dim cellule As New PdfPCell(New Phrase(hdt, helvetica)) With {.HorizontalAlignment = Element.ALIGN_LEFT} 'Set a cell
+                    Dim cellule As New PdfPCell(New Phrase(hdt, helvetica)) With {.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT} 'Set a cell
                     myTable.AddCell(cellule) ' Add cell to table
                     Dim donneesCI As DonneesCalcul
                     If IsNothing(rationCInbJours) = False Then
@@ -112,7 +112,7 @@ Partial Module Impression
                                 End If
                             End If
 
-                            cellule.HorizontalAlignment = Element.ALIGN_RIGHT
+                            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                             myTable.AddCell(cellule)
                             j += 1
                         Next
@@ -147,7 +147,7 @@ Partial Module Impression
                                 End If
                             End If
 
-                            cellule.HorizontalAlignment = Element.ALIGN_RIGHT
+                            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                             myTable.AddCell(cellule)
                         Next
                     End If
@@ -233,7 +233,7 @@ Partial Module Impression
             End Select
             If IsNothing(myTable) = False Then
                 helvetica.Size = (10 * myBouton.Ech)
-                Dim cellComplement1j As New PdfPCell(New Phrase(titreTable, helvetica)) With {.Colspan = qteColonnes + 1, .HorizontalAlignment = Element.ALIGN_CENTER}
+                Dim cellComplement1j As New PdfPCell(New Phrase(titreTable, helvetica)) With {.Colspan = qteColonnes + 1, .HorizontalAlignment = iTextSharp.text.Element.ALIGN_CENTER}
                 myTable.AddCell(cellComplement1j)
 
                 helvetica.Size = 6.5 * myBouton.Ech
@@ -253,9 +253,9 @@ Partial Module Impression
                 Do
                     Dim rationCINbJour = rationCI.ListeNiveauCINbJours(hdProgression)
                     If IsNothing(rationCINbJour) = False Then
-                        Dim cellDebut As New PdfPCell(New Phrase(rationCINbJour.Debut, helvetica)) With {.HorizontalAlignment = Element.ALIGN_LEFT}
+                        Dim cellDebut As New PdfPCell(New Phrase(rationCINbJour.Debut, helvetica)) With {.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT}
                         myTable.AddCell(cellDebut)
-                        Dim cellFin As New PdfPCell(New Phrase(rationCINbJour.Fin, helvetica)) With {.HorizontalAlignment = Element.ALIGN_LEFT}
+                        Dim cellFin As New PdfPCell(New Phrase(rationCINbJour.Fin, helvetica)) With {.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT}
                         myTable.AddCell(cellFin)
                         Dim j As Integer = 0
                         For Each prodCINbJ In rationCINbJour.Donnees.ListeProduitCalcul
@@ -294,7 +294,7 @@ Partial Module Impression
                                     cellule = New PdfPCell(New Phrase("", helvetica))
                                 End If
                             End If
-                            cellule.HorizontalAlignment = Element.ALIGN_RIGHT
+                            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                             myTable.AddCell(cellule)
                             j += 1
                         Next
@@ -320,7 +320,7 @@ Partial Module Impression
                                 End If
                             End If
 
-                            cellule.HorizontalAlignment = Element.ALIGN_RIGHT
+                            cellule.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                             myTable.AddCell(cellule)
                         Next
                     End If

@@ -56,35 +56,35 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 12 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(12 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString), 0)
 
                 '-----digestibilite-----
                 label = Traduire("Digestibilité", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 9 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(9 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
 
                 '-----dndf-----
                 label = Traduire("dNDF (%)", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 9 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(9 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + (9 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + (9 * myBouton.Ech) + hauteurString), 0)
 
                 '-----encombrement-----
                 label = Traduire("Encombrement", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 9 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(9 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 25 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 25 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
 
                 '-----ndf indigestible-----
                 label = Traduire("NDF indig (g/kgMS)", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 9 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(9 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 25 * myBouton.Ech), ConvertY(myBouton.Ypos + (9 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 25 * myBouton.Ech), ConvertY(myBouton.Ypos + (9 * myBouton.Ech) + hauteurString), 0)
 
                 '---positionnement graphique fibre---
                 If File.Exists(REP_APPLI & "/Images/Icownic/fibre.png") Then
@@ -140,28 +140,28 @@ Partial Module Impression
                     label = optiP.Entete
                     canvas.SetFontAndSize(bf_helv_bold, 9 * myBouton.Ech)
                     hauteurString = PointsToMillimeters(9 * myBouton.Ech)
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString), 0)
                     canvas.SetFontAndSize(bf_helv, 9 * myBouton.Ech)
                     label = optiP.EnteteNDF & " : " & optiP.txtNDFDig
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
                     label = optiP.EnteteTauxNDF & " : " & optiP.txtTauxNDFDig
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 50 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 50 * myBouton.Ech), ConvertY(myBouton.Ypos + (5 * myBouton.Ech) + hauteurString), 0)
                     label = optiP.TypeRation
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (10 * myBouton.Ech) + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (10 * myBouton.Ech) + hauteurString), 0)
                     label = optiP.Repere
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 50 * myBouton.Ech), ConvertY(myBouton.Ypos + (10 * myBouton.Ech) + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 50 * myBouton.Ech), ConvertY(myBouton.Ypos + (10 * myBouton.Ech) + hauteurString), 0)
                     ' The comment line alone is set in 8 pt italic. The font is set back to
                     ' regular 9 pt after the graphs, so later drawing does not inherit it.
                     canvas.SetFontAndSize(bf_helv_italic, 8 * myBouton.Ech)
                     label = optiP.Commentaire
-                    AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (15 * myBouton.Ech) + hauteurString), 0)
+                    AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + (15 * myBouton.Ech) + hauteurString), 0)
                     Dim posY As Single
                     ' Graph rows start 23 × Ech below the block top and step down 12 × Ech each,
                     ' so the block's height grows with the number of graphs.
                     posY = myBouton.Ypos + (23 * myBouton.Ech)
                     For Each graphe As GrapheOptiphibreView In optiP.ListeGraphes
                         label = graphe.Titre
-                        AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(posY + (2 * myBouton.Ech) + hauteurString), 0)
+                        AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(posY + (2 * myBouton.Ech) + hauteurString), 0)
                         ' The gauge picture is not checked for existence. If it is missing,
                         ' GetInstance throws, and the remaining rows are not drawn.
                         Dim uriFichier As Uri = New Uri(REP_APPLI & "/Images/Indicateurs/Jauge OptipHibre.jpg", UriKind.Absolute)
@@ -229,13 +229,13 @@ Partial Module Impression
                 ' term comes from doc.PageSize.Width, so it is in points and is added outside
                 ' ConvertX. Example: with a 595 pt page, RenvoieLargeur 40 and Ech 1, the offset
                 ' is 119 pt.
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
             Else
                 label = viewProd.NomGMQPetit
                 canvas.SetFontAndSize(bf_helv, 12 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(12 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
             End If
             If File.Exists(viewProd.ImageSource) Then
                 Dim uriFichier As Uri = New Uri(viewProd.ImageSource, UriKind.Absolute)
@@ -257,7 +257,7 @@ Partial Module Impression
             ' again.
             canvas.SetColorFill(New BaseColor(133, 179, 63))
             largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-            AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString + (34 * myBouton.Ech)), 0)
+            AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString + (34 * myBouton.Ech)), 0)
 
             If viewProd.AffichePerformance = Visibility.Visible Then
                 label = Traduire("Performance objectif : ", False, False, "")
@@ -268,7 +268,7 @@ Partial Module Impression
                 ' the pair is centred as one line even though it is drawn in two colours.
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label + "   " + viewProd.ValeurObjectif, True))
                 Dim x As String = ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2
-                AddTextAligned(Element.ALIGN_LEFT, label, x, ConvertY(myBouton.Ypos + hauteurString + (45 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, x, ConvertY(myBouton.Ypos + hauteurString + (45 * myBouton.Ech)), 0)
 
                 ' Re-measured on the label alone, so the objective starts just after it, 2 × Ech
                 ' further right.
@@ -277,7 +277,7 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(133, 179, 63))
-                AddTextAligned(Element.ALIGN_LEFT, label, CSng(x + ConvertX((2 * myBouton.Ech) + largeurString)), ConvertY(myBouton.Ypos + hauteurString + (45 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, CSng(x + ConvertX((2 * myBouton.Ech) + largeurString)), ConvertY(myBouton.Ypos + hauteurString + (45 * myBouton.Ech)), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
             End If
         Catch ex As Exception
@@ -330,14 +330,14 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 12 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(12 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 12 * myBouton.Ech), ConvertY(myBouton.Ypos + (3 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 12 * myBouton.Ech), ConvertY(myBouton.Ypos + (3 * myBouton.Ech) + hauteurString), 0)
 
                 'Affichage Temperature
                 label = viewProd.EnteteTemperature
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (10 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (10 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.Temperature)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
@@ -345,7 +345,7 @@ Partial Module Impression
                 ' black so the next header is not coloured.
                 canvas.SetColorFill(New BaseColor(133, 179, 63))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (15 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (15 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage Humidite
@@ -353,13 +353,13 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (20 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (20 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.Humidite)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(133, 179, 63))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (25 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (25 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage THI
@@ -367,13 +367,13 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (30 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 0 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (30 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.THI)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(133, 179, 63))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (35 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (35 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage Perte de lait
@@ -381,7 +381,7 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (12 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (12 * myBouton.Ech)), 0)
 
                 'image lait
                 Dim uri1 = New Uri(REP_APPLI & "/Images/Icownic/lait.png", UriKind.Absolute)
@@ -396,7 +396,7 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(133, 179, 63))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 43 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 43 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
             Else
                 'Affichage Temperature
@@ -406,19 +406,19 @@ Partial Module Impression
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
                 ' Same centring as the production title: half the button width from the page size
                 ' in points, minus half the text width.
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString), 0)
 
                 label = viewProd.EnteteTemperature
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (8 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (8 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.Temperature)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(80, 119, 149))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (14 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (14 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage Humidite
@@ -426,13 +426,13 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (26 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos), ConvertY(myBouton.Ypos + hauteurString + (26 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.Humidite)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(80, 119, 149))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 6 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage THI
@@ -440,13 +440,13 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (8 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (8 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.THI)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(80, 119, 149))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 38 * myBouton.Ech), ConvertY(myBouton.Ypos + (14 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 38 * myBouton.Ech), ConvertY(myBouton.Ypos + (14 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
                 'Affichage Perte Lait
@@ -454,13 +454,13 @@ Partial Module Impression
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (26 * myBouton.Ech)), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 32 * myBouton.Ech), ConvertY(myBouton.Ypos + hauteurString + (26 * myBouton.Ech)), 0)
 
                 label = Arrondi(viewProd.PerteLait)
                 canvas.SetFontAndSize(bf_helv_bold, 10 * myBouton.Ech)
                 canvas.SetColorFill(New BaseColor(80, 119, 149))
                 largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
-                AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 38 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos + 38 * myBouton.Ech), ConvertY(myBouton.Ypos + (32 * myBouton.Ech) + hauteurString), 0)
                 canvas.SetColorFill(New BaseColor(0, 0, 0))
 
             End If

@@ -12,10 +12,10 @@ Partial Module Impression
 
     Private TableHeight As Single
 
-    Private helveticaBold As New Font(Font.FontFamily.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
-    Private helvetica As New Font(Font.FontFamily.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
-    Private helveticaItalic As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 10, iTextSharp.text.Font.ITALIC, BaseColor.BLACK)
-    Private helveticaBoldItalic As New iTextSharp.text.Font(iTextSharp.text.Font.FontFamily.HELVETICA, 10, iTextSharp.text.Font.BOLDITALIC, BaseColor.BLACK)
+    Private helveticaBold As New Font(Font.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
+    Private helvetica As New Font(Font.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
+    Private helveticaItalic As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 10, iTextSharp.text.Font.ITALIC, BaseColor.BLACK)
+    Private helveticaBoldItalic As New iTextSharp.text.Font(iTextSharp.text.Font.HELVETICA, 10, iTextSharp.text.Font.BOLDITALIC, BaseColor.BLACK)
 
     ''' <summary>
     ''' The BaseFonts are derived once from the fonts above because canvas.SetFontAndSize needs a

@@ -230,20 +230,20 @@ Public Class ImpressionCDC
                 Dim cell As PdfPCell
                 For Each ProduitCdc As EvremexCDCProduit In Me._cdcACalculer.ListeProduitChoisiLocal
                     'We first print the bullet
-                    cell = New PdfPCell(New Phrase("•", New Font(Font.FontFamily.HELVETICA, 10)))
-                    cell.HorizontalAlignment = Element.ALIGN_CENTER
+                    cell = New PdfPCell(New Phrase("•", New Font(Font.HELVETICA, 10)))
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_CENTER
                     cell.Border = iTextSharp.text.Rectangle.NO_BORDER
                     pdfTable.AddCell(cell)
                     ' VB string comparison treats Nothing as "", so a missing comment also gets
                     ' the default sentence. Left keeps at most the first 17 characters of Libelle.
                     If ProduitCdc.Commentaire = "" Then
-                        cell = New PdfPCell(New Phrase("Contient du " & Left(ProduitCdc.Libelle, 17) & " à raison de " & ProduitCdc.Quantite & " g/animal/jour", New Font(Font.FontFamily.HELVETICA, 10)))
+                        cell = New PdfPCell(New Phrase("Contient du " & Left(ProduitCdc.Libelle, 17) & " à raison de " & ProduitCdc.Quantite & " g/animal/jour", New Font(Font.HELVETICA, 10)))
                     Else
-                        cell = New PdfPCell(New Phrase(ProduitCdc.Commentaire, New Font(Font.FontFamily.HELVETICA, 10)))
+                        cell = New PdfPCell(New Phrase(ProduitCdc.Commentaire, New Font(Font.HELVETICA, 10)))
                     End If
                     'We print the produit
 
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.Border = iTextSharp.text.Rectangle.NO_BORDER
                     pdfTable.AddCell(cell)
                 Next
@@ -255,7 +255,7 @@ Public Class ImpressionCDC
                 ' The margin widens the column on the left, right and top only. Rows that do not
                 ' fit are not drawn by the single Go call.
                 Dim rectMargin As New iTextSharp.text.Rectangle(x1_Rectangle - margin, y1_Rectangle - margin, x1_Rectangle + x_Rectangle + margin, y1_Rectangle - y_Rectangle)
-                ct.SetSimpleColumn(rectMargin)
+                ct.SetSimpleColumn(rectMargin.Left, rectMargin.Bottom, rectMargin.Right, rectMargin.Top)
                 ct.Go()
 
 
@@ -287,21 +287,21 @@ Public Class ImpressionCDC
             ' ct2 is reused: each SetSimpleColumn and SetText pair replaces the previous region
             ' and text before Go.
             ct2.SetSimpleColumn(120, 290, 500, 50)
-            ct2.SetText(New Phrase(Me._produitEnCours.GetConseilIncorporation(), New Font(Font.FontFamily.HELVETICA, 10)))
+            ct2.SetText(New Phrase(Me._produitEnCours.GetConseilIncorporation(), New Font(Font.HELVETICA, 10)))
             ct2.Go()
 
             'ajout de la date
             ct2.SetSimpleColumn(33, 85, 500, 50)
-            ct2.SetText(New Phrase(Traduire("Date de calcul du minéral : ") & Format(Me._produitEnCours.DatesProduit.DateCreation, "dd/MM/yyyy"), New Font(Font.FontFamily.HELVETICA, 9)))
+            ct2.SetText(New Phrase(Traduire("Date de calcul du minéral : ") & Format(Me._produitEnCours.DatesProduit.DateCreation, "dd/MM/yyyy"), New Font(Font.HELVETICA, 9)))
             ct2.Go()
 
             'ajout de la date
             ct2.SetSimpleColumn(285, 85, 500, 50)
-            ct2.SetText(New Phrase(Traduire("Date de calcul du prix : ") & Format(Me._produitEnCours.DatesProduit.DateModification, "dd/MM/yyyy"), New Font(Font.FontFamily.HELVETICA, 9)))
+            ct2.SetText(New Phrase(Traduire("Date de calcul du prix : ") & Format(Me._produitEnCours.DatesProduit.DateModification, "dd/MM/yyyy"), New Font(Font.HELVETICA, 9)))
             ct2.Go()
 
             ct2.SetSimpleColumn(33, 70, 550, 20)
-            ct2.SetText(New Phrase(Traduire("Le " & Format(Date.Now, "dd/MM/yyyy")) & Traduire(" à ") & Format(Date.Now, "HH:mm") & Traduire(". Document non contractuel. Pour plus d'informations veuillez vous rapprocher de votre fournisseur."), New Font(Font.FontFamily.HELVETICA, 9)))
+            ct2.SetText(New Phrase(Traduire("Le " & Format(Date.Now, "dd/MM/yyyy")) & Traduire(" à ") & Format(Date.Now, "HH:mm") & Traduire(". Document non contractuel. Pour plus d'informations veuillez vous rapprocher de votre fournisseur."), New Font(Font.HELVETICA, 9)))
 
             ct2.Go()
 
@@ -319,7 +319,7 @@ Public Class ImpressionCDC
         Dim x As Single = Me.ConvertX(133)
         Dim y As Single = Me.ConvertY(78 + i * 5)
         over.SaveState()
-        ColumnText.ShowTextAligned(over, Element.ALIGN_LEFT, New Phrase("•", New Font(Font.FontFamily.HELVETICA, 8)), x, y, 0)
+        ColumnText.ShowTextAligned(over, iTextSharp.text.Element.ALIGN_LEFT, New Phrase("•", New Font(Font.HELVETICA, 8)), x, y, 0)
         over.RestoreState()
     End Sub
 
@@ -328,7 +328,7 @@ Public Class ImpressionCDC
         Dim x As Single = Me.ConvertX(136)
         Dim y As Single = Me.ConvertY(78 + i * 5)
         over.SaveState()
-        ColumnText.ShowTextAligned(over, Element.ALIGN_LEFT, New Phrase(libelleProduit, New Font(Font.FontFamily.HELVETICA, 8)), x, y, 0)
+        ColumnText.ShowTextAligned(over, iTextSharp.text.Element.ALIGN_LEFT, New Phrase(libelleProduit, New Font(Font.HELVETICA, 8)), x, y, 0)
         over.RestoreState()
     End Sub
 
@@ -371,7 +371,7 @@ Public Class ImpressionCDC
                     cb.SetColorFill(BaseColor.RED)
                     cb.FillStroke()
                     Dim bf As BaseFont = BaseFont.CreateFont(BaseFont.HELVETICA, BaseFont.CP1252, BaseFont.NOT_EMBEDDED)
-                    cb.SetColorFill(BaseColor.DARK_GRAY)
+                    cb.SetColorFill(BaseColor.DarkGray)
                     cb.SetFontAndSize(bf, 8)
                     cb.BeginText()
                     Dim text As String = "Some text here"

@@ -36,7 +36,7 @@ Public Class ImpressionListeEleveur
 
         ' The x position (in mm) is page width minus text width minus 5, so the print date ends 5
         ' mm from the right edge.
-        Me.AddTextAligned(Element.ALIGN_LEFT, text, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth - 5), ConvertY(5 + hauteurTexte), 0)
+        Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, text, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth - 5), ConvertY(5 + hauteurTexte), 0)
 
         canvas.SetFontAndSize(bf_helv_bold, 16)
         hauteurTexte = Utilities.PointsToMillimeters(16)
@@ -44,7 +44,7 @@ Public Class ImpressionListeEleveur
         textWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(text, True))
 
         ' The title is centred: (page width − text width) / 2.
-        Me.AddTextAligned(Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(10 + hauteurTexte), 0)
+        Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(10 + hauteurTexte), 0)
 
         Dim tableau As PdfPTable
         Dim cellule As PdfPCell

@@ -14,10 +14,10 @@ Public Class ImpressionProduits
     Private pdfWriter As PdfWriter
     Private TableHeight As Single
     Private stamper As PdfStamper
-    Private helveticaBold As Font = New Font(Font.FontFamily.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
-    Private helvetica As Font = New Font(Font.FontFamily.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
-    Private helveticaItalic As Font = New Font(Font.FontFamily.HELVETICA, 10, Font.ITALIC, BaseColor.BLACK)
-    Private helveticaBoldItalic As Font = New Font(Font.FontFamily.HELVETICA, 10, Font.BOLDITALIC, BaseColor.BLACK)
+    Private helveticaBold As Font = New Font(Font.HELVETICA, 10, Font.BOLD, BaseColor.BLACK)
+    Private helvetica As Font = New Font(Font.HELVETICA, 10, Font.NORMAL, BaseColor.BLACK)
+    Private helveticaItalic As Font = New Font(Font.HELVETICA, 10, Font.ITALIC, BaseColor.BLACK)
+    Private helveticaBoldItalic As Font = New Font(Font.HELVETICA, 10, Font.BOLDITALIC, BaseColor.BLACK)
     ''' <summary>
     ''' Direct canvas text needs a BaseFont rather than a Font, hence these versions derived from
     ''' the Font fields above.
@@ -129,8 +129,8 @@ Public Class ImpressionProduits
             ' wrong row.
             If (titre <> "Eleveur" Or typeProduit = EnumsApplication.Location.ELEVEUR) AndAlso (titre <> "Prix" Or typeProduit <> EnumsApplication.Location.MONDIAL) Then
                 Dim cell As New PdfPCell(New Phrase(GestionTraduction.Traduire(titre, False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), helveticaBold))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
-                cell.VerticalAlignment = Element.ALIGN_MIDDLE
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cell.Border = Rectangle.TOP_BORDER + Rectangle.LEFT_BORDER
                 ' The last column gets the right border: Prix normally, Type for MONDIAL.
                 If titre = "Prix" Then
@@ -159,12 +159,12 @@ Public Class ImpressionProduits
             End Select
 
             Dim cell As New PdfPCell(New Phrase(CStr(i), helvetica))
-            cell.HorizontalAlignment = Element.ALIGN_LEFT
-            cell.VerticalAlignment = Element.ALIGN_MIDDLE
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
             cell = New PdfPCell(New Phrase(produit.ProduitPropriete.Nom.Nom, helvetica))
-            cell.HorizontalAlignment = Element.ALIGN_LEFT
-            cell.VerticalAlignment = Element.ALIGN_MIDDLE
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
             ' A missing category or breeder still adds an empty cell to keep the row's column
             ' count.
@@ -173,8 +173,8 @@ Public Class ImpressionProduits
             Else
                 cell = New PdfPCell(New Phrase("", helvetica))
             End If
-            cell.HorizontalAlignment = Element.ALIGN_LEFT
-            cell.VerticalAlignment = Element.ALIGN_MIDDLE
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
             If typeProduit = EnumsApplication.Location.ELEVEUR Then
                 If Not IsNothing(produit.TechniciensProprietes.Eleveur) Then
@@ -182,21 +182,21 @@ Public Class ImpressionProduits
                 Else
                     cell = New PdfPCell(New Phrase("", helvetica))
                 End If
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
-                cell.VerticalAlignment = Element.ALIGN_MIDDLE
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 table.AddCell(cell)
             End If
             ' Price is shown with three decimals, e.g. 12.5 prints as 12.500 with the current
             ' culture's separator. Without a chosen price an empty cell keeps the column filled.
             If typeProduit <> EnumsApplication.Location.MONDIAL AndAlso produit.ProprietesRation.GetPrixMsChoisi() Then
                 cell = New PdfPCell(New Phrase(Format(produit.ProprietesRation.GetPrixAffichage(), "0.000"), helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
-                cell.VerticalAlignment = Element.ALIGN_MIDDLE
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 table.AddCell(cell)
             ElseIf typeProduit <> EnumsApplication.Location.MONDIAL Then
                 cell = New PdfPCell(New Phrase("", helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
-                cell.VerticalAlignment = Element.ALIGN_MIDDLE
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 table.AddCell(cell)
             End If
 

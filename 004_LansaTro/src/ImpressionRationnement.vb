@@ -73,14 +73,14 @@ Partial Public Class ImpressionRationnement
 
         textWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(text, True))
 
-        Me.AddTextAligned(Element.ALIGN_LEFT, text, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth - 5), ConvertY(5 + hauteurTexte), 0)
+        Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, text, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth - 5), ConvertY(5 + hauteurTexte), 0)
 
         canvas.SetFontAndSize(bf_helv_bold, 16)
         hauteurTexte = Utilities.PointsToMillimeters(16)
         text = Traduire("BILAN RATIONNEMENT")
         textWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(text, True))
 
-        Me.AddTextAligned(Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(10 + hauteurTexte), 0)
+        Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(10 + hauteurTexte), 0)
 
         canvas.SetFontAndSize(bf_helv, 14)
         hauteurTexte = Utilities.PointsToMillimeters(14)
@@ -88,7 +88,7 @@ Partial Public Class ImpressionRationnement
 
         textWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(text, True))
 
-        Me.AddTextAligned(Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(18 + hauteurTexte), 0)
+        Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, text, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - textWidth) / 2), ConvertY(18 + hauteurTexte), 0)
 
         Dim tableau As PdfPTable
 
@@ -192,12 +192,12 @@ Partial Public Class ImpressionRationnement
             canvas.SetFontAndSize(bf_helv, 12)
             ' The "supplied" label goes top-left in green and the "need" label top-right in blue,
             ' each 2 mm above the frame.
-            Me.AddTextAligned(Element.ALIGN_LEFT, libelleValeurs1, ConvertX(left + 2), ConvertY(top - 2), 0)
+            Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, libelleValeurs1, ConvertX(left + 2), ConvertY(top - 2), 0)
 
             canvas.SetRGBColorFill(bleuNil.R, bleuNil.G, bleuNil.B)
             canvas.SetFontAndSize(bf_helv, 12)
             Dim textWidth As Single = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(libelleValeurs2, True))
-            Me.AddTextAligned(Element.ALIGN_LEFT, libelleValeurs2, ConvertX(width + left - textWidth), ConvertY(top - 2), 0)
+            Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, libelleValeurs2, ConvertX(width + left - textWidth), ConvertY(top - 2), 0)
 
             canvas.SetRGBColorFill(0, 0, 0)
 
@@ -223,7 +223,7 @@ Partial Public Class ImpressionRationnement
                 textWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
 
                 ' The weight label is centred under its tick.
-                Me.AddTextAligned(Element.ALIGN_LEFT, label, ConvertX(left + spacingX * i - textWidth / 2), ConvertY(top + height + 2 + hauteurTexte), 0)
+                Me.AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(left + spacingX * i - textWidth / 2), ConvertY(top + height + 2 + hauteurTexte), 0)
             Next
 
             'On calcule axe Y en fonction des minima et maxima des courbes

@@ -318,7 +318,7 @@ Namespace Evremex.Model
                     Next
 
                     Dim rect As New Rectangle(x1 - maxY2, y1 - maxY2, x1 + xImage + maxY2, y1 - yPos)
-                    colText.SetSimpleColumn(rect)
+                    colText.SetSimpleColumn(rect.Left, rect.Bottom, rect.Right, rect.Top)
                     colText.Go()
 
 
@@ -330,7 +330,7 @@ Namespace Evremex.Model
                 colText2.SetSimpleColumn(120, 290, 500, 50)
                 ' The comment prints in both templates. Text that does not fit the 120–500 by
                 ' 50–290 box is not written.
-                colText2.SetText(New Phrase(_evremexRecette.Commentaire, New Font(Font.FontFamily.COURIER, 10)))
+                colText2.SetText(New Phrase(_evremexRecette.Commentaire, New Font(Font.COURIER, 10)))
                 colText2.Go()
 
                 ' Each SetText replaces the previous phrase, so one ColumnText serves every footer
@@ -338,7 +338,7 @@ Namespace Evremex.Model
                 colText2.SetSimpleColumn(33, 85, 500, 50)
                 colText2.SetText(New Phrase(GestionTraduction.Traduire("Date de calcul du minéral : ") +
                                             Format(_evremexRecette.DateCreation, "dd/MM/yyyy"),
-                                                New Font(Font.FontFamily.COURIER, 9)))
+                                                New Font(Font.COURIER, 9)))
                 colText2.Go()
                 ' The price date falls back from the value passed in, to the recipe's
                 ' DateCalculPrix, then to DateCreation. The result stays in the field for later
@@ -353,7 +353,7 @@ Namespace Evremex.Model
                 colText2.SetSimpleColumn(285, 85, 500, 50)
                 colText2.SetText(New Phrase(GestionTraduction.Traduire("Date de calcul du prix : ") +
                                             Format(_dateCalculPrix, "dd/MM/yyyy"),
-                                                New Font(Font.FontFamily.COURIER, 9)))
+                                                New Font(Font.COURIER, 9)))
                 colText2.Go()
 
                 colText2.SetSimpleColumn(33, 70, 550, 20)
@@ -362,7 +362,7 @@ Namespace Evremex.Model
                                             GestionTraduction.Traduire(" à ") +
                                             Format(Date.Now, "HH:mm") +
                                             GestionTraduction.Traduire(". Document non contractuel. Pour plus d'informations veuillez vous rapprocher de votre fournisseur."),
-                                               New Font(Font.FontFamily.COURIER, 9)))
+                                               New Font(Font.COURIER, 9)))
 
                 colText2.Go()
 
@@ -473,7 +473,7 @@ Namespace Evremex.Model
             ColumnText.ShowTextAligned(over, alignment:=0,
                                        phrase:=New Phrase(
                                        "•",
-                                       New Font(Font.FontFamily.COURIER, 8)),
+                                       New Font(Font.COURIER, 8)),
                                        x:=ConvertX(133),
                                        y:=ConvertY(78 + i * 5), rotation:=0)
             over.RestoreState()
@@ -485,7 +485,7 @@ Namespace Evremex.Model
             ColumnText.ShowTextAligned(over, alignment:=0,
                                        phrase:=New Phrase(
                                        produit,
-                                       New Font(Font.FontFamily.COURIER, 8)),
+                                       New Font(Font.COURIER, 8)),
                                        x:=ConvertX(136),
                                        y:=ConvertY(78 + i * 5), rotation:=0)
             over.RestoreState()
@@ -644,7 +644,7 @@ Namespace Evremex.Model
                         contenuPage.SetColorFill(BaseColor.RED)
                         contenuPage.FillStroke()
 
-                        contenuPage.SetColorFill(BaseColor.DARK_GRAY)
+                        contenuPage.SetColorFill(BaseColor.DarkGray)
                         contenuPage.SetFontAndSize(bf_helv, 8)
                         contenuPage.BeginText()
 

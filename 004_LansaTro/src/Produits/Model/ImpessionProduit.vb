@@ -130,7 +130,7 @@ Namespace Produits.Model
                 ' Right-aligned by hand: X = page width − text width − 5, all in mm. A 148 mm page
                 ' with 30 mm of text starts the date at 113 mm.
                 PosX = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(strDate, True))
-                AddTextAligned(Element.ALIGN_LEFT, strDate, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - PosX - 5), ConvertY(5 + sizeMm), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, strDate, ConvertX(Utilities.PointsToMillimeters(doc.PageSize.Width) - PosX - 5), ConvertY(5 + sizeMm), 0)
                 ' GetEffectiveStringWidth measures with the canvas's current font, so the font
                 ' must be set before the title is measured.
                 canvas.SetFontAndSize(bf_helv_bold, 16)
@@ -141,11 +141,11 @@ Namespace Produits.Model
                 PosX = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(strDate, True))
                 ' Centred: (page width − text width) / 2. A 148 mm page with a 100 mm title starts
                 ' it at 24 mm.
-                AddTextAligned(Element.ALIGN_LEFT, strDate, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - PosX) / 2), ConvertY(10 + sizeMm), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, strDate, ConvertX((Utilities.PointsToMillimeters(doc.PageSize.Width) - PosX) / 2), ConvertY(10 + sizeMm), 0)
                 ' Both section headings reuse the 16 pt bold canvas font set above.
-                AddTextAligned(Element.ALIGN_LEFT, GestionTraduction.Traduire("Définition"), ConvertX(10), ConvertY(26 + sizeMm), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, GestionTraduction.Traduire("Définition"), ConvertX(10), ConvertY(26 + sizeMm), 0)
 
-                AddTextAligned(Element.ALIGN_LEFT, GestionTraduction.Traduire("Nutriments"), ConvertX(130), ConvertY(26 + sizeMm), 0)
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, GestionTraduction.Traduire("Nutriments"), ConvertX(130), ConvertY(26 + sizeMm), 0)
                 Dim v = _produitEnCours.CodeProduit.CodeElement
                 ' Two columns splitting half the page width 2:5. On a 420 pt page that is 60 pt
                 ' for labels and 150 pt for values.
@@ -156,8 +156,8 @@ Namespace Produits.Model
                 helveticaBold.Size = 10
                 'Nom
                 cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("NOM"), helveticaBold))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
-                ' 5 is Element.ALIGN_MIDDLE, so the text is centred vertically.
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
+                ' 5 is iTextSharp.text.Element.ALIGN_MIDDLE, so the text is centred vertically.
                 cell.VerticalAlignment = 5
                 ' No borders, so the rows read as a label/value list rather than a grid.
                 cell.Border = 0
@@ -165,7 +165,7 @@ Namespace Produits.Model
                 cell.PaddingBottom = 5
                 headerTable.AddCell(cell)
                 cell = New PdfPCell(New Phrase(_produitEnCours.GetNom, helvetica))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = 5
                 cell.Border = 0
                 cell.PaddingTop = 5
@@ -177,14 +177,14 @@ Namespace Produits.Model
                     ' Only products at the ELEVEUR location that have an Eleveur set show this
                     ' row.
                     cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("ELEVEUR"), helveticaBold))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
                     cell.PaddingBottom = 5
                     headerTable.AddCell(cell)
                     cell = New PdfPCell(New Phrase(_produitEnCours.TechniciensProprietes.Eleveur.Nom, helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -204,14 +204,14 @@ Namespace Produits.Model
                         cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("PRIX/kg MB"), helveticaBold))
                     End If
 
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
                     cell.PaddingBottom = 5
                     headerTable.AddCell(cell)
                     cell = New PdfPCell(New Phrase(Format(Math.Round(Val(_produitEnCours.ProprietesRation.GetPrixAffichage), 3), "0.000") & " " & SYMBOLE_MONETAIRE, helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -228,13 +228,13 @@ Namespace Produits.Model
                     If Not IsNothing(_produitEnCours.ProprietesRation.GetIngestibilite) Then
                         If (_produitEnCours.GetCategorie.IngestibiliteActive) Then
                             cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("INGESTIBILITE"), helveticaBold))
-                            cell.HorizontalAlignment = Element.ALIGN_LEFT
+                            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                             cell.VerticalAlignment = 5
                             cell.Border = 0
                             headerTable.AddCell(cell)
 
                             cell = New PdfPCell(New Phrase(_produitEnCours.ProprietesRation.GetIngestibilite.Nom, helvetica))
-                            cell.HorizontalAlignment = Element.ALIGN_LEFT
+                            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                             cell.VerticalAlignment = 5
                             cell.Border = 0
                             cell.PaddingTop = 5
@@ -244,7 +244,7 @@ Namespace Produits.Model
                     End If
 
                     cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("CATEGORIE"), helveticaBold))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -252,7 +252,7 @@ Namespace Produits.Model
                     headerTable.AddCell(cell)
 
                     cell = New PdfPCell(New Phrase(_produitEnCours.GetCategorie.Nom, helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -265,7 +265,7 @@ Namespace Produits.Model
                     ' The comment row shows GetConseilIncorporation and, like the price, is left
                     ' out for MONDIAL products.
                     cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("COMMENTAIRE"), helveticaBold))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -273,7 +273,7 @@ Namespace Produits.Model
                     headerTable.AddCell(cell)
 
                     cell = New PdfPCell(New Phrase(_produitEnCours.GetConseilIncorporation, helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -287,14 +287,14 @@ Namespace Produits.Model
                     cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("POSOLOGIE") & " " & GestionTraduction.Traduire("g/animal/j"), helveticaBold))
                     ' Dosage appears only for ELEVEUR products of type MineralALaCarte that have a
                     ' Posologie.
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
                     cell.PaddingBottom = 5
                     headerTable.AddCell(cell)
                     cell = New PdfPCell(New Phrase(_produitEnCours.MineralProprietes.MineralALaCarte.Posologie, helvetica))
-                    cell.HorizontalAlignment = Element.ALIGN_LEFT
+                    cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                     cell.VerticalAlignment = 5
                     cell.Border = 0
                     cell.PaddingTop = 5
@@ -315,22 +315,22 @@ Namespace Produits.Model
                 helvetica.Size = 10
                 helveticaBold.Size = 10
                 cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("Nutriment"), helveticaBold))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = 5
                 headerTempTable.AddCell(cell)
 
                 cell = New PdfPCell(New Phrase(GestionDonnees.RenvoieNom(1, "NUTRIMENT", "", "", "", False, True, False, "ABBREVIATION"), helveticaBold))
 
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = 5
                 headerTempTable.AddCell(cell)
                 cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("Valeur"), helveticaBold))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = 5
                 headerTempTable.AddCell(cell)
 
                 cell = New PdfPCell(New Phrase(GestionTraduction.Traduire("Unité/kg"), helveticaBold))
-                cell.HorizontalAlignment = Element.ALIGN_LEFT
+                cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = 5
                 headerTempTable.AddCell(cell)
                 ' Nutrient rows are printed at 7 pt, below the 10 pt header row.
@@ -341,7 +341,7 @@ Namespace Produits.Model
                     If Not (IsNothing(nutriment) OrElse nutriment.Etat.Visible <> EtatVisible.Visible) Then
                         'nom
                         cell = New PdfPCell(New Phrase(nutriment.Nom, helveticaBold))
-                        cell.HorizontalAlignment = Element.ALIGN_LEFT
+                        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                         cell.VerticalAlignment = 5
                         headerTempTable.AddCell(cell)
                         'Ms
@@ -354,13 +354,13 @@ Namespace Produits.Model
                             ms = "X"
                         End If
                         cell = New PdfPCell(New Phrase(ms, helvetica))
-                        cell.HorizontalAlignment = Element.ALIGN_MIDDLE
+                        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                         cell.VerticalAlignment = 5
                         headerTempTable.AddCell(cell)
 
                         'valeur
                         cell = New PdfPCell(New Phrase(Arrondi(Val(nutriment.Valeur)), helvetica))
-                        cell.HorizontalAlignment = Element.ALIGN_RIGHT
+                        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                         cell.VerticalAlignment = 5
                         headerTempTable.AddCell(cell)
 
@@ -369,7 +369,7 @@ Namespace Produits.Model
                         Else
                             cell = New PdfPCell(New Phrase("", helvetica))
                         End If
-                        cell.HorizontalAlignment = Element.ALIGN_RIGHT
+                        cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
                         cell.VerticalAlignment = 5
                         headerTempTable.AddCell(cell)
                     End If

@@ -119,7 +119,7 @@ Namespace Rations.Impression.Model
         ''' <summary>
         ''' Affiche un texte selon la configuration d'alignement et centré sur X/Y, qu'il soit de 1 seule ligne ou multiligne.
         ''' </summary>
-        ''' <param name="alignment">Constante de type Element.ALIGN_CENTER, Element.ALIGN_LEFT, Element.ALIGN_RIGHT</param>
+        ''' <param name="alignment">Constante de type iTextSharp.text.Element.ALIGN_CENTER, iTextSharp.text.Element.ALIGN_LEFT, iTextSharp.text.Element.ALIGN_RIGHT</param>
         ''' <param name="text">Texte</param>
         ''' <param name="x">position X</param>
         ''' <param name="y">position Y</param>
