@@ -21,7 +21,8 @@ Public Class Range
             Return values
         End Get
         Set(value As Object)
-            Cells.Value = XLCellValue.FromObject(value, Globalization.CultureInfo.InvariantCulture)
+            ' As in Excel, an empty string leaves the cell empty.
+            Cells.Value = If(TypeOf value Is String AndAlso CStr(value) = "", Blank.Value, XLCellValue.FromObject(value, Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
