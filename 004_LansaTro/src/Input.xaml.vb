@@ -4,7 +4,7 @@ Option Strict Off
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media.Animation
-Partial Public Class Input
+Partial Public Class InputWindow
     ''' <summary>
     ''' InitializeComponent must run first so the translated controls already exist.
     ''' </summary>

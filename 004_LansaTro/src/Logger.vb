@@ -1,9 +1,9 @@
 Imports System.Runtime.InteropServices
 Imports System.Reflection
 
-Public Class Logger
+Public Module Logger
 
-    Public Shared Sub ErrorMessage(ex As Exception, m As MethodBase)
+    Public Sub ErrorMessage(ex As Exception, m As MethodBase)
         ' MsgBox blocks, so nothing is logged or sent until the user closes it.
         MsgBox(ex.Message)
         GestionApplication.EcritLog(GetExceptionInfo(ex))
@@ -13,18 +13,18 @@ Public Class Logger
         GestionApplication.EnvoieLog(True, False)
     End Sub
 
-    Public Shared Sub ErrorWithoutMessage(ex As Exception, m As MethodBase)
+    Public Sub ErrorWithoutMessage(ex As Exception, m As MethodBase)
         GestionApplication.EcritLog(GetExceptionInfo(ex))
         GestionApplication.EcritLog(m.DeclaringType.Name & " : " & m.Name)
         GestionApplication.EcritLog(ex.ToString)
         GestionApplication.EnvoieLog(True, False)
     End Sub
-    Public Shared Sub EcritFunctionName(m As System.Reflection.MethodBase)
+    Public Sub EcritFunctionName(m As System.Reflection.MethodBase)
         GestionApplication.EcritLog(m.DeclaringType.Name & " : " & m.Name)
     End Sub
 
 
-    Public Shared Function GetExceptionInfo(ex As Exception) As String
+    Public Function GetExceptionInfo(ex As Exception) As String
 
         ' X8 gives eight hex digits; for example, -2147024809 becomes 80070057.
         Dim errcode As Int32 = Marshal.GetHRForException(ex)
@@ -39,4 +39,4 @@ Public Class Logger
 
     End Function
 
-End Class
+End Module
