@@ -7,7 +7,7 @@ Public Class ApplicationJambon
 
     Dim _pageVide As IPageVide
 
-    Public Overrides ReadOnly Property RenvoiePageVideReadOnly As IPageVide
+    Public Overrides ReadOnly Property RenvoiePageVide As IPageVide
 
         Get
             ' Created on the first read. Later reads return the same instance.

@@ -10,7 +10,7 @@ Public Class ApplicationSASDalbevia
         MyBase.New()
     End Sub
 
-    Overrides ReadOnly Property RenvoiePageVideReadOnly As IPageVide
+    Overrides ReadOnly Property RenvoiePageVide As IPageVide
         Get
             ' The empty page is created on the first read and reused afterwards.
             If IsNothing(_pageVide) Then

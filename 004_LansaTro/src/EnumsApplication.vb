@@ -1,9 +1,10 @@
 ''' <summary>
-''' Because this is a Module, its enums can be named with or without the EnumsApplication prefix.
+''' Its enums can be named with or without the EnumsApplication prefix (a project import); a bare
+''' name that Declarations also holds is Declarations' enum.
 ''' Most values are explicit and have gaps, so a new member needs an unused number, and an existing
 ''' member must keep its value.
 ''' </summary>
-Public Module EnumsApplication
+Public Class EnumsApplication
 
     ''' <summary>
     ''' These values run from 0 to 33 with no gaps. BIO is 0, so an unset variable holds BIO.
@@ -757,4 +758,4 @@ Public Module EnumsApplication
         SolviviaFtpPublique = 2
     End Enum
 
-End Module
+End Class

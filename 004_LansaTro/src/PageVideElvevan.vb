@@ -1,7 +1,7 @@
 ''' <summary>
-''' Adds nothing to PageVide; it only gives Elvevan its own page type.
+''' Elvevan's own start page, a Page as its XAML declares; PageVideElvevan.xaml.vb holds its code.
 ''' </summary>
 Public Class PageVideElvevan
-    Inherits PageVide
+    Inherits Page
 
 End Class

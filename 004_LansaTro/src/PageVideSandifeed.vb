@@ -1,6 +1,6 @@
 ''' <summary>
-''' Adds nothing to PageVide; it only gives Sandifeed its own page type.
+''' Sandifeed's own start page, a Page as its XAML declares; PageVideSandifeed.xaml.vb holds its code.
 ''' </summary>
 Public Class PageVideSandifeed
-    Inherits PageVide
+    Inherits Page
 End Class

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Adds nothing to PageVide; it only gives Syvatro its own page type.
+''' Syvatro's own start page, a Page as its XAML declares; PageVideSyvatro.xaml.vb holds its code.
 ''' </summary>
 Public Class PageVideSyvatro
-    Inherits PageVide
+    Inherits Page
 End Class

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Adds nothing to PageVide; it only gives Velvatra its own page type.
+''' Velvatra's own start page, a Page as its XAML declares; PageVideVelvatra.xaml.vb holds its code.
 ''' </summary>
 Public Class PageVideVelvatra
-    Inherits PageVide
+    Inherits Page
 End Class

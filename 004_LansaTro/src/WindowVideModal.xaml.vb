@@ -3,7 +3,7 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports System.Windows.Threading
 
-Public Class WindowVideModal
+Public Class WindowVide
     Implements IDisposable
 
     Private windowCalcul As Boolean = False

@@ -81,7 +81,7 @@ Public Class DemandeRecuperationLibra
                 If MsgBox(Traduire("Un fichier en provenance de la formulation est présent, voulez-vous le traiter ?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
                     'we open a window for the valeur of nutriment,
-                    Dim dialog = New WindowVideModal
+                    Dim dialog = New WindowVide
                     Dim Affichage = New LansaTro.Libra.View.FormulesLIBRA(REPERTOIRE_BASE & Fichier, Translate)
                     dialog.Content = Affichage
                     dialog.ShowDialog()
