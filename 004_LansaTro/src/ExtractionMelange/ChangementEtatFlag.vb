@@ -1,4 +1,4 @@
-Namespace ExtractionMelange
+Namespace ExtractionMelangeVue
 Public Enum ChangementEtatFlag
     ChangementEnCours = 1
     ''' <summary>

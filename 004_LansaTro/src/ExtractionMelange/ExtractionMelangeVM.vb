@@ -1,6 +1,6 @@
 Imports System.Collections.ObjectModel
 
-Namespace ExtractionMelange
+Namespace ExtractionMelangeVue
     Public Class ExtractionMelangeVM
         Inherits BaseModeleParametrage
 

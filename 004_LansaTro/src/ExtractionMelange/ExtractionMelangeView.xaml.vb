@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Navigation
 
-Namespace ExtractionMelange
+Namespace ExtractionMelangeVue
 
     Partial Public Class ExtractionMelangeView
         Inherits System.Windows.Controls.Page

@@ -1,4 +1,4 @@
-Namespace ExtractionMelange
+Namespace ExtractionMelangeVue
 
     Partial Public Class ExtractionNutriments
 
