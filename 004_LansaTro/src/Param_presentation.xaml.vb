@@ -3,7 +3,6 @@ Option Explicit On
 Option Infer Off
 Imports System.Windows.Navigation
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Param_presentation
 
     Private WithEvents _viewModel As New PresentationRegionalViewModel

@@ -28,7 +28,7 @@ Partial Public Class Ration
     Public SynchroniserEtape2 As Boolean = False
     Public Etape2Change As Boolean = False
 
-    Public Event ProduitChanged()
+    Public Event ProduitChanged As ProduitChangedEventHandler
     Public WithEvents ActionCalculViewModel As New RationActionCalculViewModel
 
     Public WithEvents PeriodeEngraissementViewModel As New PeriodeEngraissementViewModel
