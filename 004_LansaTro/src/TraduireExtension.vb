@@ -1,0 +1,36 @@
+Imports System.Windows.Markup
+
+''' <summary>
+''' {Traduire texte} or {Traduire Texte='texte'} in XAML: the text translated by TraitementChaines.
+''' </summary>
+Public Class TraduireExtension
+    Inherits MarkupExtension
+
+    Public Property Texte As String
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal texte As String)
+        Me.Texte = texte
+    End Sub
+
+    Public Overrides Function ProvideValue(ByVal serviceProvider As IServiceProvider) As Object
+        Return TraitementChaines.Traduire(Texte)
+    End Function
+
+End Class
+
+''' <summary>
+''' {Loc Key=CLE} in XAML: the key translated by TraitementChaines, like Traduire.
+''' </summary>
+Public Class LocExtension
+    Inherits MarkupExtension
+
+    Public Property Key As String
+
+    Public Overrides Function ProvideValue(ByVal serviceProvider As IServiceProvider) As Object
+        Return TraitementChaines.Traduire(Key)
+    End Function
+
+End Class
