@@ -1,4 +1,3 @@
-Imports Caltalin.NationalDB
 Namespace Produits.Repository
 ''' <summary>
 ''' Read-only view of the national product catalogue. Each call opens and disposes its own database
@@ -26,7 +25,7 @@ Public Class ProduitNationalRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             Dim results As New List(Of ProduitNational)
-            Using db As New Caltalin.NationalDB.Basesandeasy()
+            Using db As New Basesandeasy()
                 ' With no entity given, the base country is used.
                 If IsNothing(codeEntite) Then codeEntite = Declarations.CODE_PAYS_BASE
                 If toutesLesMarques Then
@@ -101,7 +100,7 @@ Public Class ProduitNationalRepository
     Public Function GetProduitSnapshot(id As Id) As Produits.Model.ProduitSnapshot Implements IProduitRepository.GetProduitSnapshot
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
-            Using db As New Caltalin.NationalDB.Basesandeasy()
+            Using db As New Basesandeasy()
                 ' A product is keyed by its national code together with the country. A missing row
                 ' gives Nothing. More than one match throws, which the Catch turns into Nothing.
                 Dim produitNational = (From source In db.ProduitNational
