@@ -1,0 +1,46 @@
+''' <summary>
+''' Maps the APPLICATION_JALVELIO table.
+''' </summary>
+<Table(Name:="APPLICATION_JALVELIO")>
+Public Class ApplicationJALVELIO
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_application_jalvelio As Integer
+
+    <Column(Storage:="_Code_application_jalvelio", IsPrimaryKey:=True)>
+    Public Property Code_application_jalvelio() As Integer
+        Get
+            Return _Code_application_jalvelio
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_application_jalvelio, value) Then
+                _Code_application_jalvelio = value
+                OnPropertyChanged("Code_application_jalvelio")
+            End If
+        End Set
+    End Property
+
+    Private _Icownic As String
+
+    <Column(Storage:="_Icownic")>
+    Public Property Icownic() As String
+        Get
+            Return _Icownic
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Icownic, value) Then
+                _Icownic = value
+                OnPropertyChanged("Icownic")
+            End If
+        End Set
+    End Property
+
+    Public Property RenvoiePageVide As String
+
+End Class

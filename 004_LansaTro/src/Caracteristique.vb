@@ -1,0 +1,29 @@
+''' <summary>
+''' Maps the CARACTERISTIQUE table.
+''' </summary>
+<Table(Name:="CARACTERISTIQUE")>
+Public Class Caracteristique
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_caracteristique As Integer
+
+    <Column(Storage:="_Code_caracteristique", IsPrimaryKey:=True)>
+    Public Property Code_caracteristique() As Integer
+        Get
+            Return _Code_caracteristique
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_caracteristique, value) Then
+                _Code_caracteristique = value
+                OnPropertyChanged("Code_caracteristique")
+            End If
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,89 @@
+''' <summary>
+''' Maps the CARACTERISTIQUE_MODELE_NATIONAL_BOUTON table.
+''' </summary>
+<Table(Name:="CARACTERISTIQUE_MODELE_NATIONAL_BOUTON")>
+Public Class CaracteristiqueModeleNationalBouton
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_bouton As Integer
+
+    <Column(Storage:="_Code_bouton", IsPrimaryKey:=True)>
+    Public Property Code_bouton() As Integer
+        Get
+            Return _Code_bouton
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_bouton, value) Then
+                _Code_bouton = value
+                OnPropertyChanged("Code_bouton")
+            End If
+        End Set
+    End Property
+
+    Private _Code_illustration As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_illustration", CanBeNull:=True)>
+    Public Property Code_illustration() As Nullable(Of Integer)
+        Get
+            Return _Code_illustration
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_illustration, value) Then
+                _Code_illustration = value
+                OnPropertyChanged("Code_illustration")
+            End If
+        End Set
+    End Property
+
+    Private _Code_modele_national As Integer
+
+    <Column(Storage:="_Code_modele_national", IsPrimaryKey:=True)>
+    Public Property Code_modele_national() As Integer
+        Get
+            Return _Code_modele_national
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_modele_national, value) Then
+                _Code_modele_national = value
+                OnPropertyChanged("Code_modele_national")
+            End If
+        End Set
+    End Property
+
+    Private _Code_pays As Integer
+
+    <Column(Storage:="_Code_pays", IsPrimaryKey:=True)>
+    Public Property Code_pays() As Integer
+        Get
+            Return _Code_pays
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_pays, value) Then
+                _Code_pays = value
+                OnPropertyChanged("Code_pays")
+            End If
+        End Set
+    End Property
+
+    Private _No_page As Integer
+
+    <Column(Storage:="_No_page")>
+    Public Property No_page() As Integer
+        Get
+            Return _No_page
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_No_page, value) Then
+                _No_page = value
+                OnPropertyChanged("No_page")
+            End If
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,146 @@
+''' <summary>
+''' Maps the CRITERE_ECONOMIQUE_PRODUCTION_ELEVEUR table.
+''' </summary>
+<Table(Name:="CRITERE_ECONOMIQUE_PRODUCTION_ELEVEUR")>
+Public Class CritereEconomiqueProductionEleveur
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_critere_economique As Integer
+
+    <Column(Storage:="_Code_critere_economique", IsPrimaryKey:=True)>
+    Public Property Code_critere_economique() As Integer
+        Get
+            Return _Code_critere_economique
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_critere_economique, value) Then
+                _Code_critere_economique = value
+                OnPropertyChanged("Code_critere_economique")
+            End If
+        End Set
+    End Property
+
+    Private _Code_eleveur As Integer
+
+    <Column(Storage:="_Code_eleveur", IsPrimaryKey:=True)>
+    Public Property Code_eleveur() As Integer
+        Get
+            Return _Code_eleveur
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_eleveur, value) Then
+                _Code_eleveur = value
+                OnPropertyChanged("Code_eleveur")
+            End If
+        End Set
+    End Property
+
+    Private _Code_niveau As Integer
+
+    <Column(Storage:="_Code_niveau", IsPrimaryKey:=True)>
+    Public Property Code_niveau() As Integer
+        Get
+            Return _Code_niveau
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_niveau, value) Then
+                _Code_niveau = value
+                OnPropertyChanged("Code_niveau")
+            End If
+        End Set
+    End Property
+
+    Private _Code_production As Integer
+
+    <Column(Storage:="_Code_production", IsPrimaryKey:=True)>
+    Public Property Code_production() As Integer
+        Get
+            Return _Code_production
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_production, value) Then
+                _Code_production = value
+                OnPropertyChanged("Code_production")
+            End If
+        End Set
+    End Property
+
+    Private _Code_race As Integer
+
+    <Column(Storage:="_Code_race", IsPrimaryKey:=True)>
+    Public Property Code_race() As Integer
+        Get
+            Return _Code_race
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_race, value) Then
+                _Code_race = value
+                OnPropertyChanged("Code_race")
+            End If
+        End Set
+    End Property
+
+    Private _Code_region_user As Integer
+
+    <Column(Storage:="_Code_region_user", IsPrimaryKey:=True)>
+    Public Property Code_region_user() As Integer
+        Get
+            Return _Code_region_user
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_region_user, value) Then
+                _Code_region_user = value
+                OnPropertyChanged("Code_region_user")
+            End If
+        End Set
+    End Property
+
+    Private _Code_user As Integer
+
+    <Column(Storage:="_Code_user", IsPrimaryKey:=True)>
+    Public Property Code_user() As Integer
+        Get
+            Return _Code_user
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_user, value) Then
+                _Code_user = value
+                OnPropertyChanged("Code_user")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Private _Valeur As Single
+
+    <Column(Storage:="_Valeur")>
+    Public Property Valeur() As Single
+        Get
+            Return _Valeur
+        End Get
+        Set(ByVal value As Single)
+            If Not IsEquals(_Valeur, value) Then
+                _Valeur = value
+                OnPropertyChanged("Valeur")
+            End If
+        End Set
+    End Property
+
+End Class

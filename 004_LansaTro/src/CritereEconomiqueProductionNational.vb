@@ -1,0 +1,106 @@
+''' <summary>
+''' Maps the CRITERE_ECONOMIQUE_PRODUCTION_NATIONAL table.
+''' </summary>
+<Table(Name:="CRITERE_ECONOMIQUE_PRODUCTION_NATIONAL")>
+Public Class CritereEconomiqueProductionNational
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_critere_economique As Integer
+
+    <Column(Storage:="_Code_critere_economique", IsPrimaryKey:=True)>
+    Public Property Code_critere_economique() As Integer
+        Get
+            Return _Code_critere_economique
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_critere_economique, value) Then
+                _Code_critere_economique = value
+                OnPropertyChanged("Code_critere_economique")
+            End If
+        End Set
+    End Property
+
+    Private _Code_niveau As Integer
+
+    <Column(Storage:="_Code_niveau", IsPrimaryKey:=True)>
+    Public Property Code_niveau() As Integer
+        Get
+            Return _Code_niveau
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_niveau, value) Then
+                _Code_niveau = value
+                OnPropertyChanged("Code_niveau")
+            End If
+        End Set
+    End Property
+
+    Private _Code_pays As Integer
+
+    <Column(Storage:="_Code_pays", IsPrimaryKey:=True)>
+    Public Property Code_pays() As Integer
+        Get
+            Return _Code_pays
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_pays, value) Then
+                _Code_pays = value
+                OnPropertyChanged("Code_pays")
+            End If
+        End Set
+    End Property
+
+    Private _Code_production As Integer
+
+    <Column(Storage:="_Code_production", IsPrimaryKey:=True)>
+    Public Property Code_production() As Integer
+        Get
+            Return _Code_production
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_production, value) Then
+                _Code_production = value
+                OnPropertyChanged("Code_production")
+            End If
+        End Set
+    End Property
+
+    Private _Code_race As Integer
+
+    <Column(Storage:="_Code_race", IsPrimaryKey:=True)>
+    Public Property Code_race() As Integer
+        Get
+            Return _Code_race
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_race, value) Then
+                _Code_race = value
+                OnPropertyChanged("Code_race")
+            End If
+        End Set
+    End Property
+
+    Public Property GetCritereCommun As String
+
+    Private _Valeur_ref As String
+
+    <Column(Storage:="_Valeur_ref")>
+    Public Property Valeur_ref() As String
+        Get
+            Return _Valeur_ref
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Valeur_ref, value) Then
+                _Valeur_ref = value
+                OnPropertyChanged("Valeur_ref")
+            End If
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,111 @@
+''' <summary>
+''' Maps the ESPECE table.
+''' </summary>
+<Table(Name:="ESPECE")>
+Public Class Espece
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_espece As Integer
+
+    <Column(Storage:="_Code_espece", IsPrimaryKey:=True)>
+    Public Property Code_espece() As Integer
+        Get
+            Return _Code_espece
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_espece, value) Then
+                _Code_espece = value
+                OnPropertyChanged("Code_espece")
+            End If
+        End Set
+    End Property
+
+    Private _Code_famille As Integer
+
+    <Column(Storage:="_Code_famille")>
+    Public Property Code_famille() As Integer
+        Get
+            Return _Code_famille
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_famille, value) Then
+                _Code_famille = value
+                OnPropertyChanged("Code_famille")
+            End If
+        End Set
+    End Property
+
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Public Sub CopyFrom(ByRef origin As Espece)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when every mapped column of obj holds the same value as this row.
+    ''' </summary>
+    Public Function EstEgal(ByRef obj As Espece) As Boolean
+        If IsNothing(obj) Then Return False
+        For Each prp As Reflection.PropertyInfo In Me.GetType.GetProperties
+            If prp.IsDefined(GetType(ColumnAttribute), True) AndAlso Not Equals(prp.GetValue(obj, Nothing), prp.GetValue(Me, Nothing)) Then Return False
+        Next
+        Return True
+    End Function
+
+    Public Sub SetCodeEspece()
+        Code_espece = NewCode("ESPECE")
+    End Sub
+
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim tempCode As String = RenvoieCode(Nom, "ESPECE")
+        If tempCode <> "" And Not (modification And tempCode = Code_espece.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
+End Class

@@ -1,0 +1,88 @@
+''' <summary>
+''' Maps the ETAPE_CALCUL table.
+''' </summary>
+<Table(Name:="ETAPE_CALCUL")>
+Public Class EtapeCalcul
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Id As Integer
+
+    <Column(Storage:="_Id", IsPrimaryKey:=True)>
+    Public Property Id() As Integer
+        Get
+            Return _Id
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Id, value) Then
+                _Id = value
+                OnPropertyChanged("Id")
+            End If
+        End Set
+    End Property
+
+    Private _Numero As Integer
+
+    <Column(Storage:="_Numero")>
+    Public Property Numero() As Integer
+        Get
+            Return _Numero
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Numero, value) Then
+                _Numero = value
+                OnPropertyChanged("Numero")
+            End If
+        End Set
+    End Property
+
+    Private _Moment As String
+
+    <Column(Storage:="_Moment")>
+    Public Property Moment() As String
+        Get
+            Return _Moment
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Moment, value) Then
+                _Moment = value
+                OnPropertyChanged("Moment")
+            End If
+        End Set
+    End Property
+
+    Private _Affiche_etape As Boolean
+
+    <Column(Storage:="_Affiche_etape")>
+    Public Property Affiche_etape() As Boolean
+        Get
+            Return _Affiche_etape
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Affiche_etape, value) Then
+                _Affiche_etape = value
+                OnPropertyChanged("Affiche_etape")
+            End If
+        End Set
+    End Property
+
+    Public Property Donnees As DonneesCalcul
+
+    Public Property ListeNiveauCI As List(Of NiveauCI)
+
+    Public Property ListeNiveauCINbJours As List(Of NiveauCIRobotCalcul)
+
+    Public Property TableauCI As List(Of TableauComplementation)
+
+    Public Property TableauCINbJours As List(Of TableauComplementation)
+
+    Public Function Clone() As Object
+        Return Me.MemberwiseClone()
+    End Function
+
+End Class

@@ -1,0 +1,147 @@
+''' <summary>
+''' Maps the INDICATEUR table.
+''' </summary>
+<Table(Name:="INDICATEUR")>
+Public Class Indicateur
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_illustration As Integer
+
+    <Column(Storage:="_Code_illustration")>
+    Public Property Code_illustration() As Integer
+        Get
+            Return _Code_illustration
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_illustration, value) Then
+                _Code_illustration = value
+                OnPropertyChanged("Code_illustration")
+            End If
+        End Set
+    End Property
+
+    Private _Code_indicateur As Integer
+
+    <Column(Storage:="_Code_indicateur", IsPrimaryKey:=True)>
+    Public Property Code_indicateur() As Integer
+        Get
+            Return _Code_indicateur
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_indicateur, value) Then
+                _Code_indicateur = value
+                OnPropertyChanged("Code_indicateur")
+            End If
+        End Set
+    End Property
+
+    Public Property AfficheParPhase As Boolean
+
+    Public Property AfficheParRace As Boolean
+
+    Private _Nb_max As String
+
+    <Column(Storage:="_Nb_max")>
+    Public Property Nb_max() As String
+        Get
+            Return _Nb_max
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nb_max, value) Then
+                _Nb_max = value
+                OnPropertyChanged("Nb_max")
+            End If
+        End Set
+    End Property
+
+    Private _Nb_min As String
+
+    <Column(Storage:="_Nb_min")>
+    Public Property Nb_min() As String
+        Get
+            Return _Nb_min
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nb_min, value) Then
+                _Nb_min = value
+                OnPropertyChanged("Nb_min")
+            End If
+        End Set
+    End Property
+
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Public Property NomAffichage As String
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Public Sub CopyFrom(ByRef origin As Indicateur)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when every mapped column of obj holds the same value as this row.
+    ''' </summary>
+    Public Function EstEgal(ByRef obj As Indicateur) As Boolean
+        If IsNothing(obj) Then Return False
+        For Each prp As Reflection.PropertyInfo In Me.GetType.GetProperties
+            If prp.IsDefined(GetType(ColumnAttribute), True) AndAlso Not Equals(prp.GetValue(obj, Nothing), prp.GetValue(Me, Nothing)) Then Return False
+        Next
+        Return True
+    End Function
+
+    Public Sub SetCodeIndicateur()
+        Code_indicateur = NewCode("INDICATEUR")
+    End Sub
+
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim tempCode As String = RenvoieCode(Nom, "INDICATEUR")
+        If tempCode <> "" And Not (modification And tempCode = Code_indicateur.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
+End Class

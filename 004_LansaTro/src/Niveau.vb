@@ -1,0 +1,233 @@
+''' <summary>
+''' Maps the NIVEAU table.
+''' </summary>
+<Table(Name:="NIVEAU")>
+Public Class Niveau
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_niveau As Integer
+
+    <Column(Storage:="_Code_niveau", IsPrimaryKey:=True)>
+    Public Property Code_niveau() As Integer
+        Get
+            Return _Code_niveau
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_niveau, value) Then
+                _Code_niveau = value
+                OnPropertyChanged("Code_niveau")
+            End If
+        End Set
+    End Property
+
+    Public Property ListeProductions As List(Of Object)
+
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Private _Ordre_affichage As Integer
+
+    <Column(Storage:="_Ordre_affichage")>
+    Public Property Ordre_affichage() As Integer
+        Get
+            Return _Ordre_affichage
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Ordre_affichage, value) Then
+                _Ordre_affichage = value
+                OnPropertyChanged("Ordre_affichage")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Private _TAURILLON_ENGRAISSEMENT As String
+
+    <Column(Storage:="_TAURILLON_ENGRAISSEMENT")>
+    Public Property TAURILLON_ENGRAISSEMENT() As String
+        Get
+            Return _TAURILLON_ENGRAISSEMENT
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_TAURILLON_ENGRAISSEMENT, value) Then
+                _TAURILLON_ENGRAISSEMENT = value
+                OnPropertyChanged("TAURILLON_ENGRAISSEMENT")
+            End If
+        End Set
+    End Property
+
+    Private _TAURILLON_FINITION As String
+
+    <Column(Storage:="_TAURILLON_FINITION")>
+    Public Property TAURILLON_FINITION() As String
+        Get
+            Return _TAURILLON_FINITION
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_TAURILLON_FINITION, value) Then
+                _TAURILLON_FINITION = value
+                OnPropertyChanged("TAURILLON_FINITION")
+            End If
+        End Set
+    End Property
+
+    Private _TRONQUET_FINITION As String
+
+    <Column(Storage:="_TRONQUET_FINITION")>
+    Public Property TRONQUET_FINITION() As String
+        Get
+            Return _TRONQUET_FINITION
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_TRONQUET_FINITION, value) Then
+                _TRONQUET_FINITION = value
+                OnPropertyChanged("TRONQUET_FINITION")
+            End If
+        End Set
+    End Property
+
+    Private _VEAUX_DES_PRAIRIES As String
+
+    <Column(Storage:="_VEAUX_DES_PRAIRIES")>
+    Public Property VEAUX_DES_PRAIRIES() As String
+        Get
+            Return _VEAUX_DES_PRAIRIES
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_VEAUX_DES_PRAIRIES, value) Then
+                _VEAUX_DES_PRAIRIES = value
+                OnPropertyChanged("VEAUX_DES_PRAIRIES")
+            End If
+        End Set
+    End Property
+
+    Private _VEAU_DE_LAIT_ENGRAISSEMENT As String
+
+    <Column(Storage:="_VEAU_DE_LAIT_ENGRAISSEMENT")>
+    Public Property VEAU_DE_LAIT_ENGRAISSEMENT() As String
+        Get
+            Return _VEAU_DE_LAIT_ENGRAISSEMENT
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_VEAU_DE_LAIT_ENGRAISSEMENT, value) Then
+                _VEAU_DE_LAIT_ENGRAISSEMENT = value
+                OnPropertyChanged("VEAU_DE_LAIT_ENGRAISSEMENT")
+            End If
+        End Set
+    End Property
+
+    Private _VEAU_DE_LAIT_FINITION As String
+
+    <Column(Storage:="_VEAU_DE_LAIT_FINITION")>
+    Public Property VEAU_DE_LAIT_FINITION() As String
+        Get
+            Return _VEAU_DE_LAIT_FINITION
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_VEAU_DE_LAIT_FINITION, value) Then
+                _VEAU_DE_LAIT_FINITION = value
+                OnPropertyChanged("VEAU_DE_LAIT_FINITION")
+            End If
+        End Set
+    End Property
+
+    Private _VEAU_PREPA_BLANC As String
+
+    <Column(Storage:="_VEAU_PREPA_BLANC")>
+    Public Property VEAU_PREPA_BLANC() As String
+        Get
+            Return _VEAU_PREPA_BLANC
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_VEAU_PREPA_BLANC, value) Then
+                _VEAU_PREPA_BLANC = value
+                OnPropertyChanged("VEAU_PREPA_BLANC")
+            End If
+        End Set
+    End Property
+
+    Private _VEAU_SEVRE_ROUX As String
+
+    <Column(Storage:="_VEAU_SEVRE_ROUX")>
+    Public Property VEAU_SEVRE_ROUX() As String
+        Get
+            Return _VEAU_SEVRE_ROUX
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_VEAU_SEVRE_ROUX, value) Then
+                _VEAU_SEVRE_ROUX = value
+                OnPropertyChanged("VEAU_SEVRE_ROUX")
+            End If
+        End Set
+    End Property
+
+    Public Sub CopyFrom(ByRef origin As Niveau)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when every mapped column of obj holds the same value as this row.
+    ''' </summary>
+    Public Function EstEgal(ByRef obj As Niveau) As Boolean
+        If IsNothing(obj) Then Return False
+        For Each prp As Reflection.PropertyInfo In Me.GetType.GetProperties
+            If prp.IsDefined(GetType(ColumnAttribute), True) AndAlso Not Equals(prp.GetValue(obj, Nothing), prp.GetValue(Me, Nothing)) Then Return False
+        Next
+        Return True
+    End Function
+
+    Public Sub SetCodeNiveau()
+        Code_niveau = NewCode("NIVEAU")
+    End Sub
+
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim tempCode As String = RenvoieCode(Nom, "NIVEAU")
+        If tempCode <> "" And Not (modification And tempCode = Code_niveau.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
+End Class

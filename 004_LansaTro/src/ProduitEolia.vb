@@ -1,0 +1,156 @@
+''' <summary>
+''' Maps the PRODUIT_EOLIA table.
+''' </summary>
+<Table(Name:="PRODUIT_EOLIA")>
+Public Class ProduitEolia
+    Inherits SelectableItem
+
+    Private _Code_produit_eolia As Integer
+
+    <Column(Storage:="_Code_produit_eolia", IsPrimaryKey:=True)>
+    Public Property Code_produit_eolia() As Integer
+        Get
+            Return _Code_produit_eolia
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_produit_eolia, value) Then
+                _Code_produit_eolia = value
+                OnPropertyChanged("Code_produit_eolia")
+            End If
+        End Set
+    End Property
+
+    Private _Clone As ProduitEolia
+
+    <Column(Storage:="_Clone")>
+    Public Property Clone() As ProduitEolia
+        Get
+            Return _Clone
+        End Get
+        Set(ByVal value As ProduitEolia)
+            If Not IsEquals(_Clone, value) Then
+                _Clone = value
+                OnPropertyChanged("Clone")
+            End If
+        End Set
+    End Property
+
+    Private _Desactive As Boolean
+
+    <Column(Storage:="_Desactive")>
+    Public Property Desactive() As Boolean
+        Get
+            Return _Desactive
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Desactive, value) Then
+                _Desactive = value
+                OnPropertyChanged("Desactive")
+            End If
+        End Set
+    End Property
+
+    Public Property EstAdapte As Boolean
+
+    Public Property EstParDefaut As Boolean
+
+    Private _Etat As String
+
+    <Column(Storage:="_Etat")>
+    Public Property Etat() As String
+        Get
+            Return _Etat
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Etat, value) Then
+                _Etat = value
+                OnPropertyChanged("Etat")
+            End If
+        End Set
+    End Property
+
+    Public Property ListeRegion As List(Of Object)
+
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property Code As Integer
+        Get
+            Return Code_produit_eolia
+        End Get
+    End Property
+
+    Public Sub CopyFrom(ByRef origin As ProduitEolia)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when every mapped column of obj holds the same value as this row.
+    ''' </summary>
+    Public Function EstEgal(ByRef obj As ProduitEolia) As Boolean
+        If IsNothing(obj) Then Return False
+        For Each prp As Reflection.PropertyInfo In Me.GetType.GetProperties
+            If prp.IsDefined(GetType(ColumnAttribute), True) AndAlso Not Equals(prp.GetValue(obj, Nothing), prp.GetValue(Me, Nothing)) Then Return False
+        Next
+        Return True
+    End Function
+
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_produit_eolia, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
+    Public Sub SetCodeProduitEolia()
+        Code_produit_eolia = NewCode("PRODUIT_EOLIA")
+    End Sub
+
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim tempCode As String = RenvoieCode(Nom, "PRODUIT_EOLIA")
+        If tempCode <> "" And Not (modification And tempCode = Code_produit_eolia.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
+End Class

@@ -1,0 +1,125 @@
+''' <summary>
+''' Maps the PRODUIT_EOLIA_REGION table.
+''' </summary>
+<Table(Name:="PRODUIT_EOLIA_REGION")>
+Public Class ProduitEoliaRegion
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_produit As Integer
+
+    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
+    Public Property Code_produit() As Integer
+        Get
+            Return _Code_produit
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_produit, value) Then
+                _Code_produit = value
+                OnPropertyChanged("Code_produit")
+            End If
+        End Set
+    End Property
+
+    Private _Code_pays As Integer
+
+    <Column(Storage:="_Code_pays", IsPrimaryKey:=True)>
+    Public Property Code_pays() As Integer
+        Get
+            Return _Code_pays
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_pays, value) Then
+                _Code_pays = value
+                OnPropertyChanged("Code_pays")
+            End If
+        End Set
+    End Property
+
+    Private _Code_produit_eolia As Integer
+
+    <Column(Storage:="_Code_produit_eolia", IsPrimaryKey:=True)>
+    Public Property Code_produit_eolia() As Integer
+        Get
+            Return _Code_produit_eolia
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_produit_eolia, value) Then
+                _Code_produit_eolia = value
+                OnPropertyChanged("Code_produit_eolia")
+            End If
+        End Set
+    End Property
+
+    Private _Code_region As Integer
+
+    <Column(Storage:="_Code_region", IsPrimaryKey:=True)>
+    Public Property Code_region() As Integer
+        Get
+            Return _Code_region
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_region, value) Then
+                _Code_region = value
+                OnPropertyChanged("Code_region")
+            End If
+        End Set
+    End Property
+
+    Private _PaysX As EntityRef(Of Pays)
+
+    <Association(Storage:="_PaysX", ThisKey:="Code_pays")>
+    Public Property PaysX() As Pays
+        Get
+            Return _PaysX.Entity
+        End Get
+        Set(ByVal value As Pays)
+            _PaysX.Entity = value
+            If Not IsNothing(value) Then _Code_pays = value.Code_pays
+        End Set
+    End Property
+
+    Private _ProduitX As EntityRef(Of Produit)
+
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit")>
+    Public Property ProduitX() As Produit
+        Get
+            Return _ProduitX.Entity
+        End Get
+        Set(ByVal value As Produit)
+            _ProduitX.Entity = value
+            If Not IsNothing(value) Then _Code_produit = value.Code_produit
+        End Set
+    End Property
+
+    Private _RegionX As EntityRef(Of Region)
+
+    <Association(Storage:="_RegionX", ThisKey:="Code_region")>
+    Public Property RegionX() As Region
+        Get
+            Return _RegionX.Entity
+        End Get
+        Set(ByVal value As Region)
+            _RegionX.Entity = value
+            If Not IsNothing(value) Then _Code_region = value.Code_region
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+End Class

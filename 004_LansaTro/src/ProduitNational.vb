@@ -1,0 +1,534 @@
+''' <summary>
+''' Maps the PRODUIT_NATIONAL table.
+''' </summary>
+<Table(Name:="PRODUIT_NATIONAL")>
+Public Class ProduitNational
+    Inherits ProduitCommun
+
+    Private _Code_produit_national As Integer
+
+    <Column(Storage:="_Code_produit_national", IsPrimaryKey:=True)>
+    Public Property Code_produit_national() As Integer
+        Get
+            Return _Code_produit_national
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_produit_national, value) Then
+                _Code_produit_national = value
+                OnPropertyChanged("Code_produit_national")
+            End If
+        End Set
+    End Property
+
+    Private _Code_pays As Integer
+
+    <Column(Storage:="_Code_pays", IsPrimaryKey:=True)>
+    Public Property Code_pays() As Integer
+        Get
+            Return _Code_pays
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_pays, value) Then
+                _Code_pays = value
+                OnPropertyChanged("Code_pays")
+            End If
+        End Set
+    End Property
+
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Overrides Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Private _Conseil_incorporation As String
+
+    <Column(Storage:="_Conseil_incorporation")>
+    Public Property Conseil_incorporation() As String
+        Get
+            Return _Conseil_incorporation
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Conseil_incorporation, value) Then
+                _Conseil_incorporation = value
+                OnPropertyChanged("Conseil_incorporation")
+            End If
+        End Set
+    End Property
+
+    Private _Code_gescom As String
+
+    <Column(Storage:="_Code_gescom")>
+    Public Property Code_gescom() As String
+        Get
+            Return _Code_gescom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Code_gescom, value) Then
+                _Code_gescom = value
+                OnPropertyChanged("Code_gescom")
+            End If
+        End Set
+    End Property
+
+    Private _Code_formulation As String
+
+    <Column(Storage:="_Code_formulation")>
+    Public Property Code_formulation() As String
+        Get
+            Return _Code_formulation
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Code_formulation, value) Then
+                _Code_formulation = value
+                OnPropertyChanged("Code_formulation")
+            End If
+        End Set
+    End Property
+
+    Private _Origine As String
+
+    <Column(Storage:="_Origine")>
+    Public Property Origine() As String
+        Get
+            Return _Origine
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Origine, value) Then
+                _Origine = value
+                OnPropertyChanged("Origine")
+            End If
+        End Set
+    End Property
+
+    Private _Prix_ms As Boolean
+
+    <Column(Storage:="_Prix_ms")>
+    Public Property Prix_ms() As Boolean
+        Get
+            Return _Prix_ms
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Prix_ms, value) Then
+                _Prix_ms = value
+                OnPropertyChanged("Prix_ms")
+            End If
+        End Set
+    End Property
+
+    Private _Ingestibilite As Boolean
+
+    <Column(Storage:="_Ingestibilite")>
+    Public Property Ingestibilite() As Boolean
+        Get
+            Return _Ingestibilite
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Ingestibilite, value) Then
+                _Ingestibilite = value
+                OnPropertyChanged("Ingestibilite")
+            End If
+        End Set
+    End Property
+
+    Private _Obsolete As Boolean
+
+    <Column(Storage:="_Obsolete")>
+    Public Overrides Property Obsolete() As Boolean
+        Get
+            Return _Obsolete
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Obsolete, value) Then
+                _Obsolete = value
+                OnPropertyChanged("Obsolete")
+            End If
+        End Set
+    End Property
+
+    Private _Cultivable As Boolean
+
+    <Column(Storage:="_Cultivable")>
+    Public Property Cultivable() As Boolean
+        Get
+            Return _Cultivable
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Cultivable, value) Then
+                _Cultivable = value
+                OnPropertyChanged("Cultivable")
+            End If
+        End Set
+    End Property
+
+    Private _Mineral_carte As Boolean
+
+    <Column(Storage:="_Mineral_carte")>
+    Public Property Mineral_carte() As Boolean
+        Get
+            Return _Mineral_carte
+        End Get
+        Set(ByVal value As Boolean)
+            If Not IsEquals(_Mineral_carte, value) Then
+                _Mineral_carte = value
+                OnPropertyChanged("Mineral_carte")
+            End If
+        End Set
+    End Property
+
+    Private _Date_creation As Nullable(Of Date)
+
+    <Column(Storage:="_Date_creation", CanBeNull:=True)>
+    Public Overrides Property Date_creation() As Nullable(Of Date)
+        Get
+            Return _Date_creation
+        End Get
+        Set(ByVal value As Nullable(Of Date))
+            If Not IsEquals(_Date_creation, value) Then
+                _Date_creation = value
+                OnPropertyChanged("Date_creation")
+            End If
+        End Set
+    End Property
+
+    Private _Date_modif As Nullable(Of Date)
+
+    <Column(Storage:="_Date_modif", CanBeNull:=True)>
+    Public Overrides Property Date_modif() As Nullable(Of Date)
+        Get
+            Return _Date_modif
+        End Get
+        Set(ByVal value As Nullable(Of Date))
+            If Not IsEquals(_Date_modif, value) Then
+                _Date_modif = value
+                OnPropertyChanged("Date_modif")
+            End If
+        End Set
+    End Property
+
+    Private _Prix_kg As Nullable(Of Single)
+
+    <Column(Storage:="_Prix_kg", CanBeNull:=True)>
+    Public Property Prix_kg() As Nullable(Of Single)
+        Get
+            Return _Prix_kg
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Prix_kg, value) Then
+                _Prix_kg = value
+                OnPropertyChanged("Prix_kg")
+            End If
+        End Set
+    End Property
+
+    Private _Surtaxe As Nullable(Of Single)
+
+    <Column(Storage:="_Surtaxe", CanBeNull:=True)>
+    Public Property Surtaxe() As Nullable(Of Single)
+        Get
+            Return _Surtaxe
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Surtaxe, value) Then
+                _Surtaxe = value
+                OnPropertyChanged("Surtaxe")
+            End If
+        End Set
+    End Property
+
+    Private _Mini_incorporation As Nullable(Of Single)
+
+    <Column(Storage:="_Mini_incorporation", CanBeNull:=True)>
+    Public Property Mini_incorporation() As Nullable(Of Single)
+        Get
+            Return _Mini_incorporation
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Mini_incorporation, value) Then
+                _Mini_incorporation = value
+                OnPropertyChanged("Mini_incorporation")
+            End If
+        End Set
+    End Property
+
+    Private _Prix_affichage As Nullable(Of Integer)
+
+    <Column(Storage:="_Prix_affichage", CanBeNull:=True)>
+    Public Property Prix_affichage() As Nullable(Of Integer)
+        Get
+            Return _Prix_affichage
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Prix_affichage, value) Then
+                _Prix_affichage = value
+                OnPropertyChanged("Prix_affichage")
+            End If
+        End Set
+    End Property
+
+    Private _Code_categorie As Integer
+
+    <Column(Storage:="_Code_categorie")>
+    Public Overrides Property Code_categorie() As Integer
+        Get
+            Return _Code_categorie
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_categorie, value) Then
+                _Code_categorie = value
+                OnPropertyChanged("Code_categorie")
+            End If
+        End Set
+    End Property
+
+    Private _Code_ingestibilite As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_ingestibilite", CanBeNull:=True)>
+    Public Property Code_ingestibilite() As Nullable(Of Integer)
+        Get
+            Return _Code_ingestibilite
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_ingestibilite, value) Then
+                _Code_ingestibilite = value
+                OnPropertyChanged("Code_ingestibilite")
+            End If
+        End Set
+    End Property
+
+    Private _Code_marque As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_marque", CanBeNull:=True)>
+    Public Property Code_marque() As Nullable(Of Integer)
+        Get
+            Return _Code_marque
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_marque, value) Then
+                _Code_marque = value
+                OnPropertyChanged("Code_marque")
+            End If
+        End Set
+    End Property
+
+    Private _Code_gamme As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_gamme", CanBeNull:=True)>
+    Public Property Code_gamme() As Nullable(Of Integer)
+        Get
+            Return _Code_gamme
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_gamme, value) Then
+                _Code_gamme = value
+                OnPropertyChanged("Code_gamme")
+            End If
+        End Set
+    End Property
+
+    Private _Code_produit_orig As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_produit_orig", CanBeNull:=True)>
+    Public Property Code_produit_orig() As Nullable(Of Integer)
+        Get
+            Return _Code_produit_orig
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_produit_orig, value) Then
+                _Code_produit_orig = value
+                OnPropertyChanged("Code_produit_orig")
+            End If
+        End Set
+    End Property
+
+    Private _Code_entite_orig As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_entite_orig", CanBeNull:=True)>
+    Public Property Code_entite_orig() As Nullable(Of Integer)
+        Get
+            Return _Code_entite_orig
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_entite_orig, value) Then
+                _Code_entite_orig = value
+                OnPropertyChanged("Code_entite_orig")
+            End If
+        End Set
+    End Property
+
+    Private _Code_gamme_mineral As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_gamme_mineral", CanBeNull:=True)>
+    Public Overrides Property Code_gamme_mineral() As Nullable(Of Integer)
+        Get
+            Return _Code_gamme_mineral
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_gamme_mineral, value) Then
+                _Code_gamme_mineral = value
+                OnPropertyChanged("Code_gamme_mineral")
+            End If
+        End Set
+    End Property
+
+    Private _Code_evremex_formule As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_evremex_formule", CanBeNull:=True)>
+    Public Property Code_evremex_formule() As Nullable(Of Integer)
+        Get
+            Return _Code_evremex_formule
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_evremex_formule, value) Then
+                _Code_evremex_formule = value
+                OnPropertyChanged("Code_evremex_formule")
+            End If
+        End Set
+    End Property
+
+    Private _Code_evremex_base As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_evremex_base", CanBeNull:=True)>
+    Public Property Code_evremex_base() As Nullable(Of Integer)
+        Get
+            Return _Code_evremex_base
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_evremex_base, value) Then
+                _Code_evremex_base = value
+                OnPropertyChanged("Code_evremex_base")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Overrides Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Private _CategorieX As EntityRef(Of Categorie)
+
+    <Association(Storage:="_CategorieX", ThisKey:="Code_categorie")>
+    Public Property CategorieX() As Categorie
+        Get
+            Return _CategorieX.Entity
+        End Get
+        Set(ByVal value As Categorie)
+            _CategorieX.Entity = value
+            If Not IsNothing(value) Then _Code_categorie = value.Code_categorie
+        End Set
+    End Property
+
+    Private _MarqueX As EntityRef(Of Marque)
+
+    <Association(Storage:="_MarqueX", ThisKey:="Code_marque")>
+    Public Property MarqueX() As Marque
+        Get
+            Return _MarqueX.Entity
+        End Get
+        Set(ByVal value As Marque)
+            _MarqueX.Entity = value
+            If Not IsNothing(value) Then _Code_marque = value.Code_marque
+        End Set
+    End Property
+
+    Private _GammeMineralX As EntityRef(Of GammeMineral)
+
+    <Association(Storage:="_GammeMineralX", ThisKey:="Code_gamme_mineral")>
+    Public Overrides Property GammeMineralX() As GammeMineral
+        Get
+            Return _GammeMineralX.Entity
+        End Get
+        Set(ByVal value As GammeMineral)
+            _GammeMineralX.Entity = value
+            If Not IsNothing(value) Then _Code_gamme_mineral = value.Code_gamme_mineral
+        End Set
+    End Property
+
+    Public Property Couleur As Integer
+
+    Public Property EstTransfere As Boolean
+
+    Public Property ListeNutrimentsTransfert As List(Of Nutriment)
+
+    Public Sub CopyFrom(ByRef origin As ProduitNational)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim tempCode As String = RenvoieCode(Nom, "PRODUIT_NATIONAL")
+        If tempCode <> "" And Not (modification And tempCode = Code_produit_national.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
+    Public Sub SetCodeProduit()
+        Code_produit_national = NewCode("PRODUIT_NATIONAL")
+    End Sub
+
+    Public Overrides Function GetCode() As Integer
+        Return _Code_produit_national
+    End Function
+
+    Public Overrides Sub SetNewCode()
+        SetCodeProduit()
+    End Sub
+
+    Public Overrides Sub SetCodeEntite()
+        Code_pays = CODE_PAYS_BASE
+    End Sub
+
+    ''' <summary>
+    ''' A worldwide source gives "M"; any other source clears the origin.
+    ''' </summary>
+    Public Overrides Sub SetOrigine(ByVal source As ProduitCommun)
+        If TypeOf source Is ProduitMondial Then
+            Origine = "M"
+            Code_produit_orig = DirectCast(source, ProduitMondial).Code_produit_mondial
+            Code_entite_orig = Nothing
+        Else
+            SupprimerOrigine()
+        End If
+    End Sub
+
+    Public Overrides Sub SupprimerOrigine()
+        Origine = "N"
+        Code_produit_orig = Nothing
+        Code_entite_orig = Nothing
+    End Sub
+
+    Public Overrides Function GetTable() As String
+        Return "national"
+    End Function
+
+End Class

@@ -1,0 +1,68 @@
+''' <summary>
+''' Maps the TYPE_PRODUCTION table.
+''' </summary>
+<Table(Name:="TYPE_PRODUCTION")>
+Public Class TypeProduction
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_type_production As Integer
+
+    <Column(Storage:="_Code_type_production", IsPrimaryKey:=True)>
+    Public Property Code_type_production() As Integer
+        Get
+            Return _Code_type_production
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_type_production, value) Then
+                _Code_type_production = value
+                OnPropertyChanged("Code_type_production")
+            End If
+        End Set
+    End Property
+
+    Private _PRODUCTION_CHAIR As String
+
+    <Column(Storage:="_PRODUCTION_CHAIR")>
+    Public Property PRODUCTION_CHAIR() As String
+        Get
+            Return _PRODUCTION_CHAIR
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_PRODUCTION_CHAIR, value) Then
+                _PRODUCTION_CHAIR = value
+                OnPropertyChanged("PRODUCTION_CHAIR")
+            End If
+        End Set
+    End Property
+
+    Private _vache As Integer
+
+    <Column(Storage:="_vache")>
+    Public Property vache() As Integer
+        Get
+            Return _vache
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_vache, value) Then
+                _vache = value
+                OnPropertyChanged("vache")
+            End If
+        End Set
+    End Property
+
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_type_production, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
+End Class

@@ -1,0 +1,46 @@
+''' <summary>
+''' Maps the VARIABLE_EQUATION_TYPE_EQUATION table.
+''' </summary>
+<Table(Name:="VARIABLE_EQUATION_TYPE_EQUATION")>
+Public Class VariableEquationTypeEquation
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+
+    Private _Code_application_jalvelio As Integer
+
+    <Column(Storage:="_Code_application_jalvelio", IsPrimaryKey:=True)>
+    Public Property Code_application_jalvelio() As Integer
+        Get
+            Return _Code_application_jalvelio
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_application_jalvelio, value) Then
+                _Code_application_jalvelio = value
+                OnPropertyChanged("Code_application_jalvelio")
+            End If
+        End Set
+    End Property
+
+    Private _Code_type_equation As Integer
+
+    <Column(Storage:="_Code_type_equation", IsPrimaryKey:=True)>
+    Public Property Code_type_equation() As Integer
+        Get
+            Return _Code_type_equation
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_type_equation, value) Then
+                _Code_type_equation = value
+                OnPropertyChanged("Code_type_equation")
+            End If
+        End Set
+    End Property
+
+    Public Property VariableEquationX As String
+
+End Class
