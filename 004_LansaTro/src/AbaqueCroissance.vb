@@ -58,7 +58,7 @@ Public Class AbaqueCroissance
 
     Private _Mois As Integer
 
-    <Column(Storage:="_Mois")>
+    <Column(Storage:="_Mois", IsPrimaryKey:=True)>
     Public Property Mois() As Integer
         Get
             Return _Mois

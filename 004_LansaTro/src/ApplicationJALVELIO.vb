@@ -26,14 +26,14 @@ Public Class ApplicationJALVELIO
         End Set
     End Property
 
-    Private _Icownic As String
+    Private _Icownic As Boolean
 
     <Column(Storage:="_Icownic")>
-    Public Property Icownic() As String
+    Public Property Icownic() As Boolean
         Get
             Return _Icownic
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Icownic, value) Then
                 _Icownic = value
                 OnPropertyChanged("Icownic")

@@ -41,21 +41,6 @@ Public Class Base
         End Set
     End Property
 
-    Private _Code As Integer
-
-    <Column(Storage:="_Code")>
-    Public Property Code() As Integer
-        Get
-            Return _Code
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code, value) Then
-                _Code = value
-                OnPropertyChanged("Code")
-            End If
-        End Set
-    End Property
-
     Private _Date_derniere_sauvegarde As Nullable(Of Date)
 
     <Column(Storage:="_Date_derniere_sauvegarde", CanBeNull:=True)>
@@ -189,6 +174,21 @@ Public Class Base
             If Not IsEquals(_Version_test, value) Then
                 _Version_test = value
                 OnPropertyChanged("Version_test")
+            End If
+        End Set
+    End Property
+
+    Private _Code As Integer
+
+    <Column(Storage:="_Code")>
+    Public Property Code() As Integer
+        Get
+            Return _Code
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code, value) Then
+                _Code = value
+                OnPropertyChanged("Code")
             End If
         End Set
     End Property

@@ -20,22 +20,7 @@ Public Class Bouton
         End Set
     End Property
 
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
-    Public Property ListeProductions As List(Of Object)
+    Public Property ListeProductions As List(Of Production)
 
     Public Overrides ReadOnly Property Code As Integer
         Get

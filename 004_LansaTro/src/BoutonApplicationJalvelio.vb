@@ -58,7 +58,7 @@ Public Class BoutonApplicationJalvelio
 
     Private _Code_region As Integer
 
-    <Column(Storage:="_Code_region", IsPrimaryKey:=True)>
+    <Column(Storage:="_Code_region")>
     Public Property Code_region() As Integer
         Get
             Return _Code_region
@@ -112,21 +112,6 @@ Public Class BoutonApplicationJalvelio
         End Set
     End Property
 
-    Private _Image As String
-
-    <Column(Storage:="_Image")>
-    Public Property Image() As String
-        Get
-            Return _Image
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Image, value) Then
-                _Image = value
-                OnPropertyChanged("Image")
-            End If
-        End Set
-    End Property
-
     Private _Largeur_pc As String
 
     <Column(Storage:="_Largeur_pc")>
@@ -141,5 +126,7 @@ Public Class BoutonApplicationJalvelio
             End If
         End Set
     End Property
+
+    Public Property Image As Media.ImageBrush
 
 End Class

@@ -71,22 +71,9 @@ Public Class CalculITK
         End Set
     End Property
 
-    Private _CalculX As EntityRef(Of Calcul)
-
-    <Association(Storage:="_CalculX", ThisKey:="Code_calcul")>
-    Public Property CalculX() As Calcul
-        Get
-            Return _CalculX.Entity
-        End Get
-        Set(ByVal value As Calcul)
-            _CalculX.Entity = value
-            If Not IsNothing(value) Then _Code_calcul = value.Code_calcul
-        End Set
-    End Property
-
     Private _No_ration As Integer
 
-    <Column(Storage:="_No_ration")>
+    <Column(Storage:="_No_ration", IsPrimaryKey:=True)>
     Public Property No_ration() As Integer
         Get
             Return _No_ration
@@ -123,6 +110,23 @@ Public Class CalculITK
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _CalculX As EntityRef(Of Calcul)
+
+    <Association(Storage:="_CalculX", ThisKey:="Code_calcul, Code_user, Code_region_user")>
+    Public Property CalculX() As Calcul
+        Get
+            Return _CalculX.Entity
+        End Get
+        Set(ByVal value As Calcul)
+            _CalculX.Entity = value
+            If Not IsNothing(value) Then
+                _Code_calcul = value.Code_calcul
+                _Code_user = value.Code_user
+                _Code_region_user = value.Code_region_user
+            End If
         End Set
     End Property
 

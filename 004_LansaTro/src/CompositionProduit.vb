@@ -71,8 +71,6 @@ Public Class CompositionProduit
         End Set
     End Property
 
-    Public Property ProduitComposantX As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -85,17 +83,34 @@ Public Class CompositionProduit
         End Set
     End Property
 
-    Private _Taux As String
+    Private _Taux As Nullable(Of Single)
 
-    <Column(Storage:="_Taux")>
-    Public Property Taux() As String
+    <Column(Storage:="_Taux", CanBeNull:=True)>
+    Public Property Taux() As Nullable(Of Single)
         Get
             Return _Taux
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Taux, value) Then
                 _Taux = value
                 OnPropertyChanged("Taux")
+            End If
+        End Set
+    End Property
+
+    Private _ProduitComposantX As EntityRef(Of Produit)
+
+    <Association(Storage:="_ProduitComposantX", ThisKey:="Code_produit_composant, Code_user, Code_region_user", OtherKey:="Code_produit, Code_user, Code_region_user")>
+    Public Property ProduitComposantX() As Produit
+        Get
+            Return _ProduitComposantX.Entity
+        End Get
+        Set(ByVal value As Produit)
+            _ProduitComposantX.Entity = value
+            If Not IsNothing(value) Then
+                _Code_produit_composant = value.Code_produit
+                _Code_user = value.Code_user
+                _Code_region_user = value.Code_region_user
             End If
         End Set
     End Property

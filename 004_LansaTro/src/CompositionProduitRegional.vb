@@ -56,8 +56,6 @@ Public Class CompositionProduitRegional
         End Set
     End Property
 
-    Public Property ProduitComposantX As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -70,17 +68,33 @@ Public Class CompositionProduitRegional
         End Set
     End Property
 
-    Private _Taux As String
+    Private _Taux As Nullable(Of Single)
 
-    <Column(Storage:="_Taux")>
-    Public Property Taux() As String
+    <Column(Storage:="_Taux", CanBeNull:=True)>
+    Public Property Taux() As Nullable(Of Single)
         Get
             Return _Taux
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Taux, value) Then
                 _Taux = value
                 OnPropertyChanged("Taux")
+            End If
+        End Set
+    End Property
+
+    Private _ProduitComposantX As EntityRef(Of ProduitRegional)
+
+    <Association(Storage:="_ProduitComposantX", ThisKey:="Code_produit_regional_composant, Code_region", OtherKey:="Code_produit_regional, Code_region")>
+    Public Property ProduitComposantX() As ProduitRegional
+        Get
+            Return _ProduitComposantX.Entity
+        End Get
+        Set(ByVal value As ProduitRegional)
+            _ProduitComposantX.Entity = value
+            If Not IsNothing(value) Then
+                _Code_produit_regional_composant = value.Code_produit_regional
+                _Code_region = value.Code_region
             End If
         End Set
     End Property

@@ -128,19 +128,40 @@ Public Class CritereEconomiqueProductionEleveur
         End Set
     End Property
 
-    Private _Valeur As Single
+    Private _Valeur As Nullable(Of Single)
 
-    <Column(Storage:="_Valeur")>
-    Public Property Valeur() As Single
+    <Column(Storage:="_Valeur", CanBeNull:=True)>
+    Public Property Valeur() As Nullable(Of Single)
         Get
             Return _Valeur
         End Get
-        Set(ByVal value As Single)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur, value) Then
                 _Valeur = value
                 OnPropertyChanged("Valeur")
             End If
         End Set
     End Property
+
+    Private _CritereX As EntityRef(Of CritereEconomique)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_economique")>
+    Public Property CritereX() As CritereEconomique
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereEconomique)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_economique = value.Code_critere_economique
+        End Set
+    End Property
+
+    Friend Function GetCritereCommun() As CritereCommunEleveur
+        Dim item As CritereCommunEleveur = CritereX.GetCritereCommun()
+        item.Code_niveau = Code_niveau
+        item.Code_race = Code_race
+        item.Valeur = Valeur
+        Return item
+    End Function
 
 End Class

@@ -116,8 +116,6 @@ Public Class CritereElevageProductionEleveur
         End Set
     End Property
 
-    Public Property GetCritereCommun As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -144,5 +142,26 @@ Public Class CritereElevageProductionEleveur
             End If
         End Set
     End Property
+
+    Private _CritereX As EntityRef(Of CritereElevage)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_elevage")>
+    Public Property CritereX() As CritereElevage
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereElevage)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_elevage = value.Code_critere_elevage
+        End Set
+    End Property
+
+    Friend Function GetCritereCommun() As CritereCommunEleveur
+        Dim item As CritereCommunEleveur = CritereX.GetCritereCommun()
+        item.Code_niveau = Code_niveau
+        item.Code_race = Code_race
+        item.Valeur = Valeur
+        Return item
+    End Function
 
 End Class

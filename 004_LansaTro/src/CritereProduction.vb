@@ -43,7 +43,7 @@ Public Class CritereProduction
 
     Private _Code_type_ration As Nullable(Of Integer)
 
-    <Column(Storage:="_Code_type_ration", CanBeNull:=True)>
+    <Column(Storage:="_Code_type_ration", IsPrimaryKey:=True)>
     Public Property Code_type_ration() As Nullable(Of Integer)
         Get
             Return _Code_type_ration

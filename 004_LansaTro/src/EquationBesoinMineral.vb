@@ -73,7 +73,7 @@ Public Class EquationBesoinMineral
 
     Private _Code_type_equation As Integer
 
-    <Column(Storage:="_Code_type_equation", IsPrimaryKey:=True)>
+    <Column(Storage:="_Code_type_equation")>
     Public Property Code_type_equation() As Integer
         Get
             Return _Code_type_equation

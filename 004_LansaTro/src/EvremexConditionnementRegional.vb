@@ -56,14 +56,14 @@ Public Class EvremexConditionnementRegional
         End Set
     End Property
 
-    Private _Affiche As String
+    Private _Affiche As Boolean
 
     <Column(Storage:="_Affiche")>
-    Public Property Affiche() As String
+    Public Property Affiche() As Boolean
         Get
             Return _Affiche
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Affiche, value) Then
                 _Affiche = value
                 OnPropertyChanged("Affiche")
@@ -71,14 +71,14 @@ Public Class EvremexConditionnementRegional
         End Set
     End Property
 
-    Private _Cout As String
+    Private _Cout As Nullable(Of Single)
 
-    <Column(Storage:="_Cout")>
-    Public Property Cout() As String
+    <Column(Storage:="_Cout", CanBeNull:=True)>
+    Public Property Cout() As Nullable(Of Single)
         Get
             Return _Cout
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Cout, value) Then
                 _Cout = value
                 OnPropertyChanged("Cout")
@@ -86,7 +86,7 @@ Public Class EvremexConditionnementRegional
         End Set
     End Property
 
-    Public Property IsModification As String
+    Public Property IsModification As Boolean
 
     Private _Nom As String
 

@@ -56,7 +56,7 @@ Public Class EvremexMargeRegional
         End Set
     End Property
 
-    Public Property IsModification As String
+    Public Property IsModification As Boolean
 
     Private _Statut As Nullable(Of Byte)
 

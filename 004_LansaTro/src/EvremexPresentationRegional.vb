@@ -86,7 +86,7 @@ Public Class EvremexPresentationRegional
         End Set
     End Property
 
-    Public Property IsModification As String
+    Public Property IsModification As Boolean
 
     Private _Nom As String
 

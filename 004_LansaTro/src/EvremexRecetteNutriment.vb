@@ -11,21 +11,6 @@ Public Class EvremexRecetteNutriment
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_module_regional As Integer
-
-    <Column(Storage:="_Code_module_regional", IsPrimaryKey:=True)>
-    Public Property Code_module_regional() As Integer
-        Get
-            Return _Code_module_regional
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_module_regional, value) Then
-                _Code_module_regional = value
-                OnPropertyChanged("Code_module_regional")
-            End If
-        End Set
-    End Property
-
     Private _Code_evremex_recette As Integer
 
     <Column(Storage:="_Code_evremex_recette", IsPrimaryKey:=True)>
@@ -86,22 +71,6 @@ Public Class EvremexRecetteNutriment
         End Set
     End Property
 
-    Private _NutrimentModuleRegionalX As EntityRef(Of NutrimentModuleRegional)
-
-    <Association(Storage:="_NutrimentModuleRegionalX", ThisKey:="Code_nutriment, Code_module_regional")>
-    Public Property NutrimentModuleRegionalX() As NutrimentModuleRegional
-        Get
-            Return _NutrimentModuleRegionalX.Entity
-        End Get
-        Set(ByVal value As NutrimentModuleRegional)
-            _NutrimentModuleRegionalX.Entity = value
-            If Not IsNothing(value) Then
-                _Code_nutriment = value.Code_nutriment
-                _Code_module_regional = value.Code_module_regional
-            End If
-        End Set
-    End Property
-
     Private _NutrimentX As EntityRef(Of Nutriment)
 
     <Association(Storage:="_NutrimentX", ThisKey:="Code_nutriment")>
@@ -139,6 +108,19 @@ Public Class EvremexRecetteNutriment
                 _Valeur = value
                 OnPropertyChanged("Valeur")
             End If
+        End Set
+    End Property
+
+    Private _NutrimentModuleRegionalX As EntityRef(Of NutrimentModuleRegional)
+
+    <Association(Storage:="_NutrimentModuleRegionalX", ThisKey:="Code_nutriment", OtherKey:="Code_nutriment")>
+    Public Property NutrimentModuleRegionalX() As NutrimentModuleRegional
+        Get
+            Return _NutrimentModuleRegionalX.Entity
+        End Get
+        Set(ByVal value As NutrimentModuleRegional)
+            _NutrimentModuleRegionalX.Entity = value
+            If Not IsNothing(value) Then _Code_nutriment = value.Code_nutriment
         End Set
     End Property
 

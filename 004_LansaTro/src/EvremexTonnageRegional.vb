@@ -71,14 +71,14 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Private _Cout As String
+    Private _Cout As Single
 
     <Column(Storage:="_Cout")>
-    Public Property Cout() As String
+    Public Property Cout() As Single
         Get
             Return _Cout
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Single)
             If Not IsEquals(_Cout, value) Then
                 _Cout = value
                 OnPropertyChanged("Cout")
@@ -86,7 +86,7 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Public Property IsModification As String
+    Public Property IsModification As Boolean
 
     Private _Mini As String
 

@@ -71,7 +71,7 @@ Public Class EvremexZoneRegional
         End Set
     End Property
 
-    Public Property IsModification As String
+    Public Property IsModification As Boolean
 
     Private _Nom As String
 

@@ -35,14 +35,14 @@ Public Class Ingestibilite
         End Set
     End Property
 
-    Private _Valeur As String
+    Private _Valeur As Single
 
     <Column(Storage:="_Valeur")>
-    Public Property Valeur() As String
+    Public Property Valeur() As Single
         Get
             Return _Valeur
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Single)
             If Not IsEquals(_Valeur, value) Then
                 _Valeur = value
                 OnPropertyChanged("Valeur")

@@ -26,7 +26,7 @@ Public Class Niveau
         End Set
     End Property
 
-    Public Property ListeProductions As List(Of Object)
+    Public Property ListeProductions As List(Of Production)
 
     Private _Nom As String
 

@@ -26,9 +26,9 @@ Public Class Parametre
         End Set
     End Property
 
-    Public Property ListeAteliers As List(Of Object)
+    Public Property ListeAteliers As List(Of Atelier)
 
-    Public Property ListeTypeEpuisettes As List(Of Object)
+    Public Property ListeTypeEpuisettes As List(Of TypeEpuisette)
 
     Public Property ListeValeurs As List(Of ParametreListe)
 

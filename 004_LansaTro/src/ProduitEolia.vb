@@ -20,21 +20,6 @@ Public Class ProduitEolia
         End Set
     End Property
 
-    Private _Clone As ProduitEolia
-
-    <Column(Storage:="_Clone")>
-    Public Property Clone() As ProduitEolia
-        Get
-            Return _Clone
-        End Get
-        Set(ByVal value As ProduitEolia)
-            If Not IsEquals(_Clone, value) Then
-                _Clone = value
-                OnPropertyChanged("Clone")
-            End If
-        End Set
-    End Property
-
     Private _Desactive As Boolean
 
     <Column(Storage:="_Desactive")>
@@ -54,22 +39,7 @@ Public Class ProduitEolia
 
     Public Property EstParDefaut As Boolean
 
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
-    Public Property ListeRegion As List(Of Object)
+    Public Property ListeRegion As List(Of TreeProduitEoliaPays)
 
     Private _Nom As String
 

@@ -11,21 +11,6 @@ Public Class ProduitEoliaEtapeITK
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_produit As Integer
-
-    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
-    Public Property Code_produit() As Integer
-        Get
-            Return _Code_produit
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_produit, value) Then
-                _Code_produit = value
-                OnPropertyChanged("Code_produit")
-            End If
-        End Set
-    End Property
-
     Private _Code_etape_itk As Integer
 
     <Column(Storage:="_Code_etape_itk", IsPrimaryKey:=True)>
@@ -56,14 +41,14 @@ Public Class ProduitEoliaEtapeITK
         End Set
     End Property
 
-    Private _Code_produit_eolia As String
+    Private _Code_produit_eolia As Integer
 
-    <Column(Storage:="_Code_produit_eolia")>
-    Public Property Code_produit_eolia() As String
+    <Column(Storage:="_Code_produit_eolia", IsPrimaryKey:=True)>
+    Public Property Code_produit_eolia() As Integer
         Get
             Return _Code_produit_eolia
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Integer)
             If Not IsEquals(_Code_produit_eolia, value) Then
                 _Code_produit_eolia = value
                 OnPropertyChanged("Code_produit_eolia")
@@ -101,19 +86,6 @@ Public Class ProduitEoliaEtapeITK
         End Set
     End Property
 
-    Private _ProduitX As EntityRef(Of Produit)
-
-    <Association(Storage:="_ProduitX", ThisKey:="Code_produit")>
-    Public Property ProduitX() As Produit
-        Get
-            Return _ProduitX.Entity
-        End Get
-        Set(ByVal value As Produit)
-            _ProduitX.Entity = value
-            If Not IsNothing(value) Then _Code_produit = value.Code_produit
-        End Set
-    End Property
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -123,6 +95,19 @@ Public Class ProduitEoliaEtapeITK
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _ProduitX As EntityRef(Of ProduitEolia)
+
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit_eolia")>
+    Public Property ProduitX() As ProduitEolia
+        Get
+            Return _ProduitX.Entity
+        End Get
+        Set(ByVal value As ProduitEolia)
+            _ProduitX.Entity = value
+            If Not IsNothing(value) Then _Code_produit_eolia = value.Code_produit_eolia
         End Set
     End Property
 

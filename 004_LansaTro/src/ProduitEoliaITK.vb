@@ -148,7 +148,7 @@ Public Class ProduitEoliaITK
 
     Private _ProduitX As EntityRef(Of Produit)
 
-    <Association(Storage:="_ProduitX", ThisKey:="Code_produit")>
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit", OtherKey:="Code_produit")>
     Public Property ProduitX() As Produit
         Get
             Return _ProduitX.Entity

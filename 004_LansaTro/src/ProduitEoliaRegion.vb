@@ -11,21 +11,6 @@ Public Class ProduitEoliaRegion
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_produit As Integer
-
-    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
-    Public Property Code_produit() As Integer
-        Get
-            Return _Code_produit
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_produit, value) Then
-                _Code_produit = value
-                OnPropertyChanged("Code_produit")
-            End If
-        End Set
-    End Property
-
     Private _Code_pays As Integer
 
     <Column(Storage:="_Code_pays", IsPrimaryKey:=True)>
@@ -84,19 +69,6 @@ Public Class ProduitEoliaRegion
         End Set
     End Property
 
-    Private _ProduitX As EntityRef(Of Produit)
-
-    <Association(Storage:="_ProduitX", ThisKey:="Code_produit")>
-    Public Property ProduitX() As Produit
-        Get
-            Return _ProduitX.Entity
-        End Get
-        Set(ByVal value As Produit)
-            _ProduitX.Entity = value
-            If Not IsNothing(value) Then _Code_produit = value.Code_produit
-        End Set
-    End Property
-
     Private _RegionX As EntityRef(Of Region)
 
     <Association(Storage:="_RegionX", ThisKey:="Code_region")>
@@ -119,6 +91,19 @@ Public Class ProduitEoliaRegion
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _ProduitX As EntityRef(Of ProduitEolia)
+
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit_eolia")>
+    Public Property ProduitX() As ProduitEolia
+        Get
+            Return _ProduitX.Entity
+        End Get
+        Set(ByVal value As ProduitEolia)
+            _ProduitX.Entity = value
+            If Not IsNothing(value) Then _Code_produit_eolia = value.Code_produit_eolia
         End Set
     End Property
 

@@ -5,14 +5,14 @@
 Public Class QuantiteProduitEpuisette
     Inherits SelectableItem
 
-    Private _Code_categorie As Integer
+    Private _Code_categorie As Nullable(Of Integer)
 
-    <Column(Storage:="_Code_categorie", IsPrimaryKey:=True)>
-    Public Property Code_categorie() As Integer
+    <Column(Storage:="_Code_categorie", CanBeNull:=True)>
+    Public Property Code_categorie() As Nullable(Of Integer)
         Get
             Return _Code_categorie
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Integer))
             If Not IsEquals(_Code_categorie, value) Then
                 _Code_categorie = value
                 OnPropertyChanged("Code_categorie")
@@ -93,34 +93,6 @@ Public Class QuantiteProduitEpuisette
         End Set
     End Property
 
-    Private _EpuisetteX As EntityRef(Of Epuisette)
-
-    <Association(Storage:="_EpuisetteX", ThisKey:="Code_epuisette")>
-    Public Property EpuisetteX() As Epuisette
-        Get
-            Return _EpuisetteX.Entity
-        End Get
-        Set(ByVal value As Epuisette)
-            _EpuisetteX.Entity = value
-            If Not IsNothing(value) Then _Code_epuisette = value.Code_epuisette
-        End Set
-    End Property
-
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
     Private _Nom_produit As String
 
     <Column(Storage:="_Nom_produit")>
@@ -136,14 +108,14 @@ Public Class QuantiteProduitEpuisette
         End Set
     End Property
 
-    Private _Quantite_mb As Single
+    Private _Quantite_mb As Nullable(Of Single)
 
-    <Column(Storage:="_Quantite_mb")>
-    Public Property Quantite_mb() As Single
+    <Column(Storage:="_Quantite_mb", CanBeNull:=True)>
+    Public Property Quantite_mb() As Nullable(Of Single)
         Get
             Return _Quantite_mb
         End Get
-        Set(ByVal value As Single)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Quantite_mb, value) Then
                 _Quantite_mb = value
                 OnPropertyChanged("Quantite_mb")
@@ -151,14 +123,14 @@ Public Class QuantiteProduitEpuisette
         End Set
     End Property
 
-    Private _Quantite_ms As String
+    Private _Quantite_ms As Nullable(Of Single)
 
-    <Column(Storage:="_Quantite_ms")>
-    Public Property Quantite_ms() As String
+    <Column(Storage:="_Quantite_ms", CanBeNull:=True)>
+    Public Property Quantite_ms() As Nullable(Of Single)
         Get
             Return _Quantite_ms
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Quantite_ms, value) Then
                 _Quantite_ms = value
                 OnPropertyChanged("Quantite_ms")
@@ -178,9 +150,26 @@ Public Class QuantiteProduitEpuisette
         End Set
     End Property
 
+    Private _EpuisetteX As EntityRef(Of Epuisette)
+
+    <Association(Storage:="_EpuisetteX", ThisKey:="Code_epuisette, Code_user, Code_region_user")>
+    Public Property EpuisetteX() As Epuisette
+        Get
+            Return _EpuisetteX.Entity
+        End Get
+        Set(ByVal value As Epuisette)
+            _EpuisetteX.Entity = value
+            If Not IsNothing(value) Then
+                _Code_epuisette = value.Code_epuisette
+                _Code_user = value.Code_user
+                _Code_region_user = value.Code_region_user
+            End If
+        End Set
+    End Property
+
     Public Overrides ReadOnly Property Code As Integer
         Get
-            Return 0
+            Return Code_produit
         End Get
     End Property
 

@@ -88,7 +88,7 @@ Public Class QuantiteProduitITK
 
     Private _ITKX As EntityRef(Of ITK)
 
-    <Association(Storage:="_ITKX", ThisKey:="Code_itk")>
+    <Association(Storage:="_ITKX", ThisKey:="Code_itk", OtherKey:="Code_itk")>
     Public Property ITKX() As ITK
         Get
             Return _ITKX.Entity

@@ -20,22 +20,7 @@ Public Class Race
         End Set
     End Property
 
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
-    Public Property ListeAteliers As List(Of Object)
+    Public Property ListeAteliers As List(Of Atelier)
 
     Private _Nom As String
 

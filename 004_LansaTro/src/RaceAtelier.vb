@@ -48,21 +48,6 @@ Public Class RaceAtelier
         End Set
     End Property
 
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
     Private _RaceX As EntityRef(Of Race)
 
     <Association(Storage:="_RaceX", ThisKey:="Code_race")>
@@ -90,12 +75,8 @@ Public Class RaceAtelier
 
     Public Overrides ReadOnly Property Code As Integer
         Get
-            Return 0
+            Return Code_race
         End Get
     End Property
-
-    Public Overrides Function Clone() As Object
-        Return Me.MemberwiseClone()
-    End Function
 
 End Class

@@ -11,24 +11,9 @@ Public Class TableDefinition
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_table_definition As Integer
-
-    <Column(Storage:="_Code_table_definition", IsPrimaryKey:=True)>
-    Public Property Code_table_definition() As Integer
-        Get
-            Return _Code_table_definition
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_table_definition, value) Then
-                _Code_table_definition = value
-                OnPropertyChanged("Code_table_definition")
-            End If
-        End Set
-    End Property
-
     Private _Nom As String
 
-    <Column(Storage:="_Nom")>
+    <Column(Storage:="_Nom", IsPrimaryKey:=True)>
     Public Property Nom() As String
         Get
             Return _Nom

@@ -101,14 +101,14 @@ Public Class TransitionITK
         End Set
     End Property
 
-    Private _Ms As Single
+    Private _Ms As Nullable(Of Single)
 
-    <Column(Storage:="_Ms")>
-    Public Property Ms() As Single
+    <Column(Storage:="_Ms", CanBeNull:=True)>
+    Public Property Ms() As Nullable(Of Single)
         Get
             Return _Ms
         End Get
-        Set(ByVal value As Single)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Ms, value) Then
                 _Ms = value
                 OnPropertyChanged("Ms")
@@ -131,31 +131,18 @@ Public Class TransitionITK
         End Set
     End Property
 
-    Private _Pourcentage_mb As Integer
+    Private _Pourcentage_mb As Single
 
     <Column(Storage:="_Pourcentage_mb")>
-    Public Property Pourcentage_mb() As Integer
+    Public Property Pourcentage_mb() As Single
         Get
             Return _Pourcentage_mb
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Single)
             If Not IsEquals(_Pourcentage_mb, value) Then
                 _Pourcentage_mb = value
                 OnPropertyChanged("Pourcentage_mb")
             End If
-        End Set
-    End Property
-
-    Private _ProduitX As EntityRef(Of Produit)
-
-    <Association(Storage:="_ProduitX", ThisKey:="Code_produit")>
-    Public Property ProduitX() As Produit
-        Get
-            Return _ProduitX.Entity
-        End Get
-        Set(ByVal value As Produit)
-            _ProduitX.Entity = value
-            If Not IsNothing(value) Then _Code_produit = value.Code_produit
         End Set
     End Property
 
@@ -182,6 +169,23 @@ Public Class TransitionITK
             If Not IsEquals(_Type_transition, value) Then
                 _Type_transition = value
                 OnPropertyChanged("Type_transition")
+            End If
+        End Set
+    End Property
+
+    Private _ProduitX As EntityRef(Of Produit)
+
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit, Code_user, Code_region_user")>
+    Public Property ProduitX() As Produit
+        Get
+            Return _ProduitX.Entity
+        End Get
+        Set(ByVal value As Produit)
+            _ProduitX.Entity = value
+            If Not IsNothing(value) Then
+                _Code_produit = value.Code_produit
+                _Code_user = value.Code_user
+                _Code_region_user = value.Code_region_user
             End If
         End Set
     End Property

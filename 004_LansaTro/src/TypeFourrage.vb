@@ -20,21 +20,6 @@ Public Class TypeFourrage
         End Set
     End Property
 
-    Private _Etat As String
-
-    <Column(Storage:="_Etat")>
-    Public Property Etat() As String
-        Get
-            Return _Etat
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Etat, value) Then
-                _Etat = value
-                OnPropertyChanged("Etat")
-            End If
-        End Set
-    End Property
-
     Private _Nom As String
 
     <Column(Storage:="_Nom")>

@@ -56,8 +56,6 @@ Public Class TypeITK
         End Set
     End Property
 
-    Public Property EtapesITK As String
-
     Private _Nom As String
 
     <Column(Storage:="_Nom")>
@@ -72,5 +70,7 @@ Public Class TypeITK
             End If
         End Set
     End Property
+
+    Public Property EtapesITK As List(Of EtapeITK)
 
 End Class
