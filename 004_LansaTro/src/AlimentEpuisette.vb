@@ -58,7 +58,7 @@ Public Class AlimentEpuisette
 
     Private _Nom_aliment As String
 
-    <Column(Storage:="_Nom_aliment")>
+    <Column(Storage:="_Nom_aliment", IsPrimaryKey:=True)>
     Public Property Nom_aliment() As String
         Get
             Return _Nom_aliment
@@ -83,6 +83,18 @@ Public Class AlimentEpuisette
                 _Ordre_affichage = value
                 OnPropertyChanged("Ordre_affichage")
             End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
         End Set
     End Property
 

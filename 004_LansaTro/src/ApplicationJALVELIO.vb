@@ -26,21 +26,4 @@ Public Class ApplicationJALVELIO
         End Set
     End Property
 
-    Private _Icownic As Boolean
-
-    <Column(Storage:="_Icownic")>
-    Public Property Icownic() As Boolean
-        Get
-            Return _Icownic
-        End Get
-        Set(ByVal value As Boolean)
-            If Not IsEquals(_Icownic, value) Then
-                _Icownic = value
-                OnPropertyChanged("Icownic")
-            End If
-        End Set
-    End Property
-
-    Public Property RenvoiePageVide As String
-
 End Class

@@ -11,21 +11,6 @@ Public Class Base
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_base As Integer
-
-    <Column(Storage:="_Code_base", IsPrimaryKey:=True)>
-    Public Property Code_base() As Integer
-        Get
-            Return _Code_base
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_base, value) Then
-                _Code_base = value
-                OnPropertyChanged("Code_base")
-            End If
-        End Set
-    End Property
-
     Private _Code_application_jalvelio As Nullable(Of Integer)
 
     <Column(Storage:="_Code_application_jalvelio", CanBeNull:=True)>
@@ -180,7 +165,7 @@ Public Class Base
 
     Private _Code As Integer
 
-    <Column(Storage:="_Code")>
+    <Column(Storage:="_Code", IsPrimaryKey:=True)>
     Public Property Code() As Integer
         Get
             Return _Code

@@ -26,4 +26,21 @@ Public Class Caracteristique
         End Set
     End Property
 
+    Private _Nom As String
+
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
+        Get
+            Return _Nom
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
+            End If
+        End Set
+    End Property
+
+    Public Property NomAffichage As String
+
 End Class

@@ -43,7 +43,7 @@ Public Class CaracteristiqueListe
 
     Private _No_element As String
 
-    <Column(Storage:="_No_element")>
+    <Column(Storage:="_No_element", IsPrimaryKey:=True)>
     Public Property No_element() As String
         Get
             Return _No_element

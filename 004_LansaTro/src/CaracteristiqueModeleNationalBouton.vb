@@ -26,14 +26,14 @@ Public Class CaracteristiqueModeleNationalBouton
         End Set
     End Property
 
-    Private _Code_illustration As Nullable(Of Integer)
+    Private _Code_illustration As Integer
 
-    <Column(Storage:="_Code_illustration", CanBeNull:=True)>
-    Public Property Code_illustration() As Nullable(Of Integer)
+    <Column(Storage:="_Code_illustration", IsPrimaryKey:=True)>
+    Public Property Code_illustration() As Integer
         Get
             Return _Code_illustration
         End Get
-        Set(ByVal value As Nullable(Of Integer))
+        Set(ByVal value As Integer)
             If Not IsEquals(_Code_illustration, value) Then
                 _Code_illustration = value
                 OnPropertyChanged("Code_illustration")
@@ -73,7 +73,7 @@ Public Class CaracteristiqueModeleNationalBouton
 
     Private _No_page As Integer
 
-    <Column(Storage:="_No_page")>
+    <Column(Storage:="_No_page", IsPrimaryKey:=True)>
     Public Property No_page() As Integer
         Get
             Return _No_page
@@ -83,6 +83,61 @@ Public Class CaracteristiqueModeleNationalBouton
                 _No_page = value
                 OnPropertyChanged("No_page")
             End If
+        End Set
+    End Property
+
+    Private _Code_caracteristique As Integer
+
+    <Column(Storage:="_Code_caracteristique", IsPrimaryKey:=True)>
+    Public Property Code_caracteristique() As Integer
+        Get
+            Return _Code_caracteristique
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_caracteristique, value) Then
+                _Code_caracteristique = value
+                OnPropertyChanged("Code_caracteristique")
+            End If
+        End Set
+    End Property
+
+    Private _Valeur As String
+
+    <Column(Storage:="_Valeur")>
+    Public Property Valeur() As String
+        Get
+            Return _Valeur
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Valeur, value) Then
+                _Valeur = value
+                OnPropertyChanged("Valeur")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
+    Private _CaracteristiqueX As EntityRef(Of Caracteristique)
+
+    <Association(Storage:="_CaracteristiqueX", ThisKey:="Code_caracteristique")>
+    Public Property CaracteristiqueX() As Caracteristique
+        Get
+            Return _CaracteristiqueX.Entity
+        End Get
+        Set(ByVal value As Caracteristique)
+            _CaracteristiqueX.Entity = value
+            If Not IsNothing(value) Then _Code_caracteristique = value.Code_caracteristique
         End Set
     End Property
 

@@ -58,7 +58,7 @@ Public Class CommentaireITK
 
     Private _No_bloc As Integer
 
-    <Column(Storage:="_No_bloc")>
+    <Column(Storage:="_No_bloc", IsPrimaryKey:=True)>
     Public Property No_bloc() As Integer
         Get
             Return _No_bloc

@@ -11,21 +11,6 @@ Public Class CritereEconomiqueProduction
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_critere As Integer
-
-    <Column(Storage:="_Code_critere", IsPrimaryKey:=True)>
-    Public Property Code_critere() As Integer
-        Get
-            Return _Code_critere
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_critere, value) Then
-                _Code_critere = value
-                OnPropertyChanged("Code_critere")
-            End If
-        End Set
-    End Property
-
     Private _Code_critere_economique As Integer
 
     <Column(Storage:="_Code_critere_economique", IsPrimaryKey:=True)>
@@ -56,19 +41,6 @@ Public Class CritereEconomiqueProduction
         End Set
     End Property
 
-    Private _CritereX As EntityRef(Of Critere)
-
-    <Association(Storage:="_CritereX", ThisKey:="Code_critere")>
-    Public Property CritereX() As Critere
-        Get
-            Return _CritereX.Entity
-        End Get
-        Set(ByVal value As Critere)
-            _CritereX.Entity = value
-            If Not IsNothing(value) Then _Code_critere = value.Code_critere
-        End Set
-    End Property
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -78,6 +50,19 @@ Public Class CritereEconomiqueProduction
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _CritereX As EntityRef(Of CritereEconomique)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_economique")>
+    Public Property CritereX() As CritereEconomique
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereEconomique)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_economique = value.Code_critere_economique
         End Set
     End Property
 

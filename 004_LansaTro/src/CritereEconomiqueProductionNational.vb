@@ -86,21 +86,40 @@ Public Class CritereEconomiqueProductionNational
         End Set
     End Property
 
-    Public Property GetCritereCommun As String
+    Private _Valeur_ref As Nullable(Of Single)
 
-    Private _Valeur_ref As String
-
-    <Column(Storage:="_Valeur_ref")>
-    Public Property Valeur_ref() As String
+    <Column(Storage:="_Valeur_ref", CanBeNull:=True)>
+    Public Property Valeur_ref() As Nullable(Of Single)
         Get
             Return _Valeur_ref
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur_ref, value) Then
                 _Valeur_ref = value
                 OnPropertyChanged("Valeur_ref")
             End If
         End Set
     End Property
+
+    Private _CritereX As EntityRef(Of CritereEconomique)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_economique")>
+    Public Property CritereX() As CritereEconomique
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereEconomique)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_economique = value.Code_critere_economique
+        End Set
+    End Property
+
+    Friend Function GetCritereCommun() As CritereCommunEleveur
+        Dim item As CritereCommunEleveur = CritereX.GetCritereCommun()
+        item.Code_niveau = Code_niveau
+        item.Code_race = Code_race
+        item.Valeur_ref = Valeur_ref
+        Return item
+    End Function
 
 End Class

@@ -11,21 +11,6 @@ Public Class CritereEconomiqueProductionReference
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_critere As Integer
-
-    <Column(Storage:="_Code_critere", IsPrimaryKey:=True)>
-    Public Property Code_critere() As Integer
-        Get
-            Return _Code_critere
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_critere, value) Then
-                _Code_critere = value
-                OnPropertyChanged("Code_critere")
-            End If
-        End Set
-    End Property
-
     Private _Code_critere_economique As Integer
 
     <Column(Storage:="_Code_critere_economique", IsPrimaryKey:=True)>
@@ -86,21 +71,6 @@ Public Class CritereEconomiqueProductionReference
         End Set
     End Property
 
-    Private _CritereX As EntityRef(Of Critere)
-
-    <Association(Storage:="_CritereX", ThisKey:="Code_critere")>
-    Public Property CritereX() As Critere
-        Get
-            Return _CritereX.Entity
-        End Get
-        Set(ByVal value As Critere)
-            _CritereX.Entity = value
-            If Not IsNothing(value) Then _Code_critere = value.Code_critere
-        End Set
-    End Property
-
-    Public Property GetCritereCommun As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -113,14 +83,14 @@ Public Class CritereEconomiqueProductionReference
         End Set
     End Property
 
-    Private _Valeur_max As Integer
+    Private _Valeur_max As Nullable(Of Single)
 
-    <Column(Storage:="_Valeur_max")>
-    Public Property Valeur_max() As Integer
+    <Column(Storage:="_Valeur_max", CanBeNull:=True)>
+    Public Property Valeur_max() As Nullable(Of Single)
         Get
             Return _Valeur_max
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur_max, value) Then
                 _Valeur_max = value
                 OnPropertyChanged("Valeur_max")
@@ -128,14 +98,14 @@ Public Class CritereEconomiqueProductionReference
         End Set
     End Property
 
-    Private _Valeur_min As Integer
+    Private _Valeur_min As Nullable(Of Single)
 
-    <Column(Storage:="_Valeur_min")>
-    Public Property Valeur_min() As Integer
+    <Column(Storage:="_Valeur_min", CanBeNull:=True)>
+    Public Property Valeur_min() As Nullable(Of Single)
         Get
             Return _Valeur_min
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur_min, value) Then
                 _Valeur_min = value
                 OnPropertyChanged("Valeur_min")
@@ -143,18 +113,31 @@ Public Class CritereEconomiqueProductionReference
         End Set
     End Property
 
-    Private _Valeur_ref As Integer
+    Private _Valeur_ref As Nullable(Of Single)
 
-    <Column(Storage:="_Valeur_ref")>
-    Public Property Valeur_ref() As Integer
+    <Column(Storage:="_Valeur_ref", CanBeNull:=True)>
+    Public Property Valeur_ref() As Nullable(Of Single)
         Get
             Return _Valeur_ref
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur_ref, value) Then
                 _Valeur_ref = value
                 OnPropertyChanged("Valeur_ref")
             End If
+        End Set
+    End Property
+
+    Private _CritereX As EntityRef(Of CritereEconomique)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_economique")>
+    Public Property CritereX() As CritereEconomique
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereEconomique)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_economique = value.Code_critere_economique
         End Set
     End Property
 
@@ -168,5 +151,15 @@ Public Class CritereEconomiqueProductionReference
             Next
         End If
     End Sub
+
+    Friend Function GetCritereCommun() As CritereCommunEleveur
+        Dim item As CritereCommunEleveur = CritereX.GetCritereCommun()
+        item.Code_niveau = Code_niveau
+        item.Code_race = Code_race
+        item.Valeur_ref = Valeur_ref
+        item.Valeur_min = Valeur_min
+        item.Valeur_max = Valeur_max
+        Return item
+    End Function
 
 End Class

@@ -11,21 +11,6 @@ Public Class CritereElevageProduction
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_critere As Integer
-
-    <Column(Storage:="_Code_critere", IsPrimaryKey:=True)>
-    Public Property Code_critere() As Integer
-        Get
-            Return _Code_critere
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_critere, value) Then
-                _Code_critere = value
-                OnPropertyChanged("Code_critere")
-            End If
-        End Set
-    End Property
-
     Private _Code_application_jalvelio As Integer
 
     <Column(Storage:="_Code_application_jalvelio", IsPrimaryKey:=True)>
@@ -71,19 +56,6 @@ Public Class CritereElevageProduction
         End Set
     End Property
 
-    Private _CritereX As EntityRef(Of Critere)
-
-    <Association(Storage:="_CritereX", ThisKey:="Code_critere")>
-    Public Property CritereX() As Critere
-        Get
-            Return _CritereX.Entity
-        End Get
-        Set(ByVal value As Critere)
-            _CritereX.Entity = value
-            If Not IsNothing(value) Then _Code_critere = value.Code_critere
-        End Set
-    End Property
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -93,6 +65,19 @@ Public Class CritereElevageProduction
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _CritereX As EntityRef(Of CritereElevage)
+
+    <Association(Storage:="_CritereX", ThisKey:="Code_critere_elevage")>
+    Public Property CritereX() As CritereElevage
+        Get
+            Return _CritereX.Entity
+        End Get
+        Set(ByVal value As CritereElevage)
+            _CritereX.Entity = value
+            If Not IsNothing(value) Then _Code_critere_elevage = value.Code_critere_elevage
         End Set
     End Property
 

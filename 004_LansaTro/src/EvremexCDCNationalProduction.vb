@@ -1,7 +1,7 @@
 ''' <summary>
-''' Maps the EVREMEX_CDCNATIONAL_PRODUCTION table.
+''' Maps the EVREMEX_CDC_NATIONAL_PRODUCTION table.
 ''' </summary>
-<Table(Name:="EVREMEX_CDCNATIONAL_PRODUCTION")>
+<Table(Name:="EVREMEX_CDC_NATIONAL_PRODUCTION")>
 Public Class EvremexCDCNationalProduction
     Implements INotifyPropertyChanged
 

@@ -1,7 +1,7 @@
 ''' <summary>
-''' Maps the EVREMEX_CDCREGIONAL_PRODUCTION table.
+''' Maps the EVREMEX_CDC_REGIONAL_PRODUCTION table.
 ''' </summary>
-<Table(Name:="EVREMEX_CDCREGIONAL_PRODUCTION")>
+<Table(Name:="EVREMEX_CDC_REGIONAL_PRODUCTION")>
 Public Class EvremexCDCRegionalProduction
     Implements INotifyPropertyChanged
 

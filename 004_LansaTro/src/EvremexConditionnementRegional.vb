@@ -86,8 +86,6 @@ Public Class EvremexConditionnementRegional
         End Set
     End Property
 
-    Public Property IsModification As Boolean
-
     Private _Nom As String
 
     <Column(Storage:="_Nom")>
@@ -170,5 +168,28 @@ Public Class EvremexConditionnementRegional
     Public Sub SetCodeConditionnement()
         Code_evremex_conditionnement_regional = NewCode("EVREMEX_CONDITIONNEMENT_REGIONAL")
     End Sub
+
+    ''' <summary>
+    ''' Code 0 means no code has been assigned yet, see SetCodeConditionnement.
+    ''' </summary>
+    Public ReadOnly Property IsModification As Boolean
+        Get
+            Return Code_evremex_conditionnement_regional <> 0
+        End Get
+    End Property
+
+    Public Function Valide() As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Nom = "" Then
+            MsgBox(Traduire("Vous devez saisir un nom correct !"))
+            Return False
+        End If
+        Dim codeTrouve As String = RenvoieCode(Nom, "EVREMEX_CONDITIONNEMENT_REGIONAL")
+        If codeTrouve <> "" And Not (IsModification And codeTrouve = Code_evremex_conditionnement_regional.ToString) Then
+            MsgBox(Traduire("Ce nom est déjà pris!"))
+            Return False
+        End If
+        Return True
+    End Function
 
 End Class

@@ -11,6 +11,48 @@ Public Class EvremexMargeRegional
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
+    Private _Code_region As Integer
+
+    <Column(Storage:="_Code_region", IsPrimaryKey:=True)>
+    Public Property Code_region() As Integer
+        Get
+            Return _Code_region
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_region, value) Then
+                _Code_region = value
+                OnPropertyChanged("Code_region")
+            End If
+        End Set
+    End Property
+
+    Private _Cout As Nullable(Of Single)
+
+    <Column(Storage:="_Cout", CanBeNull:=True)>
+    Public Property Cout() As Nullable(Of Single)
+        Get
+            Return _Cout
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Cout, value) Then
+                _Cout = value
+                OnPropertyChanged("Cout")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
     Private _Code_evremex_marge_regional As Integer
 
     <Column(Storage:="_Code_evremex_marge_regional", IsPrimaryKey:=True)>
@@ -26,47 +68,18 @@ Public Class EvremexMargeRegional
         End Set
     End Property
 
-    Private _Code_region As Integer
+    Private _Nom As String
 
-    <Column(Storage:="_Code_region")>
-    Public Property Code_region() As Integer
+    <Column(Storage:="_Nom")>
+    Public Property Nom() As String
         Get
-            Return _Code_region
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_region, value) Then
-                _Code_region = value
-                OnPropertyChanged("Code_region")
-            End If
-        End Set
-    End Property
-
-    Private _Cout As String
-
-    <Column(Storage:="_Cout")>
-    Public Property Cout() As String
-        Get
-            Return _Cout
+            Return _Nom
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Cout, value) Then
-                _Cout = value
-                OnPropertyChanged("Cout")
+            If Not IsEquals(_Nom, value) Then
+                _Nom = value
+                OnPropertyChanged("Nom")
             End If
-        End Set
-    End Property
-
-    Public Property IsModification As Boolean
-
-    Private _Statut As Nullable(Of Byte)
-
-    <Column(Storage:="_Statut", CanBeNull:=True)>
-    Public Property Statut() As Nullable(Of Byte)
-        Get
-            Return _Statut
-        End Get
-        Set(ByVal value As Nullable(Of Byte))
-            _Statut = value
         End Set
     End Property
 
@@ -95,5 +108,28 @@ Public Class EvremexMargeRegional
     Public Sub SetCodeMarge()
         Code_evremex_marge_regional = NewCode("EVREMEX_MARGE_REGIONAL")
     End Sub
+
+    ''' <summary>
+    ''' Code 0 means no code has been assigned yet, see SetCodeMarge.
+    ''' </summary>
+    Public ReadOnly Property IsModification As Boolean
+        Get
+            Return Code_evremex_marge_regional <> 0
+        End Get
+    End Property
+
+    Public Function Valide() As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Nom = "" Then
+            MsgBox(Traduire("Vous devez saisir un nom correct !"))
+            Return False
+        End If
+        Dim codeTrouve As String = RenvoieCode(Nom, "EVREMEX_MARGE_REGIONAL")
+        If codeTrouve <> "" And Not (IsModification And codeTrouve = Code_evremex_marge_regional.ToString) Then
+            MsgBox(Traduire("Ce nom est déjà pris!"))
+            Return False
+        End If
+        Return True
+    End Function
 
 End Class

@@ -56,10 +56,6 @@ Public Class EvremexTarif
         End Set
     End Property
 
-    Public Property EvremexFormuleX As String
-
-    Public Property EvremexPresentationX As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
@@ -72,18 +68,57 @@ Public Class EvremexTarif
         End Set
     End Property
 
-    Private _Tarif As String
+    Private _Tarif As Nullable(Of Single)
 
-    <Column(Storage:="_Tarif")>
-    Public Property Tarif() As String
+    <Column(Storage:="_Tarif", CanBeNull:=True)>
+    Public Property Tarif() As Nullable(Of Single)
         Get
             Return _Tarif
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Tarif, value) Then
                 _Tarif = value
                 OnPropertyChanged("Tarif")
             End If
+        End Set
+    End Property
+
+    Private _EvremexFormuleX As EntityRef(Of EvremexFormule)
+
+    <Association(Storage:="_EvremexFormuleX", ThisKey:="Code_evremex_formule", OtherKey:="Code_evremex_formule")>
+    Public Property EvremexFormuleX() As EvremexFormule
+        Get
+            Return _EvremexFormuleX.Entity
+        End Get
+        Set(ByVal value As EvremexFormule)
+            _EvremexFormuleX.Entity = value
+            If Not IsNothing(value) Then _Code_evremex_formule = value.Code_evremex_formule
+        End Set
+    End Property
+
+    Private _EvremexPresentationX As EntityRef(Of EvremexPresentation)
+
+    <Association(Storage:="_EvremexPresentationX", ThisKey:="Code_evremex_presentation", OtherKey:="Code_evremex_presentation")>
+    Public Property EvremexPresentationX() As EvremexPresentation
+        Get
+            Return _EvremexPresentationX.Entity
+        End Get
+        Set(ByVal value As EvremexPresentation)
+            _EvremexPresentationX.Entity = value
+            If Not IsNothing(value) Then _Code_evremex_presentation = value.Code_evremex_presentation
+        End Set
+    End Property
+
+    Private _EvremexBaseX As EntityRef(Of EvremexBase)
+
+    <Association(Storage:="_EvremexBaseX", ThisKey:="Code_evremex_base", OtherKey:="Code_evremex_base")>
+    Public Property EvremexBaseX() As EvremexBase
+        Get
+            Return _EvremexBaseX.Entity
+        End Get
+        Set(ByVal value As EvremexBase)
+            _EvremexBaseX.Entity = value
+            If Not IsNothing(value) Then _Code_evremex_base = value.Code_evremex_base
         End Set
     End Property
 

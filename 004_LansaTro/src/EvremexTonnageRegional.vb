@@ -56,14 +56,14 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Private _Affiche As String
+    Private _Affiche As Boolean
 
     <Column(Storage:="_Affiche")>
-    Public Property Affiche() As String
+    Public Property Affiche() As Boolean
         Get
             Return _Affiche
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Affiche, value) Then
                 _Affiche = value
                 OnPropertyChanged("Affiche")
@@ -71,14 +71,14 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Private _Cout As Single
+    Private _Cout As Nullable(Of Single)
 
-    <Column(Storage:="_Cout")>
-    Public Property Cout() As Single
+    <Column(Storage:="_Cout", CanBeNull:=True)>
+    Public Property Cout() As Nullable(Of Single)
         Get
             Return _Cout
         End Get
-        Set(ByVal value As Single)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Cout, value) Then
                 _Cout = value
                 OnPropertyChanged("Cout")
@@ -86,16 +86,14 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Public Property IsModification As Boolean
+    Private _Mini As Nullable(Of Single)
 
-    Private _Mini As String
-
-    <Column(Storage:="_Mini")>
-    Public Property Mini() As String
+    <Column(Storage:="_Mini", CanBeNull:=True)>
+    Public Property Mini() As Nullable(Of Single)
         Get
             Return _Mini
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Mini, value) Then
                 _Mini = value
                 OnPropertyChanged("Mini")
@@ -130,21 +128,6 @@ Public Class EvremexTonnageRegional
         End Set
     End Property
 
-    Private _Valide As String
-
-    <Column(Storage:="_Valide")>
-    Public Property Valide() As String
-        Get
-            Return _Valide
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Valide, value) Then
-                _Valide = value
-                OnPropertyChanged("Valide")
-            End If
-        End Set
-    End Property
-
     Public Sub CopyFrom(ByRef origin As EvremexTonnageRegional)
         If Not IsNothing(origin) Then
             For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
@@ -170,5 +153,28 @@ Public Class EvremexTonnageRegional
     Public Sub SetCodeTonnage()
         Code_evremex_tonnage_regional = NewCode("EVREMEX_TONNAGE_REGIONAL")
     End Sub
+
+    ''' <summary>
+    ''' Code 0 means no code has been assigned yet, see SetCodeTonnage.
+    ''' </summary>
+    Public ReadOnly Property IsModification As Boolean
+        Get
+            Return Code_evremex_tonnage_regional <> 0
+        End Get
+    End Property
+
+    Public Function Valide() As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Nom = "" Then
+            MsgBox(Traduire("Vous devez saisir un nom correct !"))
+            Return False
+        End If
+        Dim codeTrouve As String = RenvoieCode(Nom, "EVREMEX_TONNAGE_REGIONAL")
+        If codeTrouve <> "" And Not (IsModification And codeTrouve = Code_evremex_tonnage_regional.ToString) Then
+            MsgBox(Traduire("Ce nom est déjà pris!"))
+            Return False
+        End If
+        Return True
+    End Function
 
 End Class

@@ -41,14 +41,14 @@ Public Class EvremexZoneRegional
         End Set
     End Property
 
-    Private _Affiche As String
+    Private _Affiche As Boolean
 
     <Column(Storage:="_Affiche")>
-    Public Property Affiche() As String
+    Public Property Affiche() As Boolean
         Get
             Return _Affiche
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Affiche, value) Then
                 _Affiche = value
                 OnPropertyChanged("Affiche")
@@ -56,22 +56,20 @@ Public Class EvremexZoneRegional
         End Set
     End Property
 
-    Private _Cout As String
+    Private _Cout As Nullable(Of Single)
 
-    <Column(Storage:="_Cout")>
-    Public Property Cout() As String
+    <Column(Storage:="_Cout", CanBeNull:=True)>
+    Public Property Cout() As Nullable(Of Single)
         Get
             Return _Cout
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Cout, value) Then
                 _Cout = value
                 OnPropertyChanged("Cout")
             End If
         End Set
     End Property
-
-    Public Property IsModification As Boolean
 
     Private _Nom As String
 
@@ -100,21 +98,6 @@ Public Class EvremexZoneRegional
         End Set
     End Property
 
-    Private _Valide As String
-
-    <Column(Storage:="_Valide")>
-    Public Property Valide() As String
-        Get
-            Return _Valide
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Valide, value) Then
-                _Valide = value
-                OnPropertyChanged("Valide")
-            End If
-        End Set
-    End Property
-
     Public Sub CopyFrom(ByRef origin As EvremexZoneRegional)
         If Not IsNothing(origin) Then
             For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
@@ -140,5 +123,28 @@ Public Class EvremexZoneRegional
     Public Sub SetCodeZone()
         Code_evremex_zone_regional = NewCode("EVREMEX_ZONE_REGIONAL")
     End Sub
+
+    ''' <summary>
+    ''' Code 0 means no code has been assigned yet, see SetCodeZone.
+    ''' </summary>
+    Public ReadOnly Property IsModification As Boolean
+        Get
+            Return Code_evremex_zone_regional <> 0
+        End Get
+    End Property
+
+    Public Function Valide() As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Nom = "" Then
+            MsgBox(Traduire("Vous devez saisir un nom correct !"))
+            Return False
+        End If
+        Dim codeTrouve As String = RenvoieCode(Nom, "EVREMEX_ZONE_REGIONAL")
+        If codeTrouve <> "" And Not (IsModification And codeTrouve = Code_evremex_zone_regional.ToString) Then
+            MsgBox(Traduire("Ce nom est déjà pris!"))
+            Return False
+        End If
+        Return True
+    End Function
 
 End Class

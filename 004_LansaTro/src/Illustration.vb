@@ -68,6 +68,21 @@ Public Class Illustration
         End Set
     End Property
 
+    Private _Code_presentation As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_presentation", CanBeNull:=True)>
+    Public Property Code_presentation() As Nullable(Of Integer)
+        Get
+            Return _Code_presentation
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_presentation, value) Then
+                _Code_presentation = value
+                OnPropertyChanged("Code_presentation")
+            End If
+        End Set
+    End Property
+
     Public Sub CopyFrom(ByRef origin As Illustration)
         If Not IsNothing(origin) Then
             For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties

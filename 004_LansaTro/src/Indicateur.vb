@@ -45,36 +45,6 @@ Public Class Indicateur
 
     Public Property AfficheParRace As Boolean
 
-    Private _Nb_max As String
-
-    <Column(Storage:="_Nb_max")>
-    Public Property Nb_max() As String
-        Get
-            Return _Nb_max
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Nb_max, value) Then
-                _Nb_max = value
-                OnPropertyChanged("Nb_max")
-            End If
-        End Set
-    End Property
-
-    Private _Nb_min As String
-
-    <Column(Storage:="_Nb_min")>
-    Public Property Nb_min() As String
-        Get
-            Return _Nb_min
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Nb_min, value) Then
-                _Nb_min = value
-                OnPropertyChanged("Nb_min")
-            End If
-        End Set
-    End Property
-
     Private _Nom As String
 
     <Column(Storage:="_Nom")>
@@ -101,6 +71,36 @@ Public Class Indicateur
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _Nb_min As String
+
+    <Column(Storage:="_Nb_min")>
+    Public Property Nb_min() As String
+        Get
+            Return _Nb_min
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nb_min, value) Then
+                _Nb_min = value
+                OnPropertyChanged("Nb_min")
+            End If
+        End Set
+    End Property
+
+    Private _Nb_max As String
+
+    <Column(Storage:="_Nb_max")>
+    Public Property Nb_max() As String
+        Get
+            Return _Nb_max
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Nb_max, value) Then
+                _Nb_max = value
+                OnPropertyChanged("Nb_max")
+            End If
         End Set
     End Property
 

@@ -26,6 +26,21 @@ Public Class IndicateurAtelier
         End Set
     End Property
 
+    Private _Code_indicateur As Integer
+
+    <Column(Storage:="_Code_indicateur", IsPrimaryKey:=True)>
+    Public Property Code_indicateur() As Integer
+        Get
+            Return _Code_indicateur
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_indicateur, value) Then
+                _Code_indicateur = value
+                OnPropertyChanged("Code_indicateur")
+            End If
+        End Set
+    End Property
+
     ''' <summary>
     ''' True when every mapped column of obj holds the same value as this row.
     ''' </summary>

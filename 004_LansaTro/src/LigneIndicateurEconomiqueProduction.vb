@@ -56,14 +56,14 @@ Public Class LigneIndicateurEconomiqueProduction
         End Set
     End Property
 
-    Private _Nb_decimales As String
+    Private _Nb_decimales As Nullable(Of Integer)
 
-    <Column(Storage:="_Nb_decimales")>
-    Public Property Nb_decimales() As String
+    <Column(Storage:="_Nb_decimales", CanBeNull:=True)>
+    Public Property Nb_decimales() As Nullable(Of Integer)
         Get
             Return _Nb_decimales
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Integer))
             If Not IsEquals(_Nb_decimales, value) Then
                 _Nb_decimales = value
                 OnPropertyChanged("Nb_decimales")

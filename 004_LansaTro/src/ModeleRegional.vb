@@ -56,4 +56,166 @@ Public Class ModeleRegional
         End Set
     End Property
 
+    Private _Date_creation As Nullable(Of Date)
+
+    <Column(Storage:="_Date_creation", CanBeNull:=True)>
+    Public Property Date_creation() As Nullable(Of Date)
+        Get
+            Return _Date_creation
+        End Get
+        Set(ByVal value As Nullable(Of Date))
+            If Not IsEquals(_Date_creation, value) Then
+                _Date_creation = value
+                OnPropertyChanged("Date_creation")
+            End If
+        End Set
+    End Property
+
+    Private _Image_fond As Nullable(Of Boolean)
+
+    <Column(Storage:="_Image_fond", CanBeNull:=True)>
+    Public Property Image_fond() As Nullable(Of Boolean)
+        Get
+            Return _Image_fond
+        End Get
+        Set(ByVal value As Nullable(Of Boolean))
+            If Not IsEquals(_Image_fond, value) Then
+                _Image_fond = value
+                OnPropertyChanged("Image_fond")
+            End If
+        End Set
+    End Property
+
+    Private _Nom_ration_imprime As Nullable(Of Boolean)
+
+    <Column(Storage:="_Nom_ration_imprime", CanBeNull:=True)>
+    Public Property Nom_ration_imprime() As Nullable(Of Boolean)
+        Get
+            Return _Nom_ration_imprime
+        End Get
+        Set(ByVal value As Nullable(Of Boolean))
+            If Not IsEquals(_Nom_ration_imprime, value) Then
+                _Nom_ration_imprime = value
+                OnPropertyChanged("Nom_ration_imprime")
+            End If
+        End Set
+    End Property
+
+    Private _Code_etape_page1 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_etape_page1", CanBeNull:=True)>
+    Public Property Code_etape_page1() As Nullable(Of Integer)
+        Get
+            Return _Code_etape_page1
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_etape_page1, value) Then
+                _Code_etape_page1 = value
+                OnPropertyChanged("Code_etape_page1")
+            End If
+        End Set
+    End Property
+
+    Private _Code_etape_page2 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_etape_page2", CanBeNull:=True)>
+    Public Property Code_etape_page2() As Nullable(Of Integer)
+        Get
+            Return _Code_etape_page2
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_etape_page2, value) Then
+                _Code_etape_page2 = value
+                OnPropertyChanged("Code_etape_page2")
+            End If
+        End Set
+    End Property
+
+    Private _Code_etape_page3 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_etape_page3", CanBeNull:=True)>
+    Public Property Code_etape_page3() As Nullable(Of Integer)
+        Get
+            Return _Code_etape_page3
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_etape_page3, value) Then
+                _Code_etape_page3 = value
+                OnPropertyChanged("Code_etape_page3")
+            End If
+        End Set
+    End Property
+
+    Private _Code_niveau_CI_page1 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_niveau_CI_page1", CanBeNull:=True)>
+    Public Property Code_niveau_CI_page1() As Nullable(Of Integer)
+        Get
+            Return _Code_niveau_CI_page1
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_niveau_CI_page1, value) Then
+                _Code_niveau_CI_page1 = value
+                OnPropertyChanged("Code_niveau_CI_page1")
+            End If
+        End Set
+    End Property
+
+    Private _Code_niveau_CI_page2 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_niveau_CI_page2", CanBeNull:=True)>
+    Public Property Code_niveau_CI_page2() As Nullable(Of Integer)
+        Get
+            Return _Code_niveau_CI_page2
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_niveau_CI_page2, value) Then
+                _Code_niveau_CI_page2 = value
+                OnPropertyChanged("Code_niveau_CI_page2")
+            End If
+        End Set
+    End Property
+
+    Private _Code_niveau_CI_page3 As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_niveau_CI_page3", CanBeNull:=True)>
+    Public Property Code_niveau_CI_page3() As Nullable(Of Integer)
+        Get
+            Return _Code_niveau_CI_page3
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_niveau_CI_page3, value) Then
+                _Code_niveau_CI_page3 = value
+                OnPropertyChanged("Code_niveau_CI_page3")
+            End If
+        End Set
+    End Property
+
+    Private _Obsolete As Nullable(Of Boolean)
+
+    <Column(Storage:="_Obsolete", CanBeNull:=True)>
+    Public Property Obsolete() As Nullable(Of Boolean)
+        Get
+            Return _Obsolete
+        End Get
+        Set(ByVal value As Nullable(Of Boolean))
+            If Not IsEquals(_Obsolete, value) Then
+                _Obsolete = value
+                OnPropertyChanged("Obsolete")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
+        End Set
+    End Property
+
 End Class

@@ -11,14 +11,14 @@ Public Class NiveauCI
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_de_Niveau As Integer
+    Private _Code_de_Niveau As String
 
     <Column(Storage:="_Code_de_Niveau")>
-    Public Property Code_de_Niveau() As Integer
+    Public Property Code_de_Niveau() As String
         Get
             Return _Code_de_Niveau
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As String)
             If Not IsEquals(_Code_de_Niveau, value) Then
                 _Code_de_Niveau = value
                 OnPropertyChanged("Code_de_Niveau")
@@ -67,21 +67,6 @@ Public Class NiveauCI
             If Not IsEquals(_Code_production, value) Then
                 _Code_production = value
                 OnPropertyChanged("Code_production")
-            End If
-        End Set
-    End Property
-
-    Private _Donnees As String
-
-    <Column(Storage:="_Donnees")>
-    Public Property Donnees() As String
-        Get
-            Return _Donnees
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Donnees, value) Then
-                _Donnees = value
-                OnPropertyChanged("Donnees")
             End If
         End Set
     End Property
@@ -145,5 +130,7 @@ Public Class NiveauCI
             End If
         End Set
     End Property
+
+    Public Property Donnees As DonneesCalcul
 
 End Class

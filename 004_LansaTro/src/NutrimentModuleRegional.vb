@@ -43,7 +43,7 @@ Public Class NutrimentModuleRegional
 
     Private _Code_unite_mesure As Integer
 
-    <Column(Storage:="_Code_unite_mesure", IsPrimaryKey:=True)>
+    <Column(Storage:="_Code_unite_mesure")>
     Public Property Code_unite_mesure() As Integer
         Get
             Return _Code_unite_mesure

@@ -73,7 +73,7 @@ Public Class NutrimentProduitEpuisette
 
     Private _Nom_produit As String
 
-    <Column(Storage:="_Nom_produit")>
+    <Column(Storage:="_Nom_produit", IsPrimaryKey:=True)>
     Public Property Nom_produit() As String
         Get
             Return _Nom_produit
@@ -86,14 +86,14 @@ Public Class NutrimentProduitEpuisette
         End Set
     End Property
 
-    Private _Valeur As String
+    Private _Valeur As Nullable(Of Single)
 
-    <Column(Storage:="_Valeur")>
-    Public Property Valeur() As String
+    <Column(Storage:="_Valeur", CanBeNull:=True)>
+    Public Property Valeur() As Nullable(Of Single)
         Get
             Return _Valeur
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Valeur, value) Then
                 _Valeur = value
                 OnPropertyChanged("Valeur")

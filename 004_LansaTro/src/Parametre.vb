@@ -124,18 +124,4 @@ Public Class Parametre
         Code_parametre = NewCode("PARAMETRE")
     End Sub
 
-    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
-        Nom = Trim(Nom)
-        If Len(Nom) = 0 Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
-            Return False
-        End If
-        Dim tempCode As String = RenvoieCode(Nom, "PARAMETRE")
-        If tempCode <> "" And Not (modification And tempCode = Code_parametre.ToString) Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
-            Return False
-        End If
-        Return True
-    End Function
-
 End Class

@@ -28,7 +28,7 @@ Public Class ParametreListe
 
     Private _No_element As Integer
 
-    <Column(Storage:="_No_element")>
+    <Column(Storage:="_No_element", IsPrimaryKey:=True)>
     Public Property No_element() As Integer
         Get
             Return _No_element
@@ -50,6 +50,21 @@ Public Class ParametreListe
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _Libelle_element As String
+
+    <Column(Storage:="_Libelle_element")>
+    Public Property Libelle_element() As String
+        Get
+            Return _Libelle_element
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(_Libelle_element, value) Then
+                _Libelle_element = value
+                OnPropertyChanged("Libelle_element")
+            End If
         End Set
     End Property
 

@@ -81,4 +81,64 @@ Public Class ParametreTypeEpuisette
         End Set
     End Property
 
+    Private _Min As Nullable(Of Single)
+
+    <Column(Storage:="_Min", CanBeNull:=True)>
+    Public Property Min() As Nullable(Of Single)
+        Get
+            Return _Min
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Min, value) Then
+                _Min = value
+                OnPropertyChanged("Min")
+            End If
+        End Set
+    End Property
+
+    Private _Max As Nullable(Of Single)
+
+    <Column(Storage:="_Max", CanBeNull:=True)>
+    Public Property Max() As Nullable(Of Single)
+        Get
+            Return _Max
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Max, value) Then
+                _Max = value
+                OnPropertyChanged("Max")
+            End If
+        End Set
+    End Property
+
+    Private _PosX As Integer
+
+    <Column(Storage:="_PosX")>
+    Public Property PosX() As Integer
+        Get
+            Return _PosX
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_PosX, value) Then
+                _PosX = value
+                OnPropertyChanged("PosX")
+            End If
+        End Set
+    End Property
+
+    Private _PosY As Integer
+
+    <Column(Storage:="_PosY")>
+    Public Property PosY() As Integer
+        Get
+            Return _PosY
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_PosY, value) Then
+                _PosY = value
+                OnPropertyChanged("PosY")
+            End If
+        End Set
+    End Property
+
 End Class

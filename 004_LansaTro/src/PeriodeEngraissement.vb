@@ -26,14 +26,14 @@ Public Class PeriodeEngraissement
         End Set
     End Property
 
-    Private _Affiche As String
+    Private _Affiche As Boolean
 
     <Column(Storage:="_Affiche")>
-    Public Property Affiche() As String
+    Public Property Affiche() As Boolean
         Get
             Return _Affiche
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Affiche, value) Then
                 _Affiche = value
                 OnPropertyChanged("Affiche")
@@ -75,14 +75,14 @@ Public Class PeriodeEngraissement
         End Set
     End Property
 
-    Private _PV As Integer
+    Private _PV As Single
 
     <Column(Storage:="_PV")>
-    Public Property PV() As Integer
+    Public Property PV() As Single
         Get
             Return _PV
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Single)
             If Not IsEquals(_PV, value) Then
                 _PV = value
                 OnPropertyChanged("PV")

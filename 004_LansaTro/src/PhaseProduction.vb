@@ -56,4 +56,17 @@ Public Class PhaseProduction
         End Set
     End Property
 
+    Private _PhaseX As EntityRef(Of Phase)
+
+    <Association(Storage:="_PhaseX", ThisKey:="Code_phase")>
+    Public Property PhaseX() As Phase
+        Get
+            Return _PhaseX.Entity
+        End Get
+        Set(ByVal value As Phase)
+            _PhaseX.Entity = value
+            If Not IsNothing(value) Then _Code_phase = value.Code_phase
+        End Set
+    End Property
+
 End Class

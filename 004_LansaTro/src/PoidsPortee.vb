@@ -11,24 +11,9 @@ Public Class PoidsPortee
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_poids_portee As Integer
-
-    <Column(Storage:="_Code_poids_portee", IsPrimaryKey:=True)>
-    Public Property Code_poids_portee() As Integer
-        Get
-            Return _Code_poids_portee
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_poids_portee, value) Then
-                _Code_poids_portee = value
-                OnPropertyChanged("Code_poids_portee")
-            End If
-        End Set
-    End Property
-
     Private _Nb_agneaux As Single
 
-    <Column(Storage:="_Nb_agneaux")>
+    <Column(Storage:="_Nb_agneaux", IsPrimaryKey:=True)>
     Public Property Nb_agneaux() As Single
         Get
             Return _Nb_agneaux
@@ -43,7 +28,7 @@ Public Class PoidsPortee
 
     Private _Poids As Single
 
-    <Column(Storage:="_Poids")>
+    <Column(Storage:="_Poids", IsPrimaryKey:=True)>
     Public Property Poids() As Single
         Get
             Return _Poids
@@ -56,14 +41,14 @@ Public Class PoidsPortee
         End Set
     End Property
 
-    Private _Poids_portee As String
+    Private _Poids_portee As Nullable(Of Single)
 
-    <Column(Storage:="_Poids_portee")>
-    Public Property Poids_portee() As String
+    <Column(Storage:="_Poids_portee", CanBeNull:=True)>
+    Public Property Poids_portee() As Nullable(Of Single)
         Get
             Return _Poids_portee
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Nullable(Of Single))
             If Not IsEquals(_Poids_portee, value) Then
                 _Poids_portee = value
                 OnPropertyChanged("Poids_portee")

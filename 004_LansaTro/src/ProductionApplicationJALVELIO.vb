@@ -41,14 +41,14 @@ Public Class ProductionApplicationJALVELIO
         End Set
     End Property
 
-    Private _Evremex As String
+    Private _Evremex As Boolean
 
     <Column(Storage:="_Evremex")>
-    Public Property Evremex() As String
+    Public Property Evremex() As Boolean
         Get
             Return _Evremex
         End Get
-        Set(ByVal value As String)
+        Set(ByVal value As Boolean)
             If Not IsEquals(_Evremex, value) Then
                 _Evremex = value
                 OnPropertyChanged("Evremex")

@@ -96,4 +96,19 @@ Public Class ProductionEleveur
         End Set
     End Property
 
+    Private _Code_atelier As Nullable(Of Integer)
+
+    <Column(Storage:="_Code_atelier", CanBeNull:=True)>
+    Public Property Code_atelier() As Nullable(Of Integer)
+        Get
+            Return _Code_atelier
+        End Get
+        Set(ByVal value As Nullable(Of Integer))
+            If Not IsEquals(_Code_atelier, value) Then
+                _Code_atelier = value
+                OnPropertyChanged("Code_atelier")
+            End If
+        End Set
+    End Property
+
 End Class

@@ -11,21 +11,6 @@ Public Class ProduitEoliaITK
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_produit As Integer
-
-    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
-    Public Property Code_produit() As Integer
-        Get
-            Return _Code_produit
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_produit, value) Then
-                _Code_produit = value
-                OnPropertyChanged("Code_produit")
-            End If
-        End Set
-    End Property
-
     Private _Code_ITK As Integer
 
     <Column(Storage:="_Code_ITK", IsPrimaryKey:=True)>
@@ -118,7 +103,7 @@ Public Class ProduitEoliaITK
 
     Private _No_bloc As Integer
 
-    <Column(Storage:="_No_bloc")>
+    <Column(Storage:="_No_bloc", IsPrimaryKey:=True)>
     Public Property No_bloc() As Integer
         Get
             Return _No_bloc
@@ -146,19 +131,6 @@ Public Class ProduitEoliaITK
         End Set
     End Property
 
-    Private _ProduitX As EntityRef(Of Produit)
-
-    <Association(Storage:="_ProduitX", ThisKey:="Code_produit", OtherKey:="Code_produit")>
-    Public Property ProduitX() As Produit
-        Get
-            Return _ProduitX.Entity
-        End Get
-        Set(ByVal value As Produit)
-            _ProduitX.Entity = value
-            If Not IsNothing(value) Then _Code_produit = value.Code_produit
-        End Set
-    End Property
-
     Private _Quantite As String
 
     <Column(Storage:="_Quantite")>
@@ -183,6 +155,19 @@ Public Class ProduitEoliaITK
         End Get
         Set(ByVal value As Nullable(Of Byte))
             _Statut = value
+        End Set
+    End Property
+
+    Private _ProduitX As EntityRef(Of ProduitEolia)
+
+    <Association(Storage:="_ProduitX", ThisKey:="Code_produit_eolia")>
+    Public Property ProduitX() As ProduitEolia
+        Get
+            Return _ProduitX.Entity
+        End Get
+        Set(ByVal value As ProduitEolia)
+            _ProduitX.Entity = value
+            If Not IsNothing(value) Then _Code_produit_eolia = value.Code_produit_eolia
         End Set
     End Property
 

@@ -37,8 +37,6 @@ Public Class Race
         End Set
     End Property
 
-    Public Property RaceGenerique As String
-
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>

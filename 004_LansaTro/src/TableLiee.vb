@@ -11,24 +11,9 @@ Public Class TableLiee
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Code_table_liee As Integer
-
-    <Column(Storage:="_Code_table_liee", IsPrimaryKey:=True)>
-    Public Property Code_table_liee() As Integer
-        Get
-            Return _Code_table_liee
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code_table_liee, value) Then
-                _Code_table_liee = value
-                OnPropertyChanged("Code_table_liee")
-            End If
-        End Set
-    End Property
-
     Private _Nom_table_liee As String
 
-    <Column(Storage:="_Nom_table_liee")>
+    <Column(Storage:="_Nom_table_liee", IsPrimaryKey:=True)>
     Public Property Nom_table_liee() As String
         Get
             Return _Nom_table_liee
@@ -43,7 +28,7 @@ Public Class TableLiee
 
     Private _Nom_table_maitre As String
 
-    <Column(Storage:="_Nom_table_maitre")>
+    <Column(Storage:="_Nom_table_maitre", IsPrimaryKey:=True)>
     Public Property Nom_table_maitre() As String
         Get
             Return _Nom_table_maitre

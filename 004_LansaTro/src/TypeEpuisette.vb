@@ -20,14 +20,14 @@ Public Class TypeEpuisette
         End Set
     End Property
 
-    Private _Code_atelier_lie_1 As Integer
+    Private _Code_atelier_lie_1 As Nullable(Of Integer)
 
-    <Column(Storage:="_Code_atelier_lie_1")>
-    Public Property Code_atelier_lie_1() As Integer
+    <Column(Storage:="_Code_atelier_lie_1", CanBeNull:=True)>
+    Public Property Code_atelier_lie_1() As Nullable(Of Integer)
         Get
             Return _Code_atelier_lie_1
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Integer))
             If Not IsEquals(_Code_atelier_lie_1, value) Then
                 _Code_atelier_lie_1 = value
                 OnPropertyChanged("Code_atelier_lie_1")
@@ -35,14 +35,14 @@ Public Class TypeEpuisette
         End Set
     End Property
 
-    Private _Code_atelier_lie_2 As Integer
+    Private _Code_atelier_lie_2 As Nullable(Of Integer)
 
-    <Column(Storage:="_Code_atelier_lie_2")>
-    Public Property Code_atelier_lie_2() As Integer
+    <Column(Storage:="_Code_atelier_lie_2", CanBeNull:=True)>
+    Public Property Code_atelier_lie_2() As Nullable(Of Integer)
         Get
             Return _Code_atelier_lie_2
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Nullable(Of Integer))
             If Not IsEquals(_Code_atelier_lie_2, value) Then
                 _Code_atelier_lie_2 = value
                 OnPropertyChanged("Code_atelier_lie_2")

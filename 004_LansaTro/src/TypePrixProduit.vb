@@ -71,18 +71,45 @@ Public Class TypePrixProduit
         End Set
     End Property
 
-    Private _Date_prix As Nullable(Of Date)
+    Private _Date_prix As Date
 
-    <Column(Storage:="_Date_prix", CanBeNull:=True)>
-    Public Property Date_prix() As Nullable(Of Date)
+    <Column(Storage:="_Date_prix", IsPrimaryKey:=True)>
+    Public Property Date_prix() As Date
         Get
             Return _Date_prix
         End Get
-        Set(ByVal value As Nullable(Of Date))
+        Set(ByVal value As Date)
             If Not IsEquals(_Date_prix, value) Then
                 _Date_prix = value
                 OnPropertyChanged("Date_prix")
             End If
+        End Set
+    End Property
+
+    Private _Montant As Nullable(Of Single)
+
+    <Column(Storage:="_Montant", CanBeNull:=True)>
+    Public Property Montant() As Nullable(Of Single)
+        Get
+            Return _Montant
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Montant, value) Then
+                _Montant = value
+                OnPropertyChanged("Montant")
+            End If
+        End Set
+    End Property
+
+    Private _Statut As Nullable(Of Byte)
+
+    <Column(Storage:="_Statut", CanBeNull:=True)>
+    Public Property Statut() As Nullable(Of Byte)
+        Get
+            Return _Statut
+        End Get
+        Set(ByVal value As Nullable(Of Byte))
+            _Statut = value
         End Set
     End Property
 

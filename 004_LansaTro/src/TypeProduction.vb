@@ -26,36 +26,6 @@ Public Class TypeProduction
         End Set
     End Property
 
-    Private _PRODUCTION_CHAIR As String
-
-    <Column(Storage:="_PRODUCTION_CHAIR")>
-    Public Property PRODUCTION_CHAIR() As String
-        Get
-            Return _PRODUCTION_CHAIR
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_PRODUCTION_CHAIR, value) Then
-                _PRODUCTION_CHAIR = value
-                OnPropertyChanged("PRODUCTION_CHAIR")
-            End If
-        End Set
-    End Property
-
-    Private _vache As Integer
-
-    <Column(Storage:="_vache")>
-    Public Property vache() As Integer
-        Get
-            Return _vache
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_vache, value) Then
-                _vache = value
-                OnPropertyChanged("vache")
-            End If
-        End Set
-    End Property
-
     Private _NomTraduction As String = ""
 
     Public ReadOnly Property NomTraduction As String

@@ -41,4 +41,13 @@ Public Class TypeRation
         End Set
     End Property
 
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_type_ration, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
 End Class

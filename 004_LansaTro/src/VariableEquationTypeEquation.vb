@@ -41,6 +41,4 @@ Public Class VariableEquationTypeEquation
         End Set
     End Property
 
-    Public Property VariableEquationX As String
-
 End Class
