@@ -56,4 +56,19 @@ Public Class ActionCalculEpuisette
         End Set
     End Property
 
+    Private _Code_action_calcul As Integer
+
+    <Column(Storage:="_Code_action_calcul", IsPrimaryKey:=True)>
+    Public Property Code_action_calcul() As Integer
+        Get
+            Return _Code_action_calcul
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_action_calcul, value) Then
+                _Code_action_calcul = value
+                OnPropertyChanged("Code_action_calcul")
+            End If
+        End Set
+    End Property
+
 End Class

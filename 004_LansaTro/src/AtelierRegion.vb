@@ -68,4 +68,17 @@ Public Class AtelierRegion
         End Set
     End Property
 
+    Private _AtelierX As EntityRef(Of Atelier)
+
+    <Association(Storage:="_AtelierX", ThisKey:="Code_atelier")>
+    Public Property AtelierX() As Atelier
+        Get
+            Return _AtelierX.Entity
+        End Get
+        Set(ByVal value As Atelier)
+            _AtelierX.Entity = value
+            If Not IsNothing(value) Then _Code_atelier = value.Code_atelier
+        End Set
+    End Property
+
 End Class

@@ -116,26 +116,9 @@ Public Class Base
         End Set
     End Property
 
-    Private _Nom As String
-
-    <Column(Storage:="_Nom")>
-    Public Property Nom() As String
-        Get
-            Return _Nom
-        End Get
-        Set(ByVal value As String)
-            If Not IsEquals(_Nom, value) Then
-                _Nom = value
-                OnPropertyChanged("Nom")
-            End If
-        End Set
-    End Property
-
-    Public Property OrdreAffichage As Integer
-
     Private _Version As String
 
-    <Column(Storage:="_Version")>
+    <Column(Storage:="_Version", IsPrimaryKey:=True)>
     Public Property Version() As String
         Get
             Return _Version
@@ -163,19 +146,17 @@ Public Class Base
         End Set
     End Property
 
-    Private _Code As Integer
+    ''' <summary>
+    ''' A base without an application code takes the running application's; a code already set is
+    ''' kept so that VerifierVersionApplication can refuse a base made for the other application.
+    ''' </summary>
+    Public Sub SetApplicationJalvelio()
+        If Not Code_application_jalvelio.HasValue Then Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
+    End Sub
 
-    <Column(Storage:="_Code", IsPrimaryKey:=True)>
-    Public Property Code() As Integer
-        Get
-            Return _Code
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Code, value) Then
-                _Code = value
-                OnPropertyChanged("Code")
-            End If
-        End Set
-    End Property
+    Public Sub SetBaseInfo()
+        Date_schema = Now
+        SetApplicationJalvelio()
+    End Sub
 
 End Class

@@ -19,7 +19,7 @@ Public Class Eleveur
             Return _Code_eleveur
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_eleveur, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_eleveur, value) Then
                 _Code_eleveur = value
                 OnPropertyChanged("Code_eleveur")
             End If
@@ -34,7 +34,7 @@ Public Class Eleveur
             Return _Code_user
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_user, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_user, value) Then
                 _Code_user = value
                 OnPropertyChanged("Code_user")
             End If
@@ -49,7 +49,7 @@ Public Class Eleveur
             Return _Code_region_user
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_region_user, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_region_user, value) Then
                 _Code_region_user = value
                 OnPropertyChanged("Code_region_user")
             End If
@@ -64,7 +64,7 @@ Public Class Eleveur
             Return _Nom
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Nom, value) Then
+            If Not FunctionsApplication.IsEquals(_Nom, value) Then
                 _Nom = value
                 OnPropertyChanged("Nom")
             End If
@@ -79,7 +79,7 @@ Public Class Eleveur
             Return _Prenom
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Prenom, value) Then
+            If Not FunctionsApplication.IsEquals(_Prenom, value) Then
                 _Prenom = value
                 OnPropertyChanged("Prenom")
             End If
@@ -94,7 +94,7 @@ Public Class Eleveur
             Return _Nom_exploitation
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Nom_exploitation, value) Then
+            If Not FunctionsApplication.IsEquals(_Nom_exploitation, value) Then
                 _Nom_exploitation = value
                 OnPropertyChanged("Nom_exploitation")
             End If
@@ -109,7 +109,7 @@ Public Class Eleveur
             Return _Adresse1
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Adresse1, value) Then
+            If Not FunctionsApplication.IsEquals(_Adresse1, value) Then
                 _Adresse1 = value
                 OnPropertyChanged("Adresse1")
             End If
@@ -124,7 +124,7 @@ Public Class Eleveur
             Return _Code_postal
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Code_postal, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_postal, value) Then
                 _Code_postal = value
                 OnPropertyChanged("Code_postal")
             End If
@@ -139,7 +139,7 @@ Public Class Eleveur
             Return _Ville
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Ville, value) Then
+            If Not FunctionsApplication.IsEquals(_Ville, value) Then
                 _Ville = value
                 OnPropertyChanged("Ville")
             End If
@@ -154,7 +154,7 @@ Public Class Eleveur
             Return _No_telephone
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_No_telephone, value) Then
+            If Not FunctionsApplication.IsEquals(_No_telephone, value) Then
                 _No_telephone = value
                 OnPropertyChanged("No_telephone")
             End If
@@ -169,7 +169,7 @@ Public Class Eleveur
             Return _No_fax
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_No_fax, value) Then
+            If Not FunctionsApplication.IsEquals(_No_fax, value) Then
                 _No_fax = value
                 OnPropertyChanged("No_fax")
             End If
@@ -184,7 +184,7 @@ Public Class Eleveur
             Return _email
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_email, value) Then
+            If Not FunctionsApplication.IsEquals(_email, value) Then
                 _email = value
                 OnPropertyChanged("email")
             End If
@@ -199,7 +199,7 @@ Public Class Eleveur
             Return _Siret
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Siret, value) Then
+            If Not FunctionsApplication.IsEquals(_Siret, value) Then
                 _Siret = value
                 OnPropertyChanged("Siret")
             End If
@@ -214,7 +214,7 @@ Public Class Eleveur
             Return _Ede
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Ede, value) Then
+            If Not FunctionsApplication.IsEquals(_Ede, value) Then
                 _Ede = value
                 OnPropertyChanged("Ede")
             End If
@@ -229,7 +229,7 @@ Public Class Eleveur
             Return _Code_gescom
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Code_gescom, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_gescom, value) Then
                 _Code_gescom = value
                 OnPropertyChanged("Code_gescom")
             End If
@@ -244,7 +244,7 @@ Public Class Eleveur
             Return _Code_client_heracles
         End Get
         Set(ByVal value As String)
-            If Not IsEquals(_Code_client_heracles, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_client_heracles, value) Then
                 _Code_client_heracles = value
                 OnPropertyChanged("Code_client_heracles")
             End If
@@ -259,7 +259,7 @@ Public Class Eleveur
             Return _Code_technicien
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_technicien, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_technicien, value) Then
                 _Code_technicien = value
                 OnPropertyChanged("Code_technicien")
             End If
@@ -274,7 +274,7 @@ Public Class Eleveur
             Return _Code_region
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_region, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_region, value) Then
                 _Code_region = value
                 OnPropertyChanged("Code_region")
             End If
@@ -289,7 +289,7 @@ Public Class Eleveur
             Return _Code_pays
         End Get
         Set(ByVal value As Integer)
-            If Not IsEquals(_Code_pays, value) Then
+            If Not FunctionsApplication.IsEquals(_Code_pays, value) Then
                 _Code_pays = value
                 OnPropertyChanged("Code_pays")
             End If
@@ -304,7 +304,7 @@ Public Class Eleveur
             Return _Inactif
         End Get
         Set(ByVal value As Boolean)
-            If Not IsEquals(_Inactif, value) Then
+            If Not FunctionsApplication.IsEquals(_Inactif, value) Then
                 _Inactif = value
                 OnPropertyChanged("Inactif")
             End If
@@ -319,7 +319,7 @@ Public Class Eleveur
             Return _Projet_data
         End Get
         Set(ByVal value As Boolean)
-            If Not IsEquals(_Projet_data, value) Then
+            If Not FunctionsApplication.IsEquals(_Projet_data, value) Then
                 _Projet_data = value
                 OnPropertyChanged("Projet_data")
             End If
@@ -334,7 +334,7 @@ Public Class Eleveur
             Return _Date_creation
         End Get
         Set(ByVal value As Nullable(Of Date))
-            If Not IsEquals(_Date_creation, value) Then
+            If Not FunctionsApplication.IsEquals(_Date_creation, value) Then
                 _Date_creation = value
                 OnPropertyChanged("Date_creation")
             End If
@@ -432,5 +432,9 @@ Public Class Eleveur
     Public Sub SetCodeEleveur()
         Code_eleveur = NewCode("ELEVEUR")
     End Sub
+
+    Public Function IsEquals(ByRef obj As Eleveur) As Boolean
+        Return EstEgal(obj)
+    End Function
 
 End Class

@@ -108,4 +108,13 @@ Public Class Espece
         Return True
     End Function
 
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_espece, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
 End Class

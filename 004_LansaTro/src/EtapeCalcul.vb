@@ -11,21 +11,6 @@ Public Class EtapeCalcul
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
-    Private _Id As Integer
-
-    <Column(Storage:="_Id", IsPrimaryKey:=True)>
-    Public Property Id() As Integer
-        Get
-            Return _Id
-        End Get
-        Set(ByVal value As Integer)
-            If Not IsEquals(_Id, value) Then
-                _Id = value
-                OnPropertyChanged("Id")
-            End If
-        End Set
-    End Property
-
     Private _Numero As Integer
 
     <Column(Storage:="_Numero")>
@@ -81,8 +66,32 @@ Public Class EtapeCalcul
 
     Public Property TableauCINbJours As List(Of TableauComplementation)
 
+    Private _Code_etape_calcul As Integer
+
+    <Column(Storage:="_Code_etape_calcul", IsPrimaryKey:=True)>
+    Public Property Code_etape_calcul() As Integer
+        Get
+            Return _Code_etape_calcul
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_etape_calcul, value) Then
+                _Code_etape_calcul = value
+                OnPropertyChanged("Code_etape_calcul")
+            End If
+        End Set
+    End Property
+
     Public Function Clone() As Object
         Return Me.MemberwiseClone()
     End Function
+
+    ''' <summary>
+    ''' The stage's key under the name the ration code compares with Code_etape_calcul of its rows.
+    ''' </summary>
+    Public ReadOnly Property Id As Integer
+        Get
+            Return Code_etape_calcul
+        End Get
+    End Property
 
 End Class

@@ -93,4 +93,13 @@ Public Class Famille
         Return True
     End Function
 
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_famille, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
 End Class

@@ -245,4 +245,15 @@ Public Class ITK
         Return Me.MemberwiseClone()
     End Function
 
+    Public Sub CopyFrom(ByRef origin As ITK)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
 End Class

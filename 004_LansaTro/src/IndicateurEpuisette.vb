@@ -56,4 +56,34 @@ Public Class IndicateurEpuisette
         End Set
     End Property
 
+    Private _Code_indicateur As Integer
+
+    <Column(Storage:="_Code_indicateur", IsPrimaryKey:=True)>
+    Public Property Code_indicateur() As Integer
+        Get
+            Return _Code_indicateur
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_indicateur, value) Then
+                _Code_indicateur = value
+                OnPropertyChanged("Code_indicateur")
+            End If
+        End Set
+    End Property
+
+    Private _Valeur As Nullable(Of Single)
+
+    <Column(Storage:="_Valeur", CanBeNull:=True)>
+    Public Property Valeur() As Nullable(Of Single)
+        Get
+            Return _Valeur
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Valeur, value) Then
+                _Valeur = value
+                OnPropertyChanged("Valeur")
+            End If
+        End Set
+    End Property
+
 End Class

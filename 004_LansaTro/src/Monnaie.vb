@@ -123,4 +123,13 @@ Public Class Monnaie
         Return True
     End Function
 
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_monnaie, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
 End Class

@@ -110,4 +110,13 @@ Public Class Niveau
         Return True
     End Function
 
+    Private _NomTraduction As String = ""
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_niveau, UCase(Me.GetType().Name))
+            Return _NomTraduction
+        End Get
+    End Property
+
 End Class

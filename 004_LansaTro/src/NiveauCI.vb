@@ -133,4 +133,19 @@ Public Class NiveauCI
 
     Public Property Donnees As DonneesCalcul
 
+    Private _PlageHorDe As Nullable(Of Single)
+
+    <Column(Storage:="_PlageHorDe", CanBeNull:=True)>
+    Public Property PlageHorDe() As Nullable(Of Single)
+        Get
+            Return _PlageHorDe
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_PlageHorDe, value) Then
+                _PlageHorDe = value
+                OnPropertyChanged("PlageHorDe")
+            End If
+        End Set
+    End Property
+
 End Class

@@ -257,6 +257,25 @@ Public Class Nutriment
 
     Public Property ParametreNutriment As NutrimentApplicationJALVELIO
 
+    Private _Code_application_jalvelio As Integer
+
+    <Column(Storage:="_Code_application_jalvelio")>
+    Public Property Code_application_jalvelio() As Integer
+        Get
+            Return _Code_application_jalvelio
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_application_jalvelio, value) Then
+                _Code_application_jalvelio = value
+                OnPropertyChanged("Code_application_jalvelio")
+            End If
+        End Set
+    End Property
+
+    Public Property NomAffichage As String
+
+    Public Property AbbreviationAffichage As String
+
     Public Sub CopyFrom(ByRef origin As Nutriment)
         If Not IsNothing(origin) Then
             For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
@@ -305,5 +324,25 @@ Public Class Nutriment
             Return _NomTraduction
         End Get
     End Property
+    Public ReadOnly Property CodeNutriment As Integer
+        Get
+            Return Code_nutriment
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Fills the editable display texts with the translated name and abbreviation.
+    ''' </summary>
+    Public Sub InitNomaffichage()
+        NomAffichage = NomTraduction
+        AbbreviationAffichage = RenvoieNom(Code_nutriment, "NUTRIMENT", , , , , , , "ABBREVIATION")
+    End Sub
+
+    ''' <summary>
+    ''' A shallow copy: lists and associated rows are shared with this nutrient.
+    ''' </summary>
+    Public Function CloneObjectOnly() As Nutriment
+        Return DirectCast(Me.MemberwiseClone(), Nutriment)
+    End Function
 
 End Class

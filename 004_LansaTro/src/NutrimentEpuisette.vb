@@ -56,4 +56,34 @@ Public Class NutrimentEpuisette
         End Set
     End Property
 
+    Private _Code_nutriment As Integer
+
+    <Column(Storage:="_Code_nutriment", IsPrimaryKey:=True)>
+    Public Property Code_nutriment() As Integer
+        Get
+            Return _Code_nutriment
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_nutriment, value) Then
+                _Code_nutriment = value
+                OnPropertyChanged("Code_nutriment")
+            End If
+        End Set
+    End Property
+
+    Private _Valeur As Nullable(Of Single)
+
+    <Column(Storage:="_Valeur", CanBeNull:=True)>
+    Public Property Valeur() As Nullable(Of Single)
+        Get
+            Return _Valeur
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Valeur, value) Then
+                _Valeur = value
+                OnPropertyChanged("Valeur")
+            End If
+        End Set
+    End Property
+
 End Class

@@ -225,4 +225,29 @@ Public Class Param
         End If
     End Sub
 
+    ''' <summary>
+    ''' Fills a new row from the current technician, region, country and branding.
+    ''' </summary>
+    Public Sub Initialiser(Optional ByVal utilisateurUnique As Boolean = False)
+        Code_technicien = CODE_TECHNICIEN_BASE
+        Code_region = CODE_REGION_BASE
+        Code_pays = CODE_PAYS_BASE
+        Nom = NOM_TECHNICIEN_BASE
+        Utilisateur_unique = utilisateurUnique
+        Logo = LOGO_SOCIETE
+        Nom_societe = SOCIETE
+        Nom_application = NOM_APPLI
+        Code_presentation = GestionInterfaces.ApplicationJalveLio.Code_presentation
+    End Sub
+
+    ''' <summary>
+    ''' Makes this row's technician, region and country the current ones.
+    ''' </summary>
+    Public Sub SetUserInfo()
+        CODE_TECHNICIEN_BASE = Code_technicien
+        NOM_TECHNICIEN_BASE = Nom
+        CODE_REGION_BASE = Code_region
+        CODE_PAYS_BASE = Code_pays
+    End Sub
+
 End Class

@@ -137,4 +137,15 @@ Public Class ParametreAtelierElevage
         End If
     End Sub
 
+    ''' <summary>
+    ''' True when every mapped column of obj holds the same value as this row.
+    ''' </summary>
+    Public Function EstEgal(ByRef obj As ParametreAtelierElevage) As Boolean
+        If IsNothing(obj) Then Return False
+        For Each prp As Reflection.PropertyInfo In Me.GetType.GetProperties
+            If prp.IsDefined(GetType(ColumnAttribute), True) AndAlso Not Equals(prp.GetValue(obj, Nothing), prp.GetValue(Me, Nothing)) Then Return False
+        Next
+        Return True
+    End Function
+
 End Class

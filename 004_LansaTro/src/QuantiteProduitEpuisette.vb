@@ -167,6 +167,21 @@ Public Class QuantiteProduitEpuisette
         End Set
     End Property
 
+    Private _Quantite_ci_mb As Nullable(Of Single)
+
+    <Column(Storage:="_Quantite_ci_mb", CanBeNull:=True)>
+    Public Property Quantite_ci_mb() As Nullable(Of Single)
+        Get
+            Return _Quantite_ci_mb
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Quantite_ci_mb, value) Then
+                _Quantite_ci_mb = value
+                OnPropertyChanged("Quantite_ci_mb")
+            End If
+        End Set
+    End Property
+
     Public Overrides ReadOnly Property Code As Integer
         Get
             Return Code_produit

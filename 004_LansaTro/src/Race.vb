@@ -49,6 +49,8 @@ Public Class Race
         End Set
     End Property
 
+    Public Property RaceGenerique As Boolean
+
     Public Overrides ReadOnly Property Code As Integer
         Get
             Return Code_race

@@ -41,4 +41,32 @@ Public Class VariableEquationTypeEquation
         End Set
     End Property
 
+    Private _Code_variable_equation As Integer
+
+    <Column(Storage:="_Code_variable_equation", IsPrimaryKey:=True)>
+    Public Property Code_variable_equation() As Integer
+        Get
+            Return _Code_variable_equation
+        End Get
+        Set(ByVal value As Integer)
+            If Not IsEquals(_Code_variable_equation, value) Then
+                _Code_variable_equation = value
+                OnPropertyChanged("Code_variable_equation")
+            End If
+        End Set
+    End Property
+
+    Private _VariableEquationX As EntityRef(Of VariableEquation)
+
+    <Association(Storage:="_VariableEquationX", ThisKey:="Code_variable_equation")>
+    Public Property VariableEquationX() As VariableEquation
+        Get
+            Return _VariableEquationX.Entity
+        End Get
+        Set(ByVal value As VariableEquation)
+            _VariableEquationX.Entity = value
+            If Not IsNothing(value) Then _Code_variable_equation = value.Code_variable_equation
+        End Set
+    End Property
+
 End Class
