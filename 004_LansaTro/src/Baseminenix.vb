@@ -23,6 +23,7 @@ Public Class Baseminenix
     Public NutrimentModuleRegional As Table(Of NutrimentModuleRegional)
     Public ObjectifMineral As Table(Of ObjectifMineral)
     Public Param As Table(Of Param)
+    Public Presentation As Table(Of Presentation)
     Public Produit As Table(Of Produit)
     Public TypeFourrage As Table(Of TypeFourrage)
 

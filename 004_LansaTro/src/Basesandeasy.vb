@@ -222,6 +222,7 @@ Public Class Basesandeasy
     Public TypeRationProduction As Table(Of TypeRationProduction)
     Public UniteMesure As Table(Of UniteMesure)
     Public Usine As Table(Of Usine)
+    Public VariableEquation As Table(Of VariableEquation)
     Public VariableEquationTypeEquation As Table(Of VariableEquationTypeEquation)
 
     ''' <summary>

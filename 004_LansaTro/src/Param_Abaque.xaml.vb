@@ -51,7 +51,7 @@ Partial Public Class Param_Abaque
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
         Try
 
-            Dim listeCourante As List(Of AbaqueCroissance) = AbaqueCroissance.GetListeElements(CodeNiveau)
+            Dim listeCourante As List(Of AbaqueCroissance) = AbaqueCroissanceViewModel.GetListeElements(CodeNiveau)
 
             ViewModel.OpenAbaque(listeCourante)
 
