@@ -127,6 +127,6 @@ Public Class BoutonApplicationJalvelio
         End Set
     End Property
 
-    Public Property Image As Media.ImageBrush
+    Public Property Image As System.Windows.Media.ImageBrush
 
 End Class

@@ -383,7 +383,7 @@ Public Class Eleveur
 
     Public Property NomCanope As String
 
-    Public Property VisibilityInterface As Visibility
+    Public Property VisibilityInterface As System.Windows.Visibility
 
     Public Property ListeAteliers As List(Of Atelier)
 

@@ -239,7 +239,7 @@ Public Class ITK
 
     Public Property ListeProduitsEolia As List(Of List(Of ProduitEoliaITK))
 
-    Public Property ListeTableaux As List(Of Controls.DataGrid)
+    Public Property ListeTableaux As List(Of System.Windows.Controls.DataGrid)
 
     Public Function Clone() As Object
         Return Me.MemberwiseClone()

@@ -268,24 +268,31 @@ Public Class ProduitMondial
         End If
     End Sub
 
-    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
-        Nom = Trim(Nom)
-        If Len(Nom) = 0 Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
-            Return False
-        End If
-        Dim tempCode As String = RenvoieCode(Nom, "PRODUIT_MONDIAL")
-        If tempCode <> "" And Not (modification And tempCode = Code_produit_mondial.ToString) Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
-            Return False
-        End If
-        Return True
-    End Function
-
     Public Sub SetCodeProduit()
         Code_produit_mondial = NewCode("PRODUIT_MONDIAL")
     End Sub
 
+    ''' <summary>
+    ''' The name is normalised as for farmer products before the checks; a new product may not reuse
+    ''' an existing name, an edited one may keep its own. A category is required.
+    ''' </summary>
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "de produit correct")
+            Return False
+        End If
+        Dim codeExistant As String = RenvoieCode(Nom, "PRODUIT_MONDIAL")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_produit_mondial.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        If Code_categorie = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_SELECTION, "la catégorie")
+            Return False
+        End If
+        Return True
+    End Function
     Public ReadOnly Property EstUnTypeMineral As Boolean
         Get
             Return Code_gamme_mineral.HasValue

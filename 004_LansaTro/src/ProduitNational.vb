@@ -478,24 +478,31 @@ Public Class ProduitNational
         End If
     End Sub
 
-    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
-        Nom = Trim(Nom)
-        If Len(Nom) = 0 Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
-            Return False
-        End If
-        Dim tempCode As String = RenvoieCode(Nom, "PRODUIT_NATIONAL")
-        If tempCode <> "" And Not (modification And tempCode = Code_produit_national.ToString) Then
-            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
-            Return False
-        End If
-        Return True
-    End Function
-
     Public Sub SetCodeProduit()
         Code_produit_national = NewCode("PRODUIT_NATIONAL")
     End Sub
 
+    ''' <summary>
+    ''' The name is normalised as for farmer products before the checks; a new product may not reuse
+    ''' an existing name, an edited one may keep its own. A category is required.
+    ''' </summary>
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "de produit correct")
+            Return False
+        End If
+        Dim codeExistant As String = RenvoieCode(Nom, "PRODUIT_NATIONAL")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_produit_national.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        If Code_categorie = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_SELECTION, "la catégorie")
+            Return False
+        End If
+        Return True
+    End Function
     Public Overrides Function GetCode() As Integer
         Return _Code_produit_national
     End Function
