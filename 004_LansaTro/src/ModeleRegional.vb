@@ -218,4 +218,31 @@ Public Class ModeleRegional
         End Set
     End Property
 
+    Public Sub CopyFrom(ByRef origin As ModeleRegional)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    Public Sub SetCodeModele()
+        Code_modele_regional = NewCode("MODELE_REGIONAL")
+    End Sub
+
+    ''' <summary>
+    ''' A template needs a name; the level of the screen does not change that rule.
+    ''' </summary>
+    Public Function Valider(ByVal ecran As Declarations.Location) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Return True
+    End Function
+
 End Class
