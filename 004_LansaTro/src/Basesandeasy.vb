@@ -10,7 +10,7 @@ Public Class Basesandeasy
     ''' </summary>
     Public AbaqueCroissance As Table(Of AbaqueCroissance)
     Public ActionCalcul As Table(Of ActionCalcul)
-    Public ActionCalculapplicationadelor As Table(Of ActionCalculapplicationadelor)
+    Public ActionCalculapplicationadelor As Table(Of ActionCalculApplicationJalvelio)
     Public ActionCalculEpuisette As Table(Of ActionCalculEpuisette)
     Public ActionCalculProduction As Table(Of ActionCalculProduction)
     Public ActionCalculRegion As Table(Of ActionCalculRegion)
@@ -106,7 +106,7 @@ Public Class Basesandeasy
     Public Famille As Table(Of Famille)
     Public Gamme As Table(Of Gamme)
     Public GammeMineral As Table(Of GammeMineral)
-    Public GroupProduit As Table(Of GroupProduit)
+    Public GroupProduit As Table(Of GroupeProduit)
     Public Illustration As Table(Of Illustration)
     Public Indicateur As Table(Of Indicateur)
     Public IndicateurApplicationJalvelio As Table(Of IndicateurApplicationJalvelio)

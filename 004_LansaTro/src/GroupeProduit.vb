@@ -1,8 +1,8 @@
 ''' <summary>
-''' Maps the GROUP_PRODUIT table.
+''' Maps the GROUPE_PRODUIT table.
 ''' </summary>
-<Table(Name:="GROUP_PRODUIT")>
-Public Class GroupProduit
+<Table(Name:="GROUPE_PRODUIT")>
+Public Class GroupeProduit
     Implements INotifyPropertyChanged
 
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
