@@ -239,4 +239,15 @@ Public Class Epuisette
         Code_epuisette = NewCode("EPUISETTE")
     End Sub
 
+    ''' <summary>
+    ''' A reading needs its date, whether it is being added or edited.
+    ''' </summary>
+    Public Function Valider(ByVal etat As EnumsApplication.EtatEcran) As Boolean
+        If Not Date_releve.HasValue Then
+            MsgBox(Traduire("Vous devez renseigner la date !"))
+            Return False
+        End If
+        Return True
+    End Function
+
 End Class

@@ -124,4 +124,27 @@ Public Class Parametre
         Code_parametre = NewCode("PARAMETRE")
     End Sub
 
+    ''' <summary>
+    ''' The name is required and may not be another parameter's; an extraction order may not be
+    ''' taken by another parameter, the order held before editing being this parameter's own.
+    ''' </summary>
+    Public Function Valider(ByVal ordrePrecedent As Integer, ByVal modification As Boolean) As Boolean
+        Nom = Trim(Nom)
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
+            Return False
+        End If
+        Dim codeTrouve As String = RenvoieCode(Nom, "PARAMETRE")
+        If codeTrouve <> "" And Not (modification And codeTrouve = Code_parametre.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Dim ordre As Integer? = Ordre_extraction
+        If ordre.HasValue AndAlso ordre.Value <> ordrePrecedent AndAlso db.Parametre.Any(Function(p) p.Ordre_extraction = ordre) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        Return True
+    End Function
+
 End Class
