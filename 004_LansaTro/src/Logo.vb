@@ -41,13 +41,4 @@ Public Class Logo
         End Set
     End Property
 
-    Private _NomTraduction As String = ""
-
-    Public ReadOnly Property NomTraduction As String
-        Get
-            If _NomTraduction = "" Then _NomTraduction = RenvoieNom(Code_logo, UCase(Me.GetType().Name))
-            Return _NomTraduction
-        End Get
-    End Property
-
 End Class
