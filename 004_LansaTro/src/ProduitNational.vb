@@ -461,6 +461,32 @@ Public Class ProduitNational
         End Set
     End Property
 
+    Private _IngestibiliteX As EntityRef(Of Ingestibilite)
+
+    <Association(Storage:="_IngestibiliteX", ThisKey:="Code_ingestibilite")>
+    Public Property IngestibiliteX() As Ingestibilite
+        Get
+            Return _IngestibiliteX.Entity
+        End Get
+        Set(ByVal value As Ingestibilite)
+            _IngestibiliteX.Entity = value
+            If Not IsNothing(value) Then _Code_ingestibilite = value.Code_ingestibilite
+        End Set
+    End Property
+
+    Private _PaysX As EntityRef(Of Pays)
+
+    <Association(Storage:="_PaysX", ThisKey:="Code_pays")>
+    Public Property PaysX() As Pays
+        Get
+            Return _PaysX.Entity
+        End Get
+        Set(ByVal value As Pays)
+            _PaysX.Entity = value
+            If Not IsNothing(value) Then _Code_pays = value.Code_pays
+        End Set
+    End Property
+
     Public Property Couleur As Integer
 
     Public Property EstTransfere As Boolean
