@@ -50,3 +50,10 @@ Public Class CaltalinInputBox
     End Sub
 
 End Class
+
+''' <summary>
+''' The same input box under the name the technician password entry gives it.
+''' </summary>
+Public Class SandifeedInputBox
+    Inherits CaltalinInputBox
+End Class

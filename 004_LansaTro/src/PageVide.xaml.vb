@@ -114,3 +114,10 @@ Public Class PageVide
         RaiseEvent BtnExitClick()
     End Sub
 End Class
+
+''' <summary>
+''' The start page of the Lornenia editions: the plain PageVide.
+''' </summary>
+Public Class PageVideLornenia
+    Inherits PageVide
+End Class
