@@ -16,3 +16,10 @@ Public Class VerilaitRation
     End Sub
 
 End Class
+
+''' <summary>
+''' The Verilait of the Icownic economic indicators: the same panel.
+''' </summary>
+Public Class VerilaitIcownic
+    Inherits VerilaitRation
+End Class
