@@ -55,6 +55,17 @@ Namespace Produits.View
 
         End Sub
 
+        ''' <summary>
+        ''' The transfer page with its view model; produitsSansOrigine offers the breeder products
+        ''' that have no origin product yet.
+        ''' </summary>
+        Public Sub New(ByVal produitsSansOrigine As Boolean)
+            Me.New()
+            produitSansOrigine = produitsSansOrigine
+            modeleVue = New TransfertProduitViewModel(produitsSansOrigine)
+            Me.DataContext = modeleVue
+        End Sub
+
 #Region "Méthodes"
 
         ''' <summary>
