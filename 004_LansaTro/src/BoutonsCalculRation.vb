@@ -61,14 +61,14 @@ Public Class btnRationAlternative
 End Class
 
 Public Class btnModifier
-    Inherits Button
+    Inherits BoutonActivable
     Public Sub New()
         Content = "Modifier"
     End Sub
 End Class
 
 Public Class btnValider
-    Inherits Button
+    Inherits BoutonActivable
     Public Sub New()
         Content = "Valider"
     End Sub
