@@ -41,7 +41,7 @@ Public Class EleveurButtonsView
                             ' A shared breeder (eleveurCommun) shows only Close here.
                             If Not eleveurCommun Then
                                 Select Case ecranEleveur
-                                    Case Windows.EcranEleveur.EcranFicheEleveur
+                                    Case EcranEleveur.EcranFicheEleveur
                                         Me.AfficheBtnValider = System.Windows.Visibility.Visible
                                         ' Modify and Delete appear only in MODIFICATION, never
                                         ' while adding.
@@ -49,7 +49,7 @@ Public Class EleveurButtonsView
                                             Me.AfficheBtnModifier = System.Windows.Visibility.Visible
                                             Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                         End If
-                                    Case Windows.EcranEleveur.EcranFicheProduction
+                                    Case EcranEleveur.EcranFicheProduction
                                         Me.AfficheBtnValider = System.Windows.Visibility.Visible
                                         ' A production record can be modified but not deleted
                                         ' from this screen.
@@ -60,7 +60,7 @@ Public Class EleveurButtonsView
                             End If
                         Case Declarations.EtatEcran.ECRAN_ATELIER
                             Select Case ecranEleveur
-                                Case Windows.EcranEleveur.EcranAtelierCriteres
+                                Case EcranEleveur.EcranAtelierCriteres
                                     ' Copying reference values stays hidden while
                                     ' transfertBase is set.
                                     If Not transfertBase Then
@@ -68,13 +68,13 @@ Public Class EleveurButtonsView
                                     Else
                                         Me.AfficheBtnCopie = System.Windows.Visibility.Collapsed
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierCalcul
+                                Case EcranEleveur.EcranAtelierCalcul
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     If selectedIndex <> -1 Then
                                         Me.AfficheBtnModifier = System.Windows.Visibility.Visible
                                         Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierITK
+                                Case EcranEleveur.EcranAtelierITK
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     ' Modify and Delete need both a non-null itemSource and a
@@ -86,7 +86,7 @@ Public Class EleveurButtonsView
                                             Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                         End If
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierEpuisette
+                                Case EcranEleveur.EcranAtelierEpuisette
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     If Not IsNothing(itemSource) Then
@@ -100,7 +100,7 @@ Public Class EleveurButtonsView
                                     If afficheGraphes Then
                                         Me.AfficheBtnModeleImpression = System.Windows.Visibility.Visible
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierEvremex
+                                Case EcranEleveur.EcranAtelierEvremex
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     If Not IsNothing(itemSource) Then
@@ -133,25 +133,25 @@ Public Class EleveurButtonsView
                             Select Case ecranEleveur
                                 ' Classic breeder record in edit mode gets Delete only. Other
                                 ' exploitation tabs add nothing to Close.
-                                Case Windows.EcranEleveur.EcranFicheEleveur
+                                Case EcranEleveur.EcranFicheEleveur
                                     Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                 Case Else
                             End Select
                         Case Declarations.EtatEcran.ECRAN_ATELIER
                             Select Case ecranEleveur
-                                Case Windows.EcranEleveur.EcranAtelierCriteres
+                                Case EcranEleveur.EcranAtelierCriteres
                                     If Not transfertBase Then
                                         Me.AfficheBtnCopie = System.Windows.Visibility.Visible
                                     Else
                                         Me.AfficheBtnCopie = System.Windows.Visibility.Collapsed
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierCalcul
+                                Case EcranEleveur.EcranAtelierCalcul
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     If selectedIndex <> -1 Then
                                         Me.AfficheBtnModifier = System.Windows.Visibility.Visible
                                         Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierITK
+                                Case EcranEleveur.EcranAtelierITK
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     If Not IsNothing(itemSource) Then
@@ -160,7 +160,7 @@ Public Class EleveurButtonsView
                                             Me.AfficheBtnSupprimer = System.Windows.Visibility.Visible
                                         End If
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierEpuisette
+                                Case EcranEleveur.EcranAtelierEpuisette
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     If Not IsNothing(itemSource) Then
@@ -172,7 +172,7 @@ Public Class EleveurButtonsView
                                     If afficheGraphes Then
                                         Me.AfficheBtnModeleImpression = System.Windows.Visibility.Visible
                                     End If
-                                Case Windows.EcranEleveur.EcranAtelierEvremex
+                                Case EcranEleveur.EcranAtelierEvremex
                                     Me.AfficheBtnAjouterProduit = System.Windows.Visibility.Visible
                                     Me.AfficheBtnFermer = System.Windows.Visibility.Visible
                                     If Not IsNothing(itemSource) Then

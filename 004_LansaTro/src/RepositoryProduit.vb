@@ -103,7 +103,7 @@ Public Class RepositoryProduit
     ''' columns are still read. If no row matches, the default Produit is returned. If several rows
     ''' match, the last one overwrites the others.
     ''' </summary>
-    Public Function GetById(id As Integer) As ProduitCommun
+    Public Function GetById(id As Integer) As ProduitCommun Implements IRepositoryProduit.GetById
         Dim requete, nomColonne, nomPropriete As String
         Dim value As Object
         Dim prop As PropertyInfo

@@ -92,7 +92,7 @@ Public Class RepositoryProduitMondial
         Return myProduitMondial
     End Function
 
-    Public Function GetCodeByName(nom As String) As Integer
+    Public Function GetCodeByName(nom As String) As Integer Implements IRepositoryProduit.GetCodeByName
         Dim sqlQuery As String
         Dim myCode As Integer = 0
 

@@ -90,7 +90,7 @@ Public Class RepositoryProduitNational
         Return myProduitNational
     End Function
 
-    Public Function GetCodeByName(nom As String) As Integer
+    Public Function GetCodeByName(nom As String) As Integer Implements IRepositoryProduit.GetCodeByName
         Dim sqlQuery As String
         Dim myCode As Integer = 0
 

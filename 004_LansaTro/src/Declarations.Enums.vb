@@ -1,0 +1,25 @@
+''' <summary>
+''' Statuses and switches of Declarations that its callers name as Declarations members. The
+''' status values are the ones the tables store: 1 created or to be sent, 2 modified, 3 deleted.
+''' </summary>
+Partial Public Module Declarations
+
+    ''' <summary>False on a user's machine, so mail goes to its real address and backups run.</summary>
+    Public Const POSTE_DEVELOPPEUR As Boolean = False
+
+    Public Const STATUT_LOCAL_SUPPRIME As Byte = 3
+
+    Public Enum StatutEnregistrement As Byte
+        Ajoute = 1
+        ATransferer = 1
+        AModifier = 2
+        Supprime = 3
+    End Enum
+
+    Public Enum StatutDB As Byte
+        CreateOnClient = 1
+        ModifyOnClient = 2
+        DeleteOnClient = 3
+    End Enum
+
+End Module
