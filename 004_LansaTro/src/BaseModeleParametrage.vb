@@ -3,10 +3,12 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Base of the parametrage models and their view models: notifies the screens bound to them, as
-''' MyBaseViewModel does.
+''' MyBaseViewModel does,
+''' and copies itself.
 ''' </summary>
 Public MustInherit Class BaseModeleParametrage
     Implements INotifyPropertyChanged
+    Implements ICloneable
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
@@ -17,4 +19,9 @@ Public MustInherit Class BaseModeleParametrage
     Protected Sub OnPropertyChanged(ByVal methode As MethodBase)
         OnPropertyChanged(MyBaseViewModel.NomPropriete(methode))
     End Sub
+
+    ''' <summary>A shallow copy; the elements that hold lists or a state copy those too.</summary>
+    Public Overridable Function Clone() As Object Implements ICloneable.Clone
+        Return MemberwiseClone()
+    End Function
 End Class

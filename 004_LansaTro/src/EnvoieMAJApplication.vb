@@ -107,7 +107,7 @@ Public Class EnvoieMAJApplication
         Return versionName
     End Function
 
-    Sub PreparerFichier()
+    Sub PreparerFichier() Implements IEnvoieMAJDonnees.PreparerFichier
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
         Dim listeFichiers() As String
@@ -337,7 +337,7 @@ Public Class EnvoieMAJApplication
         Return False
     End Function
 
-    Sub VerifierMAJ()
+    Sub VerifierMAJ() Implements IEnvoieMAJDonnees.VerifierMAJ
     End Sub
 
     Public Function ControleAccessibilite() As Boolean Implements IEnvoieMAJDonnees.ControleAccessibilite

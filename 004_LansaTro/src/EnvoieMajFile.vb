@@ -5,7 +5,7 @@ Imports System.Windows
 Public Class EnvoieMajFile
     Implements IEnvoieMaj
 
-    Public Sub EnvoieMaj(ByVal preparation As PrepareEnvoi, ByVal destinationMAJ As Declarations.Location, ByVal typeMaj As ITypeMAJ) Implements IEnvoieMaj.EnvoieMaj
+    Public Sub EnvoieMaj(ByVal preparation As PreparationMaj, ByVal destinationMAJ As Declarations.Location, ByVal typeMaj As ITypeMAJ) Implements IEnvoieMaj.EnvoieMaj
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         'Efface les fichiers de même noms
         If Dir(preparation.RepDestination & "\" & preparation.GetNomArchive(typeMaj) & ".zip") <> "" Then

@@ -25,7 +25,7 @@ Public Class ModuleRegionalRegion
     Private _Code_module_regional As Integer
 
     <Column(Storage:="_Code_module_regional", IsPrimaryKey:=True)> _
-    Public Property Code_module_regional() As Integer
+    Public Property Code_module_regional() As Integer Implements IModuleRegionalElement.Code_module_regional
         Get
             Return _Code_module_regional
         End Get
@@ -63,7 +63,7 @@ Public Class ModuleRegionalRegion
 
     Private _ModuleRegionalX As EntityRef(Of ModuleRegional)
     <Association(Storage:="_ModuleRegionalX", ThisKey:="Code_module_regional")> _
-    Public Property ModuleRegionalX() As ModuleRegional
+    Public Property ModuleRegionalX() As ModuleRegional Implements IModuleRegionalElement.ModuleRegionalX
         Get
             Return _ModuleRegionalX.Entity
         End Get
@@ -98,7 +98,7 @@ Public Class ModuleRegionalRegion
 
     Private _Date_application As Date?
     <Column(Storage:="_Date_application", CanBeNull:=True)> _
-    Public Property Date_application() As Date?
+    Public Property Date_application() As Date? Implements IModuleRegionalElement.Date_application
         Get
             Return _Date_application
         End Get
@@ -143,7 +143,7 @@ Public Class ModuleRegionalRegion
 
     Private _children As List(Of IModuleRegionalElement)
 
-    Public Property Children As List(Of IModuleRegionalElement)
+    Public Property Children As List(Of IModuleRegionalElement) Implements IModuleRegionalElement.Children
         Get
             Return _children
         End Get
@@ -159,7 +159,7 @@ Public Class ModuleRegionalRegion
     ''' Call after editing Children in place or changing the selection. Neither of these raises
     ''' ChildrenVisibility by itself.
     ''' </summary>
-    Public Sub UpdateChildren()
+    Public Sub UpdateChildren() Implements IModuleRegionalElement.UpdateChildren
         OnPropertyChanged("ChildrenVisibility")
     End Sub
 

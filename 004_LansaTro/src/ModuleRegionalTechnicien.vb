@@ -14,7 +14,7 @@ Public Class ModuleRegionalTechnicien
 
     Private _Code_module_regional As Integer
     <Column(Storage:="_Code_module_regional", IsPrimaryKey:=True)>
-    Public Property Code_module_regional() As Integer
+    Public Property Code_module_regional() As Integer Implements IModuleRegionalElement.Code_module_regional
         Get
             Return Me._Code_module_regional
         End Get
@@ -36,7 +36,7 @@ Public Class ModuleRegionalTechnicien
         End Get
     End Property
 
-    Public Sub UpdateChildren()
+    Public Sub UpdateChildren() Implements IModuleRegionalElement.UpdateChildren
 
     End Sub
 
@@ -87,7 +87,7 @@ Public Class ModuleRegionalTechnicien
 
     Private _ModuleRegionalX As EntityRef(Of ModuleRegional)
     <Association(Storage:="_ModuleRegionalX", ThisKey:="Code_module_regional")>
-    Public Property ModuleRegionalX As ModuleRegional
+    Public Property ModuleRegionalX As ModuleRegional Implements IModuleRegionalElement.ModuleRegionalX
         Get
             Return Me._ModuleRegionalX.Entity
         End Get
@@ -105,7 +105,7 @@ Public Class ModuleRegionalTechnicien
 
     Private _Date_application As Nullable(Of DateTime)
     <Column(Storage:="_Date_application", CanBeNull:=True)>
-    Public Property Date_application() As Nullable(Of DateTime)
+    Public Property Date_application() As Nullable(Of DateTime) Implements IModuleRegionalElement.Date_application
         Get
             Return Me._Date_application
         End Get
