@@ -269,7 +269,7 @@ Partial Public Class EnvoieMAJ
         Dim repSupport As String = ""
         Dim listeTechniciens As New List(Of Technicien)
         Dim recupeDonnees As Boolean
-        Dim prepareMAJ As cw
+        Dim prepareMAJ As PreparationMaj
 
         'Renvoyer l'instance
         Select Case destinationMAJ

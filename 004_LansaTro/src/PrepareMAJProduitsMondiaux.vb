@@ -1,4 +1,4 @@
-Public Class PrepareMAJProduitsMondiaux : Inherits PrepareMAJProduits
+Public Class PrepareMAJProduitsMondiaux : Inherits PreparationMaj
 
     Public Overrides Function GetNomArchive(typeMAJ As ITypeMAJ) As String
         EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)

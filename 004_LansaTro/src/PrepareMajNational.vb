@@ -2,7 +2,7 @@ Imports System.Data.Linq.SqlClient
 Imports System.Data.SqlClient
 
 Public Class PrepareMajNational
-    Inherits cw
+    Inherits PreparationMaj
 
     ''' <summary>
     ''' Lines

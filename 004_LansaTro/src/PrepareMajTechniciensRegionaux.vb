@@ -7,7 +7,7 @@ Imports System.Reflection
 ''' they differ from the general update files.
 ''' </summary>
 Public Class PrepareMajTechniciensRegionaux
-    Inherits cw
+    Inherits PreparationMaj
 
     Public Overrides Function RenvoieCodeTable() As Integer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())

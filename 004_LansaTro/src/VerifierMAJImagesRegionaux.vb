@@ -65,7 +65,7 @@ Public Class VerifierMAJImagesRegionaux
         Return RegionModel.GetElementByCode(CodeRegion).Nom
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As IPrepareMAJ
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMajRegional(CodeRegion)
     End Function
 

@@ -69,7 +69,7 @@ Public Class VerifierMAJMondiaux
         Return base.Date_maj_txt
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As PrepareMAJ
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMajMondial()
     End Function
 End Class

@@ -58,7 +58,7 @@ Public Class VerifierMAJNationaux
         Return PaysViewModel.GetElementByCode(CODE_PAYS_BASE).Nom
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As PrepareMAJ
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMajNational()
     End Function
 

@@ -39,7 +39,7 @@ Public Class VerifierMAJProduitsMondiaux
         Return baseObtenu.Date_maj_prod_txt
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As PrepareMAJ
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMAJProduitsMondiaux
     End Function
 

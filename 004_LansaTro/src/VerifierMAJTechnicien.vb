@@ -58,7 +58,7 @@ Public Class VerifierMAJTechnicien
         Return typeMaj.RenvoieNomFichierMAJTech
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As cw
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMajTechnicien
     End Function
 End Class

@@ -76,7 +76,7 @@ Public Class VerifierMAJTechniciensRegionaux
         Return RegionModel.GetElementByCode(Me.CodeRegion).Nom
     End Function
 
-    Public Overrides Function GetPrepareMAJ() As cw
+    Public Overrides Function GetPrepareMAJ() As PreparationMaj
         Return New PrepareMajTechniciensRegionaux
     End Function
 
