@@ -1,5 +1,5 @@
 ''' <summary>
-''' Statuses and switches of Declarations that its callers name as Declarations members. The
+''' Statuses, switches and the mineral module of Declarations that its callers name as Declarations members. The
 ''' status values are the ones the tables store: 1 created or to be sent, 2 modified, 3 deleted.
 ''' </summary>
 Partial Public Module Declarations
@@ -8,6 +8,12 @@ Partial Public Module Declarations
     Public Const POSTE_DEVELOPPEUR As Boolean = False
 
     Public Const STATUT_LOCAL_SUPPRIME As Byte = 3
+
+    ''' <summary>
+    ''' The mineral module in use, set by CDCMineralHelper.SetModuleRegional: 1 Evremex, 7 mineral
+    ''' to order, 8 options stacking.
+    ''' </summary>
+    Public CODE_MODULE_MINERAL As Integer
 
     Public Enum StatutEnregistrement As Byte
         Ajoute = 1
