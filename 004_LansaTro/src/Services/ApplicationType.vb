@@ -5,5 +5,7 @@ Public Enum ApplicationType As Integer
     ''' </summary>
     Sandifeed = 1
     Renommer
+    ''' <summary>The main application under the name its launcher and installer use.</summary>
+    Caltalin = Sandifeed
 End Enum
 End Namespace
