@@ -15,6 +15,9 @@ Partial Public Module Declarations
     ''' </summary>
     Public CODE_MODULE_MINERAL As Integer
 
+    ''' <summary>When set, the site is written and read over HTTPS rather than FTP.</summary>
+    Public Ecriture_HTTP As Boolean
+
     Public Enum StatutEnregistrement As Byte
         Ajoute = 1
         ATransferer = 1
