@@ -27,7 +27,7 @@ Public Class VerifierMAJImagesRegionaux
     ''' For Lornenia, DATE_MAJ_IMAGES.TXT becomes DATE_MAJ_IMAGES_LORNENIA.TXT. Replace is
     ''' case-sensitive here, so only an upper-case ".TXT" is rewritten.
     ''' </summary>
-    Public Overrides Function GetNomFichierDate(typeMaj As ITypeMAJ) As String
+    Public Overrides Function GetNomFichierDate(typeMaj As ITypeMAJ) As Object
         Dim nomFichierDate As String = typeMaj.RenvoieNomImagesDate
         If GestionInterfaces.ApplicationJalveLio.Lornenia = True Then
             nomFichierDate = Replace(nomFichierDate, ".TXT", "_LORNENIA.TXT")
@@ -35,7 +35,7 @@ Public Class VerifierMAJImagesRegionaux
         Return nomFichierDate
     End Function
 
-    Public Overrides Function GetNomArchive(typeMaj As ITypeMAJ) As String
+    Public Overrides Function GetNomArchive(typeMaj As ITypeMAJ) As Object
         ' For example, maj_donnees_images becomes maj_donnees_images_lornenia.
         Dim nomArchive As String = typeMaj.RenvoieNomImagesMAJ
         If GestionInterfaces.ApplicationJalveLio.Lornenia = True Then
