@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A criterion value of a calculation (production, breeding or economic criterion), with the
 ''' bounds it may take. ValiderCritere refuses a value outside them and says why.

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>A criterion (production, breeding or economic): its code and name.</summary>
 Public MustInherit Class CritereCommun
     Implements INotifyPropertyChanged

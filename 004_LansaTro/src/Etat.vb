@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' Display state of a list item: selected, visible and editable. The screens bind to it, so each
 ''' change is notified.

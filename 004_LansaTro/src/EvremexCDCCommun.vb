@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' What the specifications (CDC) of every level share: their key, name and flags, their nutrient
 ''' limits, productions and chosen raw materials, and their check before saving. Valide asks for a name, then the level's own checks.

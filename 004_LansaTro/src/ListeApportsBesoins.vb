@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' The values a ration's supplies (ApportsCalcul) and needs (BesoinsCalcul) share: intake (MSTI,
 ''' before and after the corrections), energy, minerals, digestible amino acids and the protein

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' What the nutrient rows of every product level share, so a product is copied from one level to
 ''' another (TransfertProduit) without knowing either table.

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' How an application (or a region of it) handles a nutrient for its laboratory and formulation
 ''' files: the codes it goes by there, the coefficients applied and its display order. The mapped

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' What the mineral goal rows of every product level share, for copying between levels.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' What the forage type rows of every product level share, for copying between levels.
 ''' </summary>

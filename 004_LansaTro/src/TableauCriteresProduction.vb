@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' One criterion of a farmer's production in the criteria grids: its reference value and limits,
 ''' the farmer's value (Valeur, with the value it had when loaded) and the kind of field that

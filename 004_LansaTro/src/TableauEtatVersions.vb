@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' One technician in the versions grid: who they are, the application version and last access
 ''' read from the site, and whether a mail can be sent to them (IsEnabled) and is chosen (Ok).

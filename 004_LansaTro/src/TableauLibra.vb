@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' One formula of a LIBRA file: its formulation code, its nutrients, the colour telling how
 ''' well it matched the products (1 matched, 2 not found, 3 partly) and whether it is chosen.
