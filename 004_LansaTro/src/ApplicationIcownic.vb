@@ -13,6 +13,12 @@ Public Class ApplicationIcownic
     ''' </summary>
     Private _pageVide = New PageVideIcownic
 
+    Public ReadOnly Property Lornenia As Boolean Implements IApplicationJalvelio.Lornenia
+        Get
+            Return False
+        End Get
+    End Property
+
     Public ReadOnly Property Icownic As Boolean Implements IApplicationJalvelio.Icownic
         Get
             Return True

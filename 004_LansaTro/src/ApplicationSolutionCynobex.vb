@@ -57,6 +57,12 @@ Public MustInherit Class ApplicationSolutionCynobex
         End Get
     End Property
 
+    Public ReadOnly Property Lornenia As Boolean Implements IApplicationJalvelio.Lornenia
+        Get
+            Return False
+        End Get
+    End Property
+
     Public ReadOnly Property Icownic As Boolean Implements IApplicationJalvelio.Icownic
         Get
             Return False

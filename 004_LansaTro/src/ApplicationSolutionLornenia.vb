@@ -12,6 +12,12 @@ Public Class ApplicationSolutionLornenia
         End Get
     End Property
 
+    Public ReadOnly Property Icownic As Boolean Implements IApplicationJalvelio.Icownic
+        Get
+            Return False
+        End Get
+    End Property
+
     Private _pageVide As IPageVide
     ''' <summary>
     ''' Reading this property also activates the Lornenia main menu. Use RenvoiePageVideReadOnly to
@@ -96,7 +102,7 @@ Public Class ApplicationSolutionLornenia
     ''' <summary>
     ''' Same value as the default Code_presentation below.
     ''' </summary>
-    Public ReadOnly Property Code_presentation_parent As Integer Implements IApplicationJalvelio.Code_presentation_parent
+    Public ReadOnly Property Code_presentation_parent As Integer
         Get
             Return 5
         End Get

@@ -87,6 +87,7 @@ Public Module Declarations
     Public Const ATELIER_BREBIS_ALLAITANTES As Integer = 7
 
     Public Enum CodesApplicationJalvelio
+        Inexistant = -1
         Generique = 0
         Sandifeed
         Icownic

@@ -51,6 +51,7 @@ Public Class EnumsApplication
     ''' convert between the two enums by integer value.
     ''' </summary>
     Public Enum CodesApplicationJalvelio
+        Inexistant = -1
         Generique = 0
         Caltalin = 1
         Icownic = 2

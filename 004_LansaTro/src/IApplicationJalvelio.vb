@@ -28,6 +28,8 @@ Public Interface IApplicationJalvelio
 
     ReadOnly Property Icownic As Boolean
 
+    ReadOnly Property Lornenia As Boolean
+
     ReadOnly Property Synchro As Boolean
 
     ReadOnly Property Code_presentation As Integer

@@ -14,4 +14,6 @@ Public Interface ITypeMAJ
     Function RenvoieNomDossier() As String
     Function RenvoieNomFichierMAJTech() As String
     Function RenvoieNomFichierDateTech() As String
+    Function RenvoieNomImagesMAJ() As String
+    Function RenvoieNomImagesDate() As String
 End Interface

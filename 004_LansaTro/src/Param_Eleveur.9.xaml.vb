@@ -78,7 +78,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
 
-    Private Sub ucListeCalculs_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs, ByVal selectedItem As Models.Calcul) Handles ucListeCalculsAtelier.MyMouseDoubleClick, ucListeCalculs.MyMouseDoubleClick
+    Private Sub ucListeCalculs_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs, ByVal selectedItem As Calcul) Handles ucListeCalculsAtelier.MyMouseDoubleClick, ucListeCalculs.MyMouseDoubleClick
 
         ' Double-clicks are ignored while transfertBase is set.
         If Not transfertBase Then
@@ -231,7 +231,7 @@ Partial Public Class Param_Eleveur
 
     End Sub
 
-    Public Sub SupprimerCalcul(elementCalcul As Models.Calcul)
+    Public Sub SupprimerCalcul(elementCalcul As Calcul)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         ' A false result means the calculation is still referenced. The wording of the message
         ' depends on which application variant is running.
@@ -250,12 +250,12 @@ Partial Public Class Param_Eleveur
     ''' <summary>
     ''' Archiving and restoring give the user no feedback, whatever the model returns.
     ''' </summary>
-    Public Sub ArchiverCalcul(elementCalcul As Models.Calcul)
+    Public Sub ArchiverCalcul(elementCalcul As Calcul)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         Me.SuppressionCalculModel.ArchiverElement(elementCalcul)
     End Sub
 
-    Public Sub RecupererCalcul(elementCalcul As Models.Calcul)
+    Public Sub RecupererCalcul(elementCalcul As Calcul)
         Me.SuppressionCalculModel.RecupererElement(elementCalcul)
 
     End Sub

@@ -15,13 +15,13 @@ Public Class MenuItemTraduction
     ''' <summary>
     ''' Generique is the default for every *Traduction control below.
     ''' </summary>
-    Private _codeSolution As CodesApplicationJalvelio = CodesApplicationJalvelio.Generique
+    Private _codeSolution As EnumsApplication.CodesApplicationJalvelio = EnumsApplication.CodesApplicationJalvelio.Generique
 
-    Public Property CodeSolution As CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
+    Public Property CodeSolution As EnumsApplication.CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
         Get
             Return Me._codeSolution
         End Get
-        Set(ByVal value As CodesApplicationJalvelio)
+        Set(ByVal value As EnumsApplication.CodesApplicationJalvelio)
             Me._codeSolution = value
         End Set
     End Property
@@ -35,13 +35,13 @@ Public Class RadioButtonTraduction
     Inherits RadioButton
     Implements IElementTraduction
 
-    Private _codeSolution As CodesApplicationJalvelio = CodesApplicationJalvelio.Generique
+    Private _codeSolution As EnumsApplication.CodesApplicationJalvelio = EnumsApplication.CodesApplicationJalvelio.Generique
 
-    Public Property CodeSolution As CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
+    Public Property CodeSolution As EnumsApplication.CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
         Get
             Return Me._codeSolution
         End Get
-        Set(ByVal value As CodesApplicationJalvelio)
+        Set(ByVal value As EnumsApplication.CodesApplicationJalvelio)
             Me._codeSolution = value
         End Set
     End Property
@@ -55,13 +55,13 @@ Public Class TabItemTraduction
     Inherits TabItem
     Implements IElementTraduction
 
-    Private _codeSolution As CodesApplicationJalvelio = CodesApplicationJalvelio.Generique
+    Private _codeSolution As EnumsApplication.CodesApplicationJalvelio = EnumsApplication.CodesApplicationJalvelio.Generique
 
-    Public Property CodeSolution As CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
+    Public Property CodeSolution As EnumsApplication.CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
         Get
             Return Me._codeSolution
         End Get
-        Set(ByVal value As CodesApplicationJalvelio)
+        Set(ByVal value As EnumsApplication.CodesApplicationJalvelio)
             Me._codeSolution = value
         End Set
     End Property
@@ -75,13 +75,13 @@ Public Class TextBlockTraduction
     Inherits TextBlock
     Implements IElementTraduction
 
-    Private _codeSolution As CodesApplicationJalvelio = CodesApplicationJalvelio.Generique
+    Private _codeSolution As EnumsApplication.CodesApplicationJalvelio = EnumsApplication.CodesApplicationJalvelio.Generique
 
-    Public Property CodeSolution As CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
+    Public Property CodeSolution As EnumsApplication.CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
         Get
             Return Me._codeSolution
         End Get
-        Set(ByVal value As CodesApplicationJalvelio)
+        Set(ByVal value As EnumsApplication.CodesApplicationJalvelio)
             Me._codeSolution = value
         End Set
     End Property
@@ -95,13 +95,13 @@ Public Class TextBoxTraduction
     Inherits TextBox
     Implements IElementTraduction
 
-    Private _codeSolution As CodesApplicationJalvelio = CodesApplicationJalvelio.Generique
+    Private _codeSolution As EnumsApplication.CodesApplicationJalvelio = EnumsApplication.CodesApplicationJalvelio.Generique
 
-    Public Property CodeSolution As CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
+    Public Property CodeSolution As EnumsApplication.CodesApplicationJalvelio Implements IElementTraduction.CodeSolution
         Get
             Return Me._codeSolution
         End Get
-        Set(ByVal value As CodesApplicationJalvelio)
+        Set(ByVal value As EnumsApplication.CodesApplicationJalvelio)
             Me._codeSolution = value
         End Set
     End Property

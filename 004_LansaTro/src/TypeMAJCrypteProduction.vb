@@ -44,7 +44,7 @@ Public Class TypeMAJCrypteProduction
     ''' <summary>
     ''' Always reports encrypted data.
     ''' </summary>
-    Public Function DonneesChiffrees() As Boolean Implements ITypeMAJ.DonneesChiffrees
+    Public Function DonneesChiffrees() As Boolean
         Return True
     End Function
 

@@ -40,7 +40,7 @@ Public Class TypeMAJCrypteTest
         Return "DATE_MAJ_C_TECH.TXT"
     End Function
 
-    Public Function DonneesChiffrees() As Boolean Implements ITypeMAJ.DonneesChiffrees
+    Public Function DonneesChiffrees() As Boolean
         Return True
     End Function
 

@@ -37,4 +37,12 @@ Public Class TypeMAJProduction
     Public Function RenvoieNomFichierDateTech() As String Implements ITypeMAJ.RenvoieNomFichierDateTech
         Return "DATE_MAJ_TECH.TXT"
     End Function
+
+    Public Function RenvoieNomImagesMAJ() As String Implements ITypeMAJ.RenvoieNomImagesMAJ
+        Return "maj_donnees_images"
+    End Function
+
+    Public Function RenvoieNomImagesDate() As String Implements ITypeMAJ.RenvoieNomImagesDate
+        Return "DATE_MAJ_IMAGES.TXT"
+    End Function
 End Class

@@ -44,4 +44,12 @@ Public Class TypeMAJTest
         Return "DATE_MAJ_TECH.TXT"
 
     End Function
+
+    Public Function RenvoieNomImagesMAJ() As String Implements ITypeMAJ.RenvoieNomImagesMAJ
+        Return "maj_donnees_images_test"
+    End Function
+
+    Public Function RenvoieNomImagesDate() As String Implements ITypeMAJ.RenvoieNomImagesDate
+        Return "DATE_MAJ_IMAGES_TEST.TXT"
+    End Function
 End Class

@@ -180,7 +180,7 @@ Partial Public Class GenisseDElevage
     '''<summary>
     '''opt6MoisEfficaciteRes control.
     '''</summary>
-    Friend WithEvents opt6MoisEfficaciteRes As Global.LansaTro.Efficacite
+    Friend WithEvents opt6MoisEfficaciteRes As Global.LansaTro.Itineraires.Efficacite
     
     '''<summary>
     '''txt6MoisCommentaire control.
@@ -255,7 +255,7 @@ Partial Public Class GenisseDElevage
     '''<summary>
     '''optVelageEfficaciteRes control.
     '''</summary>
-    Friend WithEvents optVelageEfficaciteRes As Global.LansaTro.Efficacite
+    Friend WithEvents optVelageEfficaciteRes As Global.LansaTro.Itineraires.Efficacite
     
     '''<summary>
     '''txtVelageCommentaire control.
@@ -280,7 +280,7 @@ Partial Public Class GenisseDElevage
     '''<summary>
     '''ucListeProduits control.
     '''</summary>
-    Friend WithEvents ucListeProduits As Global.LansaTro.ListeAjouter
+    Friend WithEvents ucListeProduits As Global.LansaTro.Itineraires.ListeAjouter
     
     '''<summary>
     '''ucChoixProduitEolia control.
@@ -295,6 +295,6 @@ Partial Public Class GenisseDElevage
     '''<summary>
     '''optListeProduits control.
     '''</summary>
-    Friend WithEvents optListeProduits As Global.LansaTro.ListeAjouter
+    Friend WithEvents optListeProduits As Global.LansaTro.Itineraires.ListeAjouter
 End Class
 End Namespace

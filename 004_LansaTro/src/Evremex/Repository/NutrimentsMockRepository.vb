@@ -13,10 +13,10 @@ Namespace Evremex.Repository
         End Function
 
         ''' <summary>
-        ''' Global.Nutriment names the root-namespace type, distinct from the Model.Nutriment
+        ''' Global.LansaTro.Nutriment names the root-namespace type, distinct from the Model.Nutriment
         ''' returned by the other members.
         ''' </summary>
-        Public Function GetListeNutriments() As System.Collections.Generic.List(Of Global.Nutriment) Implements INutrimentsRepository.GetListeNutriments
+        Public Function GetListeNutriments() As System.Collections.Generic.List(Of Global.LansaTro.Nutriment) Implements INutrimentsRepository.GetListeNutriments
             Throw New NotImplementedException()
         End Function
 

@@ -18,7 +18,7 @@ Namespace Produits.Repository
         ''' <summary>
         ''' Pour savoir d'ou vient l'instance du repository : Serveur ou Local
         ''' </summary>
-        ReadOnly Property Location() As Location
+        ReadOnly Property Location() As EnumsApplication.Location
 
         ''' <summary>
         ''' Archiver le produit indiqué

@@ -8,11 +8,11 @@ Namespace Rations.Indicateurs.Model
         Inherits IndicateurCO2Production
         Implements IIndicateurCO2
 
-        Friend Overrides ReadOnly Property DtoCO2 As Dto.dtoIndicateurs
+        Friend Overrides ReadOnly Property DtoCO2 As dtoIndicateurs
         Public Overrides Property ImpactConcentresRation As Double Implements IIndicateurCO2.ImpactConcentresRation
         Public Overrides Property ImpactRation As Double Implements IIndicateurCO2.ImpactRation
 
-        Public Sub New(ByVal DtoCO2 As Dto.dtoIndicateurs)
+        Public Sub New(ByVal DtoCO2 As dtoIndicateurs)
             _DtoCO2 = DtoCO2
         End Sub
 
@@ -143,9 +143,9 @@ Namespace Rations.Indicateurs.Model
 
         Public Overrides Property ImpactConcentresRation As Double Implements IIndicateurCO2.ImpactConcentresRation
         Public Overrides Property ImpactRation As Double Implements IIndicateurCO2.ImpactRation
-        Friend Overrides ReadOnly Property DtoCO2 As Dto.dtoIndicateurs
+        Friend Overrides ReadOnly Property DtoCO2 As dtoIndicateurs
 
-        Public Sub New(ByVal DtoCO2 As Dto.dtoIndicateurs)
+        Public Sub New(ByVal DtoCO2 As dtoIndicateurs)
             _DtoCO2 = DtoCO2
         End Sub
 
