@@ -11,7 +11,7 @@ Namespace Evremex.Repository
         ''' <summary>
         ''' Charge la liste des bases
         ''' </summary>
-        Public Function GetListeBases() As System.Collections.Generic.List(Of Base) Implements IBaseRepository.GetListeBases
+        Public Function GetListeBases() As System.Collections.Generic.List(Of Model.Base) Implements IBaseRepository.GetListeBases
             Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod())
             Try
 
@@ -41,7 +41,7 @@ Namespace Evremex.Repository
         ''' <summary>
         ''' Renvoie uniquement les bases utilisees dans les formules
         ''' </summary>
-        Public Function GetListeBasesUtilise() As System.Collections.Generic.List(Of Base) Implements IBaseRepository.GetListeBasesUtilise
+        Public Function GetListeBasesUtilise() As System.Collections.Generic.List(Of Model.Base) Implements IBaseRepository.GetListeBasesUtilise
             Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod())
             Try
                 Dim result As List(Of DAO.EvremexBase)
@@ -69,7 +69,7 @@ Namespace Evremex.Repository
         ''' <summary>
         ''' Charge une base par son CodeInterne
         ''' </summary>
-        Public Function GetBaseByCode(codeBase As Integer) As Base Implements IBaseRepository.GetBaseByCode
+        Public Function GetBaseByCode(codeBase As Integer) As Model.Base Implements IBaseRepository.GetBaseByCode
             Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod())
             Try
 
@@ -125,9 +125,9 @@ Namespace Evremex.Repository
         ''' <summary>
         ''' A Nothing row gives Nothing, so a missing base passes through to the caller.
         ''' </summary>
-        Private Function DbContextToModel(dbContext As DAO.EvremexBase) As Base
+        Private Function DbContextToModel(dbContext As DAO.EvremexBase) As Model.Base
             If Not IsNothing(dbContext) Then
-                Return New Base With { _
+                Return New Model.Base With { _
                     .Code = dbContext.Code_evremex_base, _
                     .Nom = dbContext.Nom, _
                     .OrdreAffichage = dbContext.Ordre_affichage
@@ -137,9 +137,9 @@ Namespace Evremex.Repository
             End If
         End Function
 
-        Private Function DbContextToModel(dbcontext As List(Of DAO.EvremexBase)) As List(Of Base)
+        Private Function DbContextToModel(dbcontext As List(Of DAO.EvremexBase)) As List(Of Model.Base)
             If Not IsNothing(dbcontext) Then
-                Dim result = New List(Of Base)
+                Dim result = New List(Of Model.Base)
                 For Each dbc In dbcontext
                     ' Each row is mapped in order, so the display order set by the query is kept.
                     result.Add(DbContextToModel(dbc))

@@ -3,6 +3,33 @@ Namespace Evremex.Repository
 Partial Public Class EleveurNationalRepository
     Implements IEleveurRepository
 
+    ''' <summary>
+    ''' The farmers of the base technician and region that have a workshop with an Evremex usage
+    ''' rate in the current application, sorted by name. Nothing on error.
+    ''' </summary>
+    Function ChargerListeEleveursEvremex() As List(Of Eleveur) Implements IEleveurRepository.ChargerListeEleveursEvremex
+        Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod)
+        Try
+            Using baseadabase As New Basesandeasy
+                Dim listeEleveurs = (From sourceEleveur In baseadabase.Eleveur
+                    From source In baseadabase.AtelierEleveur
+                    From sourceME In baseadabase.EvremexModeEmploi
+                    Where (sourceEleveur.Code_eleveur = source.Code_eleveur _
+                           And sourceEleveur.Code_user = source.Code_user _
+                           And sourceEleveur.Code_region_user = source.Code_region_user _
+                           And source.Code_atelier = sourceME.Code_atelier _
+                           And sourceME.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application _
+                           And source.Code_user = CODE_TECHNICIEN_BASE _
+                           And source.Code_region_user = CODE_REGION_BASE)
+                    Select sourceEleveur).Distinct
+                Return listeEleveurs.ToList.OrderBy(Function(x) x.Nom).ToList
+            End Using
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
+            Return Nothing
+        End Try
+    End Function
+
     Function ChargerListeAteliers(eleveurChoisi As Integer) As List(Of Atelier) Implements IEleveurRepository.ChargerListeAteliers
         Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod)
         Try

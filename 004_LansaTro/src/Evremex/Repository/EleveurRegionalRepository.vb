@@ -9,6 +9,23 @@ Public Class EleveurRegionalRepository
     Implements IEleveurRepository
 
     ''' <summary>
+    ''' The farmers of the base technician and region that have a workshop with a regional Evremex
+    ''' usage rate in the current application, sorted by name. Nothing on error.
+    ''' </summary>
+    Public Function ChargerListeEleveursEvremex() As List(Of Eleveur) Implements IEleveurRepository.ChargerListeEleveursEvremex
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Using db As New EvremexDataContext()
+                Dim listeEleveurs = (From sourceEleveur In db.Eleveur From source In db.AtelierEleveur From sourceME In db.EvremexModeEmploiRegional Where sourceEleveur.Code_eleveur = source.Code_eleveur And sourceEleveur.Code_user = source.Code_user And sourceEleveur.Code_region_user = source.Code_region_user And source.Code_atelier = sourceME.Code_atelier And sourceME.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application And source.Code_user = CODE_TECHNICIEN_BASE And source.Code_region_user = CODE_REGION_BASE And sourceME.Code_region = CODE_REGION_BASE Select sourceEleveur).Distinct.ToList
+                Return listeEleveurs.OrderBy(Function(x) x.Nom).ToList
+            End Using
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Retourne la liste des ateliers d'un éleveur
     ''' Se base sur la présence de paramétrage régional du Evremex
     ''' </summary>

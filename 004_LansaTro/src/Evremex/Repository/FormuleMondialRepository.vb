@@ -40,7 +40,7 @@ Public Class FormuleMondialRepository
     ''' Returns the non-obsolete formulas that have a usage rate for the given workshop and base,
     ''' sorted by name. Returns Nothing on error.
     ''' </summary>
-    Public Function GetListeFormules(ByVal base As [Base], ByVal atelier As Atelier) As List(Of Formule) Implements iFormuleRepository.GetListeFormules
+    Public Function GetListeFormules(ByVal base As Model.Base, ByVal atelier As Atelier) As List(Of Formule) Implements iFormuleRepository.GetListeFormules
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)

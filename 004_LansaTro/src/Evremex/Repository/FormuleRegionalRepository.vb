@@ -173,6 +173,27 @@ Namespace Evremex.Repository
             End If
         End Function
 
+        Function GetListMixesFormule(ByVal codeBase As Integer, ByVal codeFormule As Integer) As List(Of Mix) Implements iFormuleRepository.GetListMixesFormule
+            EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+            Try
+                Dim listeMix As List(Of EvremexMixRegional)
+                Using ctx As New EvremexDataContext()
+                    ' The mixes linked to this formula of the base through EvremexFormuleMixRegional.
+                    listeMix = (From source In ctx.EvremexFormuleMixRegional
+                                From sourceNom In ctx.EvremexMixRegional
+                                Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application And source.Code_region = CODE_REGION_BASE _
+                                And source.Code_evremex_base_regional = codeBase And source.Code_evremex_formule_regional = codeFormule _
+                                And sourceNom.Code_application_jalvelio = source.Code_application_jalvelio And sourceNom.Code_region = source.Code_region _
+                                And sourceNom.Code_evremex_mix_regional = source.Code_evremex_mix_regional
+                                Select sourceNom).ToList()
+                End Using
+                Return DbContextToModel(listeMix)
+            Catch ex As Exception
+                ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return Nothing
+            End Try
+        End Function
+
         Function IsMixSupprimable(ByVal codeMix As Integer) As Boolean Implements iFormuleRepository.IsMixSupprimable
             EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 

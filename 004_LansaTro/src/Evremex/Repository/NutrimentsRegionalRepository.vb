@@ -51,7 +51,7 @@ Namespace Evremex.Repository
             End Try
         End Sub
 
-        Public Function GetListNutriments(ByVal base As Base, ByVal formule As Formule) As List(Of Model.Nutriment) Implements INutrimentsRepository.GetListNutriments
+        Public Function GetListNutriments(ByVal base As Model.Base, ByVal formule As Formule) As List(Of Model.Nutriment) Implements INutrimentsRepository.GetListNutriments
             ' When either argument is missing, the result is an empty list rather than Nothing, so
             ' callers can iterate it directly.
             If IsNothing(base) Or IsNothing(formule) Then
