@@ -19,6 +19,28 @@ Public MustInherit Class ButtonsView
     Public Property EtatBtnModifier As New Etat With {.EstActive = True}
     Public Property EtatBtnRationAlternative As New Etat With {.EstActive = True}
 
+    ''' <summary>
+    ''' The clicks of the buttons of this set, handled by the view model that holds it.
+    ''' </summary>
+    Public Event BtnAfficherFicheClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnAfficherListeClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnAjouterNutrimentClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnAjouterProduitClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnEmailClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnEnregistrerClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnEuroClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnExcelClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnExportClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnFermerClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnImprimerClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnLibraClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnMiseAJourClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnModifierClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnNouveauPrixClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnPdfClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnSupprimerClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Public Event BtnValiderClick(ByVal sender As Object, ByVal e As RoutedEventArgs)
+
     Public MustOverride Sub MiseAJourAffichageBoutonAction()
 
     ''' <summary>

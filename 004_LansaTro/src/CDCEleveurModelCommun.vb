@@ -585,7 +585,7 @@ Partial Public MustInherit Class CDCEleveurModelCommun
         End Try
     End Function
 
-    Private Sub PosologieElementChanged() Handles _cdcACalculer.PosologieChanged
+    Private Sub PosologieElementChanged() Handles _cdcACalculer.ElementChanged
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         RaiseEvent PosologieChanged()
 
