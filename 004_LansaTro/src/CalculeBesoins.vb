@@ -103,6 +103,14 @@ Public Class CalculeBesoinsCLFL
         End If
     End Function
 
+    Public Overrides Function CalculAncienMAT() As Single
+        If idealSystem Then
+            Return (160 + 10 * (criteresEnCours.PL0 - 2.5)) * donneesEnCours.Besoins.MSTI + (((criteresEnCours.TP - 30) / 0.64) / 0.66) * criteresEnCours.PL0
+        Else
+            Return 2.5 * criteresEnCours.PV ^ 0.75 + (criteresEnCours.TP * criteresEnCours.PL0) / 0.64
+        End If
+    End Function
+
     Public Overrides Sub CalculeMAT()
         If idealSystem Then
             ' This reads MSTI, so CalculeMSTI must run first.

@@ -7,7 +7,7 @@ Public MustInherit Class IImpression
 
     Public nomFichierPDF As String
 
-    Private fichier As FileStream
+    Friend fichier As FileStream
 
     Friend doc As Document
 
@@ -40,7 +40,7 @@ Public MustInherit Class IImpression
     ''' <param name="nomFichierImpression">chemin complet de l'impression (pour afficher le document)</param>
     ''' <param name="afficherFichier">si False le fichier final généré dans le repertoire des exe n'est pas affiché</param>
     ''' <remarks></remarks>
-    Public Sub Imprimer(Optional ByVal nomFichierImpression As String = "", Optional ByVal afficherFichier As Boolean = True)
+    Public Overridable Sub Imprimer(Optional ByVal nomFichierImpression As String = "", Optional ByVal afficherFichier As Boolean = True)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         ' With no path given, GetNewFileName has already created an empty file, so the existence
         ' check below passes. A caller-supplied path must already exist, or nothing is printed.
@@ -74,7 +74,7 @@ Public MustInherit Class IImpression
         End If
     End Sub
 
-    Public Sub InitialiserImpression()
+    Public Overridable Sub InitialiserImpression()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         fichier = New FileStream(nomFichierPDF, FileMode.Create)
         Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
@@ -99,7 +99,7 @@ Public MustInherit Class IImpression
 
     Public MustOverride Function GetImpressionName() As String
 
-    Public Function GetNomFichier() As String
+    Public Overridable Function GetNomFichier() As String
         Return nomFichierPDF
     End Function
 
@@ -107,8 +107,8 @@ Public MustInherit Class IImpression
         Return iTextSharp.text.PageSize.A4
     End Function
 
-    Public MustOverride Sub ImprimerFichierPDF()
-    Private Sub ShowFilePdf()
+    Public MustOverride Function ImprimerFichierPDF() As Boolean
+    Friend Sub ShowFilePdf()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             System.Diagnostics.Process.Start(nomFichierPDF)

@@ -24,7 +24,7 @@ Public Class ImpressionDetailRation
         Return iTextSharp.text.PageSize.A4.Rotate()
     End Function
 
-    Overrides Sub ImprimerFichierPDF()
+    Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
         doc.NewPage()
@@ -70,6 +70,6 @@ Public Class ImpressionDetailRation
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
         End Try
 
-    End Sub
+    End Function
 
 End Class

@@ -54,7 +54,7 @@ Partial Public Class ImpressionEpuisette
         Return PageSize.A4.Rotate
     End Function
 
-    Public Overrides Sub ImprimerFichierPDF()
+    Public Overrides Function ImprimerFichierPDF() As Boolean
 
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
 
@@ -84,7 +84,7 @@ Partial Public Class ImpressionEpuisette
             doc.NewPage()
             ImprimerPageEpuisette(indexPage + 1)
         Next
-    End Sub
+    End Function
 
     Private Sub ImprimerPageEpuisette(ByVal noPage As Integer)
 

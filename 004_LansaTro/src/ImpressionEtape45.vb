@@ -15,7 +15,7 @@ Public Class ImpressionEtape45
     Public Overrides Function GetPageRotation() As Rectangle
         Return PageSize.A4.Rotate()
     End Function
-    Public Overrides Sub ImprimerFichierPDF()
+    Public Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         doc.NewPage()
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
@@ -76,6 +76,6 @@ Public Class ImpressionEtape45
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
         End Try
-    End Sub
+    End Function
 
 End Class

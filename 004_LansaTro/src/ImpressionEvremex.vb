@@ -31,7 +31,7 @@ Partial Public Class ImpressionEvremex
 #End Region
 
 #Region "Impression"
-    Overrides Sub ImprimerFichierPDF()
+    Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             Dim imageImpressionURL As Uri
@@ -65,7 +65,7 @@ Partial Public Class ImpressionEvremex
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
         End Try
 
-    End Sub
+    End Function
 
     Private Sub ImprimerNomEvremex()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)

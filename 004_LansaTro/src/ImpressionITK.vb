@@ -52,7 +52,7 @@ Public Class ImpressionITK
     ''' <summary>
     ''' Ajoute une impression de l'ITK à l'impression en cours
     ''' </summary>
-    Public Overrides Sub ImprimerFichierPDF()
+    Public Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' Déclaration des variables locales
         Dim nbPages As Integer
@@ -111,7 +111,7 @@ Public Class ImpressionITK
         ' After Close nothing more can be added to this document.
         doc.Close()
         Mouse.OverrideCursor = Cursors.Arrow
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Ajoute une page de l'ITK à l'impression en cours

@@ -13,7 +13,7 @@ Public Class ImpressionListeEleveur
         Return "fileEleveurs"
     End Function
 
-    Public Overrides Sub ImprimerFichierPDF()
+    Public Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         Dim isNothing As Boolean = False
@@ -144,6 +144,6 @@ Public Class ImpressionListeEleveur
         End If
 
 
-    End Sub
+    End Function
 
 End Class

@@ -38,7 +38,7 @@ Partial Public Class ImpressionRationnement
     ''' Prints the summary and both charts on a single page. Any exception is logged and not
     ''' rethrown, so whatever was already drawn stays in the document.
     ''' </summary>
-    Public Overrides Sub ImprimerFichierPDF()
+    Public Overrides Function ImprimerFichierPDF() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
         Try
             doc.NewPage()
@@ -53,7 +53,7 @@ Partial Public Class ImpressionRationnement
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
         End Try
 
-    End Sub
+    End Function
 
     Private Sub ImprimerRationnement()
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)

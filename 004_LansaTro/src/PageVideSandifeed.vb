@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Sandifeed's own start page, a Page as its XAML declares; PageVideSandifeed.xaml.vb holds its code.
 ''' </summary>
-Public Class PageVideSandifeed
+Partial Public Class PageVideSandifeed
     Inherits Page
 End Class

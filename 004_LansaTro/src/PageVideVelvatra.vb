@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Velvatra's own start page, a Page as its XAML declares; PageVideVelvatra.xaml.vb holds its code.
 ''' </summary>
-Public Class PageVideVelvatra
+Partial Public Class PageVideVelvatra
     Inherits Page
 End Class

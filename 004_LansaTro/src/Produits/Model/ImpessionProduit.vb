@@ -12,8 +12,7 @@ Namespace Produits.Model
     ''' printed" message is shown.
     ''' </summary>
     Public Class ImpessionProduit
-        Inherits Impression
-        Implements IImpression
+        Inherits Global.LansaTro.IImpression
         Implements LansaTro.Evremex.Model.IImpression
         Private _produitEnCours As ProduitMetier
 
@@ -22,7 +21,7 @@ Namespace Produits.Model
             MyBase.New()
         End Sub
 
-        Public Sub SetProduit(ByVal produitEnCours As MineralEvremex, Optional prix As Single? = Nothing, Optional dateCalculPrix As Date? = Nothing) Implements IImpression.SetProduit
+        Public Sub SetProduit(ByVal produitEnCours As MineralEvremex, Optional prix As Single? = Nothing, Optional dateCalculPrix As Date? = Nothing) Implements LansaTro.Evremex.Model.IImpression.SetProduit
             Throw New NotImplementedException()
         End Sub
 
@@ -30,11 +29,11 @@ Namespace Produits.Model
         ''' Only this overload stores a product for printing. Passing Nothing makes the next
         ''' Imprimer report failure.
         ''' </summary>
-        Public Sub SetProduit(produit As ProduitMetier) Implements IImpression.SetProduit
+        Public Sub SetProduit(produit As ProduitMetier) Implements LansaTro.Evremex.Model.IImpression.SetProduit
             _produitEnCours = produit
         End Sub
 
-        Public Sub SetEvremexRecette(ByVal evremexRecette As MineralEvremex, Optional prix As Single? = Nothing, Optional dateCalculPrix As Date? = Nothing) Implements IImpression.SetEvremexRecette
+        Public Sub SetEvremexRecette(ByVal evremexRecette As MineralEvremex, Optional prix As Single? = Nothing, Optional dateCalculPrix As Date? = Nothing) Implements LansaTro.Evremex.Model.IImpression.SetEvremexRecette
             Throw New NotImplementedException()
         End Sub
 
@@ -42,7 +41,7 @@ Namespace Produits.Model
         ''' An empty name gets a generated file name built from "fileProduit". The name is fixed
         ''' before any drawing, so GetNomFichier returns it even when printing fails.
         ''' </summary>
-        Public Overrides Sub Imprimer(Optional nomFichierImpression As String = "", Optional afficherFichier As Boolean = True) Implements IImpression.Imprimer
+        Public Overrides Sub Imprimer(Optional nomFichierImpression As String = "", Optional afficherFichier As Boolean = True) Implements LansaTro.Evremex.Model.IImpression.Imprimer
             Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
             If nomFichierImpression = "" Then
                 nomFichierPDF = GetNewFileName(GetImpressionName())
@@ -74,7 +73,7 @@ Namespace Produits.Model
 
         End Sub
 
-        Public Overrides Function GetNomFichier() As String Implements IImpression.GetNomFichier
+        Public Overrides Function GetNomFichier() As String Implements LansaTro.Evremex.Model.IImpression.GetNomFichier
             Return nomFichierPDF
         End Function
 
