@@ -44,7 +44,7 @@ Public Class NutrimentViewModel
     ''' Ajout d'un nouveau nutriment à la table NUTRIMENT
     ''' </summary>
     ''' <returns>True/False : nutriment ajouté ou échec de l'ajout</returns>
-    Public Function AjouterElement() As Boolean
+    Public Function AjouterElement() As Boolean Implements IViewModel.AjouterElement
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If _nutrimentEnCours.Valider(False) Then
             ' assignation d'un code au nutriment
@@ -76,7 +76,7 @@ Public Class NutrimentViewModel
     ''' Sauvegarde les changements effectués sur le nutriment en cours
     ''' </summary>
     ''' <returns>True/False modification enregistrée ou non</returns>
-    Public Function ModifierElement() As Boolean
+    Public Function ModifierElement() As Boolean Implements IViewModel.ModifierElement
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If _nutrimentEnCours.Valider(True) Then
             _nutrimentEnCours.Statut = 2
@@ -103,7 +103,7 @@ Public Class NutrimentViewModel
     ''' </summary>
     ''' <param name="listeNutriments">liste contenant les identifiants des nutriments à supprimer</param>
     ''' <returns>True/False la suppression réussit ou non</returns>
-    Public Function SupprimerElement(ByVal listeNutriments As System.Collections.IList, Optional ByVal test As Boolean = False) As Boolean
+    Public Function SupprimerElement(ByVal listeNutriments As System.Collections.IList, Optional ByVal test As Boolean = False) As Boolean Implements IViewModel.SupprimerElement
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' Nothing is deleted until the single SubmitChanges after the loop. A nutriment used in a
         ' product is only reported, never queued.
@@ -240,7 +240,7 @@ Public Class NutrimentViewModel
     ''' permet de savoir si le nutriment à été modifié
     ''' </summary>
     ''' <returns>True si modification de nutriment en cours</returns>
-    Function ModificationApportee() As Boolean
+    Function ModificationApportee() As Boolean Implements IViewModel.ModificationApportee
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Return Not (_nutrimentEnCours.EstEgal(_nutrimentSource))
     End Function
@@ -287,7 +287,7 @@ Public Class NutrimentViewModel
     ''' </summary>
     ''' <param name="codeNutriment">code du nutriment dont la traduction est à détruire</param>
     ''' <returns>True/False : traduction supprimée ou échec de suppression</returns>
-    Function SupprimerTraduction(ByVal codeNutriment As Integer) As Boolean
+    Function SupprimerTraduction(ByVal codeNutriment As Integer) As Boolean Implements IViewModel.SupprimerTraduction
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Return TraductionRepository.SupprimerTraduction(codeNutriment, "NUTRIMENT", "")
     End Function

@@ -29,6 +29,15 @@ Partial Public Class Param_Produit
     Private disposedValue As Boolean
 
     ''' <summary>
+    ''' The page holds nothing to free; Dispose only records that it ran, for the Using blocks that
+    ''' open it.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        disposedValue = True
+        GC.SuppressFinalize(Me)
+    End Sub
+
+    ''' <summary>
     ''' Event handlers for the page itself go through this WithEvents field, so they attach only
     ''' once the field holds an instance.
     ''' </summary>
