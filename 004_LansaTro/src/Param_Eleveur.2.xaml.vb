@@ -27,8 +27,6 @@ Partial Public Class Param_Eleveur
 
     Private WithEvents navigation As NavigationService
 
-    Friend WithEvents mnuCaltalin As ScrollViewer
-
     Public Sub New()
 
         ' Cet appel est requis par le concepteur.
