@@ -17,28 +17,6 @@ Imports System.Windows.Data.Binding
 Partial Public Class ModelesImpression
     Inherits Page
 
-    Friend WithEvents grdListeCaracteristiques As Grid
-    Friend WithEvents ucCaracteristiqueBouton As CaracteristiquesBouton
-    Friend WithEvents grdRation1 As Grid
-    Friend WithEvents cboRation_Page1 As ComboBox
-    Friend WithEvents cboNiveau_Page1 As ComboBox
-    Friend WithEvents grdRation2 As Grid
-    Friend WithEvents cboRation_Page2 As ComboBox
-    Friend WithEvents cboNiveau_Page2 As ComboBox
-    Friend WithEvents grdRation3 As Grid
-    Friend WithEvents cboRation_Page3 As ComboBox
-    Friend WithEvents cboNiveau_Page3 As ComboBox
-    Friend WithEvents TabGauche As TabControl
-    Friend WithEvents Page1 As TabItem
-    Friend WithEvents Canvas1 As Canvas
-    Friend WithEvents Canvas2 As Canvas
-    Friend WithEvents Canvas3 As Canvas
-    Friend WithEvents lvProductions As ListView
-    Friend WithEvents txtNom As TextBox
-    Friend WithEvents cboCopieModele As ComboBox
-    Friend WithEvents lvModeles As ListView
-    Friend WithEvents ucBandeauButtons As BandeauButtons
-
     Dim list As UIElementCollection
 
     Dim ActualCanvas As Canvas
@@ -106,6 +84,25 @@ Partial Public Class ModelesImpression
         AfficherEcran(EtatEcran.CONSULTATION_FICHE)
         txtNom.Focus()
 
+    End Sub
+
+    Private Sub BtnModifierClick(sender As Object, e As RoutedEventArgs) Handles ucBandeauButtons.BtnModifierClick
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        BtnAfficherFicheClick(sender, e)
+        AfficherEcran(EtatEcran.MODIFICATION)
+        MiseAJourAffichageBoutonAction()
+        ucBandeauButtons.AfficherBtnEnregistrer()
+    End Sub
+
+    Private Sub LvModelesMouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles lvModeles.MouseDoubleClick
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        If IsNothing(lvModeles.SelectedItem) Then Return
+        ' The double-click opens the model the way the visible band button would.
+        If ucBandeauButtons.btnModifier.Visibility = Visibility.Visible Then
+            BtnModifierClick(sender, New RoutedEventArgs)
+        Else
+            BtnAfficherFicheClick(sender, New RoutedEventArgs)
+        End If
     End Sub
 
     Private Sub LvModelesSelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles lvModeles.SelectionChanged

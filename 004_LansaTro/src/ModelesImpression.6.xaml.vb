@@ -7,36 +7,6 @@ Imports LansaTro.BasesDeDonneesLocales
 Partial Public Class ModelesImpression
     Inherits System.Windows.Controls.Page
 
-    Friend WithEvents UnenabledBorder As System.Windows.Controls.Border
-
-    Friend WithEvents grdFiche As System.Windows.Controls.Grid
-
-    Friend WithEvents imgFond1 As System.Windows.Controls.Image
-
-    Friend WithEvents imageFond1 As System.Windows.Controls.Image
-
-    Friend WithEvents Page2 As System.Windows.Controls.TabItem
-
-    Friend WithEvents imgFond2 As System.Windows.Controls.Image
-
-    Friend WithEvents imageFond2 As System.Windows.Controls.Image
-
-    Friend WithEvents Page3 As System.Windows.Controls.TabItem
-
-    Friend WithEvents imgFond3 As System.Windows.Controls.Image
-
-    Friend WithEvents imageFond3 As System.Windows.Controls.Image
-
-    Friend WithEvents chkRationTete As System.Windows.Controls.CheckBox
-
-    Friend WithEvents chkImageFond As System.Windows.Controls.CheckBox
-
-    Friend WithEvents TextBlock6 As System.Windows.Controls.TextBlock
-
-    Friend WithEvents grdCopierDepuis As System.Windows.Controls.Grid
-
-    Friend WithEvents btnCopierModele As System.Windows.Controls.Button
-
 #Region "   METHODES EVENEMENTIELLES AUTRES"
 
     ''' <summary>
