@@ -4,7 +4,7 @@ Imports LansaTro.Produits.Model
 ''' an entity is attached or saved.
 ''' </summary>
 <System.Data.Linq.Mapping.Table(Name:="NUTRIMENT_PRODUIT")> _
-Public Class NutrimentProduit
+Partial Public Class NutrimentProduit
     Inherits NutrimentProduitCommun
     Implements ICompatibiliteNutriment
 

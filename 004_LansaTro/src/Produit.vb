@@ -1,6 +1,6 @@
 Imports System.Data.Linq
 Imports System.Data.Linq.Mapping
-<Table(Name:="PRODUIT")> Public Class Produit
+<Table(Name:="PRODUIT")> Partial Public Class Produit
     Inherits ProduitCommun
     Implements LansaTro.Produits.Model.ICompatibiliteProduit
 
@@ -237,7 +237,6 @@ Imports System.Data.Linq.Mapping
 
     '--------------------------------------------------------------------------------------------
 
-    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
     Public Property CodeProduit() As Integer Implements Produits.Model.ICompatibiliteProduit.CodeProduit
         Get
             Return _Code_produit
@@ -253,7 +252,6 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    <Column(Storage:="_Code_user", IsPrimaryKey:=True)>
     Public Property CodeUser() As Integer
         Get
             Return _Code_user
@@ -266,7 +264,6 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    <Column(Storage:="_Code_region_user", IsPrimaryKey:=True)>
     Public Property CodeRegion() As Integer
         Get
             Return _Code_region_user
@@ -658,7 +655,6 @@ Imports System.Data.Linq.Mapping
     End Property
 
     Private _Prix_ms As Boolean = False
-    <Column(Storage:="_Prix_ms", CanBeNull:=False)>
     Public Property PrixMs As Boolean
         Get
             Return _Prix_ms
