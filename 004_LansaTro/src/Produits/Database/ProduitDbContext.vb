@@ -54,6 +54,19 @@ Namespace Produits.Database
             End Set
         End Property
 
+        Private _NutrimentX As EntityRef(Of Nutriment)
+        <Association(Storage:="_NutrimentX", ThisKey:="Code_nutriment"), XmlIgnore()> _
+        Public Property NutrimentX() As Nutriment
+            Get
+                Return _NutrimentX.Entity
+            End Get
+            Set(ByVal value As Nutriment)
+                _NutrimentX.Entity = value
+                If Not IsNothing(value) Then
+                    _Code_nutriment = value.Code_nutriment
+                End If
+            End Set
+        End Property
     End Class
 
     ''' <summary>

@@ -126,5 +126,15 @@ Public Class CalculLigneIndicateurEconomique
         End Set
     End Property
 
+    Private _CalculX As EntityRef(Of Calcul)
+    <Association(Storage:="_CalculX", ThisKey:="Code_calcul,Code_user,Code_region_user"), XmlIgnore()> _
+    Public Property CalculX() As Calcul
+        Get
+            Return _CalculX.Entity
+        End Get
+        Set(ByVal value As Calcul)
+            _CalculX.Entity = value
+        End Set
+    End Property
 End Class
 End Namespace

@@ -569,6 +569,47 @@ Public Class ModeleBouton
         End Set
     End Property
 
+    ''' <summary>Echelle as a factor of the sizes printed in mm: an Echelle of 100 gives 1.</summary>
+    Public ReadOnly Property Ech() As Single
+        Get
+            Return Me._Echelle / 100
+        End Get
+    End Property
+
+    Private _BoutonX As EntityRef(Of Bouton)
+    <Association(Storage:="_BoutonX", ThisKey:="Code_bouton"), XmlIgnore()>
+    Public Property BoutonX() As Bouton
+        Get
+            Return Me._BoutonX.Entity
+        End Get
+        Set(ByVal value As Bouton)
+            Me._BoutonX.Entity = value
+            If Not IsNothing(value) Then Me._Code_bouton = value.Code_bouton
+        End Set
+    End Property
+
+    Private _IllustrationX As EntityRef(Of Illustration)
+    <Association(Storage:="_IllustrationX", ThisKey:="Code_illustration"), XmlIgnore()>
+    Public Property IllustrationX() As Illustration
+        Get
+            Return Me._IllustrationX.Entity
+        End Get
+        Set(ByVal value As Illustration)
+            Me._IllustrationX.Entity = value
+            If Not IsNothing(value) Then Me._Code_illustration = value.Code_illustration
+        End Set
+    End Property
+
+    Public Sub CopyFrom(ByVal origin As ModeleBouton)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
 End Class
 Public Class ModeleDbContext
     Inherits DbContext
@@ -641,6 +682,19 @@ Public Class ModeleProduction
         End Set
     End Property
 
+    Private _ModeleX As EntityRef(Of Modele)
+    <Association(Storage:="_ModeleX", ThisKey:="Code_modele,Code_user,Code_region_user"), XmlIgnore()> _
+    Public Property ModeleX() As Modele
+        Get
+            Return Me._ModeleX.Entity
+        End Get
+        Set(ByVal value As Modele)
+            Me._ModeleX.Entity = value
+            If Not IsNothing(value) Then
+                Me._Code_modele = value.Code_modele
+            End If
+        End Set
+    End Property
 End Class
 
 ''' <summary>
@@ -705,6 +759,17 @@ Public Class ActionCalcul
         End Set
     End Property
 
+    <XmlIgnore()> Public Property Etat As New Etat
+
+    Private _NomTraduction As String = ""
+    Public ReadOnly Property NomTraduction As String
+        Get
+            If _NomTraduction = "" Then
+                _NomTraduction = RenvoieNom(Code_action_calcul, UCase(Me.GetType().Name))
+            End If
+            Return _NomTraduction
+        End Get
+    End Property
 End Class
 
 End Namespace

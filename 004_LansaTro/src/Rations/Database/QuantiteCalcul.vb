@@ -157,5 +157,15 @@ Namespace Rations.Database
             End Set
         End Property
 
+        Private _ProduitX As EntityRef(Of Produit)
+        <Association(Storage:="_ProduitX", ThisKey:="Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
+        Public Property ProduitX() As Produit
+            Get
+                Return _ProduitX.Entity
+            End Get
+            Set(ByVal value As Produit)
+                _ProduitX.Entity = value
+            End Set
+        End Property
     End Class
 End Namespace
