@@ -17,6 +17,10 @@ Partial Public Class EvremexCDCProduit
 	
 	Private _Code_produit As Integer
 	
+	Private _ProduitX As EntityRef(Of Produit)
+	
+	Private _ListeNutriments As List(Of NutrimentProduit)
+	
 	Private _No_ligne As Integer
 	
 	Private _produit_cdc As Boolean

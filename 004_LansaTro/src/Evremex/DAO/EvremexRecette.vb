@@ -371,6 +371,224 @@ Namespace Evremex.DAO
 
         End Sub
 
+        Dim _Code_eleveur As Integer
+        <Column(Storage:="_Code_eleveur")>
+        Public Property Code_eleveur As Integer
+            Set(ByVal value As Integer)
+                If Not IsEquals(_Code_eleveur, value) Then
+                    _Code_eleveur = value
+                    OnPropertyChanged("Code_eleveur")
+                End If
+            End Set
+            Get
+                Return _Code_eleveur
+            End Get
+        End Property
+
+        Dim _Code_atelier As Integer
+        <Column(Storage:="_Code_atelier")>
+        Public Property Code_atelier As Integer
+            Set(ByVal value As Integer)
+                If Not IsEquals(_Code_atelier, value) Then
+                    _Code_atelier = value
+                    OnPropertyChanged("Code_atelier")
+                End If
+            End Set
+            Get
+                Return _Code_atelier
+            End Get
+        End Property
+
+        Dim _Code_evremex_usine As Integer?
+        <Column(Storage:="_Code_evremex_usine", CanBeNull:=True)>
+        Public Property Code_evremex_usine As Integer?
+            Set(ByVal value As Integer?)
+                If Not IsEquals(_Code_evremex_usine, value) Then
+                    _Code_evremex_usine = value
+                    OnPropertyChanged("Code_evremex_usine")
+                End If
+            End Set
+            Get
+                Return _Code_evremex_usine
+            End Get
+        End Property
+
+        Dim _Commentaire As String
+        <Column(Storage:="_Commentaire", CanBeNull:=True)>
+        Public Property Commentaire As String
+            Set(ByVal value As String)
+                If Not IsEquals(_Commentaire, value) Then
+                    _Commentaire = value
+                    OnPropertyChanged("Commentaire")
+                End If
+            End Set
+            Get
+                Return _Commentaire
+            End Get
+        End Property
+
+        Dim _Volume As Single?
+        <Column(Storage:="_Volume", CanBeNull:=True)>
+        Public Property Volume As Single?
+            Set(ByVal value As Single?)
+                If Not IsEquals(_Volume, value) Then
+                    _Volume = value
+                    OnPropertyChanged("Volume")
+                End If
+            End Set
+            Get
+                Return _Volume
+            End Get
+        End Property
+
+        Private _EleveurX As EntityRef(Of Eleveur)
+        <Association(Storage:="_EleveurX", ThisKey:="Code_eleveur,Code_user,Code_region_user")>
+        Public Property EleveurX() As Eleveur
+            Get
+                Return Me._EleveurX.Entity
+            End Get
+            Set(ByVal value As Eleveur)
+                Me._EleveurX.Entity = value
+                If Not IsNothing(value) Then Code_eleveur = value.Code_eleveur
+            End Set
+        End Property
+
+        Private _AtelierX As EntityRef(Of Atelier)
+        <Association(Storage:="_AtelierX", ThisKey:="Code_atelier")>
+        Public Property AtelierX() As Atelier
+            Get
+                Return Me._AtelierX.Entity
+            End Get
+            Set(ByVal value As Atelier)
+                Me._AtelierX.Entity = value
+                If Not IsNothing(value) Then Code_atelier = value.Code_atelier
+            End Set
+        End Property
+
+        Private _EvremexBaseX As EntityRef(Of EvremexBase)
+        <Association(Storage:="_EvremexBaseX", ThisKey:="Code_evremex_base,Code_application_jalvelio")>
+        Public Property EvremexBaseX() As EvremexBase
+            Get
+                Return Me._EvremexBaseX.Entity
+            End Get
+            Set(ByVal value As EvremexBase)
+                Me._EvremexBaseX.Entity = value
+                If Not IsNothing(value) Then Code_evremex_base = value.Code_evremex_base
+            End Set
+        End Property
+
+        Private _EvremexMix1X As EntityRef(Of EvremexMix)
+        <Association(Storage:="_EvremexMix1X", ThisKey:="Code_evremex_mix_1,Code_application_jalvelio")>
+        Public Property EvremexMix1X() As EvremexMix
+            Get
+                Return Me._EvremexMix1X.Entity
+            End Get
+            Set(ByVal value As EvremexMix)
+                Me._EvremexMix1X.Entity = value
+                If Not IsNothing(value) Then Code_evremex_mix_1 = value.Code_evremex_mix
+            End Set
+        End Property
+
+        Private _EvremexMix2X As EntityRef(Of EvremexMix)
+        <Association(Storage:="_EvremexMix2X", ThisKey:="Code_evremex_mix_2,Code_application_jalvelio")>
+        Public Property EvremexMix2X() As EvremexMix
+            Get
+                Return Me._EvremexMix2X.Entity
+            End Get
+            Set(ByVal value As EvremexMix)
+                Me._EvremexMix2X.Entity = value
+                If Not IsNothing(value) Then Code_evremex_mix_2 = value.Code_evremex_mix
+            End Set
+        End Property
+
+        Private _EvremexMix3X As EntityRef(Of EvremexMix)
+        <Association(Storage:="_EvremexMix3X", ThisKey:="Code_evremex_mix_3,Code_application_jalvelio")>
+        Public Property EvremexMix3X() As EvremexMix
+            Get
+                Return Me._EvremexMix3X.Entity
+            End Get
+            Set(ByVal value As EvremexMix)
+                Me._EvremexMix3X.Entity = value
+                If Not IsNothing(value) Then Code_evremex_mix_3 = value.Code_evremex_mix
+            End Set
+        End Property
+
+        Private _EvremexPresentationX As EntityRef(Of EvremexPresentation)
+        <Association(Storage:="_EvremexPresentationX", ThisKey:="Code_evremex_presentation,Code_application_jalvelio")>
+        Public Property EvremexPresentationX() As EvremexPresentation
+            Get
+                Return Me._EvremexPresentationX.Entity
+            End Get
+            Set(ByVal value As EvremexPresentation)
+                Me._EvremexPresentationX.Entity = value
+                If Not IsNothing(value) Then Code_evremex_presentation = value.Code_evremex_presentation
+            End Set
+        End Property
+
+        Private _EvremexConditionnementX As EntityRef(Of EvremexConditionnement)
+        <Association(Storage:="_EvremexConditionnementX", ThisKey:="Code_evremex_conditionnement,Code_application_jalvelio")>
+        Public Property EvremexConditionnementX() As EvremexConditionnement
+            Get
+                Return Me._EvremexConditionnementX.Entity
+            End Get
+            Set(ByVal value As EvremexConditionnement)
+                Me._EvremexConditionnementX.Entity = value
+                If Not IsNothing(value) Then Code_evremex_conditionnement = value.Code_evremex_conditionnement
+            End Set
+        End Property
+
+        Private _EvremexUsineX As EntityRef(Of EvremexUsine)
+        <Association(Storage:="_EvremexUsineX", ThisKey:="Code_evremex_usine,Code_application_jalvelio")>
+        Public Property EvremexUsineX() As EvremexUsine
+            Get
+                Return Me._EvremexUsineX.Entity
+            End Get
+            Set(ByVal value As EvremexUsine)
+                Me._EvremexUsineX.Entity = value
+                If Not IsNothing(value) Then Code_evremex_usine = value.Code_evremex_usine
+            End Set
+        End Property
+
+        ''' <summary>Values, not stored: the nutrients of the recipe, its price per tonne and the head count of the workshop.</summary>
+        Public Property ListeNutriments As List(Of EvremexRecetteNutriment)
+        Public Property Prix As Single?
+        Public Property NbAnimaux As Single?
+
+        ''' <summary>Code of the formula the three mixes make up (0 when there is none).</summary>
+        Public Function RenvoieCodeFormule() As Integer
+            Return EvremexFormuleViewModel.RenvoieCodeFormule(EvremexMix1X, EvremexMix2X, EvremexMix3X)
+        End Function
+
+        ''' <summary>Price per tonne of the regional product of the recipe's formula and base; 0 when there is none.</summary>
+        Public Function RenvoiePrix() As Single
+            Dim produit As ProduitRegional = ProduitRegionalRepository.GetProduitEvremex(RenvoieCodeFormule(), Code_evremex_base)
+            If IsNothing(produit) Then Return 0
+            Return produit.GetPrixMB() * 1000.0F
+        End Function
+
+        ''' <summary>Sets NbAnimaux to the head count the farmer gave for the workshop.</summary>
+        Public Sub RenvoieNbAnimaux()
+            NbAnimaux = RenvoieNbTetesAtelierEleveur(Code_eleveur, Code_atelier)
+        End Sub
+
+        ''' <summary>The checks of a mineral before it is saved, stopping at the first failure.</summary>
+        Public Function Valider() As Boolean
+            If IsNothing(EvremexBaseX) Then
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous devez sélectionner la base !"))
+                Return False
+            ElseIf IsNothing(Volume) Then
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Le volume doit être renseigné !"))
+                Return False
+            ElseIf IsNothing(EvremexConditionnementX) Then
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous devez sélectionner le conditionnement !"))
+                Return False
+            ElseIf IsNothing(EvremexPresentationX) Then
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous devez sélectionner la présentation !"))
+                Return False
+            End If
+            Code_evremex_formule = RenvoieCodeFormule()
+            Return True
+        End Function
     End Class
 
 End Namespace

@@ -254,6 +254,29 @@ Namespace Evremex.DAO
             Return Me.MemberwiseClone()
         End Function
 
+        Private _EvremexFormuleX As EntityRef(Of EvremexFormule)
+        <Association(Storage:="_EvremexFormuleX", ThisKey:="Code_evremex_formule", OtherKey:="Code_evremex_formule")>
+        Public Property EvremexFormuleX() As EvremexFormule
+            Get
+                Return _EvremexFormuleX.Entity
+            End Get
+            Set(ByVal value As EvremexFormule)
+                _EvremexFormuleX.Entity = value
+                If Not IsNothing(value) Then _Code_evremex_formule = value.Code_evremex_formule
+            End Set
+        End Property
+
+        Private _EvremexBaseX As EntityRef(Of EvremexBase)
+        <Association(Storage:="_EvremexBaseX", ThisKey:="Code_evremex_base", OtherKey:="Code_evremex_base")>
+        Public Property EvremexBaseX() As EvremexBase
+            Get
+                Return _EvremexBaseX.Entity
+            End Get
+            Set(ByVal value As EvremexBase)
+                _EvremexBaseX.Entity = value
+                If Not IsNothing(value) Then _Code_evremex_base = value.Code_evremex_base
+            End Set
+        End Property
     End Class
 
 End Namespace
