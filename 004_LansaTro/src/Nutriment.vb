@@ -86,6 +86,21 @@ Public Class Nutriment
         End Set
     End Property
 
+    Private _Coeff_nutriment_org_associe As Nullable(Of Single)
+
+    <Column(Storage:="_Coeff_nutriment_org_associe", CanBeNull:=True)>
+    Public Property Coeff_nutriment_org_associe() As Nullable(Of Single)
+        Get
+            Return _Coeff_nutriment_org_associe
+        End Get
+        Set(ByVal value As Nullable(Of Single))
+            If Not IsEquals(_Coeff_nutriment_org_associe, value) Then
+                _Coeff_nutriment_org_associe = value
+                OnPropertyChanged("Coeff_nutriment_org_associe")
+            End If
+        End Set
+    End Property
+
     Private _Ordre_affichage As Integer
 
     <Column(Storage:="_Ordre_affichage")>
@@ -311,6 +326,18 @@ Public Class Nutriment
         End If
         Return True
     End Function
+
+    ''' <summary>A regional edit saves only ParametreNutriment, so that is what it needs.</summary>
+    Public Function ValiderRegional() As Boolean
+        Return Not IsNothing(ParametreNutriment)
+    End Function
+
+    ''' <summary>True when the nutrient is also dosed through an organic form (Code_nutriment_org_associe).</summary>
+    Public Property DosageOrganique As Boolean
+
+    Public Sub SetDosageOrganique()
+        DosageOrganique = Code_nutriment_org_associe.HasValue
+    End Sub
 
     Public Sub SetCodeNutriment()
         Code_nutriment = NewCode("NUTRIMENT")

@@ -26,6 +26,21 @@ Public Class ParamRegion
         End Set
     End Property
 
+    Private _Date_maj_region_img As Nullable(Of Date)
+
+    <Column(Storage:="_Date_maj_region_img", CanBeNull:=True)>
+    Public Property Date_maj_region_img() As Nullable(Of Date)
+        Get
+            Return _Date_maj_region_img
+        End Get
+        Set(ByVal value As Nullable(Of Date))
+            If Not IsEquals(_Date_maj_region_img, value) Then
+                _Date_maj_region_img = value
+                OnPropertyChanged("Date_maj_region_img")
+            End If
+        End Set
+    End Property
+
     Private _Date_maj_region_tech_txt As Nullable(Of Date)
 
     <Column(Storage:="_Date_maj_region_tech_txt", CanBeNull:=True)>

@@ -115,6 +115,36 @@ Public Class ParametreEpuisette
 
     Public Property ParametreTypeEpuisettes As ParametreTypeEpuisette
 
+    ''' <summary>
+    ''' Takes the value of the parameter from the ration's criterion of the same meaning (milk,
+    ''' butterfat, protein, daily gain, and the economic ones). A parameter with no such criterion,
+    ''' or a ration without it, keeps its value.
+    ''' </summary>
+    Public Sub SetCritere(ByVal codeCalcul As Integer)
+        Dim valeurCritere As Single? = Nothing
+        Select Case Code_parametre
+            Case CodesParametres.LaitBrut
+                valeurCritere = CalculCritereRepository.GetValeurCritere(CodesCriteres.ProductionDeLait, codeCalcul)
+            Case CodesParametres.TB
+                valeurCritere = CalculCritereRepository.GetValeurCritere(CodesCriteres.TB, codeCalcul)
+            Case CodesParametres.TP
+                valeurCritere = CalculCritereRepository.GetValeurCritere(CodesCriteres.TP, codeCalcul)
+            Case CodesParametres.GMQ
+                valeurCritere = CalculCritereRepository.GetValeurCritere(CodesCriteres.GMQ, codeCalcul)
+            Case CodesParametres.PrixDuLait
+                valeurCritere = CalculCritereEconomiqueRepository.GetValeurCritere(CodesCriteresEconomiques.PrixLait, codeCalcul)
+            Case CodesParametres.PoidsEntree
+                valeurCritere = CalculCritereEconomiqueRepository.GetValeurCritere(CodesCriteresEconomiques.PoidsEntree, codeCalcul)
+            Case CodesParametres.RendementCarcasse
+                valeurCritere = CalculCritereEconomiqueRepository.GetValeurCritere(CodesCriteresEconomiques.Rendement, codeCalcul)
+            Case CodesParametres.PoidsCarcasseObjectif
+                valeurCritere = CalculCritereEconomiqueRepository.GetValeurCritere(CodesCriteresEconomiques.PoidsCarcasse, codeCalcul)
+            Case CodesParametres.PrixDeVente
+                valeurCritere = CalculCritereEconomiqueRepository.GetValeurCritere(CodesCriteresEconomiques.PrixVente, codeCalcul)
+        End Select
+        If valeurCritere.HasValue Then Valeur = valeurCritere
+    End Sub
+
     Public Sub CopyFrom(ByRef origin As ParametreEpuisette)
         If Not IsNothing(origin) Then
             For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties

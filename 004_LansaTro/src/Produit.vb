@@ -1032,4 +1032,17 @@ Imports System.Data.Linq.Mapping
             _id = value
         End Set
     End Property
+
+    ''' <summary>Share of the product in the mineral formula on fresh matter (0.5 is half); not stored.</summary>
+    Public Property CoeffMB As Single
+    ''' <summary>CoeffMB brought back to the whole mineral dose, options included; not stored.</summary>
+    Public Property PourcentageMB As Single
+
+    ''' <summary>Name of the product in the formulation: its formulation code, or its name without one.</summary>
+    Public ReadOnly Property NomFormulation As String
+        Get
+            If String.IsNullOrEmpty(Code_formulation) Then Return Nom
+            Return Code_formulation
+        End Get
+    End Property
 End Class
