@@ -233,6 +233,107 @@ Public Class EvremexCDC
         End Set
     End Property
 
+    Private _Nom_evremex_CDC_regional As String
+    <Column(Storage:="_Nom_evremex_CDC_regional", CanBeNull:=True)>
+    Public Property Nom_evremex_CDC_regional() As String
+        Get
+            Return Me._Nom_evremex_CDC_regional
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(Me._Nom_evremex_CDC_regional, value) Then
+                Me._Nom_evremex_CDC_regional = value
+                OnPropertyChanged("Nom_evremex_CDC_regional")
+            End If
+        End Set
+    End Property
+
+    Private _Nom_evremex_conditionnement_regional As String
+    <Column(Storage:="_Nom_evremex_conditionnement_regional", CanBeNull:=True)>
+    Public Property Nom_evremex_conditionnement_regional() As String
+        Get
+            Return Me._Nom_evremex_conditionnement_regional
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(Me._Nom_evremex_conditionnement_regional, value) Then
+                Me._Nom_evremex_conditionnement_regional = value
+                OnPropertyChanged("Nom_evremex_conditionnement_regional")
+            End If
+        End Set
+    End Property
+
+    Private _Nom_evremex_presentation_regional As String
+    <Column(Storage:="_Nom_evremex_presentation_regional", CanBeNull:=True)>
+    Public Property Nom_evremex_presentation_regional() As String
+        Get
+            Return Me._Nom_evremex_presentation_regional
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(Me._Nom_evremex_presentation_regional, value) Then
+                Me._Nom_evremex_presentation_regional = value
+                OnPropertyChanged("Nom_evremex_presentation_regional")
+            End If
+        End Set
+    End Property
+
+    Private _Nom_evremex_tonnage_regional As String
+    <Column(Storage:="_Nom_evremex_tonnage_regional", CanBeNull:=True)>
+    Public Property Nom_evremex_tonnage_regional() As String
+        Get
+            Return Me._Nom_evremex_tonnage_regional
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(Me._Nom_evremex_tonnage_regional, value) Then
+                Me._Nom_evremex_tonnage_regional = value
+                OnPropertyChanged("Nom_evremex_tonnage_regional")
+            End If
+        End Set
+    End Property
+
+    Private _Nom_evremex_zone_regional As String
+    <Column(Storage:="_Nom_evremex_zone_regional", CanBeNull:=True)>
+    Public Property Nom_evremex_zone_regional() As String
+        Get
+            Return Me._Nom_evremex_zone_regional
+        End Get
+        Set(ByVal value As String)
+            If Not IsEquals(Me._Nom_evremex_zone_regional, value) Then
+                Me._Nom_evremex_zone_regional = value
+                OnPropertyChanged("Nom_evremex_zone_regional")
+            End If
+        End Set
+    End Property
+
+    Private _Posologie_mineral As Single?
+    <Column(Storage:="_Posologie_mineral", CanBeNull:=True)>
+    Public Property Posologie_mineral() As Single?
+        Get
+            Return Me._Posologie_mineral
+        End Get
+        Set(ByVal value As Single?)
+            If Not IsEquals(Me._Posologie_mineral, value) Then
+                Me._Posologie_mineral = value
+                OnPropertyChanged("Posologie_mineral")
+            End If
+        End Set
+    End Property
+
+    Private _Posologie_hors_options As Single?
+    <Column(Storage:="_Posologie_hors_options", CanBeNull:=True)>
+    Public Property Posologie_hors_options() As Single?
+        Get
+            Return Me._Posologie_hors_options
+        End Get
+        Set(ByVal value As Single?)
+            If Not IsEquals(Me._Posologie_hors_options, value) Then
+                Me._Posologie_hors_options = value
+                OnPropertyChanged("Posologie_hors_options")
+            End If
+        End Set
+    End Property
+
+    ''' <summary>Nutrient totals of the mineral per kilogram, one row per mineral nutrient; not stored.</summary>
+    Public Property ListeNutrimentsComplete As List(Of NutrimentProduit)
+
     Private _listeMP As List(Of ProduitRegional)
     Public Property ListeMP() As List(Of ProduitRegional)
         Get
