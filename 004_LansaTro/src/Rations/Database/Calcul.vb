@@ -10,7 +10,7 @@ Namespace Rations.Database
 ''' either the database mapping or the XML format, or both.
 ''' </summary>
 <Table(Name:="CALCUL")>
-Public Class Calcul
+Partial Public Class Calcul
     Implements ICloneable
 
     ''' <summary>
@@ -737,58 +737,5 @@ Public Class Calcul
             _RationFinEngraissement = value
         End Set
     End Property
-
-    Private _EleveurX As EntityRef(Of Eleveur)
-    <Association(Storage:="_EleveurX", ThisKey:="Code_eleveur,Code_user,Code_region_user"), XmlIgnore()> _
-    Public Property EleveurX() As Eleveur
-        Get
-            Return _EleveurX.Entity
-        End Get
-        Set(ByVal value As Eleveur)
-            _EleveurX.Entity = value
-            If Not IsNothing(value) Then
-                _Code_eleveur = value.Code_eleveur
-            End If
-        End Set
-    End Property
-
-    Private _ProductionX As EntityRef(Of Production)
-    <Association(Storage:="_ProductionX", ThisKey:="Code_production"), XmlIgnore()> _
-    Public Property ProductionX() As Production
-        Get
-            Return _ProductionX.Entity
-        End Get
-        Set(ByVal value As Production)
-            _ProductionX.Entity = value
-            If Not IsNothing(value) Then
-                _Code_production = value.Code_production
-            End If
-        End Set
-    End Property
-
-    Private _RaceX As EntityRef(Of Race)
-    <Association(Storage:="_RaceX", ThisKey:="Code_race"), XmlIgnore()> _
-    Public Property RaceX() As Race
-        Get
-            Return _RaceX.Entity
-        End Get
-        Set(ByVal value As Race)
-            _RaceX.Entity = value
-            If Not IsNothing(value) Then
-                _Code_race = value.Code_race
-            End If
-        End Set
-    End Property
-
-    Public Sub CopyFrom(ByVal origin As Calcul)
-        If Not IsNothing(origin) Then
-            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
-                Try
-                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
-                Catch ex As Exception
-                End Try
-            Next
-        End If
-    End Sub
 End Class
 End Namespace

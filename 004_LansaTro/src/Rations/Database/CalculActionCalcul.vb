@@ -6,7 +6,7 @@ Namespace Rations.Database
 ''' the same action twice for one calculation collides.
 ''' </summary>
 <Table(Name:="CALCUL_ACTION_CALCUL")>
-Public Class CalculActionCalcul
+Partial Public Class CalculActionCalcul
     Private _Code_action_calcul As Integer
 
     ''' <summary>
@@ -75,18 +75,5 @@ Public Class CalculActionCalcul
         End Set
     End Property
 
-    Private _ActionCalculX As EntityRef(Of ActionCalcul)
-    <Association(Storage:="_ActionCalculX", ThisKey:="Code_action_calcul"), XmlIgnore()> _
-    Public Property ActionCalculX() As ActionCalcul
-        Get
-            Return _ActionCalculX.Entity
-        End Get
-        Set(ByVal value As ActionCalcul)
-            _ActionCalculX.Entity = value
-            If Not IsNothing(value) Then
-                _Code_action_calcul = value.Code_action_calcul
-            End If
-        End Set
-    End Property
 End Class
 End Namespace

@@ -6,7 +6,7 @@ Namespace Rations.Database
 ''' the key, so computing a value twice for the same combination collides instead of adding a row.
 ''' </summary>
 <Table(Name:="CALCUL_LIGNE_INDICATEUR_ECONOMIQUE")>
-Public Class CalculLigneIndicateurEconomique
+Partial Public Class CalculLigneIndicateurEconomique
     Private _Code_ligne_indicateur_economique As Integer
     ''' <summary>
     ''' Serialized as Code rather than the property name. Renaming the property leaves the XML
@@ -126,15 +126,5 @@ Public Class CalculLigneIndicateurEconomique
         End Set
     End Property
 
-    Private _CalculX As EntityRef(Of Calcul)
-    <Association(Storage:="_CalculX", ThisKey:="Code_calcul,Code_user,Code_region_user"), XmlIgnore()> _
-    Public Property CalculX() As Calcul
-        Get
-            Return _CalculX.Entity
-        End Get
-        Set(ByVal value As Calcul)
-            _CalculX.Entity = value
-        End Set
-    End Property
 End Class
 End Namespace

@@ -156,7 +156,7 @@ Namespace Rations.Database
     ''' a calculation.
     ''' </summary>
     <Table(Name:="NIVEAU_CI_ROBOT_CALCUL")>
-    Public Class NiveauCIRobotCalcul
+    Partial Public Class NiveauCIRobotCalcul
         Private _Code_niveau_CI As Integer
         Private _Code_etape_calcul As Integer
         Private _Code_calcul As Integer
@@ -235,10 +235,7 @@ Namespace Rations.Database
             End Set
         End Property
 
-        ''' <summary>First and last day of the level; Fin is what Valeur stores.</summary>
-        <XmlIgnore()> Public Property Debut As Integer
-        <XmlIgnore()> Public Property Fin As Integer
-        <XmlIgnore()> Public Property Donnees As DonneesCalcul
+
     End Class
 
 
@@ -247,7 +244,7 @@ Namespace Rations.Database
     ''' in place of the indicator code.
     ''' </summary>
     <Table(Name:="NUTRIMENT_CALCUL")>
-    Public Class NutrimentCalcul
+    Partial Public Class NutrimentCalcul
         Private _Code_nutriment As Integer
         Private _Code_calcul As Integer
         Private _Code_user As Integer
@@ -352,38 +349,6 @@ Namespace Rations.Database
             End Set
         End Property
 
-        Private _NutrimentX As EntityRef(Of Nutriment)
-        <Association(Storage:="_NutrimentX", ThisKey:="Code_nutriment"), XmlIgnore()> _
-        Public Property NutrimentX() As Nutriment
-            Get
-                Return _NutrimentX.Entity
-            End Get
-            Set(ByVal value As Nutriment)
-                _NutrimentX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_nutriment = value.Code_nutriment
-                End If
-            End Set
-        End Property
-
-        ''' <summary>Value shown on the screens and prints; Nothing when the value is not to be shown.</summary>
-        <XmlIgnore()> Public Property ValeurAffichage As Single?
-        ''' <summary>Value on fresh matter; not stored.</summary>
-        <XmlIgnore()> Public Property ValeurMB As Single?
-        ''' <summary>False when the value can't be trusted and is not to be shown.</summary>
-        <XmlIgnore()> Public Property Correct As Boolean
-        <XmlIgnore()> Public Property Etat As New Etat
-
-        Public Sub CopyFrom(ByVal origin As NutrimentCalcul)
-            If Not IsNothing(origin) Then
-                For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
-                    Try
-                        If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
-                    Catch ex As Exception
-                    End Try
-                Next
-            End If
-        End Sub
     End Class
 
     ''' <summary>
@@ -488,7 +453,7 @@ Namespace Rations.Database
     ''' steps, levels or robot settings gives separate rows.
     ''' </summary>
     <Table(Name:="PRODUIT_CALCUL")>
-    Public Class ProduitCalcul
+    Partial Public Class ProduitCalcul
         Private _Code_groupe_produit As Integer
         Private _Code_calcul As Integer
         Private _Code_produit As Integer
@@ -664,128 +629,6 @@ Namespace Rations.Database
             End Set
         End Property
 
-        Private _Quantite_MS As Single
-        <Column(Storage:="_Quantite_MS", CanBeNull:=False), XmlElement("QuantiteMs", Namespace:="")> _
-        Public Property Quantite_MS() As Single
-            Get
-                Return _Quantite_MS
-            End Get
-            Set(ByVal value As Single)
-                _Quantite_MS = value
-            End Set
-        End Property
-
-        Private _Code_type_ingredient As Integer?
-        <Column(Storage:="_Code_type_ingredient"), XmlIgnore()> _
-        Public Property Code_type_ingredient() As Integer?
-            Get
-                Return _Code_type_ingredient
-            End Get
-            Set(ByVal value As Integer?)
-                _Code_type_ingredient = value
-            End Set
-        End Property
-
-        Private _ProduitX As EntityRef(Of Produit)
-        <Association(Storage:="_ProduitX", ThisKey:="Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property ProduitX() As Produit
-            Get
-                Return _ProduitX.Entity
-            End Get
-            Set(ByVal value As Produit)
-                _ProduitX.Entity = value
-            End Set
-        End Property
-
-        Private _ProduitCalculInfoX As EntityRef(Of ProduitCalculInfo)
-        <Association(Storage:="_ProduitCalculInfoX", ThisKey:="Code_calcul,Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property ProduitCalculInfoX() As ProduitCalculInfo
-            Get
-                Return _ProduitCalculInfoX.Entity
-            End Get
-            Set(ByVal value As ProduitCalculInfo)
-                _ProduitCalculInfoX.Entity = value
-            End Set
-        End Property
-
-        Private _CalculX As EntityRef(Of Calcul)
-        <Association(Storage:="_CalculX", ThisKey:="Code_calcul,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property CalculX() As Calcul
-            Get
-                Return _CalculX.Entity
-            End Get
-            Set(ByVal value As Calcul)
-                _CalculX.Entity = value
-            End Set
-        End Property
-
-        Private _GroupeProduitX As EntityRef(Of GroupeProduit)
-        <Association(Storage:="_GroupeProduitX", ThisKey:="Code_groupe_produit"), XmlIgnore()> _
-        Public Property GroupeProduitX() As GroupeProduit
-            Get
-                Return _GroupeProduitX.Entity
-            End Get
-            Set(ByVal value As GroupeProduit)
-                _GroupeProduitX.Entity = value
-                If Not IsNothing(value) Then _Code_groupe_produit = value.Code_groupe_produit
-            End Set
-        End Property
-
-        ''' <summary>Nutrient values of the product in the ration being worked on; not stored.</summary>
-        <XmlIgnore()> Public Property ListeNutrimentsProduit As List(Of NutrimentsRationEnCours)
-        <XmlIgnore()> Public Property CalculerLisage As Boolean
-        <XmlIgnore()> Public Property IsEtape4 As Boolean
-
-        ''' <summary>Raised when the selection state (Etat) of the line changes.</summary>
-        Public Event EtatChanged()
-        Private WithEvents _etat As New Etat
-        <XmlIgnore()> Public Property Etat() As Etat
-            Get
-                Return _etat
-            End Get
-            Set(ByVal value As Etat)
-                _etat = value
-            End Set
-        End Property
-
-        Private Sub _etat_PropertyChanged(ByVal sender As Object, ByVal e As ComponentModel.PropertyChangedEventArgs) Handles _etat.PropertyChanged
-            RaiseEvent EtatChanged()
-        End Sub
-
-        ''' <summary>Name of the product as stored with the ration.</summary>
-        Public ReadOnly Property Nom() As String
-            Get
-                If IsNothing(ProduitCalculInfoX) Then Return Nothing
-                Return ProduitCalculInfoX.Nom_produit
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' Sets Quantite_MB from Quantite_MS with the product's dry matter (nutrient 1, in %) read in
-        ''' ListeNutrimentsProduit; without it the quantities are left as they are.
-        ''' </summary>
-        Public Sub RafraichitQuantiteMSMB()
-            If IsNothing(ListeNutrimentsProduit) Then Exit Sub
-            Dim ms = (From n In ListeNutrimentsProduit Where n.Code_nutriment = 1 Select n.Valeur).FirstOrDefault
-            If ms.HasValue AndAlso ms.Value <> 0 Then Quantite_MB = Quantite_MS * 100 / ms.Value
-        End Sub
-
-        Public Sub CopyFrom(ByVal origin As ProduitCalcul)
-            If Not IsNothing(origin) Then
-                For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
-                    Try
-                        If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
-                    Catch ex As Exception
-                    End Try
-                Next
-            End If
-        End Sub
-
-        Public Function Clone() As Object
-            Dim copie As ProduitCalcul = CType(MemberwiseClone(), ProduitCalcul)
-            copie._etat = CType(_etat.Clone(), Etat)
-            Return copie
-        End Function
     End Class
 
     ''' <summary>
@@ -794,7 +637,7 @@ Namespace Rations.Database
     ''' groups and robot settings.
     ''' </summary>
     <Table(Name:="PRODUIT_CALCUL_INFO")>
-    Public Class ProduitCalculInfo
+    Partial Public Class ProduitCalculInfo
         Private _Code_calcul As Integer
         Private _Code_produit As Integer
         Private _Code_user As Integer
@@ -909,56 +752,6 @@ Namespace Rations.Database
                 _Statut = value
             End Set
         End Property
-
-        Private _ProduitX As EntityRef(Of Produit)
-        <Association(Storage:="_ProduitX", ThisKey:="Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property ProduitX() As Produit
-            Get
-                Return _ProduitX.Entity
-            End Get
-            Set(ByVal value As Produit)
-                _ProduitX.Entity = value
-            End Set
-        End Property
-
-        Private _CalculX As EntityRef(Of Calcul)
-        <Association(Storage:="_CalculX", ThisKey:="Code_calcul,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property CalculX() As Calcul
-            Get
-                Return _CalculX.Entity
-            End Get
-            Set(ByVal value As Calcul)
-                _CalculX.Entity = value
-            End Set
-        End Property
-
-        Private _IngestibiliteX As EntityRef(Of Ingestibilite)
-        <Association(Storage:="_IngestibiliteX", ThisKey:="Code_ingestibilite"), XmlIgnore()> _
-        Public Property IngestibiliteX() As Ingestibilite
-            Get
-                Return _IngestibiliteX.Entity
-            End Get
-            Set(ByVal value As Ingestibilite)
-                _IngestibiliteX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_ingestibilite = value.Code_ingestibilite
-                End If
-            End Set
-        End Property
-
-        ''' <summary>Steps of the ration the product is used in; not stored.</summary>
-        <XmlIgnore()> Public Property ListeEtapes As New List(Of Integer)
-
-        Public Sub CopyFrom(ByVal origin As ProduitCalculInfo)
-            If Not IsNothing(origin) Then
-                For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
-                    Try
-                        If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
-                    Catch ex As Exception
-                    End Try
-                Next
-            End If
-        End Sub
     End Class
 
 End Namespace

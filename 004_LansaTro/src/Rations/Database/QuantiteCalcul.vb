@@ -7,7 +7,7 @@ Namespace Rations.Database
     ''' product appears at most once per ration.
     ''' </summary>
     <Table(Name:="QUANTITE_CALCUL")>
-    Public Class QuantiteCalcul
+    Partial Public Class QuantiteCalcul
         ' Code calcul
         Private _Code_calcul As Integer
         ''' <summary>
@@ -157,15 +157,5 @@ Namespace Rations.Database
             End Set
         End Property
 
-        Private _ProduitX As EntityRef(Of Produit)
-        <Association(Storage:="_ProduitX", ThisKey:="Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property ProduitX() As Produit
-            Get
-                Return _ProduitX.Entity
-            End Get
-            Set(ByVal value As Produit)
-                _ProduitX.Entity = value
-            End Set
-        End Property
     End Class
 End Namespace

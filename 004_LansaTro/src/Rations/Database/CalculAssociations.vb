@@ -1,0 +1,104 @@
+Imports System.Data.Linq
+Imports System.Data.Linq.Mapping
+Imports System.Xml.Serialization
+
+Namespace Rations.Database
+
+    Partial Public Class Calcul
+        Private _EleveurX As EntityRef(Of Eleveur)
+        <Association(Storage:="_EleveurX", ThisKey:="Code_eleveur,Code_user,Code_region_user"), XmlIgnore()> _
+        Public Property EleveurX() As Eleveur
+            Get
+                Return _EleveurX.Entity
+            End Get
+            Set(ByVal value As Eleveur)
+                _EleveurX.Entity = value
+                If Not IsNothing(value) Then
+                    _Code_eleveur = value.Code_eleveur
+                End If
+            End Set
+        End Property
+
+        Private _ProductionX As EntityRef(Of Production)
+        <Association(Storage:="_ProductionX", ThisKey:="Code_production"), XmlIgnore()> _
+        Public Property ProductionX() As Production
+            Get
+                Return _ProductionX.Entity
+            End Get
+            Set(ByVal value As Production)
+                _ProductionX.Entity = value
+                If Not IsNothing(value) Then
+                    _Code_production = value.Code_production
+                End If
+            End Set
+        End Property
+
+        Private _RaceX As EntityRef(Of Race)
+        <Association(Storage:="_RaceX", ThisKey:="Code_race"), XmlIgnore()> _
+        Public Property RaceX() As Race
+            Get
+                Return _RaceX.Entity
+            End Get
+            Set(ByVal value As Race)
+                _RaceX.Entity = value
+                If Not IsNothing(value) Then
+                    _Code_race = value.Code_race
+                End If
+            End Set
+        End Property
+
+        Public Sub CopyFrom(ByVal origin As Calcul)
+            If Not IsNothing(origin) Then
+                For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                    Try
+                        If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                    Catch ex As Exception
+                    End Try
+                Next
+            End If
+        End Sub
+    End Class
+
+    Partial Public Class CalculActionCalcul
+        Private _ActionCalculX As EntityRef(Of ActionCalcul)
+        <Association(Storage:="_ActionCalculX", ThisKey:="Code_action_calcul"), XmlIgnore()> _
+        Public Property ActionCalculX() As ActionCalcul
+            Get
+                Return _ActionCalculX.Entity
+            End Get
+            Set(ByVal value As ActionCalcul)
+                _ActionCalculX.Entity = value
+                If Not IsNothing(value) Then
+                    _Code_action_calcul = value.Code_action_calcul
+                End If
+            End Set
+        End Property
+    End Class
+
+    Partial Public Class CalculLigneIndicateurEconomique
+        Private _CalculX As EntityRef(Of Calcul)
+        <Association(Storage:="_CalculX", ThisKey:="Code_calcul,Code_user,Code_region_user"), XmlIgnore()> _
+        Public Property CalculX() As Calcul
+            Get
+                Return _CalculX.Entity
+            End Get
+            Set(ByVal value As Calcul)
+                _CalculX.Entity = value
+            End Set
+        End Property
+    End Class
+
+    Partial Public Class QuantiteCalcul
+        Private _ProduitX As EntityRef(Of Produit)
+        <Association(Storage:="_ProduitX", ThisKey:="Code_produit,Code_user,Code_region_user"), XmlIgnore()> _
+        Public Property ProduitX() As Produit
+            Get
+                Return _ProduitX.Entity
+            End Get
+            Set(ByVal value As Produit)
+                _ProduitX.Entity = value
+            End Set
+        End Property
+    End Class
+
+End Namespace
