@@ -6,7 +6,7 @@ Namespace Produits.Database
 '-------------------------------------------------------------------
 <Table(Name:="PRODUIT_REGIONAL")> _
 Public Class ProduitRegional
-    Implements ICloneable
+    Inherits ProduitCommun
 
     ''' <summary>
     ''' One row of PRODUIT_REGIONAL, also written to and read from XML. The key is the pair
@@ -80,7 +80,7 @@ Public Class ProduitRegional
 
     <XmlElement("CodeCategorie", Namespace:="")> _
     <Column(Storage:="_Code_categorie", CanBeNull:=False)> _
-    Public Property Code_categorie() As Integer
+    Public Overrides Property Code_categorie() As Integer
         Get
             Return Me._Code_categorie
         End Get
@@ -113,7 +113,7 @@ Public Class ProduitRegional
 
     <XmlElement("Nom", Namespace:="")> _
     <Column(Storage:="_Nom", CanBeNull:=False)> _
-    Public Property Nom() As String
+    Public Overrides Property Nom() As String
         Get
             Return Me._Nom
         End Get
@@ -124,7 +124,7 @@ Public Class ProduitRegional
 
     <XmlElement("DateCreation", Namespace:="")> _
     <Column(Storage:="_Date_creation", CanBeNull:=True)> _
-    Public Property Date_creation() As Date?
+    Public Overrides Property Date_creation() As Date?
         Get
             Return Me._Date_creation
         End Get
@@ -135,7 +135,7 @@ Public Class ProduitRegional
 
     <XmlElement("DateModif", Namespace:="")> _
     <Column(Storage:="_Date_modif", CanBeNull:=True)> _
-    Public Property Date_modif() As Date?
+    Public Overrides Property Date_modif() As Date?
         Get
             Return Me._Date_modif
         End Get
@@ -234,7 +234,7 @@ Public Class ProduitRegional
 
     <XmlElement("CodeGammeMineral", Namespace:="")> _
     <Column(Storage:="_Code_gamme_mineral")> _
-    Public Property Code_gamme_mineral() As Integer?
+    Public Overrides Property Code_gamme_mineral() As Integer?
         Get
             Return Me._Code_gamme_mineral
         End Get
@@ -348,7 +348,7 @@ Public Class ProduitRegional
 
     <XmlElement("Obsolete", Namespace:="")> _
     <Column(Storage:="_Obsolete")> _
-    Public Property Obsolete() As Boolean
+    Public Overrides Property Obsolete() As Boolean
         Get
             Return Me._Obsolete
         End Get
@@ -362,7 +362,7 @@ Public Class ProduitRegional
     ''' Statut.
     ''' </summary>
     <Column(Storage:="_Statut")> _
-    Public Property Statut() As Byte?
+    Public Overrides Property Statut() As Byte?
         Get
             Return Me._Statut
         End Get
@@ -411,7 +411,7 @@ Public Class ProduitRegional
     ''' the copy also changes the original. The copy keeps the original's Code_produit_regional and
     ''' Code_region, so it carries the same key until those are reassigned.
     ''' </summary>
-    Public Function Clone() As Object Implements System.ICloneable.Clone
+    Public Overrides Function Clone() As Object
         Return Me.MemberwiseClone()
     End Function
 
@@ -420,6 +420,217 @@ Public Class ProduitRegional
     ''' </summary>
     Public Function CloneProduit() As ProduitRegional
         Return DirectCast(Me.Clone(), ProduitRegional)
+    End Function
+
+    Private _Prix_affichage As Single?
+    <Column(Storage:="_Prix_affichage")> _
+    Public Property Prix_affichage() As Single?
+        Get
+            Return Me._Prix_affichage
+        End Get
+        Set(value As Single?)
+            Me._Prix_affichage = value
+        End Set
+    End Property
+
+    Private _Compose As Boolean?
+    <Column(Storage:="_Compose")> _
+    Public Property Compose() As Boolean?
+        Get
+            Return Me._Compose
+        End Get
+        Set(value As Boolean?)
+            Me._Compose = value
+        End Set
+    End Property
+
+    Private _Myriade As Boolean?
+    <Column(Storage:="_Myriade")> _
+    Public Property Myriade() As Boolean?
+        Get
+            Return Me._Myriade
+        End Get
+        Set(value As Boolean?)
+            Me._Myriade = value
+        End Set
+    End Property
+
+    Private _Indisponible As Boolean
+    <Column(Storage:="_Indisponible")> _
+    Public Property Indisponible() As Boolean
+        Get
+            Return Me._Indisponible
+        End Get
+        Set(value As Boolean)
+            Me._Indisponible = value
+        End Set
+    End Property
+
+    Private _CategorieX As EntityRef(Of Categorie)
+    <Association(Storage:="_CategorieX", ThisKey:="Code_categorie")> _
+    Public Property CategorieX() As Categorie
+        Get
+            Return Me._CategorieX.Entity
+        End Get
+        Set(value As Categorie)
+            Me._CategorieX.Entity = value
+            If Not IsNothing(value) Then Me._Code_categorie = value.Code_categorie
+        End Set
+    End Property
+
+    Private _MarqueX As EntityRef(Of Marque)
+    <Association(Storage:="_MarqueX", ThisKey:="Code_marque")> _
+    Public Property MarqueX() As Marque
+        Get
+            Return Me._MarqueX.Entity
+        End Get
+        Set(value As Marque)
+            Me._MarqueX.Entity = value
+            If Not IsNothing(value) Then Me._Code_marque = value.Code_marque
+        End Set
+    End Property
+
+    Private _IngestibiliteX As EntityRef(Of Ingestibilite)
+    <Association(Storage:="_IngestibiliteX", ThisKey:="Code_ingestibilite")> _
+    Public Property IngestibiliteX() As Ingestibilite
+        Get
+            Return Me._IngestibiliteX.Entity
+        End Get
+        Set(value As Ingestibilite)
+            Me._IngestibiliteX.Entity = value
+            If Not IsNothing(value) Then Me._Code_ingestibilite = value.Code_ingestibilite
+        End Set
+    End Property
+
+    Private _GammeMineralX As EntityRef(Of GammeMineral)
+    <Association(Storage:="_GammeMineralX", ThisKey:="Code_gamme_mineral")> _
+    Public Overrides Property GammeMineralX() As GammeMineral
+        Get
+            Return Me._GammeMineralX.Entity
+        End Get
+        Set(value As GammeMineral)
+            Me._GammeMineralX.Entity = value
+            If Not IsNothing(value) Then Me._Code_gamme_mineral = value.Code_gamme_mineral
+        End Set
+    End Property
+
+    Private _RegionX As EntityRef(Of Region)
+    <Association(Storage:="_RegionX", ThisKey:="Code_region")> _
+    Public Property RegionX() As Region
+        Get
+            Return Me._RegionX.Entity
+        End Get
+        Set(value As Region)
+            Me._RegionX.Entity = value
+            If Not IsNothing(value) Then Me._Code_region = value.Code_region
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Values the screens and the mineral calculation work with; not stored: the share of the raw
+    ''' material in the formula (Coeff, CoeffMB), the display colour, the transfer mark and the
+    ''' nutrient rows of the product and of a transfer.
+    ''' </summary>
+    Public Property Coeff As Single
+    Public Property CoeffMB As Single
+    Public Property Couleur As Integer
+    Public Property EstTransfere As Boolean
+    Public Property ListeNutriments As List(Of Global.LansaTro.NutrimentProduitRegional)
+    Public Property ListeNutrimentsTransfert As List(Of Nutriment)
+
+    Public ReadOnly Property CodeProduit As Integer
+        Get
+            Return Me._Code_produit_regional
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Price on an as-fed basis from the product's dry matter (nutrient 1, in %); without a dry
+    ''' matter the price is returned unchanged.
+    ''' </summary>
+    Public Function GetPrixMB() As Single
+        Dim ms As Single? = (From n In Declarations.db.NutrimentProduitRegional
+                             Where n.Code_produit_regional = Me._Code_produit_regional And n.Code_region = Me._Code_region And n.Code_nutriment = 1
+                             Select n.Valeur).FirstOrDefault
+        If Val(ms) = 0 Then Return Val(Me._Prix_kg)
+        Return Val(Me._Prix_kg) * ms.Value / 100
+    End Function
+
+    Public Sub CopyFrom(ByRef origin As ProduitRegional)
+        If Not IsNothing(origin) Then
+            For Each prp As Reflection.PropertyInfo In origin.GetType.GetProperties
+                Try
+                    If prp.CanWrite Then prp.SetValue(Me, prp.GetValue(origin, Nothing), Nothing)
+                Catch ex As Exception
+                End Try
+            Next
+        End If
+    End Sub
+
+    Public Sub SetCodeProduit()
+        Code_produit_regional = NewCode("PRODUIT_REGIONAL")
+    End Sub
+
+    ''' <summary>
+    ''' The name is normalised as for the other product levels before the checks; a new product may
+    ''' not reuse an existing name, an edited one may keep its own. A category is required.
+    ''' </summary>
+    Public Function Valider(Optional ByVal modification As Boolean = False) As Boolean
+        Nom = Trim(UCase(SansAccents(Nom)))
+        If Len(Nom) = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "de produit correct")
+            Return False
+        End If
+        Dim codeExistant As String = RenvoieCode(Nom, "PRODUIT_REGIONAL")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_produit_regional.ToString) Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
+            Return False
+        End If
+        If Code_categorie = 0 Then
+            AfficherMessageErreur(Declarations.TypeMessage.ERREUR_SELECTION, "la catégorie")
+            Return False
+        End If
+        Return True
+    End Function
+
+    Public Overrides Function GetCode() As Integer
+        Return Me._Code_produit_regional
+    End Function
+
+    Public Overrides Sub SetNewCode()
+        SetCodeProduit()
+    End Sub
+
+    Public Overrides Sub SetCodeEntite()
+        Code_region = CODE_REGION_BASE
+    End Sub
+
+    ''' <summary>
+    ''' A national source gives "N" with its country, a worldwide one "M"; any other source clears
+    ''' the origin.
+    ''' </summary>
+    Public Overrides Sub SetOrigine(ByVal source As ProduitCommun)
+        If TypeOf source Is ProduitNational Then
+            Origine = "N"
+            Code_produit_orig = DirectCast(source, ProduitNational).Code_produit_national
+            Code_entite_orig = DirectCast(source, ProduitNational).Code_pays
+        ElseIf TypeOf source Is ProduitMondial Then
+            Origine = "M"
+            Code_produit_orig = DirectCast(source, ProduitMondial).Code_produit_mondial
+            Code_entite_orig = Nothing
+        Else
+            SupprimerOrigine()
+        End If
+    End Sub
+
+    Public Overrides Sub SupprimerOrigine()
+        Origine = "R"
+        Code_produit_orig = Nothing
+        Code_entite_orig = Nothing
+    End Sub
+
+    Public Overrides Function GetTable() As String
+        Return "regional"
     End Function
 
 End Class
