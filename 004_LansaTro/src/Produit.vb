@@ -378,6 +378,9 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
+    ''' <summary>Set while a product is being copied, so CategorieX keeps the copied key and ingestibility.</summary>
+    Public Property ModeCopie As Boolean
+
     Private _CategorieX As EntityRef(Of Categorie)
     <Association(Storage:="_CategorieX", ThisKey:="Code_categorie")>
     Public Property CategorieX As Categorie
@@ -629,7 +632,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Property Prix_kg() As System.Nullable(Of Single)
+    Public Property Prix_kg() As System.Nullable(Of Single)
         Get
             Return _Prix_kg
         End Get
@@ -910,7 +913,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Sub SetBaseCdc(baseCdc As Boolean)
+    Public Sub SetBaseCdc(baseCdc As Boolean)
         ' Writes the field directly, so no change notice is raised.
         _base_cdc = baseCdc
     End Sub
@@ -950,7 +953,7 @@ Imports System.Data.Linq.Mapping
         End If
     End Sub
 
-    Public Overrides Function GetPrixMB() As Single
+    Public Function GetPrixMB() As Single
         Try
             ' Price on an as-fed basis from the dry-matter percentage. Example: Prix_kg 0.30 with
             ' MS 88 gives 0.30 * 88 / 100 = 0.264. An MS of 0 counts as 100, so the price is

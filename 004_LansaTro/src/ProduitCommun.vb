@@ -40,7 +40,7 @@ Public MustInherit Class ProduitCommun
     End Property
 
     ''' <summary>
-    ''' Mineral controls stay hidden unless a subclass overrides these.
+    ''' Mineral controls stay hidden unless a subclass overrides or sets these.
     ''' </summary>
     Public Overridable ReadOnly Property MineralCarteVisibility As Visibility
         Get
@@ -48,10 +48,15 @@ Public MustInherit Class ProduitCommun
         End Get
     End Property
 
-    Public Overridable ReadOnly Property MineralVisibility As Visibility
+    ''' <summary>Hidden by default; the farmer product shows it from its dosage.</summary>
+    Private _mineralVisibility As Visibility = Visibility.Collapsed
+    Public Overridable Property MineralVisibility As Visibility
         Get
-            Return Visibility.Collapsed
+            Return _mineralVisibility
         End Get
+        Set(ByVal value As Visibility)
+            _mineralVisibility = value
+        End Set
     End Property
 
     ' Default functions
