@@ -130,6 +130,7 @@ Public Class Basesandeasy
     Public ModeleRegional As Table(Of ModeleRegional)
     Public ModeleRegionalBouton As Table(Of ModeleRegionalBouton)
     Public ModeleRegionalProduction As Table(Of ModeleRegionalProduction)
+    Public ModuleRegional As Table(Of ModuleRegional)
     Public ModuleRegionalRegion As Table(Of ModuleRegionalRegion)
     Public ModuleRegionalTechnicien As Table(Of ModuleRegionalTechnicien)
     Public Monnaie As Table(Of Monnaie)
