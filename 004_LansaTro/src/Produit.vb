@@ -1,6 +1,6 @@
 Imports System.Data.Linq
 Imports System.Data.Linq.Mapping
-<Table(Name:="PRODUIT")> Public Class Produit
+<Table(Name:="PRODUIT")> Partial Public Class Produit
     Inherits ProduitCommun
     Implements LansaTro.Produits.Model.ICompatibiliteProduit
 
@@ -237,7 +237,6 @@ Imports System.Data.Linq.Mapping
 
     '--------------------------------------------------------------------------------------------
 
-    <Column(Storage:="_Code_produit", IsPrimaryKey:=True)>
     Public Property CodeProduit() As Integer Implements Produits.Model.ICompatibiliteProduit.CodeProduit
         Get
             Return _Code_produit
@@ -253,7 +252,6 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    <Column(Storage:="_Code_user", IsPrimaryKey:=True)>
     Public Property CodeUser() As Integer
         Get
             Return _Code_user
@@ -266,7 +264,6 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    <Column(Storage:="_Code_region_user", IsPrimaryKey:=True)>
     Public Property CodeRegion() As Integer
         Get
             Return _Code_region_user
@@ -380,6 +377,9 @@ Imports System.Data.Linq.Mapping
             End If
         End Set
     End Property
+
+    ''' <summary>Set while a product is being copied, so CategorieX keeps the copied key and ingestibility.</summary>
+    Public Property ModeCopie As Boolean
 
     Private _CategorieX As EntityRef(Of Categorie)
     <Association(Storage:="_CategorieX", ThisKey:="Code_categorie")>
@@ -632,7 +632,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Property Prix_kg() As System.Nullable(Of Single)
+    Public Property Prix_kg() As System.Nullable(Of Single)
         Get
             Return _Prix_kg
         End Get
@@ -658,7 +658,6 @@ Imports System.Data.Linq.Mapping
     End Property
 
     Private _Prix_ms As Boolean = False
-    <Column(Storage:="_Prix_ms", CanBeNull:=False)>
     Public Property PrixMs As Boolean
         Get
             Return _Prix_ms
@@ -914,7 +913,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Sub SetBaseCdc(baseCdc As Boolean)
+    Public Sub SetBaseCdc(baseCdc As Boolean)
         ' Writes the field directly, so no change notice is raised.
         _base_cdc = baseCdc
     End Sub
@@ -954,7 +953,7 @@ Imports System.Data.Linq.Mapping
         End If
     End Sub
 
-    Public Overrides Function GetPrixMB() As Single
+    Public Function GetPrixMB() As Single
         Try
             ' Price on an as-fed basis from the dry-matter percentage. Example: Prix_kg 0.30 with
             ' MS 88 gives 0.30 * 88 / 100 = 0.264. An MS of 0 counts as 100, so the price is
@@ -1035,5 +1034,18 @@ Imports System.Data.Linq.Mapping
         Set(value As Id)
             _id = value
         End Set
+    End Property
+
+    ''' <summary>Share of the product in the mineral formula on fresh matter (0.5 is half); not stored.</summary>
+    Public Property CoeffMB As Single
+    ''' <summary>CoeffMB brought back to the whole mineral dose, options included; not stored.</summary>
+    Public Property PourcentageMB As Single
+
+    ''' <summary>Name of the product in the formulation: its formulation code, or its name without one.</summary>
+    Public ReadOnly Property NomFormulation As String
+        Get
+            If String.IsNullOrEmpty(Code_formulation) Then Return Nom
+            Return Code_formulation
+        End Get
     End Property
 End Class

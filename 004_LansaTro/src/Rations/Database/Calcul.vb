@@ -10,7 +10,7 @@ Namespace Rations.Database
 ''' either the database mapping or the XML format, or both.
 ''' </summary>
 <Table(Name:="CALCUL")>
-Public Class Calcul
+Partial Public Class Calcul
     Implements ICloneable
 
     ''' <summary>

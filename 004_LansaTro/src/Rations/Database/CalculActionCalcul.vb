@@ -6,7 +6,7 @@ Namespace Rations.Database
 ''' the same action twice for one calculation collides.
 ''' </summary>
 <Table(Name:="CALCUL_ACTION_CALCUL")>
-Public Class CalculActionCalcul
+Partial Public Class CalculActionCalcul
     Private _Code_action_calcul As Integer
 
     ''' <summary>

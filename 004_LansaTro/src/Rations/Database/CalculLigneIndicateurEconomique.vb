@@ -6,7 +6,7 @@ Namespace Rations.Database
 ''' the key, so computing a value twice for the same combination collides instead of adding a row.
 ''' </summary>
 <Table(Name:="CALCUL_LIGNE_INDICATEUR_ECONOMIQUE")>
-Public Class CalculLigneIndicateurEconomique
+Partial Public Class CalculLigneIndicateurEconomique
     Private _Code_ligne_indicateur_economique As Integer
     ''' <summary>
     ''' Serialized as Code rather than the property name. Renaming the property leaves the XML

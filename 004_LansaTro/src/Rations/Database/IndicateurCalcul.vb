@@ -156,7 +156,7 @@ Namespace Rations.Database
     ''' a calculation.
     ''' </summary>
     <Table(Name:="NIVEAU_CI_ROBOT_CALCUL")>
-    Public Class NiveauCIRobotCalcul
+    Partial Public Class NiveauCIRobotCalcul
         Private _Code_niveau_CI As Integer
         Private _Code_etape_calcul As Integer
         Private _Code_calcul As Integer
@@ -244,7 +244,7 @@ Namespace Rations.Database
     ''' in place of the indicator code.
     ''' </summary>
     <Table(Name:="NUTRIMENT_CALCUL")>
-    Public Class NutrimentCalcul
+    Partial Public Class NutrimentCalcul
         Private _Code_nutriment As Integer
         Private _Code_calcul As Integer
         Private _Code_user As Integer
@@ -453,7 +453,7 @@ Namespace Rations.Database
     ''' steps, levels or robot settings gives separate rows.
     ''' </summary>
     <Table(Name:="PRODUIT_CALCUL")>
-    Public Class ProduitCalcul
+    Partial Public Class ProduitCalcul
         Private _Code_groupe_produit As Integer
         Private _Code_calcul As Integer
         Private _Code_produit As Integer
@@ -637,7 +637,7 @@ Namespace Rations.Database
     ''' groups and robot settings.
     ''' </summary>
     <Table(Name:="PRODUIT_CALCUL_INFO")>
-    Public Class ProduitCalculInfo
+    Partial Public Class ProduitCalculInfo
         Private _Code_calcul As Integer
         Private _Code_produit As Integer
         Private _Code_user As Integer

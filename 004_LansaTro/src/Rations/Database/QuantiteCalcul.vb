@@ -7,7 +7,7 @@ Namespace Rations.Database
     ''' product appears at most once per ration.
     ''' </summary>
     <Table(Name:="QUANTITE_CALCUL")>
-    Public Class QuantiteCalcul
+    Partial Public Class QuantiteCalcul
         ' Code calcul
         Private _Code_calcul As Integer
         ''' <summary>
