@@ -1,0 +1,12 @@
+Imports System.Runtime.CompilerServices
+
+''' <summary>
+''' The comparison that the entity setters write as field.IsEquals(value): the same rule as
+''' FunctionsApplication.IsEquals (Nothing equals only Nothing, otherwise Equals decides).
+''' </summary>
+Public Module ExtentionsMethods
+    <Extension()>
+    Public Function IsEquals(Of T)(ByVal valeur As T, ByVal autre As Object) As Boolean
+        Return FunctionsApplication.IsEquals(valeur, autre)
+    End Function
+End Module
