@@ -375,7 +375,7 @@ Namespace Evremex.DAO
         <Column(Storage:="_Code_eleveur")>
         Public Property Code_eleveur As Integer
             Set(ByVal value As Integer)
-                If Not IsEquals(_Code_eleveur, value) Then
+                If Not _Code_eleveur.IsEquals(value) Then
                     _Code_eleveur = value
                     OnPropertyChanged("Code_eleveur")
                 End If
@@ -389,7 +389,7 @@ Namespace Evremex.DAO
         <Column(Storage:="_Code_atelier")>
         Public Property Code_atelier As Integer
             Set(ByVal value As Integer)
-                If Not IsEquals(_Code_atelier, value) Then
+                If Not _Code_atelier.IsEquals(value) Then
                     _Code_atelier = value
                     OnPropertyChanged("Code_atelier")
                 End If
@@ -403,7 +403,7 @@ Namespace Evremex.DAO
         <Column(Storage:="_Code_evremex_usine", CanBeNull:=True)>
         Public Property Code_evremex_usine As Integer?
             Set(ByVal value As Integer?)
-                If Not IsEquals(_Code_evremex_usine, value) Then
+                If Not _Code_evremex_usine.IsEquals(value) Then
                     _Code_evremex_usine = value
                     OnPropertyChanged("Code_evremex_usine")
                 End If
@@ -417,7 +417,7 @@ Namespace Evremex.DAO
         <Column(Storage:="_Commentaire", CanBeNull:=True)>
         Public Property Commentaire As String
             Set(ByVal value As String)
-                If Not IsEquals(_Commentaire, value) Then
+                If Not _Commentaire.IsEquals(value) Then
                     _Commentaire = value
                     OnPropertyChanged("Commentaire")
                 End If
@@ -431,7 +431,7 @@ Namespace Evremex.DAO
         <Column(Storage:="_Volume", CanBeNull:=True)>
         Public Property Volume As Single?
             Set(ByVal value As Single?)
-                If Not IsEquals(_Volume, value) Then
+                If Not _Volume.IsEquals(value) Then
                     _Volume = value
                     OnPropertyChanged("Volume")
                 End If
