@@ -1,0 +1,36 @@
+''' <summary>
+''' The corrections and calculation option of a ration: the corrections it is calculated with,
+''' Ideal System, the additive method, and the option (OPTION_CALCUL: 0 standard, 1 Ideal System).
+''' </summary>
+Public Class CorrectionViewModel
+    Implements ICloneable
+
+    Public Property CorrectionsCalcul As New CorrectionsCalcul
+    Public Property IdealSystem As Nullable(Of Boolean)
+    Public Property MethodeAdditive As Boolean
+    Public Property Code_production As Integer
+
+    Private _code_option_calcul As Integer
+    ''' <summary>Setting the option code also sets OptionCalcul: 1 Ideal System, any other the standard option.</summary>
+    Public Property Code_option_calcul As Integer
+        Get
+            Return _code_option_calcul
+        End Get
+        Set(value As Integer)
+            _code_option_calcul = value
+            If value = 1 Then
+                Me.OptionCalcul = New OptionCalculIdealSystem
+            Else
+                Me.OptionCalcul = New OptionCalculStandard
+            End If
+        End Set
+    End Property
+
+    Public Property OptionCalcul As IOptionCalcul = New OptionCalculStandard
+
+    Public Function Clone() As Object Implements ICloneable.Clone
+        Dim copie = DirectCast(Me.MemberwiseClone(), CorrectionViewModel)
+        copie.CorrectionsCalcul = CType(FunctionsApplication.CloneObjet(Me.CorrectionsCalcul), CorrectionsCalcul)
+        Return copie
+    End Function
+End Class
