@@ -9,11 +9,6 @@ Imports System.Windows.Input
 Partial Public Class CalculRation
     Inherits Page
 
-#Region "Variables"
-    Private Property RationEnCours As Ration
-
-#End Region
-
 
     ''' <summary>
     ''' Adds the product picked in the list to the fat, starch or mineral panel and recalculates the

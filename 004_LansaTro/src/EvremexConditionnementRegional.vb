@@ -6,9 +6,11 @@ Public Class EvremexConditionnementRegional
     Implements INotifyPropertyChanged
 
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+    Public Event ElementChanged()
 
     Protected Sub OnPropertyChanged(ByVal propertyName As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+        RaiseEvent ElementChanged()
     End Sub
 
     Private _Code_evremex_conditionnement_regional As Integer
