@@ -85,6 +85,16 @@ Namespace Rations.Indicateurs.Model
             Return CalculerEtapesImpactPetit()
         End Function
 
+        ''' <summary>
+        ''' phase2 holds the ration being calculated (the constructor's first argument), so the
+        ''' ration's impact is that phase's.
+        ''' </summary>
+        Friend Sub CalculerImpactRation() Implements IIndicateurCO2.CalculerImpactRation
+            Me.phase2.CalculerImpactRation()
+            Me.ImpactRation = Me.phase2.ImpactRation
+            Me.ImpactConcentresRation = Me.phase2.ImpactConcentresRation
+        End Sub
+
         Friend Function CalculerIndicateurGlobal(ByVal ImpactMethaneEnterique As Double, ByVal ImpactPetit As Double, ByVal ImpactRation As Double) As Double Implements IIndicateurCO2.CalculerIndicateurGlobal
             Return CalculerEtapesIndicateurGlobal(ImpactMethaneEnterique, ImpactPetit, ImpactRation)
         End Function
