@@ -34,10 +34,10 @@ Public Class ParamAppliView
     Public Property RationMAT As Boolean
 
     Public Sub Rafraichit()
-        Societe = SOCIETE
+        Societe = Declarations.SOCIETE
         ConnexionADSL = CONNEXION_ADSL
         EcritureFTP = Not ECRITURE_FTP
-        Centralisation = CENTRALISATION
+        Centralisation = Declarations.CENTRALISATION
         CristalSystem = CRISTAL_SYSTEM
         CalculAutomatique = CALCUL_AUTOMATIQUE
         ArchivageCalcul = ARCHIVAGE_CALCUL
