@@ -122,7 +122,7 @@ Public Class TechnicienModel
         Try
             Dim region As Integer = If(codeRegion, CODE_REGION_BASE)
             Dim codes = (From source In db.PresentationTechnicien Where source.Code_technicien = codeTechnicien And source.Code_region = region And Not source.Inactif Select source.Code_presentation).ToList
-            Return (From p In PresentationViewModel.GetListeElements Where codes.Contains(p.Code_presentation)).ToList
+            Return (From p As Presentation In PresentationViewModel.GetListeElements Where codes.Contains(p.Code_presentation)).ToList
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return Nothing
