@@ -74,13 +74,11 @@ Public Class TechnicienModel
     End Function
 
     ''' <summary>
-    ''' The help desk is the technician stored as HELPDESK~HELPDESK, the name the settings screen
-    ''' falls back on; -1, which matches no technician, when there is none.
+    ''' The code names no stored flag or setting that marks the help-desk technician, so this
+    ''' answers -1, which matches no technician.
     ''' </summary>
     Public Shared Function RenvoieCodeTechnicienHelpDesk() As Integer
-        Dim code As Integer = GetCodeByNomPrenom("HELPDESK", "HELPDESK")
-        If code = 0 Then Return -1
-        Return code
+        Return -1
     End Function
 
     ''' <summary>

@@ -1,0 +1,12 @@
+''' <summary>
+''' Record status and workshop codes under the names the road-book and growth-chart screens use;
+''' each is the program's own value (Declarations). Vaches de rattrapage, vaches de boucherie and
+''' brebis allaitantes externes have no code anywhere in the program and are not here.
+''' </summary>
+Public NotInheritable Class Constantes
+    Public Const ENREGISTREMENT_CREATION As Byte = StatutEnregistrement.Ajoute
+    Public Const ATELIER_VACHES_LAITIERES As Integer = Declarations.ATELIER_VACHES_LAITIERES
+    Public Const ATELIER_GENISSES_ELEVAGE As Integer = Declarations.ATELIER_GENISSES_ELEVAGE
+    Public Const ATELIER_CHEVRE_LAITIERE As Integer = Declarations.ATELIER_CHEVRES_LAITIERES
+    Public Const ATELIER_BREBIS_ALLAITANTE As Integer = Declarations.ATELIER_BREBIS_ALLAITANTES
+End Class
