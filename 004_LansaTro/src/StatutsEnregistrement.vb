@@ -57,3 +57,11 @@ Public Enum ETable
     PRODUIT_REGIONAL
     PRODUIT_NATIONAL
 End Enum
+
+''' <summary>
+''' A product row handed back to its own level is stored as modified, to be sent again: the same
+''' update of PRODUIT in MajProduitsAtomatique writes statut = 2.
+''' </summary>
+Public Enum EtatProduit As Byte
+    À_valider = 2
+End Enum
