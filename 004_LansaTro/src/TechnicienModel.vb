@@ -239,8 +239,11 @@ Public Class TechnicienModel
 
     Friend Function EnregistrerElement() As Boolean
         RafraichitRegions()
-        _technicienEnCours.ListeRegions = _technicienEnCours.ListeRegionsSelectionnes
-        If _technicienEnCours.ListeRegions.Count = 0 Then RaiseEvent OpenPageRegions()
+        If _technicienEnCours.ListeRegionsSelectionnes.Count = 0 Then
+            MsgBox(Traduire("Vous devez indiquer au moins un client pour ce technicien !"), MsgBoxStyle.Information, Traduire("Erreur de saisie"))
+            RaiseEvent OpenPageRegions()
+            Return False
+        End If
         If Not _technicienEnCours.Valider(Not ajout) Then Return False
         If ajout Then
             _technicienEnCours.SetCodeTechnicien()
