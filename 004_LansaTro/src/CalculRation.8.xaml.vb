@@ -10,7 +10,6 @@ Partial Public Class CalculRation
     Inherits Page
 
 #Region "Variables"
-    Private Property RationEnCours As Ration
 
 #End Region
 
