@@ -36,7 +36,7 @@ Partial Public Class CalculRation
     Dim fileNameImpressionEtape78 As String = Declarations.REP_TEMP + "/impressionEtape78.png"
 
     'Gestion des vues
-    Dim parentPage As Object
+    Friend parentPage As Object
     Dim menuProductionView As New MenuProductionView()
 
     'Delegue de controleFocus

@@ -5,7 +5,7 @@ Partial Public Class CalculRation
 
 
     Private Sub UcSaisieEnvironnementValider(sender As Object, e As EventArgs) Handles ucSaisieEnvironnement.Valider
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisieEnvironnement.Visibility = Windows.Visibility.Collapsed
 
@@ -19,13 +19,13 @@ Partial Public Class CalculRation
     End Sub
 
     Private Sub UcSaisieEnvironnementFermer(sender As Object, e As EventArgs) Handles ucSaisieEnvironnement.Fermer
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisieEnvironnement.Visibility = Windows.Visibility.Collapsed
     End Sub
 
     Private Sub UcSaisiePotentielValider(sender As Object, e As EventArgs) Handles ucSaisiePotentiel.Valider
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisiePotentiel.Visibility = Windows.Visibility.Collapsed
 
@@ -39,14 +39,14 @@ Partial Public Class CalculRation
     End Sub
 
     Private Sub UcSaisiePotentielFermer(sender As Object, e As EventArgs) Handles ucSaisiePotentiel.Fermer
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisiePotentiel.Visibility = Windows.Visibility.Collapsed
     End Sub
 
 
     Private Sub UcSaisieTamisageValider(sender As Object, e As EventArgs) Handles ucSaisieTamisage.Valider
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisieTamisage.Visibility = Windows.Visibility.Collapsed
 
@@ -134,7 +134,7 @@ Partial Public Class CalculRation
     End Sub
 
     Private Sub UcSaisieTamisageFermer(sender As Object, e As EventArgs) Handles ucSaisieTamisage.Fermer
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdSaisieTamisage.Visibility = Windows.Visibility.Collapsed
     End Sub
@@ -144,7 +144,7 @@ Partial Public Class CalculRation
     ''' </summary>
     Private Sub ImgPVJBMouseEnter(sender As Object, e As MouseEventArgs) Handles imgPVJB.MouseEnter, imgCI1.MouseEnter, imgCI1Icownic.MouseEnter, imgCI1IcownicEn.MouseEnter _
         , imgRecommendationGMQ.MouseEnter, imgRecommendationGMQ2019.MouseEnter
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         ' The cursor file is loaded from REP_APPLI on every mouse entry. Mouse.OverrideCursor
         ' applies to the whole application, not just this image.
@@ -154,7 +154,7 @@ Partial Public Class CalculRation
 
     Private Sub ImgPVJBMouseLeave(sender As Object, e As MouseEventArgs) Handles imgPVJB.MouseLeave, imgCI1.MouseLeave, imgCI1Icownic.MouseLeave, imgCI1IcownicEn.MouseLeave _
         , imgRecommendationGMQ.MouseLeave, imgRecommendationGMQ2019.MouseLeave
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         ' Arrow is set as an override, not released with Nothing, so the override stays active
         ' after leaving.
@@ -168,7 +168,7 @@ Partial Public Class CalculRation
     Private Sub ImgPVJBMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) _
         Handles imgPVJB.MouseLeftButtonDown, imgCI1.MouseLeftButtonUp, imgCI1Icownic.MouseLeftButtonUp, imgCI1IcownicEn.MouseLeftButtonUp _
         , imgRecommendationGMQ.MouseLeftButtonDown, imgRecommendationGMQ2019.MouseLeftButtonUp
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         ' Hides every border first so only the one chosen below is visible.
         CacherBorders()
@@ -192,14 +192,14 @@ Partial Public Class CalculRation
 
 
     Private Sub GrdCriteresInfoMouseEnter(sender As Object, e As MouseEventArgs) Handles grdCriteresInfo.MouseEnter
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Dim monCurseurZoomMoins As New Cursor(REP_APPLI & "/Images/Logos/zoom-.cur")
         Mouse.OverrideCursor = monCurseurZoomMoins
     End Sub
 
     Private Sub GrdCriteresInfoMouseLeave(sender As Object, e As MouseEventArgs) Handles grdCriteresInfo.MouseLeave
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Mouse.OverrideCursor = Cursors.Arrow
     End Sub
@@ -208,13 +208,13 @@ Partial Public Class CalculRation
     ''' A click anywhere on the information panel closes it.
     ''' </summary>
     Private Sub GrdCriteresInfoMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles grdCriteresInfo.MouseLeftButtonDown
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdCriteresInfo.Visibility = Windows.Visibility.Collapsed
     End Sub
 
     Public Sub ValiderPermutation(rationPrincipal As Ration, rationAlternative As Ration)
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Dim rationTransfert As Ration
         Dim rationACharger As Ration
@@ -356,7 +356,7 @@ Partial Public Class CalculRation
     ''' The grid shows the cumulated list of step 4.5, the copy built during the swap.
     ''' </summary>
     Public Sub RafraichitRation(etape45 As EtapeCalcul)
-        Dim LogMethod As String = Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         ' Recopie de la ration principale avec les produits en contreindication
         ucProduitRation.SetDgRationItemsSource(etape45.Donnees.ListeProduitCumulee)

@@ -56,7 +56,7 @@ Public Class CategorieViewModel
                 ' Runs after SubmitChanges, so the category row is already stored when its
                 ' translation is written.
                 If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
-                    EnregistreDonneeTraduite(_categorieEnCours.Code_categorie, _categorieEnCours.Nom, "CATEGORIE")
+                    TraductionRepository.EnregistreDonneeTraduite(_categorieEnCours.Code_categorie, _categorieEnCours.Nom, "CATEGORIE")
                 End If
                 Return True
             Catch ex As Exception
@@ -80,7 +80,7 @@ Public Class CategorieViewModel
             Try
                 db.SubmitChanges()
                 If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
-                    EnregistreDonneeTraduite(_categorieEnCours.Code_categorie, _categorieEnCours.Nom, "CATEGORIE")
+                    TraductionRepository.EnregistreDonneeTraduite(_categorieEnCours.Code_categorie, _categorieEnCours.Nom, "CATEGORIE")
                 End If
                 Return True
             Catch ex As Exception

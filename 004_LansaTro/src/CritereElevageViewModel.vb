@@ -46,8 +46,8 @@ Public Class CritereElevageViewModel
                 ' three roles tested. On failure the queued insert is discarded, so the next
                 ' submit does not retry it.
                 db.SubmitChanges()
-                If EST_RESPONSABLE_NATION() Or ADMINISTRATEUR() Or DEVELOPPEUR() Then
-                    EnregistreDonneeTraduite(_critereElevageEnCours.Code_critere_elevage, _critereElevageEnCours.Nom, "CRITERE_ELEVAGE", "")
+                If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
+                    TraductionRepository.EnregistreDonneeTraduite(_critereElevageEnCours.Code_critere_elevage, _critereElevageEnCours.Nom, "CRITERE_ELEVAGE", "")
                 End If
                 Return True
 
@@ -68,8 +68,8 @@ Public Class CritereElevageViewModel
             _critereElevageSource.CopyFrom(_critereElevageEnCours)
             Try
                 db.SubmitChanges()
-                If EST_RESPONSABLE_NATION() Or ADMINISTRATEUR() Or DEVELOPPEUR() Then
-                    EnregistreDonneeTraduite(_critereElevageEnCours.Code_critere_elevage, _critereElevageEnCours.Nom, "CRITERE_ELEVAGE", "")
+                If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
+                    TraductionRepository.EnregistreDonneeTraduite(_critereElevageEnCours.Code_critere_elevage, _critereElevageEnCours.Nom, "CRITERE_ELEVAGE", "")
                 End If
                 Return True
             Catch ex As Exception

@@ -42,8 +42,8 @@ Public Class CritereProductionViewModel
                 ' The translation is saved only after a successful submit and only for the three
                 ' roles tested. On failure the pending insert is discarded.
                 db.SubmitChanges()
-                If EST_RESPONSABLE_NATION() Or ADMINISTRATEUR() Or DEVELOPPEUR() Then
-                    EnregistreDonneeTraduite(_critereEnCours.Code_critere, _critereEnCours.Nom, "CRITERE", "")
+                If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
+                    TraductionRepository.EnregistreDonneeTraduite(_critereEnCours.Code_critere, _critereEnCours.Nom, "CRITERE", "")
                 End If
                 Return True
             Catch ex As Exception
@@ -63,8 +63,8 @@ Public Class CritereProductionViewModel
             _critereSource.CopyFrom(_critereEnCours)
             Try
                 db.SubmitChanges()
-                If EST_RESPONSABLE_NATION() Or ADMINISTRATEUR() Or DEVELOPPEUR() Then
-                    EnregistreDonneeTraduite(_critereEnCours.Code_critere, _critereEnCours.Nom, "CRITERE", "")
+                If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
+                    TraductionRepository.EnregistreDonneeTraduite(_critereEnCours.Code_critere, _critereEnCours.Nom, "CRITERE", "")
                 End If
                 Return True
             Catch ex As Exception

@@ -49,7 +49,7 @@ Public Class CritereEconomiqueViewModel
             Try
                 db.SubmitChanges()
                 If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
-                    EnregistreDonneeTraduite(_critereEconomiqueEnCours.Code_critere_economique, _critereEconomiqueEnCours.Nom, "CRITERE_ECONOMIQUE")
+                    TraductionRepository.EnregistreDonneeTraduite(_critereEconomiqueEnCours.Code_critere_economique, _critereEconomiqueEnCours.Nom, "CRITERE_ECONOMIQUE")
                 End If
                 Return True
             Catch ex As Exception
@@ -71,7 +71,7 @@ Public Class CritereEconomiqueViewModel
             Try
                 db.SubmitChanges()
                 If EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR Then
-                    EnregistreDonneeTraduite(_critereEconomiqueEnCours.Code_critere_economique, _critereEconomiqueEnCours.Nom, "CRITERE_ECONOMIQUE")
+                    TraductionRepository.EnregistreDonneeTraduite(_critereEconomiqueEnCours.Code_critere_economique, _critereEconomiqueEnCours.Nom, "CRITERE_ECONOMIQUE")
                 End If
                 Return True
             Catch ex As Exception
