@@ -373,7 +373,7 @@ Partial Public Class CalculRation
                     ' The alternative restarts at the step with Code_etape 1. SingleOrDefault
                     ' gives Nothing if no such step exists and throws if there are several.
                     RationEnCours.RationAlternative.EtapeEnCours = (From source In RationEnCours.RationAlternative.ListeEtapesCalcul
-                                                                    Where source.Code_etape = 1).SingleOrDefault()
+                                                                    Where source.Code_etape_calcul = 1).SingleOrDefault()
                     RationEnCours.RationAlternative.ChargerContenuRation()
                     RationEnCours.RationAlternative.RationParent = RationEnCours
                     ' The current litre price is passed in and the indicator model returns the

@@ -59,4 +59,13 @@ Public Class CriteresViewModel
         copie.criteresProduction = CType(Me.criteresProduction.Clone(), CriteresProduction)
         Return copie
     End Function
+    Public Property Code_eleveur As Integer
+    Public Property Code_niveau As Integer?
+    Public Property Code_race As Integer?
+    Public Property Code_type_ration As Integer?
+    Public Property Code_phase As Integer
+    Public Property Code_calcul As Integer
+    ''' <summary>Set when the step 2 criteria were changed.</summary>
+    Public Property Etape2Change As Boolean
+    Public Property ListeGMQ As List(Of Integer)
 End Class

@@ -381,7 +381,7 @@ Public Class Eleveur
 
     Public Property Ok As Boolean
 
-    Public Property NomCanope As String
+    Public Shared Property NomCanope As String
 
     Public Property VisibilityInterface As System.Windows.Visibility
 

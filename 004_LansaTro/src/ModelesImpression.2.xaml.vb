@@ -511,4 +511,8 @@ Partial Public Class ModelesImpression
 
 #End Region
 
+    ''' <summary>Sets the level (breeder, regional or national) whose templates the page edits.</summary>
+    Public Sub SetModele(ecran As Location)
+        EcranModeleEnCours = ecran
+    End Sub
 End Class

@@ -308,4 +308,20 @@ Public Class TechniciensViewModel
 
 #End Region ' INotifyPropertyChanged Members
 
+    ''' <summary>
+    ''' Charge les responsables régionaux (de la région, ou des régions du pays de base si paysEnCours) pour la treeview
+    ''' </summary>
+    Public Shared Function ChargeResponsablesRegionaux(ByVal paysEnCours As Boolean) As List(Of TechniciensViewModel)
+        EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod) 'écrit log
+        Dim viewModel As New TechniciensViewModel("Techniciens", -1, "", False) With {.IsInitiallySelected = True}
+        Dim listeRegions As List(Of Region) = If(paysEnCours, RegionModel.GetListeElementsByPays(CODE_PAYS_BASE), RegionModel.GetListeElements(False))
+        Dim result = (From reg In listeRegions, tech In db.Technicien.ToList() _
+                      Where reg.Code_technicien_responsable = tech.Code_technicien And tech.Inactif <> True
+                      Select responsable = tech, region = reg).OrderBy(Function(x) x.responsable.Nom)
+        For Each res In result
+            viewModel.Children.Add(New TechniciensViewModel(res.responsable.NomPrenom, res.responsable.Code_technicien, res.region.Nom, False))
+        Next
+        viewModel.Initialize()
+        Return New List(Of TechniciensViewModel) From {viewModel}
+    End Function
 End Class
