@@ -74,7 +74,7 @@ Public Class AbaqueCroissanceViewModel
             For Each ab In listeAbaque
                 ' Every item is marked as a creation because the level is rewritten in full rather
                 ' than updated row by row.
-                ab.Statut = Constantes.ENREGISTREMENT_CREATION
+                ab.Statut = STATUT_CREATION
                 Declarations.db.AbaqueCroissance.InsertOnSubmit(ab)
             Next
             Declarations.db.SubmitChanges()
@@ -165,7 +165,7 @@ Public Class AbaqueCroissanceViewModel
                 ' Defaults apply to breed 0 and beef production for every month.
                 abaque.Code_race = 0
                 abaque.Code_production = TypeProduction.PRODUCTION_CHAIR
-                abaque.Statut = Constantes.ENREGISTREMENT_CREATION
+                abaque.Statut = STATUT_CREATION
                 Declarations.db.AbaqueCroissance.InsertOnSubmit(abaque)
                 moisNiv22 = moisNiv22 + 1
             End While
@@ -260,7 +260,7 @@ Public Class AbaqueCroissanceViewModel
                 abaque.Poids = pds
                 abaque.Code_race = 0
                 abaque.Code_production = TypeProduction.PRODUCTION_CHAIR
-                abaque.Statut = Constantes.ENREGISTREMENT_CREATION
+                abaque.Statut = STATUT_CREATION
                 Declarations.db.AbaqueCroissance.InsertOnSubmit(abaque)
                 moisNiv23 = moisNiv23 + 1
             End While

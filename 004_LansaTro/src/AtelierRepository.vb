@@ -85,7 +85,7 @@ Public Class AtelierRepository
                ' In that case the list is empty, and callers read an empty list as no restriction
                ' at all.
                listeAtelierDispo = (From source In listeatelieratechnicien
-                                    Where Not source.Inactif.GetValueOrDefault
+                                    Where Not source.Inactif
                                     Select source.Code_atelier).ToList
             End If
 

@@ -74,7 +74,7 @@ Public Class AtelierViewModel
             ' The code is set before copying, so the inserted source row and the translation and
             ' race links share it.
             AtelierEnCours.SetCodeAtelier()
-            AtelierEnCours.Statut = Enumerations.ElementStatus.nouveau
+            AtelierEnCours.Statut = StatutEnregistrement.Ajoute
             ' The source, not the edited copy, is what goes to InsertOnSubmit.
             _atelierSource.CopyFrom(_atelierEnCours)
             db.Atelier.InsertOnSubmit(_atelierSource)
@@ -103,7 +103,7 @@ Public Class AtelierViewModel
                 ' Only these roles write the workshop row. A national manager still saves the
                 ' translation and races, and the method still returns True.
                 If ADMINISTRATEUR Or DEVELOPPEUR Then
-                    AtelierEnCours.Statut = Enumerations.ElementStatus.modif
+                    AtelierEnCours.Statut = StatutEnregistrement.AModifier
                     _atelierSource.CopyFrom(_atelierEnCours)
                     db.SubmitChanges()
                 End If

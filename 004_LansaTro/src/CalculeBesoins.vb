@@ -17,7 +17,7 @@ Public Class CalculeBesoinsBLTarie
     End Sub
 
     Public Overrides Sub CalculeMAT()
-        donneesEnCours.Besoins.MAT = (2.23 * (criteresEnCours.PV ^ 0.75) + 13.8 * criteresEnCours.PP) / 0.66
+        donneesEnCours.Besoins.SystemeProteique.MAT = (2.23 * (criteresEnCours.PV ^ 0.75) + 13.8 * criteresEnCours.PP) / 0.66
     End Sub
 
     Public Overrides Sub CalculeP()
@@ -114,9 +114,9 @@ Public Class CalculeBesoinsCLFL
     Public Overrides Sub CalculeMAT()
         If idealSystem Then
             ' This reads MSTI, so CalculeMSTI must run first.
-            donneesEnCours.Besoins.MAT = (160 + 10 * (criteresEnCours.PL0 - 2.5)) * donneesEnCours.Besoins.MSTI + (((criteresEnCours.TP - 30) / 0.64) / 0.66) * criteresEnCours.PL0
+            donneesEnCours.Besoins.SystemeProteique.MAT = (160 + 10 * (criteresEnCours.PL0 - 2.5)) * donneesEnCours.Besoins.MSTI + (((criteresEnCours.TP - 30) / 0.64) / 0.66) * criteresEnCours.PL0
         Else
-            donneesEnCours.Besoins.MAT = 2.5 * criteresEnCours.PV ^ 0.75 + (criteresEnCours.TP * criteresEnCours.PL0) / 0.64
+            donneesEnCours.Besoins.SystemeProteique.MAT = 2.5 * criteresEnCours.PV ^ 0.75 + (criteresEnCours.TP * criteresEnCours.PL0) / 0.64
         End If
     End Sub
 

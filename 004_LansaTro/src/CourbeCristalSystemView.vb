@@ -67,9 +67,9 @@ Public Class CourbeCristalSystemView
 
             Affiche = Visibility.Visible
 
-            If nutrimentEnCours.NutrimentX.Code_nutriment = 31 And ApplicationJalveLio.Icownic Then
+            If nutrimentEnCours.NutrimentX.Code_nutriment = 31 And GestionInterfaces.ApplicationJalveLio.Icownic Then
                 Nom = Traduire("P opti")
-            ElseIf nutrimentEnCours.NutrimentX.Code_nutriment = 33 And ApplicationJalveLio.Icownic Then
+            ElseIf nutrimentEnCours.NutrimentX.Code_nutriment = 33 And GestionInterfaces.ApplicationJalveLio.Icownic Then
                 Nom = Traduire("Ca opti")
             Else
                 Nom = RenvoieNom(nutrimentEnCours.NutrimentX.Code_nutriment.ToString, "NUTRIMENT")
@@ -110,7 +110,7 @@ Public Class CourbeCristalSystemView
             If Not FoundMinimumIcnue Then
 
 
-                If ApplicationJalveLio.Icownic And {CodesProductions.VLDL, CodesProductions.VLML, CodesProductions.VLFL}.Contains(RationEnCours.Code_production) And (nutrimentEnCours.Code_nutriment = 31 Or nutrimentEnCours.Code_nutriment = 33) Then
+                If GestionInterfaces.ApplicationJalveLio.Icownic And {CodesProductions.VLDL, CodesProductions.VLML, CodesProductions.VLFL}.Contains(RationEnCours.Code_production) And (nutrimentEnCours.Code_nutriment = 31 Or nutrimentEnCours.Code_nutriment = 33) Then
                     If nutrimentEnCours.Code_nutriment = 31 Then
                         IcnueBesMini = Math.Round(CDbl(donneesEnCours.Besoins.P), 0)
                     Else
@@ -125,7 +125,7 @@ Public Class CourbeCristalSystemView
 
                         IcnueBesMini = Arrondi(VariableEquationViewModel.EvalueEquation(resulMinMax.Equation, donneesEnCours.VariableEquationViewModel.ListeVariablesNutrimentCristal))
 
-                        If ApplicationJalveLio.Icownic Then
+                        If GestionInterfaces.ApplicationJalveLio.Icownic Then
                             If nutrimentEnCours.Code_nutriment = 31 Then
                                 IcnueBesMini = Math.Round(IcnueBesMini * Ration.RenvoieCoeffPCaOpti(RationEnCours.ProductionX.Code_atelier, RationEnCours.Code_production, 31))
                             ElseIf nutrimentEnCours.Code_nutriment = 33 Then
@@ -141,7 +141,7 @@ Public Class CourbeCristalSystemView
             ' requirement.
             ValeurBes = IcnueBesMini
 
-            If ApplicationJalveLio.Icownic And {CodesProductions.VLDL, CodesProductions.VLML, CodesProductions.VLFL}.Contains(RationEnCours.Code_production) And (nutrimentEnCours.Code_nutriment = 31 Or nutrimentEnCours.Code_nutriment = 33) Then
+            If GestionInterfaces.ApplicationJalveLio.Icownic And {CodesProductions.VLDL, CodesProductions.VLML, CodesProductions.VLFL}.Contains(RationEnCours.Code_production) And (nutrimentEnCours.Code_nutriment = 31 Or nutrimentEnCours.Code_nutriment = 33) Then
                 If nutrimentEnCours.Code_nutriment = 31 Then
                     ' P scale: 0, opti/1.04, opti, 1.2, 1.4 and 3 times opti. With opti 100 that
                     ' gives 0, 96.2, 100, 120, 140, 300. The scale then runs from 0 to 3 times

@@ -95,7 +95,7 @@ Partial Public Class CrystalSystemIcownic
         ' visibility and order changes there do not affect them. A null Oligo_element counts as
         ' false.
         Dim lstNutrSystoleIcownic As List(Of NutrimentCalcul) = rationEnCours.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours.
-            Where(Function(nutr) nutr.NutrimentX.Oligo_element.GetValueOrDefault).
+            Where(Function(nutr) nutr.NutrimentX.Oligo_element).
             OrderBy(Function(emp) emp.NutrimentX.Ordre_affichage).ToList()
         Dim courbeCrystal As CourbeCristalSystemIcownic
         Dim courbeCrystalModele As CourbeCristalSystemView

@@ -162,7 +162,7 @@ Public Class DemarrageModel
 
             _lanceManager.VerifierCoherenceDonnees()
 
-            GestionBase.OpenBaseDeDonnees(False)
+            GestionBase.OpenBaseSandifeed(False)
 
 
         End Using

@@ -222,7 +222,7 @@ Public Class EleveurViewModel
             _eleveurEnCours.Code_region_user = CODE_REGION_BASE
             _eleveurEnCours.Code_technicien = CODE_TECHNICIEN_BASE
             _eleveurEnCours.Date_creation = Date.Now()
-            _eleveurEnCours.Statut = StatutApplication.InsertEnCoursMaj
+            _eleveurEnCours.Statut = StatutEnregistrement.Ajoute
 
             ' The source is aligned before the insert, so after a successful save
             ' ModificationApportee reports no change.
@@ -253,7 +253,7 @@ Public Class EleveurViewModel
     Public Function ModifierElement() As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         If _eleveurEnCours.Valider(True) Then
-            _eleveurEnCours.Statut = StatutApplication.UpdateAFaire
+            _eleveurEnCours.Statut = StatutEnregistrement.AModifier
             ' The status is set before the copy, so the source snapshot carries it too.
             _eleveurSource.CopyFrom(_eleveurEnCours)
             Try
@@ -1625,7 +1625,7 @@ Public Class EleveurViewModel
                 ' associations are checked.
                 If inactif Then
                     eleveurCommun.Inactif = False
-                    eleveurCommun.Statut = StatutApplication.UpdateAFaire
+                    eleveurCommun.Statut = StatutEnregistrement.AModifier
                     BaseRepository.EleveurRepository.ModifierElement()
                 End If
 

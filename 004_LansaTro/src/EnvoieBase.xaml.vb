@@ -60,7 +60,7 @@ Public Class EnvoieBase
 
         ' The database is closed before compressing so its file can be read whole. It is reopened
         ' below whatever the send returns.
-        CloseBaseCaltalin()
+        CloseBaseSandifeed()
 
         ' Drops the last four characters, the extension with its dot, so "Base.sdf" gives "Base"
         ' and the archive "Base.ZIP".
@@ -82,7 +82,7 @@ Public Class EnvoieBase
         End If
         Mouse.OverrideCursor = Cursors.Arrow
 
-        OpenBaseCaltalin(False)
+        OpenBaseSandifeed(False)
 
         Me.NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
     End Sub

@@ -94,4 +94,8 @@ Public Class EtapeCalcul
         End Get
     End Property
 
+    ''' <summary>Index of the step's tab on the calculation page (ETAPE_CALCUL column).</summary>
+    <Column(Storage:="_Numero_tab")>
+    Public Property Numero_tab As Integer
+
 End Class

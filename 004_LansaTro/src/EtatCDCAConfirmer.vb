@@ -32,7 +32,7 @@ Public Class EtatCDCAConfirmer
                     ProduitViewModel.ArchiverProduitSQL(produit, False)
                 End If
             Next
-            GestionBase.OpenBaseDeDonnees(False)
+            GestionBase.OpenBaseSandifeed(False)
         End If
         ' The list is cleared even when nothing was archived.
         ListeProduitsASupprimer = Nothing
@@ -55,7 +55,7 @@ Public Class EtatCDCAConfirmer
                     ProduitViewModel.ArchiverProduitSQL(produit, False)
                 End If
             Next
-            GestionBase.OpenBaseDeDonnees(False)
+            GestionBase.OpenBaseSandifeed(False)
         End If
         ProduitADesarchive = Nothing
         ListeProduitsASupprimer = Nothing

@@ -190,7 +190,7 @@ Public Class EvremexRecetteViewModel
             Me._recetteEnCours.Code_user = CODE_TECHNICIEN_BASE
             Me._recetteEnCours.Code_region_user = CODE_REGION_BASE
             Me._recetteEnCours.Date_creation = Date.Now
-            Me._recetteEnCours.Statut = Sauvegarde.Cree
+            Me._recetteEnCours.Statut = StatutEnregistrement.Ajoute
             ' The source, not the working copy, is what gets inserted, so it becomes the entity
             ' the context tracks for later updates.
             Me._recetteSource.CopyFrom(Me._recetteEnCours)
@@ -212,7 +212,7 @@ Public Class EvremexRecetteViewModel
     Public Function ModifierElement() As Boolean
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
         If Me._recetteEnCours.Valider Then
-            Me._recetteEnCours.Statut = Sauvegarde.EnCoursDeModification
+            Me._recetteEnCours.Statut = StatutEnregistrement.AModifier
             ' No InsertOnSubmit here, because the source came from OpenRecette and SubmitChanges
             ' writes the copied values as an update.
             Me._recetteSource.CopyFrom(Me._recetteEnCours)
@@ -271,7 +271,7 @@ Public Class EvremexRecetteViewModel
             For Each nutriment In Me._recetteEnCours.ListeNutriments
                 ' Each row is built fresh from Code_nutriment and Valeur under the recipe's own
                 ' keys. The objects in the working list are never inserted themselves.
-                Dim nutrimentToAdd = New EvremexRecetteNutriment() With {.Code_evremex_recette = Me._recetteEnCours.Code_evremex_recette, .Code_user = Me._recetteEnCours.Code_user, .Code_region_user = Me._recetteEnCours.Code_region_user, .Code_nutriment = nutriment.Code_nutriment, .Valeur = nutriment.Valeur, .Statut = Sauvegarde.Cree}
+                Dim nutrimentToAdd = New EvremexRecetteNutriment() With {.Code_evremex_recette = Me._recetteEnCours.Code_evremex_recette, .Code_user = Me._recetteEnCours.Code_user, .Code_region_user = Me._recetteEnCours.Code_region_user, .Code_nutriment = nutriment.Code_nutriment, .Valeur = nutriment.Valeur, .Statut = StatutEnregistrement.Ajoute}
                 db.EvremexRecetteNutriment.InsertOnSubmit(nutrimentToAdd)
             Next
             db.SubmitChanges()

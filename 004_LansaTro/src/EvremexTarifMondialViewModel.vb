@@ -64,7 +64,7 @@ Public Class EvremexTarifMondialViewModel
         ' the deleted ones in one submit.
         db.SubmitChanges()
 
-        OpenBaseCaltalin(False)
+        OpenBaseSandifeed(False)
 
         For Each CT As EvremexTarif In listSave
             ' Fresh entities are inserted instead of reusing the shown rows, which may be tracked

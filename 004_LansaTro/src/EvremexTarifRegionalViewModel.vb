@@ -77,7 +77,7 @@ Public Class EvremexTarifRegionalViewModel
         db.SubmitChanges()
 
         'Envoie de la modif aux autres utilisateurs
-        OpenBaseCaltalin(False)
+        OpenBaseSandifeed(False)
         For Each tarif In listeActuelleTarifs
             ' Only the keys, the price and Statut 1 are copied. TarifMondial and the linked
             ' objects are not stored.

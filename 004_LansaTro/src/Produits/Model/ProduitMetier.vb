@@ -791,7 +791,7 @@ Public Class ProduitMetier
 		End Set
 	End Property
 
-	Public Property Nom As String
+	Public Property Nom As String Implements ICompatibiliteProduit.Nom
 		Get
 			Return GetNom()
 		End Get

@@ -169,6 +169,9 @@ Namespace Rations.Database
             copie._etat = CType(_etat.Clone(), Etat)
             Return copie
         End Function
+
+        ''' <summary>Cleared when the user edits the quantity of a complementation row.</summary>
+        <XmlIgnore()> Public Property ValeurCalculee As Boolean
     End Class
 
     Partial Public Class ProduitCalculInfo
