@@ -245,7 +245,7 @@ Partial Public MustInherit Class CDCEleveurModelCommun
             If (Not IsNothing(produitMineral) AndAlso Not produitMineral.Obsolete AndAlso ParamCDC.ArchivageProduitsAutomatique) Then
 
 
-                ProduitViewModel.ArchiverProduitSQL(produitMineral)
+                ProduitViewModel.ArchiverProduitSQL(produitMineral, False)
             End If
             If (Not IsNothing(Ration.EtatCDCAConfirmer)) Then
                 ' Recorded even when no mineral product was found, in which case produitMineral is

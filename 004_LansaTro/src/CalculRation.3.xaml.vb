@@ -74,7 +74,7 @@ Partial Public Class CalculRation
             If IsNothing(ucPremiereEtape.cboChoixEleveur.SelectedItem) Then
                 cboChoixProduction.ItemsSource = Nothing
             Else
-                menuProductionView.InitByAtelier(RationEnCours.CodeAtelier, False, RationEnCours.EleveurX, RationEnCours)
+                menuProductionView.InitByAtelier(RationEnCours.CodeAtelier, False, RationEnCours.EleveurX, RationEnCours.ProductionX)
             End If
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod())

@@ -1015,7 +1015,7 @@ Public Class EleveurViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         Try
             Dim listeCriteresReference = CritereElevageProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(codeProduction, codeNiveau, codeRace)
-            Dim listeCriteresProduction = CritereElevageProductionRepository.ChargerListeCriteresElevageByProduction(codeProduction)
+            Dim listeCriteresProduction = CritereElevageProductionRepository.ChargerListeCriteresElevageByProduction(codeProduction, False)
             Dim listeCriteresReferenceGeneriques = CritereElevageProductionReferenceRepository.ChargerListeCriteresReference(codeProduction)
 
             Dim listeTableauCriteresProduction = New List(Of TableauCriteresProduction)
@@ -1123,7 +1123,7 @@ Public Class EleveurViewModel
     Public Function ChargerListeCritereEconomiquesEleveur(ByVal codeProduction As Integer, codeRace As Integer, ByVal codeNiveau As Integer) As List(Of TableauCriteresProduction)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         Try
-            Dim listeCriteres = CritereEconomiqueProductionRepository.ChargerListeCriteresEconomiquesByProduction(codeProduction)
+            Dim listeCriteres = CritereEconomiqueProductionRepository.ChargerListeCriteresEconomiquesByProduction(codeProduction, False)
             Dim listeCriteresReference = CritereEconomiqueProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(codeProduction, codeNiveau, codeRace)
             Dim listeCriteresNationaux = CritereEconomiqueProductionNationalRepository.GetListeCriteresNationaux(codeProduction)
 
@@ -1189,7 +1189,7 @@ Public Class EleveurViewModel
         Try
             ' A missing phase becomes 0, so codePhase.Value below cannot fail.
             If IsNothing(codePhase) Then codePhase = 0
-            Dim listeCriteres = CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(codeProduction, codeTypeRation)
+            Dim listeCriteres = CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(codeProduction, codeTypeRation, False)
             Dim listeCriteresReference = CritereProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(codeProduction, codeTypeRation, codeNiveau,
                                                                                                                         codeRace, codePhase.Value)
             Dim listeTableauCriteresProduction = New List(Of TableauCriteresProduction)

@@ -11,9 +11,9 @@ Public Class EnvoieEmailViewModel
             ' The header text and its translation function depend on which application variant is
             ' running.
             If GestionInterfaces.ApplicationJalveLio.Icownic Then
-                Return TraduireIcownic("Envoyer un minéral via options par mail")
+                Return GestionTraduction.TraduireIcownic("Envoyer un minéral via options par mail")
             Else
-                Return TraduireCaltalin("Envoyer un fichier EvreMex par mail")
+                Return GestionTraduction.TraduireSandifeed("Envoyer un fichier EvreMex par mail")
             End If
 
         End Get

@@ -104,7 +104,7 @@ Public Class EnvoieProduit
             pEP.ModeEnvoie = New EnvoieProduitSupport
             pEP.RepSupport = txtPath.Text
         End If
-        success = pEP.bad()
+        success = pEP.Envoyer()
         grdPatience.Visibility = Visibility.Collapsed
         Forms.Application.DoEvents()
         Return success

@@ -10,7 +10,7 @@ Public Class EtatCDCAConfirmer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         'desarchiver le produit desarchive precedemment
         If ajout AndAlso Not IsNothing(ProduitADesarchive) AndAlso ProduitADesarchive.Obsolete Then
-            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive)
+            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive.Nom, ProduitADesarchive.CodeProduit, ProduitADesarchive.CodeUser, ProduitADesarchive.CodeRegion)
         End If
 
         ProduitADesarchive = Nothing
@@ -42,7 +42,7 @@ Public Class EtatCDCAConfirmer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         ' The product is restored only when a specification was set through SetCDC.
         If Not IsNothing(ProduitADesarchive) AndAlso ProduitADesarchive.Obsolete AndAlso _cdcExist Then
-            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive)
+            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive.Nom, ProduitADesarchive.CodeProduit, ProduitADesarchive.CodeUser, ProduitADesarchive.CodeRegion)
         End If
 
         Dim viewModelProduit = New ProduitViewModel

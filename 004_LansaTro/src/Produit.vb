@@ -516,7 +516,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Property Nom() As String
+    Public Overrides Property Nom() As String Implements Produits.Model.ICompatibiliteProduit.Nom
         Get
             Return _Nom
         End Get

@@ -524,4 +524,7 @@ Partial Public Class Ration
 
     Public Event RationChanged As EventHandler
 
+    ''' <summary>The mineral specification change awaiting confirmation, with the products it archived.</summary>
+    Public Property EtatCDCAConfirmer As EtatCDCAConfirmer
+
 End Class
