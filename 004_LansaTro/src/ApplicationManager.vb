@@ -67,7 +67,7 @@ Public Class ApplicationManager
         End If
 
         ' &H80000001 is the HKEY_CURRENT_USER root, so the brand is read per user.
-        Dim applicationName As String = RegistreManager.ReadRegistreValue(&H80000001, RegistreManager.GetCaltalinPath(), registryKey)
+        Dim applicationName As String = RegistreManager.ReadRegistreValue(&H80000001, RegistreManager.GetSandifeedPath(), registryKey)
 
         ' The comparison ignores case, but Case Else returns the registry value with its
         ' original casing. An empty or missing value maps to "caltalin".

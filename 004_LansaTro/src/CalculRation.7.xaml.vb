@@ -35,17 +35,17 @@ Partial Public Class CalculRation
             ' whatever visibility it already had. Codes with an empty case are accepted but draw
             ' nothing.
             Select Case indicateur.Code_indicateur
-                Case CodesIndicateurs.IndGLUF4
+                Case CodesIndicateurs.GLUF4
                     indiGLUF4.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiGLUF4, LeftCi)
                     Canvas.SetTop(indiGLUF4, TopCi)
                     indiGLUF4.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndMaF
+                Case CodesIndicateurs.MAF4
                     indiMAF4.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiMAF4, LeftCi)
                     Canvas.SetTop(indiMAF4, TopCi)
                     indiMAF4.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndGR
+                Case CodesIndicateurs.GR
                     indiGR.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiGR, LeftCi)
                     Canvas.SetTop(indiGR, TopCi)
@@ -57,22 +57,22 @@ Partial Public Class CalculRation
                     Canvas.SetLeft(indiMGR, LeftCi)
                     Canvas.SetTop(indiMGR, TopCi)
                     indiMGR.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndMgP
+                Case CodesIndicateurs.MGP
                     indiMGP.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiMGP, LeftCi)
                     Canvas.SetTop(indiMGP, TopCi)
                     indiMGP.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndMPR
+                Case CodesIndicateurs.MPRC
                     indiMPR.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiMPR, LeftCi)
                     Canvas.SetTop(indiMPR, TopCi)
                     indiMPR.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndMpI
+                Case CodesIndicateurs.MPIC
                     indiMPI.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiMPI, LeftCi)
                     Canvas.SetTop(indiMPI, TopCi)
                     indiMPI.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndPP
+                Case CodesIndicateurs.PP
                     ' For this production the production indicator is neither made visible nor
                     ' moved.
                     If RationEnCours.Code_production <> CodesProductions.BemAlBaisser Then
@@ -81,18 +81,18 @@ Partial Public Class CalculRation
                         Canvas.SetTop(indiProductionPermise, TopCi)
                         indiProductionPermise.Rafraichit(RationEnCours, False)
                     End If
-                Case CodesIndicateurs.IndGPH
+                Case CodesIndicateurs.GPH
                     indiGpH.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiGpH, LeftCi)
                     Canvas.SetTop(indiGpH, TopCi)
                     indiGpH.Rafraichit(RationEnCours)
                 Case CodesIndicateurs.Indic45GP
-                Case CodesIndicateurs.IndToni
+                Case CodesIndicateurs.PuissanceToni
                     indiToni.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiToni, LeftCi)
                     Canvas.SetTop(indiToni, TopCi)
                     indiToni.Rafraichit(RationEnCours)
-                Case CodesIndicateurs.IndIdealro
+                Case CodesIndicateurs.IdealPro
                     indiIdealPro.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiIdealPro, LeftCi)
                     Canvas.SetTop(indiIdealPro, TopCi)
@@ -108,7 +108,7 @@ Partial Public Class CalculRation
                         ' position of the production indicator when that indicator is in the list.
                         ' Otherwise it keeps the Tenor position. SingleOrDefault throws if the
                         ' list holds more than one production indicator.
-                        Dim IndPP = (From ind As IndicateurCalcul In RationEnCours.IndicateurViewModel.ListeIndicateur Where ind.Code_indicateur = CodesIndicateurs.IndPP Select ind).SingleOrDefault()
+                        Dim IndPP = (From ind As IndicateurCalcul In RationEnCours.IndicateurViewModel.ListeIndicateur Where ind.Code_indicateur = CodesIndicateurs.PP Select ind).SingleOrDefault()
                         If Not IsNothing(IndPP) Then
                             IndicateurProduction = IndicateurProductionRepository.GetElement(RationEnCours.Code_production, RationEnCours.Code_race, IndPP.Code_indicateur, RationEnCours.Code_phase, -1)
 
@@ -120,22 +120,22 @@ Partial Public Class CalculRation
                         Canvas.SetTop(indiGMQvache, TopCi)
                         indiGMQvache.Rafraichit(RationEnCours)
                     End If
-                Case CodesIndicateurs.IndEffi4
+                Case CodesIndicateurs.EFFI4
                     indiEFFI4.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiEFFI4, LeftCi)
                     Canvas.SetTop(indiEFFI4, TopCi)
                     indiEFFI4.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.Indbaca
+                Case CodesIndicateurs.BACA
                     indiBaca.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiBaca, LeftCi)
                     Canvas.SetTop(indiBaca, TopCi)
                     indiBaca.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.IndVerilait
+                Case CodesIndicateurs.Verilait
                     indiVerilait.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiVerilait, LeftCi)
                     Canvas.SetTop(indiVerilait, TopCi)
                     indiVerilait.Rafraichit(RationEnCours, RationEnCours.EtapeEnCours.Donnees)
-                Case CodesIndicateurs.IndECMMSI
+                Case CodesIndicateurs.ECMKGMSI
                     indiECMMSI.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiECMMSI, LeftCi)
                     Canvas.SetTop(indiECMMSI, TopCi)
@@ -143,15 +143,15 @@ Partial Public Class CalculRation
                 Case CodesIndicateurs.IndEFO
                 ' This indicator is refreshed but not placed on the canvas, so it keeps its layout
                 ' position.
-                Case CodesIndicateurs.IndPotentielColostral
+                Case CodesIndicateurs.PotentielColostral
                     indiPotentielColostral.Visibility = Visibility.Visible
                     indiPotentielColostral.Rafraichit(RationEnCours)
-                Case CodesIndicateurs.IndAppetit
+                Case CodesIndicateurs.Appetit
                     indiAppetit.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiAppetit, LeftCi)
                     Canvas.SetTop(indiAppetit, TopCi)
                     indiAppetit.Rafraichit(RationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, RationEnCours, False)
-                Case CodesIndicateurs.KgMatières
+                Case CodesIndicateurs.EFFIMAT
                     indiEffiMat.Visibility = Visibility.Visible
                     Canvas.SetLeft(indiEffiMat, LeftCi)
                     Canvas.SetTop(indiEffiMat, TopCi)
@@ -184,7 +184,7 @@ Partial Public Class CalculRation
         End If
 
         'Affichage bi-phase JB
-        If RationEnCours.Code_production = CodesProductions.JB AndAlso RationEnCours.RationBiPhase Then
+        If RationEnCours.Code_production = CodesProductions.BEJB AndAlso RationEnCours.RationBiPhase Then
             ' The two-phase growth/finishing label takes priority over the alternative-ration
             ' label.
             txtJBBiPhase.Visibility = Visibility.Visible

@@ -639,7 +639,7 @@ Public Class ExtractionMelange
                                              .Code_calcul = RationEnCours.Code_calcul, _
                                              .Origine = "ME", _
                                              .Code_marque = 0, _
-                                             .Statut = StatutProduit.Cree}
+                                             .Statut = StatutEnregistrement.Ajoute}
             Else
                 ' A replacement keeps the existing product's code, owner and creation date. Only
                 ' the fields below are overwritten.

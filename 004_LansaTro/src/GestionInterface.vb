@@ -213,4 +213,9 @@ Public Class GestionInterface
         ' the display name set by InitLogoParIni.
         NOM_APPLI_AFFICHAGE = UCase(Left(NOM_APPLI, 1)) & LCase(Right(NOM_APPLI, (NOM_APPLI.Length) - 1))
     End Sub
+
+    ''' <summary>The executing assembly's name in lower case.</summary>
+    Public Shared Function RenvoieNomAsseblyLower() As String
+        Return LCase(System.Reflection.Assembly.GetExecutingAssembly().GetName().Name)
+    End Function
 End Class
