@@ -123,4 +123,14 @@ Public Class ActionCalculRepository
         End Try
 
     End Function
+    ''' <summary>
+    ''' The calculation actions linked to a production and enabled for the current application.
+    ''' </summary>
+    Friend Shared Function GetListeActionCalculByProduction(codeProduction As Integer) As List(Of ActionCalcul)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Dim query = From source In Declarations.db.ActionCalculProduction, appJalvelio In db.ActionCalculapplicationadelor
+                    Where source.Code_production = codeProduction And appJalvelio.Code_action_calcul = source.Code_action_calcul And appJalvelio.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
+                    Select source.ActionCalculX
+        Return query.ToList
+    End Function
 End Class

@@ -364,7 +364,7 @@ Public Class ConditionnementRegionalViewModel
     ''' Forwards edits of the working element as ViewModelChanged; changes to the selected element
     ''' are not forwarded here.
     ''' </summary>
-    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.ElementChanged
+    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.PropertyChanged
 
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 

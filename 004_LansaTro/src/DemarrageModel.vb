@@ -236,7 +236,7 @@ Public Class DemarrageModel
         If AppuisARecuperer Then
             _messageAAfficher = Traduire("RECUPERATION DES APPUIS SUR INTERNET, PATIENTEZ SVP...", False)
             RaiseEvent MessageChanged()
-            RecupererMAJAppuis(MessageLog)
+            GestionMAJAppuis.RecupererMAJAppuis(MessageLog)
             RaiseEvent MessageClosed()
         End If
 
@@ -250,7 +250,7 @@ Public Class DemarrageModel
     Private Sub SauvegardeBaseAutomatique()
         ' Same pattern as the reference-data fetch: the message is shown, the work runs, and the
         ' message is hidden only after a normal return.
-        If IsSauvegardeNecessaire() = True Then
+        If GestionBaseSDF.IsSauvegardeNecessaire() = True Then
             _messageAAfficher = Traduire("SAUVEGARDE AUTOMATIQUE DE LA BASE EN COURS, PATIENTEZ SVP...", False)
             RaiseEvent MessageChanged()
 

@@ -12,7 +12,7 @@ Public Class DonnéesTraduction
     Public Sub ValiderDonnées()
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If DEVELOPPEUR Then
-            Dim listeTables As List(Of TableDefinition) = TableDefinitionRepository.GetListeTablesDefinition
+            Dim listeTables As List(Of TableDefinition) = TableDefinitionRepository.GetListeAllElements
             For Each tableCourante As TableDefinition In listeTables
                 ValiderTraductionTable(tableCourante.Nom)
             Next

@@ -120,4 +120,8 @@ Public Class PeriodeEngraissement
         End Set
     End Property
 
+    ''' <summary>Whether the period offers a fattening plan (PERIODE_ENGRAISSEMENT column).</summary>
+    <Column(Storage:="_Plan_engraissement")>
+    Public Property Plan_engraissement As Boolean
+
 End Class
