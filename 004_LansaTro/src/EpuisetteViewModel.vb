@@ -117,4 +117,16 @@ Partial Public Class EpuisetteViewModel
         End Try
     End Function
 
+    ''' <summary>The foods saved with the current unit for this technician and region.</summary>
+    Public Function RenvoieListeAlimentsSauvegardes() As List(Of AlimentEpuisette)
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Return (From al In db.AlimentEpuisette
+                Where al.Code_epuisette = EpuisetteEnCours.Code_epuisette _
+                   AndAlso al.Code_user = CODE_TECHNICIEN_BASE AndAlso al.Code_region_user = CODE_REGION_BASE).ToList
+    End Function
+
+    ''' <summary>The calculations of the unit's breeder.</summary>
+    Public Function RenvoieListeCalculs() As List(Of Calcul)
+        Return CalculRepository.GetListeCalculByEleveur(EpuisetteEnCours.Code_eleveur)
+    End Function
 End Class

@@ -50,7 +50,7 @@ Public Class EtatCDCAConfirmer
             ' Unlike SauvegarderEtatCDC, every entry including the last is archived. The obsolete
             ' state is read again from the database.
             For Each produit In ListeProduitsASupprimer
-                Dim produitPresent = ProduitRepository.GetElementByCode(produit.CodeProduit, produit.CodeUser, produit.CodeRegion, False)
+                Dim produitPresent = ProduitViewModel.GetElementByCode(produit.CodeProduit, produit.CodeUser, produit.CodeRegion)
                 If Not produitPresent.Obsolete AndAlso ParamCDC.ArchivageProduitsAutomatique Then
                     ProduitViewModel.ArchiverProduitSQL(produit, False)
                 End If
