@@ -393,7 +393,7 @@ Partial Public Class Accueil
             End If
             ' Runs before the cloud backup. An exception here skips the backup, but the process
             ' still ends.
-            BeforeApplicationClosed()
+            GestionCentralisation.BeforeApplicationClosed()
             CreerBackupCloud()
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -60,4 +60,9 @@ Public Class RationActionCalculViewModel
     Public Function Clone() As Object Implements ICloneable.Clone
         Return Me.MemberwiseClone()
     End Function
+    ''' <summary>Takes the action chosen on screen and sets the flags from it.</summary>
+    Public Sub InitActionCalcul(action As ActionCalcul)
+        Me.ListeActionCalcul = action
+        InitValeursActionCalcul()
+    End Sub
 End Class
