@@ -9,6 +9,10 @@ Imports System.Windows.Input
 Partial Public Class CalculRation
     Inherits Page
 
+#Region "Variables"
+
+#End Region
+
 
     ''' <summary>
     ''' Adds the product picked in the list to the fat, starch or mineral panel and recalculates the

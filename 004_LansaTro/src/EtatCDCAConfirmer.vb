@@ -10,7 +10,7 @@ Public Class EtatCDCAConfirmer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         'desarchiver le produit desarchive precedemment
         If ajout AndAlso Not IsNothing(ProduitADesarchive) AndAlso ProduitADesarchive.Obsolete Then
-            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive)
+            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive.Nom, ProduitADesarchive.CodeProduit, ProduitADesarchive.CodeUser, ProduitADesarchive.CodeRegion)
         End If
 
         ProduitADesarchive = Nothing
@@ -32,7 +32,7 @@ Public Class EtatCDCAConfirmer
                     ProduitViewModel.ArchiverProduitSQL(produit, False)
                 End If
             Next
-            GestionBase.OpenBaseDeDonnees(False)
+            GestionBase.OpenBaseSandifeed(False)
         End If
         ' The list is cleared even when nothing was archived.
         ListeProduitsASupprimer = Nothing
@@ -42,7 +42,7 @@ Public Class EtatCDCAConfirmer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         ' The product is restored only when a specification was set through SetCDC.
         If Not IsNothing(ProduitADesarchive) AndAlso ProduitADesarchive.Obsolete AndAlso _cdcExist Then
-            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive)
+            ProduitViewModel.DesarchiverProduitSQL(ProduitADesarchive.Nom, ProduitADesarchive.CodeProduit, ProduitADesarchive.CodeUser, ProduitADesarchive.CodeRegion)
         End If
 
         Dim viewModelProduit = New ProduitViewModel
@@ -50,12 +50,12 @@ Public Class EtatCDCAConfirmer
             ' Unlike SauvegarderEtatCDC, every entry including the last is archived. The obsolete
             ' state is read again from the database.
             For Each produit In ListeProduitsASupprimer
-                Dim produitPresent = ProduitRepository.GetElementByCode(produit.CodeProduit, produit.CodeUser, produit.CodeRegion, False)
+                Dim produitPresent = ProduitViewModel.GetElementByCode(produit.CodeProduit, produit.CodeUser, produit.CodeRegion)
                 If Not produitPresent.Obsolete AndAlso ParamCDC.ArchivageProduitsAutomatique Then
                     ProduitViewModel.ArchiverProduitSQL(produit, False)
                 End If
             Next
-            GestionBase.OpenBaseDeDonnees(False)
+            GestionBase.OpenBaseSandifeed(False)
         End If
         ProduitADesarchive = Nothing
         ListeProduitsASupprimer = Nothing
