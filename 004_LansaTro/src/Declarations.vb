@@ -1355,4 +1355,9 @@ Public Module Declarations
 #End Region
 
 
+    ''' <summary>
+    ''' True once the technician's update has been checked in this session.
+    ''' </summary>
+    Public MAJ_TECHNICIEN_VERIFIE As Boolean = False
+
 End Module

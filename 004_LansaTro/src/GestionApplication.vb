@@ -437,7 +437,7 @@ Module GestionApplication
     ''' default back when the key is missing. Every key the code asks for therefore ends up present
     ''' in the file.
     ''' </summary>
-    Function LectureParametre(ByVal nomTypeParametre As String, ByVal nomParametre As String, ByVal valeurParDefaut As String, _
+    Function LectureParametre(ByVal nomTypeParametre As String, ByVal nomParametre As String, Optional ByVal valeurParDefaut As String = "", _
                               Optional ByVal valeurAChanger As String = "", Optional ByVal isKrypt As Boolean = False, Optional ByVal fileName As String = "") As String
         Dim valeurRecup As String
         Dim nbcar As Integer

@@ -630,4 +630,19 @@ Partial Module GestionBase
 #Region "TiragesTracksWhens"
 #End Region
 
+    ''' <summary>
+    ''' The same base under the names its callers use.
+    ''' </summary>
+    Public Function OpenBaseCaltalin(Optional reparationFait As Boolean = False) As Boolean
+        Return OpenBaseSandifeed(reparationFait)
+    End Function
+
+    Public Function OpenBaseDeDonnees(Optional reparationFait As Boolean = False) As Boolean
+        Return OpenBaseSandifeed(reparationFait)
+    End Function
+
+    Public Sub CloseBaseCaltalin()
+        CloseBaseSandifeed()
+    End Sub
+
 End Module

@@ -1362,4 +1362,13 @@ Module GestionDonnees
 
     End Function
 
+    ''' <summary>
+    ''' The product tables, in the order they are walked.
+    ''' </summary>
+    Private Enum ETable
+        PRODUIT
+        PRODUIT_REGIONAL
+        PRODUIT_NATIONAL
+    End Enum
+
 End Module

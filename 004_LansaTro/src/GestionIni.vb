@@ -24,14 +24,14 @@ Public Class GestionIni
         If Not VERSION_TEST Then
             If Dir(REP_APPLI, FileAttribute.Directory) = "" Then
                 If Dir(REP_COMMONDOC & "\Sandifeed", FileAttribute.Directory) <> "" Then
-                    monConfig.ApplicationSandifeedInstalle = True
+                    monConfig.ApplicationCaltalinInstalle = True
                 Else
                     System.IO.Directory.CreateDirectory(REP_APPLI)
                 End If
             End If
             If Dir(REP_INI, FileAttribute.Directory) = "" Then
                 If Dir(REP_MESDOCS & "\Sandifeed", FileAttribute.Directory) <> "" Then
-                    monConfig.ApplicationSandifeedInstalle = True
+                    monConfig.ApplicationCaltalinInstalle = True
                 Else
                     System.IO.Directory.CreateDirectory(REP_INI)
                 End If
@@ -39,7 +39,7 @@ Public Class GestionIni
         Else
             If Dir(REP_APPLI, FileAttribute.Directory) = "" Then
                 If Dir(REP_COMMONDOC & "\Sandifeed_test", FileAttribute.Directory) <> "" Then
-                    monConfig.ApplicationSandifeedInstalle = True
+                    monConfig.ApplicationCaltalinInstalle = True
                 Else
                     If Dir(REP_COMMONDOC & "\Sandifeed", FileAttribute.Directory) <> "" Then
                         System.IO.Directory.CreateDirectory(REP_APPLI)
@@ -49,7 +49,7 @@ Public Class GestionIni
             End If
             If Dir(REP_INI, FileAttribute.Directory) = "" Then
                 If Dir(REP_MESDOCS & "\Sandifeed_test", FileAttribute.Directory) <> "" Then
-                    monConfig.ApplicationSandifeedInstalle = True
+                    monConfig.ApplicationCaltalinInstalle = True
                 Else
                     If Dir(REP_MESDOCS & "\Sandifeed", FileAttribute.Directory) <> "" Then
                         System.IO.Directory.CreateDirectory(REP_INI)
@@ -58,7 +58,7 @@ Public Class GestionIni
                 End If
             End If
         End If
-        If monConfig.ApplicationSandifeedInstalle Then
+        If monConfig.ApplicationCaltalinInstalle Then
             REP_INI = monConfig.RepIni
             REP_APPLI = monConfig.RepAppli
         End If

@@ -80,17 +80,17 @@ Public Class ImpressionProduits
         Dim texteEspece As String
         Select Case typeProduit
             Case EnumsApplication.Location.ELEVEUR
-                texteEspece = GestionTraduction.Traduire("Liste des produits des éleveurs", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN)
+                texteEspece = GestionTraduction.Traduire("Liste des produits des éleveurs", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
             Case EnumsApplication.Location.REGIONAL
                 If GestionInterfaces.ApplicationJalveLio.Icownic() Then
-                    texteEspece = GestionTraduction.Traduire("Liste des produits des clients", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN)
+                    texteEspece = GestionTraduction.Traduire("Liste des produits des clients", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Else
-                    texteEspece = GestionTraduction.Traduire("Liste des produits régionaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN)
+                    texteEspece = GestionTraduction.Traduire("Liste des produits régionaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 End If
             Case EnumsApplication.Location.NATIONAL
-                texteEspece = GestionTraduction.Traduire("Liste des produits nationaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN)
+                texteEspece = GestionTraduction.Traduire("Liste des produits nationaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
             Case EnumsApplication.Location.MONDIAL
-                texteEspece = GestionTraduction.Traduire("Liste des produits mondiaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN)
+                texteEspece = GestionTraduction.Traduire("Liste des produits mondiaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
         End Select
         Dim C As Single = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(texteEspece, True))
         ' Starts at (page width − title width) / 2 so the title is centred.
@@ -128,7 +128,7 @@ Public Class ImpressionProduits
             ' and row cell counts must both equal the table's column count, or cells wrap into the
             ' wrong row.
             If (titre <> "Eleveur" Or typeProduit = EnumsApplication.Location.ELEVEUR) AndAlso (titre <> "Prix" Or typeProduit <> EnumsApplication.Location.MONDIAL) Then
-                Dim cell As New PdfPCell(New Phrase(GestionTraduction.Traduire(titre, False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), helveticaBold))
+                Dim cell As New PdfPCell(New Phrase(GestionTraduction.Traduire(titre, False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), helveticaBold))
                 cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
                 cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                 cell.Border = Rectangle.TOP_BORDER + Rectangle.LEFT_BORDER

@@ -524,4 +524,9 @@ Partial Public Class Ration
 
     Public Event RationChanged As EventHandler
 
+    ''' <summary>
+    ''' The print model chosen for this ration.
+    ''' </summary>
+    Public Property ModeleX As Modele
+
 End Class

@@ -38,4 +38,21 @@ Module Stopwatch
     End Sub
 
 
+    Private TimerConnection As Int64
+
+    Public Sub StartTimerConnection()
+
+        QueryPerformanceCounter(TimerConnection)
+
+    End Sub
+
+    Public Function GetTimerConnectionInSeconds() As Long
+
+        Dim maintenant, frequenceConnexion As Int64
+        QueryPerformanceCounter(maintenant)
+        QueryPerformanceFrequency(frequenceConnexion)
+        Return (maintenant - TimerConnection) \ frequenceConnexion
+
+    End Function
+
 End Module
