@@ -1891,4 +1891,11 @@ Module FunctionsApplication
 
 #End Region
 
+    ''' <summary>
+    ''' Shows the wait cursor over the whole application until it is set back.
+    ''' </summary>
+    Public Sub DisplayWaitCursor()
+        Mouse.OverrideCursor = Cursors.Wait
+    End Sub
+
 End Module

@@ -16,7 +16,7 @@ Public Class GestionCentralisation
         If Faire_Centralisation Then
 
             If CONNEXION_ADSL Then
-                CONNEXION_ADSL_OUVERTE = ConnexionInternetActive()
+                CONNEXION_ADSL_OUVERTE = Services.Connexion.GestionConnexion.ConnexionInternetActive()
 
                 If CONNEXION_ADSL_OUVERTE Then
 
@@ -115,7 +115,7 @@ Public Class GestionCentralisation
         Dim listetables() As String = {"COMPOSITION_PRODUIT", "TYPE_PRIX_PRODUIT", "NUTRIMENT_PRODUIT", "PRODUIT_TYPE_FOURRAGE", "PRODUIT_OBJECTIF_MINERAL",
                                       "PRODUIT"}
 
-        For Each tab In listetables
+        For Each tab As String In listetables
             myBaseConnector.LanceRequete("delete from " & tab & " where statut = " & CStr(CByte(3)))
         Next
 

@@ -72,7 +72,7 @@ Partial Public Class ITKEpuisette
                                     Select aet).ToList
 
                 Case EcranAtelier.Epuisette
-                    listeAteliers = AtelierEleveurRepository.GetListeAteliersTypeEpuistte(EleveurEnCoursITK.Code_eleveur)
+                    listeAteliers = AtelierEleveurViewModel.GetListeAteliersTypeEpuistte(EleveurEnCoursITK.Code_eleveur)
 
                     ' Verifier si presence atelier fabrique
                     ' Si presence fabrique, verifier si on a une production

@@ -232,7 +232,7 @@ Public Class ITKViewModel
                          Where it.Code_itk = itk.Code_itk _
                              And it.Code_user = Declarations.CODE_TECHNICIEN_BASE _
                              And it.Code_region_user = Declarations.CODE_REGION_BASE _
-                             And it.Date_creation >= itk.Date_creation And it.Date_creation < itk.Date_creation.AddSeconds(1)).First
+                             And it.Date_creation >= itk.Date_creation And it.Date_creation < itk.Date_creation.Value.AddSeconds(1)).First
 
             db.ITK.DeleteOnSubmit(itkASuppr)
 
@@ -544,7 +544,7 @@ Public Class ITKViewModel
 
                                 ' Code_produit.Value throws when a row has no product. The outer
                                 ' catch then discards the pending inserts.
-                                Dim qteITK As New QuantiteProduitITK With {.Code_itk = ITKEnCours.Code_itk, .Code_produit = qte.Code_produit.Value,
+                                Dim qteITK As New QuantiteProduitITK With {.Code_itk = ITKEnCours.Code_itk, .Code_produit = qte.Code_produit,
                                         .Code_user = Declarations.CODE_TECHNICIEN_BASE,
                                         .Code_region_user = Declarations.CODE_REGION_BASE, .No_tableau = noTableau, .Code_etape_itk = codeEtape,
                                         .No_colonne = noColonne, .No_ordre = noBloc}
@@ -569,7 +569,7 @@ Public Class ITKViewModel
                     For Each qte As TableauRation In listeQuantites
                         ' Each product code is listed once, so each matching product is updated
                         ' once.
-                        If Not listeCodesProduits.Contains(qte.Code_produit.Value) Then listeCodesProduits.Add(qte.Code_produit.Value)
+                        If Not listeCodesProduits.Contains(qte.Code_produit) Then listeCodesProduits.Add(qte.Code_produit)
                     Next
                 End If
             End If

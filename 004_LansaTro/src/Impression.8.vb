@@ -136,7 +136,7 @@ Partial Module Impression
                 Dim optiP As New OptiPhibreView()
                 optiP.Init(RationEnCours, myRation)
                 ' A collapsed OptiPhibre view prints nothing at all, not even the header.
-                If Not (optiP.Affichage = Visibility.Collapsed) Then
+                If Not (optiP.Affichage = Windows.Visibility.Collapsed) Then
                     label = optiP.Entete
                     canvas.SetFontAndSize(bf_helv_bold, 9 * myBouton.Ech)
                     hauteurString = PointsToMillimeters(9 * myBouton.Ech)
@@ -214,12 +214,12 @@ Partial Module Impression
             viewProd.Rafraichit(RationEnCours, myRation)
             ' The block is skipped only when both the full and the short production displays are
             ' collapsed.
-            If viewProd.Affiche = Visibility.Collapsed And viewProd.AfficheGMQPetit = Visibility.Collapsed Then
+            If viewProd.Affiche = Windows.Visibility.Collapsed And viewProd.AfficheGMQPetit = Windows.Visibility.Collapsed Then
                 Exit Sub
             End If
             ' When the header is visible, the fixed translated title is printed. Otherwise the
             ' short GMQ name stands in as the title.
-            If viewProd.AfficheEntete = Visibility.Visible Then    '----Titre et nom du GMQ en entier----
+            If viewProd.AfficheEntete = Windows.Visibility.Visible Then    '----Titre et nom du GMQ en entier----
                 label = Traduire("Production permise", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 12 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(12 * myBouton.Ech)
@@ -246,7 +246,7 @@ Partial Module Impression
                 img.SetAbsolutePosition(ConvertX(myBouton.Xpos) + (RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2 - img.ScaledWidth / 2), ConvertY(myBouton.Ypos + (10 * myBouton.Ech) + PointsToMillimeters(img.ScaledHeight)))
                 doc.Add(img)
             End If
-            If viewProd.AffichePerformance = Visibility.Visible Then
+            If viewProd.AffichePerformance = Windows.Visibility.Visible Then
                 label = viewProd.ValeurPerformance
             Else
                 label = viewProd.ValeurGMQPetit
@@ -259,7 +259,7 @@ Partial Module Impression
             largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
             AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2, ConvertY(myBouton.Ypos + hauteurString + (34 * myBouton.Ech)), 0)
 
-            If viewProd.AffichePerformance = Visibility.Visible Then
+            If viewProd.AffichePerformance = Windows.Visibility.Visible Then
                 label = Traduire("Performance objectif : ", False, False, "")
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurString = PointsToMillimeters(10 * myBouton.Ech)
@@ -313,7 +313,7 @@ Partial Module Impression
             ' Init needs the calculated indicators and the breeding criteria. A collapsed result
             ' means nothing is printed for this section.
             viewProd.Init(myRation.IndicateurDonneesViewModel.ListeIndicateursCalcul, RationEnCours.CriteresViewModel.criteresElevage)
-            If viewProd.Affichage = Visibility.Collapsed Then
+            If viewProd.Affichage = Windows.Visibility.Collapsed Then
                 Exit Sub
             End If
             If GestionInterfaces.ApplicationJalveLio.Icownic Then

@@ -29,6 +29,7 @@ Public Class ImpressionCDC
 
     Private _produitEnCours As ProduitMetier
     Private _cdcACalculer As EvremexCDC
+    Private _listeNutriments As List(Of NutrimentProduit)
     Private nomFichierPDFLocal As String
     Private nomFichierPDFTmp As String
     Private fichierTemp As System.IO.FileStream
@@ -153,7 +154,7 @@ Public Class ImpressionCDC
             If Me._produitEnCours.ProprietesRation.Prix.PrixExprimeEnMS Then
                 prix = Me._produitEnCours.ProprietesRation.Prix.GetPrix() * 1000
             Else
-                Dim ms As Single = RenvoieMSProduit(Me._produitEnCours.CodeProduit.CodeElement, Me._produitEnCours.CodeProduit.CodeUser, Me._produitEnCours.CodeProduit.CodeRegion)
+                Dim ms As Single = NutrimentProduitRepository.RenvoieMSProduit(Me._produitEnCours.CodeProduit.CodeElement, Me._produitEnCours.CodeProduit.CodeUser, Me._produitEnCours.CodeProduit.CodeRegion)
                 ' When the price is not already expressed in MS, it is first scaled by the MS
                 ' percentage. For example, price 0.45 with MS 88 gives 0.45 × 88 / 100 × 1000 =
                 ' 396. In the MS case, 0.45 simply gives 450.

@@ -75,4 +75,11 @@ Public Class IndicateurRepository
         Return False
 
     End Function
+    ''' <summary>
+    ''' What a failed read hands back: the default it is given.
+    ''' </summary>
+    Private Shared Function ReturnDefautOnError(Of T)(defaut As T) As T
+        Return defaut
+    End Function
+
 End Class

@@ -66,4 +66,13 @@ Public Class InstallationManager
 #End Region
 
 
+    Private langueISO As String
+
+    ''' <summary>
+    ''' The running assembly's name in lower case, e.g. to tell a test build by its name.
+    ''' </summary>
+    Private Function RenvoieNomAsseblyLower() As String
+        Return Assembly.GetExecutingAssembly().GetName().Name.ToLower()
+    End Function
+
 End Class

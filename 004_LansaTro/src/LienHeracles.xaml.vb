@@ -505,7 +505,7 @@ Public Class LienHeracles
             ' first match is used, and without one the name is split from the HERACLES Nom.
             Dim leCont As TableauHeraclesContacts = Aggregate con In listeEleveursContacts
                                                         Where con.Code_eleveur = ID
-                                                        Into FirstOrDefault(con)
+                                                        Into FirstOrDefault()
             If IsNothing(leCont) Then
                 ' On récupère le Nom et le Prénom dans le contact
                 PID = InStr(SelectedItemEleveur.Nom, " ")
@@ -682,7 +682,7 @@ Public Class LienHeracles
             Dim WindowFicheDetaillee = New WindowVide
 
             'Paramétre la fenêtre pour laquelle cette page sera à l'intérieur
-            WindowFicheDetaillee.Owner = MyMainWindow()
+            WindowFicheDetaillee.Owner = MyMainWindow
 
             'Insére
             WindowFicheDetaillee.Content = FicheDetaillee

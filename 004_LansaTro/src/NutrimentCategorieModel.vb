@@ -62,7 +62,7 @@ Public Class NutrimentCategorieModel
     End Sub
 
     Public Sub ChargerListeCategories()
-        _listeCategories = CategorieRepository.GetListeElements()
+        _listeCategories = CategorieRepository.GetListeElements(False)
     End Sub
 
     Public Function GetListeNutrimentsByCodeCategorie(ByVal codeCategorie As Integer) As List(Of Integer)

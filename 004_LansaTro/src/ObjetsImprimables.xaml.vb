@@ -343,7 +343,7 @@ Partial Public Class ObjetsImprimables
                     ' Navigating from here raises Navigating on this page, which calls
                     ' BtnFermerClick with sender Me. That call takes the Else branch and returns
                     ' True, so this move is not blocked.
-                    NavigationService.Navigate(ApplicationJalveLio.RenvoiePageVide)
+                    NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
                 Else
                     Return True
                 End If

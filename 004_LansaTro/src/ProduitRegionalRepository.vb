@@ -282,4 +282,15 @@ Public Class ProduitRegionalRepository
 
     End Function
 
+    ''' <summary>
+    ''' Every regional product of every region, mineral-card (MAC) products included.
+    ''' </summary>
+    Public Shared Function GetListeAllProduitsRegionauxEtMAC() As List(Of ProduitRegional)
+
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+
+        Return (From source In Declarations.db.ProduitRegional Select source).ToList()
+
+    End Function
+
 End Class
