@@ -16,6 +16,9 @@ Module GestionApplication
     Private WithEvents _ad As ApplicationDeployment
 
     Private Declare Function SHChangeNotify Lib "Shell32.dll" (ByVal wEventID As Integer, ByVal uFlags As Integer, ByVal dwItem1 As Integer, ByVal dwItem2 As Integer) As Integer
+    ' Shell32's event and flag values for SHChangeNotify.
+    Private Const SHCNE_ASSOCCHANGED As Integer = &H8000000
+    Private Const SHCNF_IDLIST As Integer = 0
 
     ''' <summary>
     ''' The search for an old SANDEASY.INI runs only when SANDIFEED.INI is absent from REP_INI; if

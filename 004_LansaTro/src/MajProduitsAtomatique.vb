@@ -385,7 +385,7 @@ Public Class MajProduitsAtomatique
                         Dim builder = TransfertDirector.InitBuilder(item, Location.ELEVEUR, _logger).SetDestination(itemProduit).SetMajPrix(True).SetMajAutomatique(True)
                         builder.LancerTransfert()
                     Else
-                        cr = TransfertProduitMAJ(item, item.RegionX,
+                        cr = TransfertProduitModule.TransfertProduitMAJ(item, item.RegionX,
                                                                  Location.REGIONAL, Location.ELEVEUR,
                                                                  itemProduit, , True)
                         _logger.Log(cr)
@@ -482,7 +482,7 @@ Public Class MajProduitsAtomatique
                     Dim builder = TransfertDirector.InitBuilder(item, Location.ELEVEUR, _logger).SetDestination(itemProduit).SetMajPrix(True).SetMajAutomatique(True)
                     builder.LancerTransfert()
                 Else
-                    cr = TransfertProduitMAJ(item, item.RegionX,
+                    cr = TransfertProduitModule.TransfertProduitMAJ(item, item.RegionX,
                                      Location.REGIONAL, Location.ELEVEUR,
                                      itemProduit, , True)
                     _logger.Log(cr)
@@ -561,7 +561,7 @@ Public Class MajProduitsAtomatique
                 Dim builder = TransfertDirector.InitBuilder(item, Location.ELEVEUR, _logger).SetDestination(newProduit2).SetMajPrix(False).SetMajAutomatique(True)
                 builder.LancerTransfert()
             Else
-                cr = TransfertProduitMAJ(item, item.RegionX,
+                cr = TransfertProduitModule.TransfertProduitMAJ(item, item.RegionX,
                      Location.REGIONAL, Location.ELEVEUR,
                      newProduit2, , True)
             End If
@@ -602,7 +602,7 @@ Public Class MajProduitsAtomatique
                 Dim builder = TransfertDirector.InitBuilder(item, Location.ELEVEUR, _logger).SetMajPrix(False).SetMajAutomatique(True)
                 builder.LancerTransfert()
             Else
-                cr = TransfertProduitMAJ(item, item.RegionX,
+                cr = TransfertProduitModule.TransfertProduitMAJ(item, item.RegionX,
                                              Location.REGIONAL, Location.ELEVEUR,
                                              , , True)
                 _logger.Log(cr)
@@ -614,7 +614,7 @@ Public Class MajProduitsAtomatique
                     Dim builder = TransfertDirector.InitBuilder(item, Location.ELEVEUR, _logger).SetDestination(itemProduit).SetMajPrix(False).SetMajAutomatique(True)
                     builder.LancerTransfert()
                 Else
-                    cr = TransfertProduitMAJ(item, item.RegionX,
+                    cr = TransfertProduitModule.TransfertProduitMAJ(item, item.RegionX,
                                              Location.REGIONAL, Location.ELEVEUR,
                                              itemProduit, , True)
                     _logger.Log(cr)

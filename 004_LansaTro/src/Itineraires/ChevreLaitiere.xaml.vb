@@ -519,8 +519,8 @@ Namespace Itineraires
             EcritFunctionName(Reflection.MethodInfo.GetCurrentMethod())
 
             '----- Etape 1 -----
-            RemplirListeContorle(lvEoliaMB.ItemsSource, controleParamMBEolia)
-            RemplirListeContorle(lvEoliaLactation.ItemsSource, controleParamLactEolia)
+            RemplirListeContorle(Of ProduitEolia)(lvEoliaMB.ItemsSource, controleParamMBEolia)
+            RemplirListeContorle(Of ProduitEolia)(lvEoliaLactation.ItemsSource, controleParamLactEolia)
             '----- Etape 2 -----
             Dim listeRationLact As New List(Of Calcul)
             listeRationLact.Add(cbRationLactationDebut.SelectedItem)
@@ -540,9 +540,9 @@ Namespace Itineraires
             EcritFunctionName(Reflection.MethodInfo.GetCurrentMethod())
 
             '----- Etape 1 -----
-            RemplirListeContorle(dgLactation.ItemsSource, controleLactation)
-            RemplirListeContorle(dgPreparation.ItemsSource, controlePreparation)
-            RemplirListeContorle(dgMBauPic.ItemsSource, controleMBauPic)
+            RemplirListeContorle(Of TableauRation)(dgLactation.ItemsSource, controleLactation)
+            RemplirListeContorle(Of TableauRation)(dgPreparation.ItemsSource, controlePreparation)
+            RemplirListeContorle(Of TableauRation)(dgMBauPic.ItemsSource, controleMBauPic)
             ' The efficacy controls expose their items through DataContext.
             RemplirListeContorle(Of ProduitEoliaITK)(optLactEfficaciteRes.DataContext, controleLactEolia)
             RemplirListeContorle(Of ProduitEoliaITK)(optMBEfficaciteRes.DataContext, controleMBEolia)
@@ -747,15 +747,15 @@ Namespace Itineraires
 
             If Not EstControleEgal(listeLactCalcul, controleRationsLactation) Then
                 Return True
-            ElseIf Not EstControleEgal(lvEoliaLactation.ItemsSource, controleParamLactEolia) Then
+            ElseIf Not EstControleEgal(Of ProduitEolia)(lvEoliaLactation.ItemsSource, controleParamLactEolia) Then
                 Return True
-            ElseIf Not EstControleEgal(lvEoliaMB.ItemsSource, controleParamMBEolia) Then
+            ElseIf Not EstControleEgal(Of ProduitEolia)(lvEoliaMB.ItemsSource, controleParamMBEolia) Then
                 Return True
-            ElseIf Not EstControleEgal(dgLactation.ItemsSource, controleLactation) Then
+            ElseIf Not EstControleEgal(Of TableauRation)(dgLactation.ItemsSource, controleLactation) Then
                 Return True
-            ElseIf Not EstControleEgal(dgMBauPic.ItemsSource, controleMBauPic) Then
+            ElseIf Not EstControleEgal(Of TableauRation)(dgMBauPic.ItemsSource, controleMBauPic) Then
                 Return True
-            ElseIf Not EstControleEgal(dgPreparation.ItemsSource, controlePreparation) Then
+            ElseIf Not EstControleEgal(Of TableauRation)(dgPreparation.ItemsSource, controlePreparation) Then
                 Return True
             ElseIf Not EstControleEgal(Of ProduitEoliaITK)(optLactEfficaciteRes.DataContext, controleLactEolia) Then
                 Return True
@@ -1040,7 +1040,7 @@ Namespace Itineraires
                 ' differs from the snapshot, so efficacy values entered earlier survive going back
                 ' and forth.
                 If Not IsNothing(controleParamMBEolia) Then
-                    If Not EstControleEgal(lvEoliaMB.ItemsSource, controleParamMBEolia) _
+                    If Not EstControleEgal(Of ProduitEolia)(lvEoliaMB.ItemsSource, controleParamMBEolia) _
                     Or lvEoliaMB.Items.Count <> optMBEfficaciteRes.GetItems.Count Then
                         '----- Chargement des produits Eolia MB -----
                         optMBEfficaciteRes.Init(lvEoliaMB.ItemsSource, NO_BLOC_MB, CODE_ETAPE_CL_MB, ViewModel.ITKEnCours)
@@ -1051,7 +1051,7 @@ Namespace Itineraires
                 End If
 
                 If Not IsNothing(controleParamLactEolia) Then
-                    If Not EstControleEgal(lvEoliaLactation.ItemsSource, controleParamLactEolia) _
+                    If Not EstControleEgal(Of ProduitEolia)(lvEoliaLactation.ItemsSource, controleParamLactEolia) _
                  Or lvEoliaLactation.Items.Count <> optLactEfficaciteRes.GetItems.Count Then
                         '----- Chargement des produits Eolia Lact -----
                         optLactEfficaciteRes.Init(lvEoliaLactation.ItemsSource, NO_BLOC_LACTATION, CODE_ETAPE_CL_LACTATION, ViewModel.ITKEnCours)
