@@ -419,4 +419,11 @@ Public Class BrebisAllaitanteViewModel
 
     End Sub
 
+    ''' <summary>
+    ''' The dairy-ewe tables are saved with 4 columns, the suckler-ewe lactation table with 3.
+    ''' </summary>
+    Public Overloads Function ChargeTableaux(codeEtape As Integer, noTableau As Integer, estBrebisLaitieres As Boolean) As List(Of TableauRation)
+        Return ChargeTableaux(codeEtape, noTableau, If(estBrebisLaitieres, 4, 3))
+    End Function
+
 End Class

@@ -542,8 +542,6 @@ Public Class ITKViewModel
 
                             If Not IsNothing(q) Then
 
-                                ' Code_produit.Value throws when a row has no product. The outer
-                                ' catch then discards the pending inserts.
                                 Dim qteITK As New QuantiteProduitITK With {.Code_itk = ITKEnCours.Code_itk, .Code_produit = qte.Code_produit,
                                         .Code_user = Declarations.CODE_TECHNICIEN_BASE,
                                         .Code_region_user = Declarations.CODE_REGION_BASE, .No_tableau = noTableau, .Code_etape_itk = codeEtape,
@@ -661,5 +659,83 @@ Public Class ITKViewModel
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Reads back a table that AjouterQuantiteProduitsITK saved for the current plan: one line per
+    ''' saved row (No_ordre), each cell in the Quantite of its column, up to colonnes columns.
+    ''' </summary>
+    Public Function ChargeTableaux(codeEtape As Integer, Optional noTableau As Integer = 1, Optional colonnes As Integer = 7) As List(Of TableauRation)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Dim cellules = (From qte In db.QuantiteProduitITK
+                            Where qte.Code_itk = ITKEnCours.Code_itk AndAlso qte.Code_user = CODE_TECHNICIEN_BASE _
+                                AndAlso qte.Code_region_user = CODE_REGION_BASE AndAlso qte.No_tableau = noTableau _
+                                AndAlso qte.Code_etape_itk = codeEtape AndAlso qte.No_colonne <= colonnes
+                            Select qte).ToList()
+            Dim liste As New List(Of TableauRation)
+            For Each ligne In cellules.GroupBy(Function(qte) qte.No_ordre).OrderBy(Function(g) g.Key)
+                Dim codeProduit As Integer = ligne.First.Code_produit
+                Dim tableau As New TableauRation With {.Code_produit = codeProduit, .Ordre = ligne.Key,
+                    .Produit = (From prod In db.Produit Where prod.Code_produit = codeProduit AndAlso prod.Code_user = CODE_TECHNICIEN_BASE _
+                                    AndAlso prod.Code_region_user = CODE_REGION_BASE Select prod).FirstOrDefault}
+                For Each cellule In ligne
+                    Select Case cellule.No_colonne
+                        Case 1 : tableau.Quantite1 = cellule.Valeur
+                        Case 2 : tableau.Quantite2 = cellule.Valeur
+                        Case 3 : tableau.Quantite3 = cellule.Valeur
+                        Case 4 : tableau.Quantite4 = cellule.Valeur
+                        Case 5 : tableau.Quantite5 = cellule.Valeur
+                        Case 6 : tableau.Quantite6 = cellule.Valeur
+                        Case 7 : tableau.Quantite7 = cellule.Valeur
+                    End Select
+                Next
+                liste.Add(tableau)
+            Next
+            Return liste
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return New List(Of TableauRation)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' One line per product of the given rations, with its quantity (Quantite_MB) in each ration
+    ''' in Quantite1, Quantite2 and Quantite3, in the order of the rations. A missing ration leaves
+    ''' its column empty.
+    ''' </summary>
+    Public Function RemplirTableau(ParamArray rations() As Calcul) As List(Of TableauRation)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Dim liste As New List(Of TableauRation)
+            For colonne = 1 To rations.Length
+                If IsNothing(rations(colonne - 1)) Then Continue For
+                Dim codeCalcul As Integer = rations(colonne - 1).Code_calcul
+                For Each quantite In (From calProd In db.QuantiteCalcul Where calProd.Code_calcul = codeCalcul AndAlso calProd.Code_user = CODE_TECHNICIEN_BASE _
+                                          AndAlso calProd.Code_region_user = CODE_REGION_BASE Select calProd).ToList()
+                    Dim codeProduit As Integer = quantite.Code_produit
+                    Dim ligne = liste.FirstOrDefault(Function(l) l.Code_produit = codeProduit)
+                    If IsNothing(ligne) Then
+                        ligne = New TableauRation With {.Code_produit = codeProduit,
+                            .Produit = (From prod In db.Produit Where prod.Code_produit = codeProduit AndAlso prod.Code_user = CODE_TECHNICIEN_BASE _
+                                            AndAlso prod.Code_region_user = CODE_REGION_BASE Select prod).FirstOrDefault}
+                        liste.Add(ligne)
+                    End If
+                    Select Case colonne
+                        Case 1 : ligne.Quantite1 = quantite.Quantite_MB
+                        Case 2 : ligne.Quantite2 = quantite.Quantite_MB
+                        Case 3 : ligne.Quantite3 = quantite.Quantite_MB
+                    End Select
+                Next
+            Next
+            Return liste
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function RemplirTableauLactation(calDebut As Calcul, calMilieu As Calcul, calFin As Calcul) As List(Of TableauRation)
+        Return RemplirTableau(calDebut, calMilieu, calFin)
+    End Function
 
 End Class

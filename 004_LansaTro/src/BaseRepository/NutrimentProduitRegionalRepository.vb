@@ -22,5 +22,20 @@ Public Class NutrimentProduitRegionalRepository
         End Try
     End Function
 
+    ''' <summary>
+    ''' Returns nutrient 1 (MS) of one regional product in one region, like its national twin: 100
+    ''' when no value is found or the read fails.
+    ''' </summary>
+    Friend Shared Function RenvoieMSProduitRegional(ByVal code_produit_regional As Integer, ByVal code_region As Integer) As Single
+        Dim valeurMS As Single = 100
+        Try
+            Dim ms = GetListeElementsProduitRegional(code_produit_regional, code_region).LastOrDefault(Function(nutr) nutr.Code_nutriment = 1)
+            If Not IsNothing(ms) AndAlso ms.Valeur.HasValue Then valeurMS = ms.Valeur.Value
+        Catch ex As Exception
+            EcritLog(ex.Message)
+        End Try
+        Return valeurMS
+    End Function
+
 End Class
 End Namespace
