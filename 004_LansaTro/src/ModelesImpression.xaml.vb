@@ -237,4 +237,50 @@ Partial Public Class ModelesImpression
 
 #End Region
 
+    ''' <summary>
+    ''' Shows the list for CONSULTATION_LISTE and the template sheet otherwise, then updates the
+    ''' band buttons.
+    ''' </summary>
+    Private Sub AfficherEcran(ByVal newEcran As EtatEcran)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        EcranEnCours = newEcran
+        If EcranEnCours = EtatEcran.CONSULTATION_LISTE Then
+            grdListe.Visibility = Visibility.Visible
+            grdFiche.Visibility = Visibility.Collapsed
+        Else
+            grdListe.Visibility = Visibility.Collapsed
+            grdFiche.Visibility = Visibility.Visible
+        End If
+        MiseAJourAffichageBoutonAction()
+    End Sub
+
+    Private Sub MiseAJourAffichageBoutonAction()
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        ucBandeauButtons.MiseAJourAffichageBoutonAction(EcranEnCours, lvModeles.SelectedIndex, EcranModeleEnCours)
+    End Sub
+
+    ''' <summary>
+    ''' Lists the templates of the level being managed for this base: the obsolete ones when
+    ''' chkObsolete is ticked, the others when it is not.
+    ''' </summary>
+    Private Sub ChargerListeElement()
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        Try
+            Dim obsoletes As Boolean = chkObsolete.IsChecked.GetValueOrDefault
+            Select Case EcranModeleEnCours
+                Case Location.ELEVEUR
+                    lvModeles.ItemsSource = (From modele In db.Modele Where modele.Code_user = CODE_TECHNICIEN_BASE AndAlso modele.Code_region_user = CODE_REGION_BASE _
+                                             AndAlso modele.Obsolete.GetValueOrDefault = obsoletes Order By modele.Nom).ToList
+                Case Location.REGIONAL
+                    lvModeles.ItemsSource = (From modele In db.ModeleRegional Where modele.Code_region = CODE_REGION_BASE _
+                                             AndAlso modele.Obsolete.GetValueOrDefault = obsoletes Order By modele.Nom).ToList
+                Case Location.NATIONAL
+                    lvModeles.ItemsSource = (From modele In db.ModeleNational Where modele.Code_pays = CODE_PAYS_BASE _
+                                             AndAlso modele.Obsolete.GetValueOrDefault = obsoletes Order By modele.Nom).ToList
+            End Select
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+        End Try
+    End Sub
+
 End Class
