@@ -16,6 +16,9 @@ Module GestionApplication
     Private WithEvents _ad As ApplicationDeployment
 
     Private Declare Function SHChangeNotify Lib "Shell32.dll" (ByVal wEventID As Integer, ByVal uFlags As Integer, ByVal dwItem1 As Integer, ByVal dwItem2 As Integer) As Integer
+    ' Shell32's event and flag values for SHChangeNotify.
+    Private Const SHCNE_ASSOCCHANGED As Integer = &H8000000
+    Private Const SHCNF_IDLIST As Integer = 0
 
     ''' <summary>
     ''' The search for an old SANDEASY.INI runs only when SANDIFEED.INI is absent from REP_INI; if
@@ -437,7 +440,7 @@ Module GestionApplication
     ''' default back when the key is missing. Every key the code asks for therefore ends up present
     ''' in the file.
     ''' </summary>
-    Function LectureParametre(ByVal nomTypeParametre As String, ByVal nomParametre As String, ByVal valeurParDefaut As String, _
+    Function LectureParametre(ByVal nomTypeParametre As String, ByVal nomParametre As String, Optional ByVal valeurParDefaut As String = "", _
                               Optional ByVal valeurAChanger As String = "", Optional ByVal isKrypt As Boolean = False, Optional ByVal fileName As String = "") As String
         Dim valeurRecup As String
         Dim nbcar As Integer

@@ -527,4 +527,9 @@ Partial Public Class Ration
     ''' <summary>The mineral specification change awaiting confirmation, with the products it archived.</summary>
     Public Property EtatCDCAConfirmer As EtatCDCAConfirmer
 
+    ''' <summary>
+    ''' The print model chosen for this ration.
+    ''' </summary>
+    Public Property ModeleX As Modele
+
 End Class
