@@ -170,7 +170,7 @@ Partial Public Class Ration
             ' An empty ration only triggers a warning; validation continues.
             If nombre_aliments = 0 Then
                 If Not ChargementCalcul Then
-                    AfficheAvertissementRationVide()
+                    GestionMessages.AfficheAvertissementRationVide()
                 End If
             End If
 
@@ -218,7 +218,7 @@ Partial Public Class Ration
                 ' vanish: 41.6 against 42.4 compares 42 with 42 and is not flagged.
                 If Math.Round(EtapeEnCours.Donnees.Apports.P, 0) < Math.Round(EtapeEnCours.Donnees.Besoins.P, 0) Then
                     Try
-                        Select Case CouleursGraphe.RenvoieCouleur(EtapeEnCours.Donnees, GraphType.Phosphores, Code_production.Value, CorrectionViewModel.CorrectionsCalcul, Me)
+                        Select Case CouleursGraphe.RenvoieCouleur(EtapeEnCours.Donnees, GraphType.P, Code_production.Value, CorrectionViewModel.CorrectionsCalcul, Me)
                             Case Declarations.COULEUR_RATION_CORRIGEE_FORTEMEMT_SOUS_ALIMENTATION, Declarations.COULEUR_RATION_CORRIGEE_SOUS_ALIMENTATION
 
                                 pbes_est_pas_atteint = True
@@ -229,7 +229,7 @@ Partial Public Class Ration
 
                 If Math.Round(EtapeEnCours.Donnees.Apports.Ca, 0) < Math.Round(EtapeEnCours.Donnees.Besoins.Ca, 0) Then
                     Try
-                        Select Case CouleursGraphe.RenvoieCouleur(EtapeEnCours.Donnees, GraphType.Calcium, Code_production.Value, CorrectionViewModel.CorrectionsCalcul, Me)
+                        Select Case CouleursGraphe.RenvoieCouleur(EtapeEnCours.Donnees, GraphType.Ca, Code_production.Value, CorrectionViewModel.CorrectionsCalcul, Me)
                             Case Declarations.COULEUR_RATION_CORRIGEE_FORTEMEMT_SOUS_ALIMENTATION, Declarations.COULEUR_RATION_CORRIGEE_SOUS_ALIMENTATION
 
                                 ' The calcium warning appears only when phosphorus is also short
@@ -252,7 +252,7 @@ Partial Public Class Ration
             ' The intake warning allows a 2% margin: with a requirement of 20 it fires above 20.4.
             If EtapeEnCours.Donnees.Apports.MSTI > EtapeEnCours.Donnees.Besoins.MSTI * 1.02 Then
                 If Not ChargementCalcul AndAlso Not silence Then
-                    AfficheAvertissementMSTI()
+                    GestionMessages.AfficheAvertissementMSTI()
                 End If
             End If
 
@@ -260,7 +260,7 @@ Partial Public Class Ration
                 Case 2, 3, 4, 51
                     If EtapeEnCours.Donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.GpH < 6.35 Then
                         If Not ChargementCalcul AndAlso Not silence Then
-                            AfficheAvertissementGpH()
+                            GestionMessages.AfficheAvertissementGpH()
                         End If
                     End If
 

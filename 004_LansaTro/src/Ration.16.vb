@@ -182,7 +182,7 @@ Partial Public Class Ration
         Next
         ' Deletion is done after the loop because a For Each list cannot be changed while it is
         ' enumerated.
-        For Each produitinfo In ListeProduitInfoASupprimer
+        For Each produitinfo As ProduitCalculInfo In ListeProduitInfoASupprimer
             ListeProduitCalculInfo.Remove(produitinfo)
         Next
     End Sub

@@ -254,7 +254,7 @@ Partial Public Class Ration
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         Dim encombrementLiquide As Single = 0
 
-        For Each produitCalcul In EtapeEnCours.Donnees.ListeProduitCumulee
+        For Each produitCalcul As ProduitCalcul In EtapeEnCours.Donnees.ListeProduitCumulee
             Dim codeProduit As Integer = produitCalcul.Code_produit
 
             ' The product is loaded on first use and cached on the item. Items whose code is not
@@ -374,7 +374,7 @@ Partial Public Class Ration
 
         ''Calculs Besoins en MSTI
         ''recuperation Quantite_MS_MSFI
-        For Each produitCalcul In donneesEnCours.ListeProduitCumulee
+        For Each produitCalcul As ProduitCalcul In donneesEnCours.ListeProduitCumulee
             Dim codeProduit As Integer = produitCalcul.Code_produit
 
             ' The product is loaded on first use and kept on the item. An unknown code leaves it
@@ -389,7 +389,7 @@ Partial Public Class Ration
 
         ''corrections sur le besoin MSTI
         If Not quantite_MSFI = 0 Then
-            For Each produitCalcul In donneesEnCours.ListeProduitCumulee
+            For Each produitCalcul As ProduitCalcul In donneesEnCours.ListeProduitCumulee
                 If (produitCalcul.ProduitX.EstUnTypeMSFI()) Then ' s'il s'agit d'un mf
                     If (Not (IsNothing(produitCalcul.ProduitCalculInfoX.IngestibiliteX))) Then
                         ingesti = produitCalcul.ProduitCalculInfoX.IngestibiliteX.Valeur

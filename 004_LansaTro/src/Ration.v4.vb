@@ -572,7 +572,7 @@ Partial Public Class Ration
 
         Stopwatch.ShowTimer()
         '........Produit_calcul_info
-        For Each produitInfo In rationCible.ListeProduitCalculInfo
+        For Each produitInfo As ProduitCalculInfo In rationCible.ListeProduitCalculInfo
             ' Info rows are kept only for products used in at least one step.
             If produitInfo.ListeEtapes.Count > 0 Then
                 Dim calculProduitCalInfo As New ProduitCalculInfo()
@@ -663,7 +663,7 @@ Partial Public Class Ration
 
         '.........Indicateurs economique
         EcritLog("IndicateurEconomiqueCalcul")
-        For Each indicateur In rationCible.IndicateurEconomiqueViewModel.ListeIndicateurEconomiqueASauvegarder
+        For Each indicateur As CalculLigneIndicateurEconomique In rationCible.IndicateurEconomiqueViewModel.ListeIndicateurEconomiqueASauvegarder
             Dim indicateurEconomiquecalcul = New CalculLigneIndicateurEconomique
             indicateurEconomiquecalcul.Code_calcul = rationCible.Code_calcul
             indicateurEconomiquecalcul.Code_ligne_indicateur_economique = indicateur.Code_ligne_indicateur_economique
@@ -684,7 +684,7 @@ Partial Public Class Ration
         End Try
 
         EcritLog("ListeApportBesoin")
-        For Each apportBesoin In rationCible.ListeApportBesoinASauvegarder
+        For Each apportBesoin As CalculApportBesoin In rationCible.ListeApportBesoinASauvegarder
             Dim apportBesoinCalcul = New CalculApportBesoin()
             apportBesoinCalcul.Code_calcul = rationCible.Code_calcul
             apportBesoinCalcul.Code_nutriment = apportBesoin.Code_nutriment
@@ -833,7 +833,7 @@ Partial Public Class Ration
         EcritLog("CommentaireCalcul")
         '........Commentaire_calcul
         If Not IsNothing(rationCible.ListeCommentaires) Then
-            For Each commentaire In rationCible.ListeCommentaires
+            For Each commentaire As CommentaireCalcul In rationCible.ListeCommentaires
                 ' An empty comment is not saved. In Visual Basic a Nothing text also compares
                 ' equal to "", so it is skipped too.
                 If commentaire.Texte_commentaire <> "" Then

@@ -4,6 +4,13 @@ Imports LansaTro.Declarations
 Partial Public Class Ration
     Inherits Calcul
     Implements IDisposable
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+
+    Protected Sub OnPropertyChanged(ByVal propertyName As String)
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
 
     Public PermutationEffectuee As Boolean = False
     Public ChargementCalcul As Boolean = False

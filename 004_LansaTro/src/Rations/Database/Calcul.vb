@@ -514,7 +514,7 @@ Partial Public Class Calcul
     ''' duplicated. The copy also keeps the same three key values, so it maps to the same CALCUL row
     ''' until they change.
     ''' </summary>
-    Public Function Clone() As Object Implements System.ICloneable.Clone
+    Public Overridable Function Clone() As Object Implements System.ICloneable.Clone
         Return MemberwiseClone()
     End Function
 

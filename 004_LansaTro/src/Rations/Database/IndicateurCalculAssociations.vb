@@ -221,6 +221,19 @@ Namespace Rations.Database
                 Next
             End If
         End Sub
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>Info row of a product newly put in the ration, used first at the given step.</summary>
+        Public Sub New(ByVal codeCalcul As Integer, ByVal produit As Produit, ByVal codeUser As Integer, ByVal codeRegionUser As Integer, ByVal codeEtape As Integer)
+            Code_calcul = codeCalcul
+            ProduitX = produit
+            If Not IsNothing(produit) Then Code_produit = produit.Code_produit
+            Code_user = codeUser
+            Code_region_user = codeRegionUser
+            ListeEtapes.Add(codeEtape)
+        End Sub
     End Class
 
 End Namespace
