@@ -1224,6 +1224,8 @@ Public Module Declarations
         ECRAN_ITK
         ECRAN_EPUISETTES
         ECRAN_CRITERES
+        SELECTION
+        RECHERCHE
     End Enum
 
 

@@ -118,4 +118,35 @@ Public Class MenuProductionView
         OnPropertyChanged("Active")
     End Sub
 
+    ''' <summary>Codes of the choice; a ration type or phase not chosen reads as 0.</summary>
+    Public ReadOnly Property CodeProduction As Integer
+        Get
+            Return ProductionChoisie.Code_production
+        End Get
+    End Property
+
+    Public ReadOnly Property CodeRace As Integer
+        Get
+            Return RaceChoisie.Code_race
+        End Get
+    End Property
+
+    Public ReadOnly Property CodeNiveau As Integer
+        Get
+            Return NiveauChoisi.Code_niveau
+        End Get
+    End Property
+
+    Public ReadOnly Property CodeTypeRation As Integer
+        Get
+            Return If(IsNothing(TypeRationChoisi), 0, TypeRationChoisi.Code_type_ration)
+        End Get
+    End Property
+
+    Public ReadOnly Property CodePhase As Integer
+        Get
+            Return If(IsNothing(PhaseChoisie), 0, PhaseChoisie.Code_phase)
+        End Get
+    End Property
+
 End Class

@@ -298,7 +298,7 @@ Partial Public Class Param_Eleveur
                 If tabEpuisettes.Equals(Me.tabcrtlAtelier.SelectedItem) Then
                     ' Samplings are identified by their reading date, shown in the current
                     ' culture's short date format.
-                    message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & CType(lvEpuisettes.SelectedItem, Epuisette).Date_releve.ToShortDateString
+                    message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & CType(lvEpuisettes.SelectedItem, Epuisette).Date_releve.Value.ToShortDateString
                 End If
                 If tabEvremex.Equals(Me.tabcrtlAtelier.SelectedItem) Then
                     message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & lvEvremex.SelectedItem.Nom

@@ -15,7 +15,7 @@ Partial Public Class Param_Eleveur
 #Region "Ajout/Modif"
 
     Private Sub AjouterITK()
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim at As Atelier
         at = AtelierViewModel.GetElementByCode(ViewModel.AtelierEnCours.Code_atelier)
         Dim nouvITK As New ITK
@@ -92,7 +92,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
     Private Sub ModifierITK()
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim at As Atelier
         at = AtelierViewModel.GetElementByCode(ViewModel.AtelierEnCours.Code_atelier)
 
@@ -152,7 +152,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
     Private Sub AjouterEpuisette()
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim vlEpuisette As New Epuisette
         vlEpuisette.Code_eleveur = ViewModel.EleveurSource.Code_eleveur
         Dim nTypeEpuisette As Integer = 0
@@ -178,7 +178,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
     Private Sub ModifierEpuisette(epuisette As Epuisette)
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim vlWindow As New WindowVide
         Dim ajoutEpuisette As New AjoutEpuisette
         ajoutEpuisette.ModifierEpuisette(epuisette, Me)
@@ -188,7 +188,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
     Private Sub AjouterRation(Optional atelierChoisi As Boolean = False)
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim vlWindow As New WindowVide
         Dim ajoutCalcul As New CalculRation
         If atelierChoisi Then
@@ -210,7 +210,7 @@ Partial Public Class Param_Eleveur
     End Sub
 
     Private Sub AjouterEvremex()
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim vlWindow As New WindowVide
         Dim ajoutEvremex As New AjoutEvremex
         ajoutEvremex.Init(ViewModel.EleveurSource, ViewModel.AtelierEnCours, Me)
@@ -220,7 +220,7 @@ Partial Public Class Param_Eleveur
         ChargerListeEvremex()
     End Sub
     Private Sub ModifierEvremex(newRecette As EvremexRecette)
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim vlWindow As New WindowVide
         Dim ajoutEvremex As New AjoutEvremex
         vlWindow.Owner = Declarations.MyMainWindow
@@ -230,7 +230,7 @@ Partial Public Class Param_Eleveur
         ChargerListeCalculs(grdAtelier.Visibility = Windows.Visibility.Visible)
     End Sub
     Private Sub ModifierRation(newCalcul As Calcul, conserverNutriments As Boolean)
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         ''1.4.6 ajout préalable d'une variable de version premium (Possibilité d'avoir des - pressurants :XD
         ''Variable VERSION_PREMIUM (Dans Declarations) : False lorsque version UF/PDI, True lorsque version Premium
         If VERSION_PREMIUM = False AndAlso Not IsNothing(newCalcul) AndAlso newCalcul.Code_option_calcul = 1 Then
@@ -257,7 +257,7 @@ Partial Public Class Param_Eleveur
 
 
     Private Function ModificationApportee() As Boolean
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Return ViewModel.ModificationApportee
     End Function
 
@@ -266,7 +266,7 @@ Partial Public Class Param_Eleveur
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub BtnCopierValeurReferenceClick(sender As Object, e As RoutedEventArgs) Handles ucBandeauButtons.BtnCopieClick
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         CopierCritereProductionReference()
         ' After the copy, the save button shows only if the three grids now differ from the stored
         ' criteria. Otherwise it is hidden again.
@@ -286,7 +286,7 @@ Partial Public Class Param_Eleveur
     ''' <param name="e">RoutedEventArgs</param>
     ''' <remarks></remarks>
     Private Sub BtnAfficherFicheClick(sender As Object, e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnAfficherFicheClick
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         ' Without a selected farmer the sheet is not opened and the cursor is left unchanged.
         If IsNothing(lvEleveur.SelectedItem) Then Exit Sub
 
@@ -327,7 +327,7 @@ Partial Public Class Param_Eleveur
 
 
     Public Sub AjouterProduits()
-        MethodInfo.GetCurrentMethod().EcritFunctionName()
+        Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
 
 
         Select Case ActionUtilisateur

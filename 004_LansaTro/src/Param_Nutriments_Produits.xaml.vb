@@ -583,7 +583,7 @@ Partial Public Class Param_Nutriments_Produits
                 Return False
             End If
         End If
-        GestionBase.OpenBaseCaltalin(False)
+        GestionBase.OpenBaseSandifeed(False)
 
 
         If Not IsNothing(Me.ParentPage) Then

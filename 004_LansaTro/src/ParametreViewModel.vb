@@ -67,7 +67,7 @@ Public Class ParametreViewModel
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If _parametreEnCours.Valider(0, False) Then
             _parametreEnCours.SetCodeParametre()
-            _parametreEnCours.Statut = ParametreStatut.Ajout
+            _parametreEnCours.Statut = StatutEnregistrement.Ajoute
             _parametreSource.CopyFrom(_parametreEnCours)
             If ParametreRepository.AjouterElement(_parametreSource) Then
                 SauvegarderListes()
@@ -82,7 +82,7 @@ Public Class ParametreViewModel
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' Passes the extraction order stored before editing, not the edited one.
         If _parametreEnCours.Valider(_parametreSource.Ordre_extraction.Value, True) Then
-            _parametreEnCours.Statut = ParametreStatut.Modif
+            _parametreEnCours.Statut = StatutEnregistrement.AModifier
             _parametreSource.CopyFrom(_parametreEnCours)
             ' Takes no argument; the edits were copied into _parametreSource just above.
             If ParametreRepository.ModifierElement() Then
@@ -273,7 +273,7 @@ Public Class ParametreViewModel
             'Mise à jour des mets en insertion
             For Each oElement In listeValeursATraiter
                 If Not listeValeursATraiterEnCours.Contains(oElement) Then
-                    oElement.Statut = ParametreStatut.Ajout
+                    oElement.Statut = StatutEnregistrement.Ajoute
                     db.ParametreListe.InsertOnSubmit(oElement)
                 End If
             Next

@@ -481,10 +481,10 @@ Public Class Patch32
                     i += 1
 
                     ' i counts every calcul attempted, including failed and incoherent ones.
-                    ' OpenBaseCaltalin(False) therefore runs after the 10th, 20th, 30th calcul and
+                    ' OpenBaseSandifeed(False) therefore runs after the 10th, 20th, 30th calcul and
                     ' so on.
                     If i Mod 10 = 0 Then
-                        OpenBaseCaltalin(False)
+                        OpenBaseSandifeed(False)
                     End If
                 End Using
 

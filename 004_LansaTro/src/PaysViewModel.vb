@@ -57,7 +57,7 @@ Public Class PaysViewModel
         'Permet de faire l'ajout d'un pays
         If _paysEnCours.Valider(False) Then
             _paysEnCours.SetCodePays()
-            _paysEnCours.Statut = PaysStatut.Ajout
+            _paysEnCours.Statut = StatutEnregistrement.Ajoute
             _paysSource.CopyFrom(_paysEnCours)
             ' The source copy is inserted, not the edited one. The translation is written only for
             ' these roles, and only after the submit succeeds.
@@ -82,7 +82,7 @@ Public Class PaysViewModel
         'Permet de faire la modification d'un pays
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If _paysEnCours.Valider(True) Then
-            _paysEnCours.Statut = PaysStatut.Modif
+            _paysEnCours.Statut = StatutEnregistrement.AModifier
             _paysSource.CopyFrom(_paysEnCours)
 
             Try

@@ -343,7 +343,7 @@ Public Class ProduitViewModel
             ' copy holds.
             _produitEnCours.Code_user = CODE_TECHNICIEN_BASE
             _produitEnCours.Code_region_user = CODE_REGION_BASE
-            _produitEnCours.Statut = Info_Statut.Nouveau
+            _produitEnCours.Statut = StatutEnregistrement.Ajoute
             _produitSource.CopyFrom(_produitEnCours)
             Declarations.db.Produit.InsertOnSubmit(_produitSource)
             Try
@@ -381,7 +381,7 @@ Public Class ProduitViewModel
         Dim nutriment
         If Not IsNothing(RationEnCours) Then
             nutriment = (From nut In _nutrimentsRationEnCours
-                                Where nut.Code_nutriment = Info_Nutriment.Ms
+                                Where nut.Code_nutriment = CodesNutriments.MS
                                 Select nut).SingleOrDefault
             ' A hidden MS entry passes this check even without a value.
             If Not IsNothing(nutriment.Valeur) Or nutriment.Etat.Visible = Visibility.Collapsed Then
@@ -390,7 +390,7 @@ Public Class ProduitViewModel
 
         Else
             nutriment = (From nut In _nutrimentsEnCours
-                                 Where nut.Code_nutriment = Info_Nutriment.Ms
+                                 Where nut.Code_nutriment = CodesNutriments.MS
                                  Select nut).SingleOrDefault
             If Not IsNothing(nutriment.Valeur) Or nutriment.Etat.Visible = Visibility.Collapsed Then
                 existe = True
@@ -447,7 +447,7 @@ Public Class ProduitViewModel
                 End If
             End If
             _produitEnCours.Date_modif = DateTime.Now
-            _produitEnCours.Statut = Info_Statut.Modifie
+            _produitEnCours.Statut = StatutEnregistrement.AModifier
             _produitSource.CopyFrom(_produitEnCours)
             Try
                 Declarations.db.SubmitChanges()
@@ -567,15 +567,15 @@ Public Class ProduitViewModel
                         ' their tables.
                         If SupprimerCompositionProduit() AndAlso SupprimerTypePrix() AndAlso SupprimerNutriments() AndAlso SupprimerParametresMineraux() Then
                             'Retirer le produit
-                            Declarations.myBaseConnector.LanceRequete("UPDATE PRODUIT set Statut = " & Info_Statut.Supprime & " where Code_produit = " & codeProd & " and Code_user = " & codeUserProduit & " and Code_region_user = " & codeRegionProduit)
+                            Declarations.myBaseConnector.LanceRequete("UPDATE PRODUIT set Statut = " & StatutEnregistrement.Supprime & " where Code_produit = " & codeProd & " and Code_user = " & codeUserProduit & " and Code_region_user = " & codeRegionProduit)
                         End If
                     End If
                 End If
             Next
             ' The base is closed and reopened after statements sent through LanceRequete, which
             ' run outside the LINQ context.
-            GestionBase.CloseBaseCaltalin()
-            GestionBase.OpenBaseCaltalin(False)
+            GestionBase.CloseBaseSandifeed()
+            GestionBase.OpenBaseSandifeed(False)
             If msgUtiliseDansElevage <> "" Or msgUtilisePourComposes <> "" Or msgUtiliseDansCopieDeAutre <> "" Then
                 Dim message As String = ""
                 If msgUtilisePourComposes <> "" Then
@@ -617,8 +617,8 @@ Public Class ProduitViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
-            GestionBase.CloseBaseCaltalin()
-            GestionBase.OpenBaseCaltalin(False)
+            GestionBase.CloseBaseSandifeed()
+            GestionBase.OpenBaseSandifeed(False)
             Return False
         End Try
 
@@ -709,11 +709,11 @@ Public Class ProduitViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         Try
-            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set STATUT = " & Info_Statut.Supprime & " where Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set STATUT = " & StatutEnregistrement.Supprime & " where Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Dim listeTables = {"TYPE_PRIX_PRODUIT", "NUTRIMENT_PRODUIT", "PRODUIT_TYPE_FOURRAGE", "PRODUIT_OBJECTIF_MINERAL", "PRODUIT"}
             For Each table In listeTables
                 Dim Champ As String = "Code_produit"
-                Declarations.myBaseConnector.LanceRequete("UPDATE " & table & " set STATUT = " & Info_Statut.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+                Declarations.myBaseConnector.LanceRequete("UPDATE " & table & " set STATUT = " & StatutEnregistrement.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Next
             Return True
         Catch ex As Exception
@@ -957,7 +957,7 @@ Public Class ProduitViewModel
                 If Not IsNothing(RationEnCours) Then
                     If Not IsNothing(_nutrimentsRationEnCours) Then
                         For Each nutriment In _nutrimentsRationEnCours
-                            If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                            If nutriment.Code_nutriment = CodesNutriments.MS Then
                                 matiereSeche = Val(nutriment.Valeur)
                                 Exit For
                             End If
@@ -966,7 +966,7 @@ Public Class ProduitViewModel
                 Else
                     If Not IsNothing(_nutrimentsEnCours) Then
                         For Each nutriment In _nutrimentsEnCours
-                            If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                            If nutriment.Code_nutriment = CodesNutriments.MS Then
                                 matiereSeche = Val(nutriment.Valeur)
                                 Exit For
                             End If
@@ -1008,7 +1008,7 @@ Public Class ProduitViewModel
             If Not IsNothing(RationEnCours) Then
                 If Not IsNothing(_nutrimentsRationEnCours) Then
                     For Each nutriment In _nutrimentsRationEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If
@@ -1017,7 +1017,7 @@ Public Class ProduitViewModel
             Else
                 If Not IsNothing(_nutrimentsEnCours) Then
                     For Each nutriment In _nutrimentsEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If
@@ -1348,7 +1348,7 @@ Public Class ProduitViewModel
                 For Each ligne In listeProduitsTransition
                     ligne.Prix_kg = produitRation.Prix_kg
                     ligne.Prix_ms = produitRation.Prix_ms
-                    ligne.Statut = Info_Statut.Modifie
+                    ligne.Statut = StatutEnregistrement.AModifier
                 Next
                 Declarations.db.SubmitChanges()
             End If
@@ -1375,7 +1375,7 @@ Public Class ProduitViewModel
             For Each ligne In listeProduitsTransition
                 ligne.Code_ingestibilite = _produitEnCours.Code_ingestibilite
                 ligne.Nom_produit = _produitEnCours.Nom_ration
-                ligne.Statut = Info_Statut.Modifie
+                ligne.Statut = StatutEnregistrement.AModifier
             Next
             Declarations.db.SubmitChanges()
 
@@ -1383,7 +1383,7 @@ Public Class ProduitViewModel
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
             GestionBase.DiscardUpdates()
-            GestionBase.OpenBaseCaltalin()
+            GestionBase.OpenBaseSandifeed()
         End Try
     End Sub
 
@@ -1455,7 +1455,7 @@ Public Class ProduitViewModel
                     End If
                     ' The MS value is kept for the conversion below. It stays 0 when MS is hidden
                     ' or empty.
-                    If nutrimentRation.Code_nutriment = Info_Nutriment.Ms Then nutrimentMS = nutrimentRation.Valeur
+                    If nutrimentRation.Code_nutriment = CodesNutriments.MS Then nutrimentMS = nutrimentRation.Valeur
                 Else
                     Dim nutriment As NutrimentsRationEnCours = (From nutr In RationEnCours.ListeNutrimentsEnCours _
                                             Where nutr.Code_nutriment = codeNutriment And nutr.Code_produit = _produitEnCours.Code_produit _
@@ -1502,7 +1502,7 @@ Public Class ProduitViewModel
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
             GestionBase.DiscardUpdates()
-            GestionBase.OpenBaseCaltalin()
+            GestionBase.OpenBaseSandifeed()
         End Try
     End Sub
 
@@ -1516,7 +1516,7 @@ Public Class ProduitViewModel
             Dim codeProduit As Integer = _produitEnCours.Code_produit
             Dim codeUser As Integer = _produitEnCours.Code_user
             Dim codeRegionUser As Integer = _produitEnCours.Code_region_user
-            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set Statut = " & Info_Statut.Supprime & " where Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set Statut = " & StatutEnregistrement.Supprime & " where Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Return True
 
         Catch ex As Exception
@@ -1536,7 +1536,7 @@ Public Class ProduitViewModel
             Dim codeProduit As Integer = _produitEnCours.Code_produit
             Dim codeUser As Integer = _produitEnCours.Code_user
             Dim codeRegionUser As Integer = _produitEnCours.Code_region_user
-            Declarations.myBaseConnector.LanceRequete("UPDATE TYPE_PRIX_PRODUIT set Statut = " & Info_Statut.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("UPDATE TYPE_PRIX_PRODUIT set Statut = " & StatutEnregistrement.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Return True
 
         Catch ex As Exception
@@ -1558,7 +1558,7 @@ Public Class ProduitViewModel
             Dim codeRegionUser As Integer = _produitEnCours.Code_region_user
             ' Product nutrient rows are only marked deleted, while their calculation copies in
             ' NUTRIMENT_PRODUIT_CALCUL are removed outright.
-            Declarations.myBaseConnector.LanceRequete("UPDATE NUTRIMENT_PRODUIT set Statut = " & Info_Statut.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("UPDATE NUTRIMENT_PRODUIT set Statut = " & StatutEnregistrement.Supprime & " where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             ' de même pour les tables de calcul
             Declarations.myBaseConnector.LanceRequete("DELETE FROM NUTRIMENT_PRODUIT_CALCUL where Code_produit = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Return True
@@ -1624,14 +1624,14 @@ Public Class ProduitViewModel
                 Dim matiereSeche As Single = 0
                 If Not IsNothing(RationEnCours) AndAlso Not IsNothing(_nutrimentsRationEnCours) Then
                     For Each nutriment In _nutrimentsRationEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If
                     Next
                 ElseIf Not IsNothing(_nutrimentsEnCours) Then
                     For Each nutriment As NutrimentProduit In _nutrimentsEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If
@@ -1654,14 +1654,14 @@ Public Class ProduitViewModel
                 Dim matiereSeche As Single = 0
                 If Not IsNothing(RationEnCours) AndAlso Not IsNothing(_nutrimentsRationEnCours) Then
                     For Each nutriment In _nutrimentsRationEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If
                     Next
                 ElseIf Not IsNothing(_nutrimentsEnCours) Then
                     For Each nutriment As NutrimentProduit In _nutrimentsEnCours
-                        If nutriment.Code_nutriment = Info_Nutriment.Ms Then
+                        If nutriment.Code_nutriment = CodesNutriments.MS Then
                             matiereSeche = Val(nutriment.Valeur)
                             Exit For
                         End If

@@ -238,7 +238,7 @@ Partial Public Class Ration
         ' Unlike the deletes above, this one uses the target's own user and region codes.
         BaseRepository.CDCCalculRepository.SupprimerCDCSQL(rationCible.Code_calcul, rationCible.Code_user, rationCible.Code_region_user)
 
-        OpenBaseCaltalin(False)
+        OpenBaseSandifeed(False)
         Stopwatch.ShowTimer()
 
         Dim dejaBackUp As Boolean = False

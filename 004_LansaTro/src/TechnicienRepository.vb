@@ -128,7 +128,7 @@ Public Class TechnicienRepository
             For Each reg As Region In listeRegions
                 'Si ni invisible ni non selectionnée => actif
                 If reg.Etat.Visible = Visibility.Visible And reg.Etat.EstSelectionne Then
-                    db.RegionTechnicien.InsertOnSubmit(New RegionTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = reg.Code_region, .Statut = TypeStatut.Actif})
+                    db.RegionTechnicien.InsertOnSubmit(New RegionTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = reg.Code_region, .Statut = StatutEnregistrement.Ajoute})
                 End If
             Next
             db.SubmitChanges()
@@ -166,9 +166,9 @@ Public Class TechnicienRepository
             For Each at As Atelier In listeAteliers
                 'Si ni invisible ni non selectionnée => actif
                 If at.Etat.Visible = Visibility.Visible And at.Etat.EstActive And at.Etat.EstSelectionne Then
-                    db.AtelierTechnicien.InsertOnSubmit(New AtelierTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = CODE_REGION_BASE, .Code_atelier = at.Code_atelier, .Inactif = False, .Statut = TypeStatut.Actif})
+                    db.AtelierTechnicien.InsertOnSubmit(New AtelierTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = CODE_REGION_BASE, .Code_atelier = at.Code_atelier, .Inactif = False, .Statut = StatutEnregistrement.Ajoute})
                 Else
-                    db.AtelierTechnicien.InsertOnSubmit(New AtelierTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = CODE_REGION_BASE, .Code_atelier = at.Code_atelier, .Inactif = True, .Statut = TypeStatut.Actif})
+                    db.AtelierTechnicien.InsertOnSubmit(New AtelierTechnicien() With {.Code_technicien = codeTechnicien, .Code_region = CODE_REGION_BASE, .Code_atelier = at.Code_atelier, .Inactif = True, .Statut = StatutEnregistrement.Ajoute})
                 End If
             Next
             db.SubmitChanges()
@@ -204,9 +204,9 @@ Public Class TechnicienRepository
             For Each pres As Presentation In listePresentations
                 'Si ni invisible ni non selectionnée => actif
                 If pres.Etat.Visible = Visibility.Visible And pres.Etat.EstActive And pres.Etat.EstSelectionne Then
-                    db.PresentationTechnicien.InsertOnSubmit(New PresentationTechnicien() With {.Code_technicien = codeTechnicien, .Code_presentation = pres.Code_presentation, .Code_region = CODE_REGION_BASE, .Inactif = False, .Statut = TypeStatut.Actif})
+                    db.PresentationTechnicien.InsertOnSubmit(New PresentationTechnicien() With {.Code_technicien = codeTechnicien, .Code_presentation = pres.Code_presentation, .Code_region = CODE_REGION_BASE, .Inactif = False, .Statut = StatutEnregistrement.Ajoute})
                 Else
-                    db.PresentationTechnicien.InsertOnSubmit(New PresentationTechnicien() With {.Code_technicien = codeTechnicien, .Code_presentation = pres.Code_presentation, .Code_region = CODE_REGION_BASE, .Inactif = True, .Statut = TypeStatut.Actif})
+                    db.PresentationTechnicien.InsertOnSubmit(New PresentationTechnicien() With {.Code_technicien = codeTechnicien, .Code_presentation = pres.Code_presentation, .Code_region = CODE_REGION_BASE, .Inactif = True, .Statut = StatutEnregistrement.Ajoute})
                 End If
             Next
             db.SubmitChanges()
@@ -242,9 +242,9 @@ Public Class TechnicienRepository
             For Each mod_reg As ModuleRegionalTechnicien In listeModules
                 'Si ni invisible ni non selectionnée => actif
                 If mod_reg.Etat.Visible = Visibility.Visible And mod_reg.Etat.EstActive And mod_reg.Etat.EstSelectionne Then
-                    db.ModuleRegionalTechnicien.InsertOnSubmit(New ModuleRegionalTechnicien() With {.Code_technicien = codeTechnicien, .Date_application = mod_reg.Date_application, .Code_region = CODE_REGION_BASE, .Code_module_regional = mod_reg.Code_module_regional, .Inactif = False, .Statut = TypeStatut.Actif})
+                    db.ModuleRegionalTechnicien.InsertOnSubmit(New ModuleRegionalTechnicien() With {.Code_technicien = codeTechnicien, .Date_application = mod_reg.Date_application, .Code_region = CODE_REGION_BASE, .Code_module_regional = mod_reg.Code_module_regional, .Inactif = False, .Statut = StatutEnregistrement.Ajoute})
                 Else
-                    db.ModuleRegionalTechnicien.InsertOnSubmit(New ModuleRegionalTechnicien() With {.Code_technicien = codeTechnicien, .Date_application = mod_reg.Date_application, .Code_region = CODE_REGION_BASE, .Code_module_regional = mod_reg.Code_module_regional, .Inactif = True, .Statut = TypeStatut.Actif})
+                    db.ModuleRegionalTechnicien.InsertOnSubmit(New ModuleRegionalTechnicien() With {.Code_technicien = codeTechnicien, .Date_application = mod_reg.Date_application, .Code_region = CODE_REGION_BASE, .Code_module_regional = mod_reg.Code_module_regional, .Inactif = True, .Statut = StatutEnregistrement.Ajoute})
                 End If
             Next
             ' New rows always take the base region, whatever region they were loaded with.
@@ -371,9 +371,9 @@ Public Class TechnicienRepository
                     ' is visible. Whether the production is selected is not checked. Every action
                     ' of every production gets a row.
                     If ac.Etat.Visible = Visibility.Visible And ac.Etat.EstSelectionne And prod.Etat.Visible = Visibility.Visible Then
-                        db.ActionCalculTechnicien.InsertOnSubmit(New ActionCalculTechnicien() With {.Code_technicien = codeTechnicien, .Code_action_calcul = ac.Code_action_calcul, .Code_region = CODE_REGION_BASE, .Code_production = prod.Code_production, .Inactif = False, .Statut = TypeStatut.Actif})
+                        db.ActionCalculTechnicien.InsertOnSubmit(New ActionCalculTechnicien() With {.Code_technicien = codeTechnicien, .Code_action_calcul = ac.Code_action_calcul, .Code_region = CODE_REGION_BASE, .Code_production = prod.Code_production, .Inactif = False, .Statut = StatutEnregistrement.Ajoute})
                     Else
-                        db.ActionCalculTechnicien.InsertOnSubmit(New ActionCalculTechnicien() With {.Code_technicien = codeTechnicien, .Code_action_calcul = ac.Code_action_calcul, .Code_region = CODE_REGION_BASE, .Code_production = prod.Code_production, .Inactif = True, .Statut = TypeStatut.Actif})
+                        db.ActionCalculTechnicien.InsertOnSubmit(New ActionCalculTechnicien() With {.Code_technicien = codeTechnicien, .Code_action_calcul = ac.Code_action_calcul, .Code_region = CODE_REGION_BASE, .Code_production = prod.Code_production, .Inactif = True, .Statut = StatutEnregistrement.Ajoute})
                     End If
                 Next
             Next

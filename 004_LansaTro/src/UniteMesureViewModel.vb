@@ -46,7 +46,7 @@ Public Class UniteMesureViewModel
             Return False
         End If
         _uniteEnCours.SetCodeUniteMesure()
-        _uniteEnCours.Statut = EnumStatut.Actif
+        _uniteEnCours.Statut = StatutEnregistrement.Ajoute
         _uniteSource.CopyFrom(_uniteEnCours)
         db.UniteMesure.InsertOnSubmit(_uniteSource)
         Try
@@ -68,7 +68,7 @@ Public Class UniteMesureViewModel
         If Not _uniteEnCours.Valider(True) Then
             Return False
         End If
-        _uniteEnCours.Statut = EnumStatut.Modifie
+        _uniteEnCours.Statut = StatutEnregistrement.AModifier
         ' _uniteSource is the entity passed to OpenUniteMesure. Copying into it is what
         ' SubmitChanges saves.
         _uniteSource.CopyFrom(_uniteEnCours)
