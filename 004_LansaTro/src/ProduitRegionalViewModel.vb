@@ -752,7 +752,7 @@ Public Class ProduitRegionalViewModel
             If Not IsNothing(source) Then
                 ' Farm and regional sources match by name. National sources match only products of
                 ' national origin, through their origin product code and country.
-                For Each produitS In listeDestinations
+                For Each produitS As Object In listeDestinations
                     Select Case locationSource
                         Case Location.ELEVEUR
                             For Each produitE As Produit In source

@@ -237,9 +237,9 @@ Partial Public Class Ration
                                 ' product being in the ration.
                                 If pbes_est_pas_atteint Then
                                     If ration_mineral AndAlso Not silence Then
-                                        AfficheAvertissementPCaAvecMineral()
+                                        GestionMessages.AfficheAvertissementPCaAvecMineral()
                                     Else
-                                        AfficheAvertissementPCaSansMineral()
+                                        GestionMessages.AfficheAvertissementPCaSansMineral()
                                     End If
                                 End If
                         End Select

@@ -41,9 +41,9 @@ Namespace Rations.Repository
         ''' Every list reader in this region follows the same pattern: it returns the rows of one
         ''' calcul, filtered by the three key parts of the IdUser.
         ''' </summary>
-        Friend Function GetCriteres(ByVal id As IdUser) As List(Of CalculCritere)
+        Friend Function GetCriteres(ByVal id As IdUser) As List(Of Database.CalculCritere)
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
-            Dim retour As List(Of CalculCritere)
+            Dim retour As List(Of Database.CalculCritere)
             Try
                 Using context As New Rations.Database.RationsDbContext
                     retour = (From source
@@ -57,12 +57,12 @@ Namespace Rations.Repository
             End Try
             ' Reached only after an exception. The empty list looks the same as a calcul with no
             ' criteria, so these list readers never give Nothing to their callers.
-            Return New List(Of CalculCritere)
+            Return New List(Of Database.CalculCritere)
         End Function
 
-        Friend Function GetCriteresElevage(ByVal id As IdUser) As List(Of CalculCritereElevage)
+        Friend Function GetCriteresElevage(ByVal id As IdUser) As List(Of Database.CalculCritereElevage)
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
-            Dim retour As List(Of CalculCritereElevage)
+            Dim retour As List(Of Database.CalculCritereElevage)
             Try
                 Using context As New Rations.Database.RationsDbContext
                     retour = (From source
@@ -74,12 +74,12 @@ Namespace Rations.Repository
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             End Try
-            Return New List(Of CalculCritereElevage)
+            Return New List(Of Database.CalculCritereElevage)
         End Function
 
-        Friend Function GetCriteresEconomiques(ByVal id As IdUser) As List(Of CalculCritereEconomique)
+        Friend Function GetCriteresEconomiques(ByVal id As IdUser) As List(Of Database.CalculCritereEconomique)
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
-            Dim retour As List(Of CalculCritereEconomique)
+            Dim retour As List(Of Database.CalculCritereEconomique)
             Try
                 Using context As New Rations.Database.RationsDbContext
                     retour = (From source
@@ -91,7 +91,7 @@ Namespace Rations.Repository
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             End Try
-            Return New List(Of CalculCritereEconomique)
+            Return New List(Of Database.CalculCritereEconomique)
         End Function
 
         Friend Function GetActionsCalcul(ByVal idRation As IdUser) As List(Of CalculActionCalcul)
@@ -535,7 +535,7 @@ Namespace Rations.Repository
             Return False
         End Function
 
-        Friend Function AjouterCriteres(ByVal criteres As List(Of CalculCritere)) As Boolean
+        Friend Function AjouterCriteres(ByVal criteres As List(Of Database.CalculCritere)) As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
             Try
                 Using context As New Rations.Database.RationsDbContext
@@ -549,7 +549,7 @@ Namespace Rations.Repository
             Return False
         End Function
 
-        Friend Function AjouterCriteresEconomiques(ByVal criteresEconomiques As List(Of CalculCritereEconomique)) As Boolean
+        Friend Function AjouterCriteresEconomiques(ByVal criteresEconomiques As List(Of Database.CalculCritereEconomique)) As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
             Try
                 Using context As New Rations.Database.RationsDbContext
@@ -563,7 +563,7 @@ Namespace Rations.Repository
             Return False
         End Function
 
-        Friend Function AjouterCriteresElevage(ByVal criteresElevage As List(Of CalculCritereElevage)) As Boolean
+        Friend Function AjouterCriteresElevage(ByVal criteresElevage As List(Of Database.CalculCritereElevage)) As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
             Try
                 Using context As New Rations.Database.RationsDbContext

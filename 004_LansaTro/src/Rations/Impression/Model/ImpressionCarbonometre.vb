@@ -47,7 +47,7 @@ Public Class ImpressionCarbonometre
                 ' Rafraichit must run before TopArrow is read; the view is built only to get that
                 ' arrow level.
                 co2View.Rafraichit(Me.RationEnCours, donnees)
-                myString = GestionTraduction.Traduire("Impact climatique", False, False, "", CodesApplicationJalvelio.Aucune)
+                myString = GestionTraduction.Traduire("Impact climatique", False, False, "", CodesApplicationJalvelio.Inexistant)
                 canvas.SetFontAndSize(bf_helv, 14 * myBouton.Ech)
                 fontSize = Utilities.PointsToMillimeters(14 * myBouton.Ech)
                 stringWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(myString, True))
@@ -106,7 +106,7 @@ Public Class ImpressionCarbonometre
                 Dim isBrebis As Boolean? = RationEnCours.Code_production = CodesProductions.Brebis
                 Dim isChevre As Boolean? = RationEnCours.Code_production = CodesProductions.Chevre
                 If (isBrebis = True Or isChevre = True) Then
-                    myString = "(" & GestionTraduction.Traduire("En kg d'équivalent CO2/kg GMQ", False, False, "", CodesApplicationJalvelio.Aucune) & ")"
+                    myString = "(" & GestionTraduction.Traduire("En kg d'équivalent CO2/kg GMQ", False, False, "", CodesApplicationJalvelio.Inexistant) & ")"
                     ' Vertical offset of the symbol and value beside the gauge: above 17.5 it
                     ' moves down 7.22 mm, below 16.5 it moves up 10.84 mm, and 16.5 to 17.5
                     ' inclusive gives -2.65 mm (all times Ech).
@@ -118,7 +118,7 @@ Public Class ImpressionCarbonometre
                         ajout = -2.65 * myBouton.Ech
                     End If
                 Else
-                    myString = "(" & GestionTraduction.Traduire("En kg d'équivalent CO2/l lait", False, False, "", CodesApplicationJalvelio.Aucune) & ")"
+                    myString = "(" & GestionTraduction.Traduire("En kg d'équivalent CO2/l lait", False, False, "", CodesApplicationJalvelio.Inexistant) & ")"
                     ' Dairy codes use the 0.7 to 1 band; other milk productions use 0.9 to 1.1
                     ' below. The same three offsets apply in every case.
                     If {CodesProductions.VLDL, CodesProductions.VLML, CodesProductions.VLFL,
@@ -392,7 +392,7 @@ Public Class ImpressionCarbonometre
 
         If impactClimat.CO2MiniVM.ImactGlobal <= 0 Then Exit Sub
 
-        myString = GestionTraduction.Traduire("Impact climatique", False, False, "", CodesApplicationJalvelio.Aucune)
+        myString = GestionTraduction.Traduire("Impact climatique", False, False, "", CodesApplicationJalvelio.Inexistant)
         canvas.SetFontAndSize(bf_helv, 14 * myBouton.Ech)
         fontSize = Utilities.PointsToMillimeters(14 * myBouton.Ech)
         stringWidth = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(myString, True))

@@ -94,7 +94,7 @@ Namespace Rations.Indicateurs.Model
         Private Sub ChargerBornes()
             EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
             ' When no record matches, CO2Present is False and Bornes stays Nothing.
-            Dim ip As Model.IndicateurProduction = Model.IndicateurProductionRepository.GetElement(Me.CodeProduction, _dtoCO2.codeRace, 34, 0, -1)
+            Dim ip As IndicateurProduction = IndicateurProductionRepository.GetElement(Me.CodeProduction, _dtoCO2.codeRace, 34, 0, -1)
             If IsNothing(ip) Then
                 _CO2Present = False
                 Exit Sub

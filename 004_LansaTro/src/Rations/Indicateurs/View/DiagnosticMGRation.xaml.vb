@@ -27,7 +27,7 @@ Namespace Rations.Indicateurs.View
 
             'Affichage des indicateurs de l'AGIR
 
-            Dim indicateur As IndicateurCalcul = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.IndicateursCalcul.AGIR Select liste).SingleOrDefault
+            Dim indicateur As IndicateurCalcul = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.CodesIndicateurs.AGIR Select liste).SingleOrDefault
 
             If Not IsNothing(indicateur) Then
                 ' Only a True result from Rafraichit counts towards showing the panel.
@@ -36,7 +36,7 @@ Namespace Rations.Indicateurs.View
                 End If
             Else
                 ' With no AGIR indicator, APG is shown in the same indiAGIR chart instead.
-                indicateur = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.IndicateursCalcul.APG Select liste).SingleOrDefault
+                indicateur = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.CodesIndicateurs.APG Select liste).SingleOrDefault
 
                 If Not IsNothing(indicateur) Then
                     If (indiAGIR.Rafraichit(rationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, rationEnCours, False)) Then
@@ -50,7 +50,7 @@ Namespace Rations.Indicateurs.View
 
 
             'Affichage des indicateurs de l'AGIP
-            indicateur = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.IndicateursCalcul.AGIP Select liste).SingleOrDefault
+            indicateur = (From liste In rationEnCours.IndicateurViewModel.ListeIndicateur Where liste.Code_indicateur = EnumsApplication.CodesIndicateurs.AGIP Select liste).SingleOrDefault
 
             If Not IsNothing(indicateur) Then
                 If (indiAGIP.Rafraichit(rationEnCours.EtapeEnCours.Donnees, indicateur.Code_indicateur, rationEnCours, False)) Then

@@ -10,7 +10,7 @@ Namespace Rations.Indicateurs.ViewModel
 Public Class CO2MiniViewModel : Inherits MyBaseViewModel
 
     'Privées
-    Private _co2 As IndicateurCO2
+    Private _co2 As Model.IndicateurCO2
     Private _AfficheIndicateur As Visibility
     Private _AfficheIndicateurMini As Visibility
     Private _EcranPrincipal As Boolean = False
@@ -187,7 +187,7 @@ Public Class CO2MiniViewModel : Inherits MyBaseViewModel
     ''' <summary>
     ''' co2 must not be Nothing: the unit and the gauge position read it before any check.
     ''' </summary>
-    Public Sub New(ByVal co2 As IndicateurCO2, ByVal ecranPrincipal As Boolean)
+    Public Sub New(ByVal co2 As Model.IndicateurCO2, ByVal ecranPrincipal As Boolean)
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
 
         _co2 = co2
@@ -359,7 +359,7 @@ End Class
 Public Class CO2ViewModel : Inherits MyBaseViewModel
 
     'Privées
-    Private _co2 As IndicateurCO2
+    Private _co2 As Model.IndicateurCO2
     Private _CO2MiniVM As CO2MiniViewModel
 
     ''' <summary>
@@ -420,7 +420,7 @@ Public Class CO2ViewModel : Inherits MyBaseViewModel
     ''' <summary>
     ''' co2 must not be Nothing: it is read for the list without a check.
     ''' </summary>
-    Public Sub New(ByVal co2 As IndicateurCO2)
+    Public Sub New(ByVal co2 As Model.IndicateurCO2)
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
 
         _co2 = co2

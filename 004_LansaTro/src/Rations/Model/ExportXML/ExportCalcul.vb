@@ -65,10 +65,10 @@ Namespace Rations.Model.ExportXML
         ''' <param name="idRation"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Overridable Function RenvoieCriteres(idRation As IdUser) As List(Of CalculCritere)
+        Friend Overridable Function RenvoieCriteres(idRation As IdUser) As List(Of Database.CalculCritere)
             ' A new repository is created on every call, so no state is shared between the reads.
             Dim ration As RationRepository = New RationRepository
-            Dim criteres As List(Of CalculCritere) = ration.GetCriteres(idRation)
+            Dim criteres As List(Of Database.CalculCritere) = ration.GetCriteres(idRation)
             Return criteres
         End Function
 
@@ -78,9 +78,9 @@ Namespace Rations.Model.ExportXML
         ''' <param name="idRation"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Overridable Function RenvoieCriteresElevage(idRation As IdUser) As List(Of CalculCritereElevage)
+        Friend Overridable Function RenvoieCriteresElevage(idRation As IdUser) As List(Of Database.CalculCritereElevage)
             Dim ration As RationRepository = New RationRepository
-            Dim criteresElevage As List(Of CalculCritereElevage) = ration.GetCriteresElevage(idRation)
+            Dim criteresElevage As List(Of Database.CalculCritereElevage) = ration.GetCriteresElevage(idRation)
             Return criteresElevage
         End Function
 
@@ -90,9 +90,9 @@ Namespace Rations.Model.ExportXML
         ''' <param name="idRation"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Overridable Function RenvoieCriteresEconomiques(idRation As IdUser) As List(Of CalculCritereEconomique)
+        Friend Overridable Function RenvoieCriteresEconomiques(idRation As IdUser) As List(Of Database.CalculCritereEconomique)
             Dim ration As RationRepository = New RationRepository
-            Dim criteresEconomique As List(Of CalculCritereEconomique) = ration.GetCriteresEconomiques(idRation)
+            Dim criteresEconomique As List(Of Database.CalculCritereEconomique) = ration.GetCriteresEconomiques(idRation)
             Return criteresEconomique
         End Function
 

@@ -16,7 +16,7 @@ Namespace Rations.Model.ExportXML
         ''' <param name="codeProduit"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Function RenvoieNutrimentsProduitReference(ByVal codeProduit As Integer, idRation As IdUser) As List(Of NutrimentProduit)
+        Private Function RenvoieNutrimentsProduitReference(ByVal codeProduit As Integer, idRation As IdUser) As List(Of Produits.Database.NutrimentProduit)
             ' Nutrients are read for one product code within the ration's user and region.
             Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
             Dim produitRepository As LansaTro.Produits.Repository.ProduitRepository = New LansaTro.Produits.Repository.ProduitRepository
@@ -69,11 +69,11 @@ Namespace Rations.Model.ExportXML
         ''' <param name="code"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Function RenvoieTypeFourrageProduitReference(ByVal code As Integer, idRation As IdUser) As List(Of ProduitTypeFourrage)
+        Private Function RenvoieTypeFourrageProduitReference(ByVal code As Integer, idRation As IdUser) As List(Of Produits.Database.ProduitTypeFourrage)
             Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
             Dim produitRepository As LansaTro.Produits.Repository.ProduitRepository = New LansaTro.Produits.Repository.ProduitRepository
 
-            Dim typesFourrage As List(Of ProduitTypeFourrage) = produitRepository.GetListeTypesFourrage(code, idRation.CodeUser, idRation.CodeRegion)
+            Dim typesFourrage As List(Of Produits.Database.ProduitTypeFourrage) = produitRepository.GetListeTypesFourrage(code, idRation.CodeUser, idRation.CodeRegion)
             Return typesFourrage
         End Function
 
@@ -83,11 +83,11 @@ Namespace Rations.Model.ExportXML
         ''' <param name="code"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Function RenvoieObjectifMineralProduitReference(ByVal code As Integer, idRation As IdUser) As List(Of ProduitObjectifMineral)
+        Private Function RenvoieObjectifMineralProduitReference(ByVal code As Integer, idRation As IdUser) As List(Of Produits.Database.ProduitObjectifMineral)
             Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
             Dim produitRepository As LansaTro.Produits.Repository.ProduitRepository = New LansaTro.Produits.Repository.ProduitRepository
 
-            Dim produitsObjectifs As List(Of ProduitObjectifMineral) = produitRepository.GetListeObjectifsMineral(code, idRation.CodeUser, idRation.CodeRegion)
+            Dim produitsObjectifs As List(Of Produits.Database.ProduitObjectifMineral) = produitRepository.GetListeObjectifsMineral(code, idRation.CodeUser, idRation.CodeRegion)
             Return produitsObjectifs
         End Function
 

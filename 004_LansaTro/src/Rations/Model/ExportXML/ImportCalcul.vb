@@ -166,10 +166,10 @@ Namespace Rations.Model.ExportXML
         ''' back as is, and a Nothing list throws inside the loop, which is logged and gives
         ''' Nothing.
         ''' </summary>
-        Private Function MettreAJourCodes(ByVal liste As List(Of CalculCritere), ByVal idCalcul As IdUser) As List(Of CalculCritere)
+        Private Function MettreAJourCodes(ByVal liste As List(Of Database.CalculCritere), ByVal idCalcul As IdUser) As List(Of Database.CalculCritere)
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             Try
-                For Each element As CalculCritere In liste
+                For Each element As Database.CalculCritere In liste
                     element.Code_calcul = idCalcul.CodeElement
                     element.Code_user = idCalcul.CodeUser
                     element.Code_region_user = idCalcul.CodeRegion
@@ -183,10 +183,10 @@ Namespace Rations.Model.ExportXML
         End Function
 
 
-        Private Function MettreAJourCodes(ByVal liste As List(Of CalculCritereEconomique), ByVal idCalcul As IdUser) As List(Of CalculCritereEconomique)
+        Private Function MettreAJourCodes(ByVal liste As List(Of Database.CalculCritereEconomique), ByVal idCalcul As IdUser) As List(Of Database.CalculCritereEconomique)
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             Try
-                For Each element As CalculCritereEconomique In liste
+                For Each element As Database.CalculCritereEconomique In liste
                     element.Code_calcul = idCalcul.CodeElement
                     element.Code_user = idCalcul.CodeUser
                     element.Code_region_user = idCalcul.CodeRegion
@@ -200,10 +200,10 @@ Namespace Rations.Model.ExportXML
         End Function
 
 
-        Private Function MettreAJourCodes(ByVal liste As List(Of CalculCritereElevage), ByVal idCalcul As IdUser) As List(Of CalculCritereElevage)
+        Private Function MettreAJourCodes(ByVal liste As List(Of Database.CalculCritereElevage), ByVal idCalcul As IdUser) As List(Of Database.CalculCritereElevage)
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             Try
-                For Each element As CalculCritereElevage In liste
+                For Each element As Database.CalculCritereElevage In liste
                     element.Code_calcul = idCalcul.CodeElement
                     element.Code_user = idCalcul.CodeUser
                     element.Code_region_user = idCalcul.CodeRegion
