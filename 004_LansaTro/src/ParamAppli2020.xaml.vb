@@ -164,7 +164,7 @@ Partial Public Class ParamAppli2020
             CONNEXION_ADSL = SauvegarderValeurRegistre("APPLICATIONS", "CONNEXION_ADSL", chkConnection.IsChecked.Value)
             If CONNEXION_ADSL Then
                 EcritLog("Connexion ADSL")
-                CONNEXION_ADSL_OUVERTE = ConnexionInternetActive()
+                CONNEXION_ADSL_OUVERTE = Services.Connexion.GestionConnexion.ConnexionInternetActive()
                 EcritLog("Connexion ouverte - " & CONNEXION_ADSL_OUVERTE)
             Else
                 CONNEXION_ADSL_OUVERTE = False

@@ -534,7 +534,7 @@ Partial Public Class Ration
                                 produitCalculDB.Code_calcul = rationCible.Code_calcul
                                 produitCalculDB.Code_user = CODE_TECHNICIEN_BASE
                                 produitCalculDB.Code_region_user = CODE_REGION_BASE
-                                produitCalculDB.Code_etape_calcul = Declarations.CodeEtape.Rationnement
+                                produitCalculDB.Code_etape_calcul = Declarations.CodesEtapesCalcul.etape85
                                 produitCalculDB.Niveau = ligne.CodeNiveauCI
                                 produitCalculDB.Numero_ordre = i
                                 produitCalculDB.Robot = False

@@ -194,7 +194,7 @@ Public Class SaisieNom
         Else
             If itemType = "CALCUL" Then
                 Dim idEleveur As Integer = CType(resultat, Calcul).Code_eleveur
-                Dim listElements As List(Of Calcul) = GetListeAllCalculsByEleveur(idEleveur, CODE_TECHNICIEN_BASE, CODE_REGION_BASE)
+                Dim listElements As List(Of Calcul) = CalculRepository.GetListeAllCalculsByEleveur(idEleveur, CODE_TECHNICIEN_BASE, CODE_REGION_BASE)
                 If listElements.Any(Function(elem As Calcul) UCase(elem.Nom) = UCase(txtNom.Text)) Then
                     AfficherMessageErreur(TypeMessage.ERREUR_DOUBLON, "")
                     Return False

@@ -353,7 +353,7 @@ Public Class TableauRationnement
                                                                    Select source).SingleOrDefault.Donnees
                 ListeLignes(i).RationLigne.InitSystemeProteique(ListeLignes(i).RationLigne.EtapeEnCours.Donnees)
 
-                Dim gmqCritere As CalculCritere = (From source In ListeLignes(i).RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.GMQ Select source).SingleOrDefault
+                Dim gmqCritere As CalculCritere = (From source In ListeLignes(i).RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.GMQ Select source).SingleOrDefault
                 gmqCritere.Valeur = ListeLignes(i).GMQ
 
                 ListeMSTIReference.Add(selectionEtape.Donnees.Besoins.MSTI)
@@ -387,7 +387,7 @@ Public Class TableauRationnement
                                                                    Where source.Code_niveau_CI = ListeLignes(i).CodeNiveauCI
                                                                    Select source).SingleOrDefault.Donnees
 
-                Dim gmqCritere As CalculCritere = (From source In ListeLignes(i).RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.GMQ Select source).SingleOrDefault
+                Dim gmqCritere As CalculCritere = (From source In ListeLignes(i).RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.GMQ Select source).SingleOrDefault
                 gmqCritere.Valeur = ListeLignes(i).GMQ
 
                 ' The row's own weight goes into its weight criterion before its needs are
@@ -1023,7 +1023,7 @@ Public Class TableauRationnement
         Dim valeurMATSwith As NutrimentCalcul
 
         For i = 0 To ListeLignes.Count - 1
-            valeurMAT = (From source In ListeLignes(i).RationLigne.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours Where source.Code_nutriment = Nutriments.Code.UFV Select source).SingleOrDefault
+            valeurMAT = (From source In ListeLignes(i).RationLigne.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours Where source.Code_nutriment = CodesNutriments.UFV Select source).SingleOrDefault
 
             valeurMATSwith = (From source In ListeLignes(i).RationLigne.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours Where source.Code_nutriment = Me.RationEnCours.CorrectionViewModel.CorrectionsCalcul.RenvoieCodeMAT.Item(0) Select source).SingleOrDefault
 

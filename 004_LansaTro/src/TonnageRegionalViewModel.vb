@@ -222,7 +222,7 @@ Public Class TonnageRegionalViewModel
     ''' <summary>
     ''' This is wired to the edited element, so edits in the form raise ViewModelChanged.
     ''' </summary>
-    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.ElementChanged
+    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.PropertyChanged
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         RaiseEvent ViewModelChanged()
     End Sub

@@ -611,7 +611,7 @@ Public Class TranfertBase
         If Not IsNothing(listeEpuisettesATransferes) Then
             For Each EP In listeEpuisettesATransferes
                 cpt += 1
-                sender.ReportProgress(cpt, TraitementChaines.Traduire("EPUISETTE") & vbTab & TraitementChaines.Traduire("Transfert ") & EP.Date_releve.ToShortDateString)
+                sender.ReportProgress(cpt, TraitementChaines.Traduire("EPUISETTE") & vbTab & TraitementChaines.Traduire("Transfert ") & EP.Date_releve.Value.ToShortDateString)
                 Dim code As New Correspondance
                 code.CodeInitial = EP.Code_epuisette
                 code.CodeTransfert = GestionDonnees.NewCode("EPUISETTE")
@@ -742,7 +742,7 @@ Public Class TranfertBase
             requeteInsert &= " " & listeColonnesBase(cpt) & ","
         Next
         requeteInsert &= " Statut) values (" & codes.CodeTransfert & "," & CODE_TECHNICIEN_BASE & "," & CODE_REGION_BASE & ","
-        For Each data In listeData
+        For Each data As Object In listeData
             Dim listeChamps As New List(Of String)
             For cpt As Integer = 0 To listeColonnesBase.Count - 1
                 ' A database null becomes an empty string, and the branches below read "" as null.

@@ -11,10 +11,10 @@ Public Class VerifierMAJProduitsMondiaux
     Public Overrides Sub ForcerMaj()
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         Try
-            ' Only tables typed EtatMajProduits are cleared, and only their rows for the base
+            ' Only tables typed ProduitsMondiaux are cleared, and only their rows for the base
             ' technician and base region. Any failure is logged and swallowed, so the caller is
             ' not told.
-            Dim listeTableDef As List(Of String) = (From ta In db.TableDefinition Where ta.Type_table = EnumDefinitionTable.EtatMajProduits Select ta.Nom).ToList()
+            Dim listeTableDef As List(Of String) = (From ta In db.TableDefinition Where ta.Type_table = CodesTypesTables.ProduitsMondiaux Select ta.Nom).ToList()
 
             For Each nomTable In listeTableDef
                 db.EtatMAJ.DeleteAllOnSubmit((From ar In db.EtatMAJ Where ar.Nom_table = nomTable And ar.Code_user = CODE_TECHNICIEN_BASE And ar.Code_region_user = CODE_REGION_BASE))

@@ -304,7 +304,7 @@ Public Class ZoneRegionalViewModel
     ''' WithEvents, assigning ElementEnCours moves the subscription to the new element, and setting
     ''' it to Nothing detaches it.
     ''' </summary>
-    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.ElementChanged
+    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.PropertyChanged
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         RaiseEvent ViewModelChanged()
     End Sub
