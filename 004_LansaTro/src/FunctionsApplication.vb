@@ -1891,4 +1891,9 @@ Module FunctionsApplication
 
 #End Region
 
+    ''' <summary>A value type or a string, the property types the program copies and compares field by field.</summary>
+    Public Function IsPrimitiveType(ByVal t As Type) As Boolean
+        Return Not t.IsClass Or t.Name = "String"
+    End Function
+
 End Module

@@ -288,7 +288,7 @@ Partial Public Class Param_Produit
         ' In consultation, the whole list for the current level is printed. Otherwise the sheet
         ' uses the grid's current values, unsaved edits included.
         Select Case _ecranEnCours
-            Case Declarations.EtatEcran.Consultation
+            Case Declarations.EtatEcran.CONSULTATION_LISTE
                 Impression.ImprimerListeProduits(_ecranProduitEnCours)
             Case Else
                 Dim codeProduit As Integer = ViewModel.CodeProduit

@@ -50,7 +50,7 @@ Public Class PathManager
         REP_APPLI = _jalveLioConfig.RepAppli
         REP_INI = _jalveLioConfig.RepIni
 
-        ValiderDossiersUser()
+        GestionIni.ValiderDossiersUser()
 
         ''Creation des dossiers REP_INI et Log
         '-----------------------------------------

@@ -364,7 +364,7 @@ Public Class PremierePageView
                                 Select source.AtelierX).Distinct().ToList()
                 ' No unit: warn the user and hide both the unit and calculation panels.
                 If ListeAteliers.Count = 0 Then
-                    MsgBox(TraduireString("Aucun atelier pour cet éleveur !"), MsgBoxStyle.OkOnly, Nothing)
+                    MsgBox(Traduire("Aucun atelier pour cet éleveur !"), MsgBoxStyle.OkOnly, Nothing)
                     AtelierVisibility = Visibility.Collapsed
                     CalculVisibility = Visibility.Collapsed
                 Else

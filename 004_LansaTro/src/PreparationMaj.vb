@@ -141,15 +141,15 @@ Public MustInherit Class PreparationMaj
             If ExisteTable(definition.Nom) Then
                 limiteMemoire = False
 
-                EcritEnteteTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & ".TXT", Encoding.Default)
+                GenerationFichier.EcritEnteteTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & ".TXT", Encoding.Default)
 
-                EcritTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & ".TXT", Encoding.Default, False, False, limiteMemoire, "")
+                GenerationFichier.EcritTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & ".TXT", Encoding.Default, False, False, limiteMemoire, "")
 
                 ' The second UTF-8 copy is written only when limiteMemoire is True after the call
                 ' above.
                 If limiteMemoire Then
-                    EcritEnteteTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & "_2.TXT", Encoding.UTF8)
-                    EcritTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & "_2.TXT", Encoding.UTF8, False, False, False, "")
+                    GenerationFichier.EcritEnteteTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & "_2.TXT", Encoding.UTF8)
+                    GenerationFichier.EcritTableDansFichier(definition.Nom, repDestinationInter & "\" & definition.Nom & "_2.TXT", Encoding.UTF8, False, False, False, "")
                 End If
 
                 ' The recorded time is the text file's last-write time, not the current time.
@@ -176,8 +176,8 @@ Public MustInherit Class PreparationMaj
 
             ' ETAT_MAJ is exported after the loop, so it includes the states recorded for every
             ' table above.
-            EcritEnteteTableDansFichier("ETAT_MAJ", repDestinationInter & "\" & "ETAT_MAJ.TXT", Encoding.Default)
-            EcritTableDansFichier("ETAT_MAJ", repDestinationInter & "\" & "ETAT_MAJ.TXT", Encoding.Default, False, False, False, "")
+            GenerationFichier.EcritEnteteTableDansFichier("ETAT_MAJ", repDestinationInter & "\" & "ETAT_MAJ.TXT", Encoding.Default)
+            GenerationFichier.EcritTableDansFichier("ETAT_MAJ", repDestinationInter & "\" & "ETAT_MAJ.TXT", Encoding.Default, False, False, False, "")
             If Dir(repDestinationInter & "\" & "ETAT_MAJ.TXT", FileAttribute.Normal) <> "" Then
                 zip1.AddFile(repDestinationInter & "\" & "ETAT_MAJ.TXT", String.Empty)
             End If

@@ -228,7 +228,7 @@ Public Class PresentationRegionalViewModel
     ''' <summary>
     ''' Despite its name, this handler listens to the element being edited, not to the selected one.
     ''' </summary>
-    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.ElementChanged
+    Private Sub ElementSelectionneElementChanged() Handles _elementEnCours.PropertyChanged
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         RaiseEvent ViewModelChanged()
     End Sub

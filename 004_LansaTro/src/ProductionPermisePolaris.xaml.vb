@@ -213,7 +213,7 @@ Public Class ProductionPermiseIcownic
 
             ' Milk rations with no Production_Permise_PL criterion fall back to the GMQ criterion.
             If IsNothing(res) Then
-                res = rationEnCours.CriteresViewModel.ListeCalculCritere.Where(Function(crec) crec.Code_critere = CalculCritere.eCodeCritere.GMQ).Select(Function(crec) crec).SingleOrDefault
+                res = rationEnCours.CriteresViewModel.ListeCalculCritere.Where(Function(crec) crec.Code_critere = CodesCriteres.GMQ).Select(Function(crec) crec).SingleOrDefault
             End If
 
 

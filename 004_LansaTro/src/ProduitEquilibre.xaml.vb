@@ -63,7 +63,7 @@ Partial Public Class ProduitEquilibre
             If Not IsNothing(produitCumEnCours.Quantite_MS) Then
                 ' Setting the text runs ChangerMS through TextChanged. That writes the value back
                 ' and raises QuantiteChanged only if it differs.
-                txtQuantiteMS.Text = produitCumEnCours.Quantite_MS.Value
+                txtQuantiteMS.Text = produitCumEnCours.Quantite_MS
             Else
                 txtQuantiteMS.Text = ""
             End If
