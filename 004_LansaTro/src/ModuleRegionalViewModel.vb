@@ -348,4 +348,10 @@ Public Class ModuleRegionalViewModel
 
         Return ModuleRegionalRepository.GetListeModulesByListePresentation(listePresentations)
     End Function
+    Shared Function EstCarbonometreActive() As Boolean
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+
+        Return EstModuleActive(EnumsApplication.CodesModulesRegionaux.Carbonometre)
+    End Function
+
 End Class

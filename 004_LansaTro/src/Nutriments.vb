@@ -262,6 +262,15 @@ Public Class Nutriments
         _tpm = (From source In listeNutriments Where source.Code_nutriment = 153 Select source.Valeur).SingleOrDefault
         _glFlash = (From source In listeNutriments Where source.Code_nutriment = 147 Select source.Valeur).SingleOrDefault
         _BACA = (From source In listeNutriments Where source.Code_nutriment = 34 Select source.Valeur).SingleOrDefault
+        _mg = (From source In listeNutriments Where source.Code_nutriment = CodesNutriments.MG Select source.Valeur).SingleOrDefault
     End Sub
+
+    Private _mg As Single
+
+    Public ReadOnly Property MG As Single
+        Get
+            Return _mg
+        End Get
+    End Property
 
 End Class

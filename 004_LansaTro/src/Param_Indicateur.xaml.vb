@@ -48,7 +48,7 @@ Partial Public Class Param_Indicateur
         ChargerListeElement()
         ChargerListeIllustration()
         ' With Icownic set, the illustration row is hidden.
-        If ApplicationJalveLio.Icownic Then grdIllustration.Visibility = Windows.Visibility.Collapsed
+        If GestionInterfaces.ApplicationJalveLio.Icownic Then grdIllustration.Visibility = Windows.Visibility.Collapsed
 
     End Sub
 
@@ -308,7 +308,7 @@ Partial Public Class Param_Indicateur
                 ' Only the real Fermer button leaves the page from the list. When called from
                 ' Navigating (sender Me) it just returns True so the navigation proceeds.
                 If sender.Equals(ucBandeauButtons.btnFermer) Then
-                    NavigationService.Navigate(ApplicationJalveLio.RenvoiePageVide)
+                    NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
                 Else : Return True
                 End If
 

@@ -60,7 +60,7 @@ Namespace Rations.Indicateurs.Model
                             If IsNothing(produitUtilise.ProduitX) Then
                                 ValeurMBSansCerealesConcentre += Val(produitUtilise.Quantite_MS) * nutriRation.ValeurMS
                             Else
-                                If Categorie.EstUnTypeMSFI(produitUtilise.ProduitX.Code_categorie) Then
+                                If produitUtilise.ProduitX.EstUnTypeMSFI() Then
                                     ValeurMBSansCerealesConcentre += Val(produitUtilise.Quantite_MS) * nutriRation.ValeurMS
                                 Else
                                     ValeurMSConcentre += Val(produitUtilise.Quantite_MS) * nutriRation.ValeurMS

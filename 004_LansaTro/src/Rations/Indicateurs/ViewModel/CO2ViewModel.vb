@@ -89,7 +89,7 @@ Public Class CO2MiniViewModel : Inherits MyBaseViewModel
             If GestionInterfaces.ApplicationJalveLio.Icownic Then
                 Return GestionTraduction.Traduire("Impact climatique")
             Else
-                Dim texteEntete = GestionTraduction.TraduireCaltalin("Carbonomètre")
+                Dim texteEntete = GestionTraduction.TraduireSandifeed("Carbonomètre")
 
                 ' An asterisk is added to the header when DeuxiemePhase is set.
                 If Not IsNothing(_co2) Then
@@ -346,7 +346,7 @@ Public Class CO2MiniViewModel : Inherits MyBaseViewModel
 
         ' Production and atelier are looked up from the indicator's codes to open the matching CO2
         ' help.
-        Dim production = ProductionRepository.GetElementByCode(_co2.CodeProduction)
+        Dim production = ProductionViewModel.GetElementByCode(_co2.CodeProduction)
         Dim atelier = AtelierRepository.GetElementByCode(_co2.CodeAtelier)
         FunctionsApplication.AfficheAppui(EnumsApplication.Appuis.CO2, Me, production, atelier, 0)
     End Sub
