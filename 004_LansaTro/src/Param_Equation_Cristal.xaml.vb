@@ -318,4 +318,23 @@ Partial Public Class Param_Equation_Cristal
 
     End Sub
 
+    ''' <summary>
+    ''' Loads the current production's stored equations: EquationSource keeps them for change
+    ''' detection, the grid edits copies in the same order.
+    ''' </summary>
+    Private Sub ChargerListeValeurs()
+        EcritFunctionName(MethodBase.GetCurrentMethod)
+        EquationEnCours.Clear()
+        EquationSource.Clear()
+        EquationSource.AddRange(From eq In db.EquationBesoinOligo Where eq.Code_production = ProductionEnCours.Code_production Select eq)
+        For Each eq As EquationBesoinOligo In EquationSource
+            Dim copie As New EquationBesoinOligo
+            copie.CopyFrom(eq)
+            EquationEnCours.Add(copie)
+        Next
+        dgValeurs.ItemsSource = Nothing
+        dgValeurs.ItemsSource = EquationEnCours
+        grdCriteres.Visibility = Windows.Visibility.Visible
+    End Sub
+
 End Class
