@@ -223,4 +223,21 @@ Public Class ProduitCalculRepository
         End Try
 	End Function
 
+    ''' <summary>
+    ''' Sets today as the last-use date of the listed products of the current user and region.
+    ''' </summary>
+    Public Sub SauvegarderDateModifProduit(listeCodes As List(Of Integer))
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Try
+            Using maBase = New Basesandeasy
+                For Each produitUtilise As Produit In (From source In maBase.Produit Where listeCodes.Contains(source.Code_produit) And source.Code_user = CODE_TECHNICIEN_BASE And source.Code_region_user = CODE_REGION_BASE).ToList()
+                    produitUtilise.Date_derniere_utilisation = DateTime.Now
+                Next
+                maBase.SubmitChanges()
+            End Using
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+        End Try
+    End Sub
+
 End Class
