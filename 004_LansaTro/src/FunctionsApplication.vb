@@ -1898,4 +1898,9 @@ Module FunctionsApplication
         Mouse.OverrideCursor = Cursors.Wait
     End Sub
 
+    ''' <summary>A value type or a string, the property types the program copies and compares field by field.</summary>
+    Public Function IsPrimitiveType(ByVal t As Type) As Boolean
+        Return Not t.IsClass Or t.Name = "String"
+    End Function
+
 End Module
