@@ -114,34 +114,6 @@ Namespace Rations.Database
             End If
         End Sub
 
-        Private _ModeleX As EntityRef(Of Modele)
-        <Association(Storage:="_ModeleX", ThisKey:="Code_modele,Code_user,Code_region_user"), XmlIgnore()> _
-        Public Property ModeleX() As Modele
-            Get
-                Return _ModeleX.Entity
-            End Get
-            Set(ByVal value As Modele)
-                _ModeleX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_modele = value.Code_modele
-                End If
-            End Set
-        End Property
-
-        Private _NiveauX As EntityRef(Of Niveau)
-        <Association(Storage:="_NiveauX", ThisKey:="Code_niveau"), XmlIgnore()> _
-        Public Property NiveauX() As Niveau
-            Get
-                Return _NiveauX.Entity
-            End Get
-            Set(ByVal value As Niveau)
-                _NiveauX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_niveau = value.Code_niveau
-                End If
-            End Set
-        End Property
-
         Private _TypeRationX As EntityRef(Of TypeRation)
         <Association(Storage:="_TypeRationX", ThisKey:="Code_type_ration"), XmlIgnore()> _
         Public Property TypeRationX() As TypeRation
@@ -156,33 +128,6 @@ Namespace Rations.Database
             End Set
         End Property
 
-        Private _PhaseX As EntityRef(Of Phase)
-        <Association(Storage:="_PhaseX", ThisKey:="Code_phase"), XmlIgnore()> _
-        Public Property PhaseX() As Phase
-            Get
-                Return _PhaseX.Entity
-            End Get
-            Set(ByVal value As Phase)
-                _PhaseX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_phase = value.Code_phase
-                End If
-            End Set
-        End Property
-
-        Private _OptionCalculX As EntityRef(Of OptionCalcul)
-        <Association(Storage:="_OptionCalculX", ThisKey:="Code_option_calcul"), XmlIgnore()> _
-        Public Property OptionCalculX() As OptionCalcul
-            Get
-                Return _OptionCalculX.Entity
-            End Get
-            Set(ByVal value As OptionCalcul)
-                _OptionCalculX.Entity = value
-                If Not IsNothing(value) Then
-                    _Code_option_calcul = value.Code_option_calcul
-                End If
-            End Set
-        End Property
     End Class
 
     Partial Public Class CalculActionCalcul
