@@ -618,4 +618,10 @@ Public Class BandeauButtons
     'Déclaration des vues des boutons
     Private ButtonsView As ButtonsView
 
+
+    ''' <summary>The import button has no visibility in the buttons view; it is shown directly.</summary>
+    Public Sub AfficherBtnImport()
+        btnImport.Visibility = Visibility.Visible
+    End Sub
+
 End Class

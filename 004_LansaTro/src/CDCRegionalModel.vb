@@ -269,4 +269,10 @@ Public Class CDCRegionalModel
 
 #End Region
 
+
+    ''' <summary>True when a regional specification already uses this regional product as an MP.</summary>
+    Friend Shared Function EstMineralUtilise(codeProduitRegional As Integer, codeRegion As Integer) As Boolean
+        Return db.EvremexCDCRegionalProduitRegional.Any(Function(p) p.Code_produit_regional = codeProduitRegional AndAlso p.Code_region = codeRegion)
+    End Function
+
 End Class

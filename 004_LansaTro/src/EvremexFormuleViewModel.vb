@@ -102,4 +102,11 @@ Public Class EvremexFormuleViewModel
     End Function
 #End Region
 
+
+    ''' <summary>The same from the mixes' codes, a code of Nothing standing for a missing mix.</summary>
+    Public Shared Function RenvoieCodeFormule(codeMix1 As Integer?, codeMix2 As Integer?, codeMix3 As Integer?) As Integer
+        Dim mixes = {codeMix1, codeMix2, codeMix3}.Select(Function(c) If(c.HasValue, New EvremexMix With {.Code_evremex_mix = c.Value}, Nothing)).ToArray()
+        Return RenvoieCodeFormule(mixes(0), mixes(1), mixes(2))
+    End Function
+
 End Class

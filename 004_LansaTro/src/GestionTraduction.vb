@@ -568,4 +568,9 @@ Public Class GestionTraduction
 
 #End Region
 
+
+    Public Shared Function TraduireCaltalin(ByVal texteInitial As String) As String
+        Return Traduire(texteInitial, False, False, "", EnumsApplication.CodesApplicationJalvelio.Caltalin)
+    End Function
+
 End Class

@@ -165,7 +165,7 @@ Public Class ModuleRegionalViewModel
              EstModuleActive(7)
     End Function
 
-    Shared Function EstGestionMineralCarteEmpliementActive() As Boolean
+    Shared Function EstGestionMineralCarteEmpilementActive() As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
 
         Return PUBLICATION_CDC_OPTIMISATION.Disponible AndAlso

@@ -337,4 +337,17 @@ Public Class NutrimentModel
 
     End Sub
 
+
+    ''' <summary>
+    ''' The mineral module of an application, as CDCMineralHelper.SetModuleRegional sets it for the
+    ''' running one: Icownic stacks options or optimises the mineral to order, the others use Evremex.
+    ''' </summary>
+    Public Shared Function RenvoieCodeModuleMineral(codeApplication As Integer) As Integer
+        If codeApplication = EnumsApplication.CodesApplicationJalvelio.Icownic Then
+            If ModuleRegionalViewModel.EstGestionMineralCarteEmpilementActive() Then Return EnumsApplication.CodesModulesRegionaux.MineralALaCarteEmpilement
+            Return EnumsApplication.CodesModulesRegionaux.MineralALaCarteOptimisation
+        End If
+        Return EnumsApplication.CodesModulesRegionaux.Evremex
+    End Function
+
 End Class

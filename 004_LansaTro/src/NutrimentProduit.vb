@@ -28,7 +28,7 @@ Partial Public Class NutrimentProduit
 #Region "Propriétés dynamiques"
 
 
-    Public Overrides Property Code_nutriment() As Integer
+    Public Overrides Property Code_nutriment() As Integer Implements ICompatibiliteNutriment.CodeNutriment
         Get
             Return _Code_nutriment
         End Get
@@ -248,7 +248,7 @@ Partial Public Class NutrimentProduit
     End Property
     Private _parametresNutriment As ParametresNutriment
 
-    Public Property ParametreNutriment() As ParametresNutriment
+    Public Property ParametreNutriment() As ParametresNutriment Implements ICompatibiliteNutriment.ParametreNutriment
         Get
             Return _parametresNutriment
         End Get

@@ -252,7 +252,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Property CodeUser() As Integer
+    Public Property CodeUser() As Integer Implements Produits.Model.ICompatibiliteProduit.CodeUser
         Get
             Return _Code_user
         End Get
@@ -264,7 +264,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Property CodeRegion() As Integer
+    Public Property CodeRegion() As Integer Implements Produits.Model.ICompatibiliteProduit.CodeRegion
         Get
             Return _Code_region_user
         End Get
@@ -516,7 +516,7 @@ Imports System.Data.Linq.Mapping
         End Set
     End Property
 
-    Public Overrides Property Nom() As String
+    Public Overrides Property Nom() As String Implements Produits.Model.ICompatibiliteProduit.Nom
         Get
             Return _Nom
         End Get

@@ -484,4 +484,19 @@ Public Class Region
         A.Etat = Etat.Clone
         Return A
     End Function
+
+    Private _Code_type_echange As Integer?
+    ''' <summary>The region's exchange application, a TypesApplicationEchange value (2 = Galderex).</summary>
+    <System.Data.Linq.Mapping.Column(Storage:="_Code_type_echange")>
+    Public Property Code_type_echange() As Integer?
+        Get
+            Return _Code_type_echange
+        End Get
+        Set(value As Integer?)
+            If IsEquals(_Code_type_echange, value) = False Then
+                _Code_type_echange = value
+                OnPropertyChanged("Code_type_echange")
+            End If
+        End Set
+    End Property
 End Class

@@ -7,4 +7,5 @@ Option Strict On
 Public Enum TypeExport
     Galderex 'pour les exports EDE standards
     Dospf ' pour les exports EDE en dospf
+    InGraind
 End Enum

@@ -29,7 +29,7 @@ Public Class CDCRegionalRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
 
-            elementSource.Statut = StatutElement.Modifie
+            elementSource.Statut = StatutEnregistrement.AModifier
 
             ' SubmitChanges on the shared context sends every pending change, so edits already
             ' made to elementSource are saved along with the status.
@@ -75,7 +75,7 @@ Public Class CDCRegionalRepository
             ' inserted row. The region is forced to the base region whatever the caller passed.
             elementSource.SetCodeCDC()
             elementSource.Code_region = CODE_REGION_BASE
-            elementSource.Statut = StatutElement.Insere
+            elementSource.Statut = StatutEnregistrement.Ajoute
             db.EvremexCDCRegional.InsertOnSubmit(elementSource)
             db.SubmitChanges()
         Catch ex As Exception
@@ -196,7 +196,7 @@ Public Class CDCRegionalRepository
                     listetoAddInDb.Add(New EvremexCDCRegionalProduction() With {.Code_evremex_CDC_regional = code_evremex_CDC_regional, _
                                                                    .Code_production = item.Code_production, _
                                                                    .Code_region = CODE_REGION_BASE, _
-                                                                   .Statut = StatutElement.Insere})
+                                                                   .Statut = StatutEnregistrement.Ajoute})
                 End If
 
             Next
@@ -252,7 +252,7 @@ Public Class CDCRegionalRepository
                                                                    .Code_produit_regional = item.Code_produit_regional, _
                                                                    .Code_region = CODE_REGION_BASE, _
                                                                    .Libelle = item.Libelle, .Quantite = item.Quantite, _
-                                                                   .Statut = StatutElement.Insere})
+                                                                   .Statut = StatutEnregistrement.Ajoute})
                 End If
 
             Next
@@ -303,7 +303,7 @@ Public Class CDCRegionalRepository
                                                                    .Code_nutriment = item.Code_nutriment, _
                                                                    .Code_region = CODE_REGION_BASE, _
                                                                    .Mini = item.Mini, .Maxi = item.Maxi, _
-                                                                   .Statut = StatutElement.Insere})
+                                                                   .Statut = StatutEnregistrement.Ajoute})
                 End If
 
             Next

@@ -488,5 +488,13 @@ Public Class EleveurRepository
 
 #End Region
 
+
+    ''' <summary>The common farmer of the id's technician and region, Nothing when there is none.</summary>
+    Public Shared Function GetEleveurCommunLocal(id As Id) As Eleveur
+        Return (From source In Db.Eleveur
+                Where source.Nom_exploitation = "COMMUN" AndAlso source.Code_user = id.CodeUser AndAlso source.Code_region_user = id.CodeRegion
+                Select source).FirstOrDefault()
+    End Function
+
 End Class
 End Namespace

@@ -22,5 +22,18 @@ Public Class NutrimentProduitRegionalRepository
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' Returns nutrient 1 for this regional product and region, as RenvoieMSProduitNational does:
+    ''' 100 when no row exists, and the last row wins if there are several.
+    ''' </summary>
+    Friend Shared Function RenvoieMSProduitRegional(code_produit_regional As Integer, code_region As Integer) As Single
+        Dim valeurMS As Single = 100
+        For Each n In GetListeElementsProduitRegional(code_produit_regional, code_region)
+            If n.Code_nutriment = 1 AndAlso n.Valeur.HasValue Then valeurMS = n.Valeur.Value
+        Next
+        Return valeurMS
+    End Function
+
 End Class
 End Namespace

@@ -211,8 +211,8 @@ Public Class EvremexExport
                         ' and all validations, while the data below is still written.
                         stylebox1 = feuille.Application.ActiveWorkbook.Styles.Add("Entete")
                         stylebox1.Font.Bold = True
-                        stylebox1.Font.Color = ColorTranslator.ToOle(Color.White)
-                        stylebox1.Interior.Color = ColorTranslator.ToOle(Color.FromArgb(24, 138, 128))
+                        stylebox1.Font.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.White)
+                        stylebox1.Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(24, 138, 128))
                         ' -4108 is Excel's xlCenter constant.
                         stylebox1.HorizontalAlignment = -4108
                         stylebox1.VerticalAlignment = 2
@@ -251,9 +251,9 @@ Public Class EvremexExport
                         stylebox7.Value = Traduire("Base")
 
                         If GestionInterfaces.ApplicationJalveLio.Icownic Then
-                            stylebox8.Value = TraduireIcownic("OPTION par formule")
+                            stylebox8.Value = GestionTraduction.TraduireIcownic("OPTION par formule")
                         Else
-                            stylebox8.Value = TraduireCaltalin("MIX par formule")
+                            stylebox8.Value = GestionTraduction.TraduireCaltalin("MIX par formule")
                         End If
 
 
@@ -268,7 +268,7 @@ Public Class EvremexExport
                         cs = feuille.Application.ActiveWorkbook.Styles.Add("Produits")
                         cs.Font.Bold = True
 
-                        cs.Interior.Color = ColorTranslator.ToOle(Color.FromArgb(209, 247, 243))
+                        cs.Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(209, 247, 243))
 
                         Dim styleboxget As Object
                         Dim styleboxset As Object
@@ -279,7 +279,7 @@ Public Class EvremexExport
                         styleboxset.Style = "Produits"
 
                         ' Style Obsolete
-                        feuille.Application.ActiveWorkbook.Styles.Add("Obsolete").Interior.Color = ColorTranslator.ToOle(Color.FromArgb(220, 220, 220))
+                        feuille.Application.ActiveWorkbook.Styles.Add("Obsolete").Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(220, 220, 220))
 
                         ' With no lines, the first three columns are styled down to row 200, the
                         ' same depth as the validations.

@@ -480,7 +480,7 @@ Public Class EvremexRecetteVM
 
         Select Case _EcranEnCours
 
-            Case EnumsApplication.EtatEcran.AUCUN
+            Case EnumsApplication.EtatEcran.CONSULTATION_LISTE
                 'On peut fermer
                 result = True
 
@@ -987,7 +987,7 @@ Public Class EvremexRecetteVM
 
         Select Case _EcranEnCours
 
-            Case EnumsApplication.EtatEcran.AUCUN
+            Case EnumsApplication.EtatEcran.CONSULTATION_LISTE
                 FermerViewModel()
 
             Case EnumsApplication.EtatEcran.AJOUT, EnumsApplication.EtatEcran.MODIFICATION

@@ -109,7 +109,7 @@ Partial Public Class ImpressionEvremex
         ' Saved products are reloaded by recipe ID, and others are rebuilt from their base and
         ' formula codes. A saved product without a recipe code leaves the current recipe
         ' unchanged.
-        If produit.Location <> Produit.ProduitLocation.Sauvegardé Then
+        If produit.Location <> EnumsApplication.Location.ELEVEUR Then
             _evremexRecette = _controller.GetEvremexByFormule(produit.GetCodeBase, produit.GetCodeFormule)
         Else
             Dim codeRecette As Integer? = produit.GetCodeRecette
@@ -555,5 +555,10 @@ Partial Public Class ImpressionEvremex
     End Sub
 
 #End Region
+
+    Private Overloads Sub AddTextAligned(alignment As Integer, text As String, x As Single, y As Single)
+        AddTextAligned(alignment, text, x, y, 0)
+    End Sub
+
 End Class
 End Namespace

@@ -761,13 +761,13 @@ Namespace Evremex.Model
             ' Every listed packaging code gives the same picture. Unknown codes leave nomImage
             ' empty, and the caller's File.Exists check then skips the image.
             Select Case codeConditionnement
-                Case EvremexConditionnement.BIGBAG
+                Case CodesEvremexConditionnement.Sac
                     nomImage = "big bag Cynobex 2.png"
-                Case EvremexConditionnement.CABAS
+                Case CodesEvremexConditionnement.BB1t
                     nomImage = "big bag Cynobex 2.png"
-                Case EvremexConditionnement.SEAU
+                Case CodesEvremexConditionnement.BB500
                     nomImage = "big bag Cynobex 2.png"
-                Case EvremexConditionnement.VRAC
+                Case CodesEvremexConditionnement.Box
                     nomImage = "big bag Cynobex 2.png"
 
             End Select
@@ -781,11 +781,11 @@ Namespace Evremex.Model
             ' Every listed presentation gives the same picture. Unknown codes leave nomImage
             ' empty, and the image is skipped.
             Select Case codePresentation
-                Case EvremexPresentation.FARINE
+                Case CodesEvremexPresentation.Farine
                     nomImage = "semoulette.png"
-                Case EvremexPresentation.MINIPELLET
+                Case CodesEvremexPresentation.Granule
                     nomImage = "semoulette.png"
-                Case EvremexPresentation.SEMOULE
+                Case CodesEvremexPresentation.Semoulette
                     nomImage = "semoulette.png"
 
             End Select

@@ -45,7 +45,7 @@ Namespace Evremex.Repository
             Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod())
             Try
                 Dim result As List(Of DAO.EvremexBase)
-                Using dataContext As New DAO.EvremexDataContext()
+                Using dataContext As New EvremexDataContext()
                     ' The join repeats a base once per formule that uses it, so Distinct is needed
                     ' to list each base only once. Only the base row is filtered on the current
                     ' application.
@@ -99,7 +99,7 @@ Namespace Evremex.Repository
             Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod())
             Try
                 Dim result As DAO.EvremexFormule
-                Using dataContext As New DAO.EvremexDataContext()
+                Using dataContext As New EvremexDataContext()
                     Dim resultDb = From source In dataContext.EvremexFormule Where _
                         source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application AndAlso _
                         source.Code_evremex_base = codeBase Select source

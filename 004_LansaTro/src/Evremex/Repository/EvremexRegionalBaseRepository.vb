@@ -64,7 +64,7 @@ Public Class EvremexRegionalBaseRepository
                 baseRegional.Nom = elementSource.Nom
                 baseRegional.Affiche = elementSource.Affiche
                 ' Every edit sets MODIFIE_CLOUD, even on a row that is still AJOUTE_CLOUD.
-                baseRegional.Statut = StatutElementBase.MODIFIE_CLOUD
+                baseRegional.Statut = StatutEnregistrement.AModifier
                 dbContext.SubmitChanges()
             End Using
         Catch ex As Exception
@@ -95,12 +95,12 @@ Public Class EvremexRegionalBaseRepository
                         .Ordre_affichage = elementSource.Ordre_affichage,
                         .Affiche = elementSource.Affiche,
                         .Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application,
-                        .Statut = StatutElementBase.AJOUTE_CLOUD}
+                        .Statut = StatutEnregistrement.Ajoute}
 
                 ' The caller's object is aligned with the inserted row. This happens before
                 ' SubmitChanges, so these values stay set even if the insert fails.
                 elementSource.Code_region = Declarations.CODE_REGION_BASE
-                elementSource.Statut = StatutElementBase.AJOUTE_CLOUD
+                elementSource.Statut = StatutEnregistrement.Ajoute
 
                 dbContext.EvremexBaseRegional.InsertOnSubmit(baseElement)
                 dbContext.SubmitChanges()

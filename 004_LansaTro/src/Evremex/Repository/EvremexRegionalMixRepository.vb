@@ -58,7 +58,7 @@ Namespace Evremex.Repository
                     elementModifier.Chemin_illustration = elementSource.Chemin_illustration
                     elementModifier.Nom = elementSource.Nom
                     elementModifier.Affiche = elementSource.Affiche
-                    elementModifier.Statut = Jalvelio.DAO.Enumeration.StatutDonnee.Modifie
+                    elementModifier.Statut = StatutEnregistrement.AModifier
                     interfaceContext.SubmitChanges()
                 End Using
             Catch ex As Exception
@@ -81,11 +81,11 @@ Namespace Evremex.Repository
                         .Chemin_illustration = elementSource.Chemin_illustration,
                         .Affiche = elementSource.Affiche,
                         .Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application,
-                        .Statut = Jalvelio.DAO.Enumeration.StatutDonnee.Ajoute
+                        .Statut = StatutEnregistrement.Ajoute
                     }
                     ' The caller's object gets the same region and status as the inserted row.
                     elementSource.Code_region = CODE_REGION_BASE
-                    elementSource.Statut = Jalvelio.DAO.Enumeration.StatutDonnee.Ajoute
+                    elementSource.Statut = StatutEnregistrement.Ajoute
                     interfaceContext.EvremexMixRegional.InsertOnSubmit(elementAjoute)
                     interfaceContext.SubmitChanges()
                 End Using

@@ -70,7 +70,7 @@ Public Class FormuleMondialRepository
                                         And sourceMode.Code_evremex_base = base.Code _
                                         And sourceMode.Valeur.HasValue
                                      Select source).OrderBy(Function(source) source.Formule).Distinct.ToList
-                    listeProduit = ProduitRegionalRepository.GetListeElementsParam(False, Declarations.CODE_REGION_BASE, True, True)
+                    listeProduit = LansaTro.ProduitRegionalRepository.GetListeElementsParam(False, Declarations.CODE_REGION_BASE, True, True)
                 End Using
 
                 ' Unlike ChargerListeFormules, this fills ModeEmploi and CodeProduit from the

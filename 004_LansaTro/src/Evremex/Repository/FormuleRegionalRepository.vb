@@ -89,7 +89,7 @@ Namespace Evremex.Repository
                                  Order By source.Formule).Distinct.ToList
 
                     ' The flag arguments are passed as they stand. This call does not use ctx.
-                    listeProduits = ProduitRegionalRepository.GetListeElementsParam(False, CODE_REGION_BASE, True, True)
+                    listeProduits = LansaTro.ProduitRegionalRepository.GetListeElementsParam(False, CODE_REGION_BASE, True, True)
 
                 End Using
 

@@ -172,7 +172,7 @@ Implements IRecetteRepository
                         .Code_evremex_presentation = mineralEvremex.Combinaison.Formule.Presentation.Code
 
                         ' Marked as modified; the parameters row below gets the same status.
-                        .Statut = StatutDonnee.Modifier
+                        .Statut = StatutEnregistrement.AModifier
                     End With
                 Else
                     Return False
@@ -195,12 +195,12 @@ Implements IRecetteRepository
                         .Prix = mineralEvremex.Prix
                         .Cree_depuis_eleveur = mineralEvremex.CreeDepuisEleveur
                         ' The regional module is always Evremex, whatever the incoming value.
-                        .Code_module_regional = ModuleRegional.Evremex
+                        .Code_module_regional = CodesModulesRegionaux.Evremex
                         .Date_calcul_prix = mineralEvremex.DateCalculPrix
                         .Nom = mineralEvremex.Nom
                         .Obsolete = False
                         .Volume = mineralEvremex.Volume.Valeur
-                        .Statut = StatutDonnee.Modifier
+                        .Statut = StatutEnregistrement.AModifier
                     End With
                 Else
                     Return False
@@ -227,8 +227,8 @@ Implements IRecetteRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             Using db As New EvremexDataContext
-                ' Both rows are stamped StatutDonnee.Creer; ModifierElement later switches them to
-                ' Modifier.
+                ' Both rows are stamped StatutEnregistrement.Ajoute; ModifierElement later switches them to
+                ' AModifier.
                 Dim EvremexRecette As New EvremexRecette With _
                     {
                     .Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application,
@@ -240,7 +240,7 @@ Implements IRecetteRepository
                     .Code_user = CODE_TECHNICIEN_BASE,
                     .Code_region_user = CODE_REGION_BASE,
                     .Date_creation = mineralEvremex.DateCreation,
-                    .Statut = StatutDonnee.Creer
+                    .Statut = StatutEnregistrement.Ajoute
                     }
                 ' Same slot rule as in ModifierElement: up to three mixes, in list order.
                 If mineralEvremex.Combinaison.Mixes.Count > 0 Then
@@ -274,12 +274,12 @@ Implements IRecetteRepository
                     .Commentaire = mineralEvremex.Commentaire,
                     .Prix = mineralEvremex.Prix,
                     .Cree_depuis_eleveur = mineralEvremex.CreeDepuisEleveur,
-                    .Code_module_regional = ModuleRegional.Evremex,
+                    .Code_module_regional = CodesModulesRegionaux.Evremex,
                     .Date_calcul_prix = mineralEvremex.DateCalculPrix,
                     .Nom = mineralEvremex.Nom,
                     .Obsolete = False,
                     .Volume = mineralEvremex.Volume.Valeur,
-                    .Statut = StatutDonnee.Creer
+                    .Statut = StatutEnregistrement.Ajoute
                     }
 
                 db.EvremexRecetteParametres.InsertOnSubmit(parametre)
@@ -506,7 +506,7 @@ Implements IRecetteRepository
                                                         .Code_region_user = CODE_REGION_BASE,
                                                         .Code_nutriment = source.CodeNutriment,
                                                         .Valeur = source.Valeur,
-                                                        .Statut = StatutDonnee.Creer
+                                                        .Statut = StatutEnregistrement.Ajoute
                                                     }
 
                     ' One row per nutrient of the combination, keyed by CodeParametre and

@@ -81,8 +81,8 @@ Namespace Evremex.Repository
                             .Code_evremex_conditionnement_regional = mineralEvremex.Combinaison.Conditionnement.Code
                             .Code_evremex_formule_regional = mineralEvremex.Combinaison.Formule.CodeFormule
                             .Code_evremex_presentation_regional = mineralEvremex.Combinaison.Formule.Presentation.Code
-                            .Code_module_regional = IdentifiantModule.Evremex
-                            .Statut = StatutsBase.Modification
+                            .Code_module_regional = CodesModulesRegionaux.Evremex
+                            .Statut = StatutEnregistrement.AModifier
                         End With
                     Else
                         Return False
@@ -108,7 +108,7 @@ Namespace Evremex.Repository
                             .Code_evremex_mix_regional = _mixEnCours.Code,
                             .Code_user = CODE_TECHNICIEN_BASE,
                             .Code_region_user = CODE_REGION_BASE,
-                            .Statut = StatutsBase.Insertion}
+                            .Statut = StatutEnregistrement.Ajoute}
                         dbContext.EvremexRecetteRegionalMix.InsertOnSubmit(evremexRecetteRegionalMix)
                     Next
 
@@ -130,12 +130,12 @@ Namespace Evremex.Repository
                             .Commentaire = mineralEvremex.Commentaire
                             .Prix = mineralEvremex.Prix
                             .Cree_depuis_eleveur = mineralEvremex.CreeDepuisEleveur
-                            .Code_module_regional = IdentifiantModule.Evremex
+                            .Code_module_regional = CodesModulesRegionaux.Evremex
                             .Nom = mineralEvremex.Nom
                             .Obsolete = False
                             .Date_calcul_prix = mineralEvremex.DateCalculPrix
                             .Code_evremex_tonnage_regional = mineralEvremex.Volume.Code
-                            .Statut = StatutsBase.Modification
+                            .Statut = StatutEnregistrement.AModifier
                         End With
                     Else
                         ' At this point the recipe row and its mixes are already saved, so a
@@ -176,11 +176,11 @@ Namespace Evremex.Repository
                         .Code_evremex_formule_regional = mineralEvremex.Combinaison.Formule.CodeFormule,
                         .Code_evremex_presentation_regional = mineralEvremex.Combinaison.Formule.Presentation.Code,
                         .Code_evremex_recette_regional = mineralEvremex.CodeRecette,
-                        .Code_module_regional = IdentifiantModule.Evremex,
+                        .Code_module_regional = CodesModulesRegionaux.Evremex,
                         .Code_user = CODE_TECHNICIEN_BASE,
                         .Code_region_user = CODE_REGION_BASE,
                         .Date_creation = mineralEvremex.DateCreation,
-                        .Statut = StatutsBase.Insertion}
+                        .Statut = StatutEnregistrement.Ajoute}
                     dbContext.EvremexRecetteRegional.InsertOnSubmit(evremexRecetteRegional)
                     ' Submitted on its own so the regional recipe exists before any row carrying
                     ' its code is added.
@@ -199,7 +199,7 @@ Namespace Evremex.Repository
                                 .Code_user = CODE_TECHNICIEN_BASE,
                                 .Code_region_user = CODE_REGION_BASE,
                                 .Ordre_affichage = compteur,
-                                .Statut = StatutsBase.Insertion}
+                                .Statut = StatutEnregistrement.Ajoute}
                             dbContext.EvremexRecetteRegionalMix.InsertOnSubmit(evremexRecetteRegionalMix)
                             compteur = compteur + 1
                         Next
@@ -222,12 +222,12 @@ Namespace Evremex.Repository
                         .Prix = mineralEvremex.Prix,
                         .Commentaire = mineralEvremex.Commentaire,
                         .Cree_depuis_eleveur = mineralEvremex.CreeDepuisEleveur,
-                        .Code_module_regional = IdentifiantModule.Evremex,
+                        .Code_module_regional = CodesModulesRegionaux.Evremex,
                         .Date_calcul_prix = mineralEvremex.DateCalculPrix,
                         .Nom = mineralEvremex.Nom,
                         .Obsolete = False,
                         .Code_evremex_tonnage_regional = mineralEvremex.Volume.Code,
-                        .Statut = StatutsBase.Insertion}
+                        .Statut = StatutEnregistrement.Ajoute}
                     dbContext.EvremexRecetteParametres.InsertOnSubmit(evremexRecetteParametre)
                     dbContext.SubmitChanges()
                 End Using
@@ -402,14 +402,14 @@ Namespace Evremex.Repository
                 If (Not IsNothing(_parametresRecetteEnCours.Combinaison.ListeNutriments)) Then
                     Using dbContext As New EvremexDataContext
                         'Insertion des nutriments                
-                        For Each _nutrimentEnCours As Nutriment In _parametresRecetteEnCours.Combinaison.ListeNutriments
+                        For Each _nutrimentEnCours As Model.Nutriment In _parametresRecetteEnCours.Combinaison.ListeNutriments
                             Dim evremexRecetteParametresNutriment As New EvremexRecetteParametresNutriment With {
                                 .Code_evremex_recette_parametres = _parametresRecetteEnCours.CodeParametre,
                               .Code_user = CODE_TECHNICIEN_BASE,
                             .Code_region_user = CODE_REGION_BASE,
                                   .Code_nutriment = _nutrimentEnCours.CodeNutriment,
                                   .Valeur = _nutrimentEnCours.Valeur,
-                                  .Statut = StatutsBase.Insertion}
+                                  .Statut = StatutEnregistrement.Ajoute}
                             dbContext.EvremexRecetteparametresNutriment.InsertOnSubmit(evremexRecetteParametresNutriment)
                         Next
                         dbContext.SubmitChanges()

@@ -277,7 +277,7 @@ Public Class LibraController
                         ' code. It stays unset if no entry matches.
                         For Each param In lig.Caracts
                             If param.Code = valCaract.Code Then
-                                nouveauNutriment.Nom = param.LibA
+                                nouveauNutriment.Nom = param.kki
                                 Exit For
                             End If
                         Next
@@ -287,7 +287,7 @@ Public Class LibraController
                         If IsNothing(paramNutriment.Code_formulation) Then
                             For Each par In lig.Caracts
                                 If par.Code = valCaract.Code Then
-                                    nouveauNutriment.Nom = par.LibA
+                                    nouveauNutriment.Nom = par.kki
                                     Exit For
                                 End If
                             Next
@@ -299,7 +299,7 @@ Public Class LibraController
                         End If
                         ' This always multiplies, with no zero-coefficient fallback. A value of
                         ' 3.2 with a coefficient that Val reads as 0 gives 0.
-                        nouveauNutriment.Valeur = valCaract.Val * Val(paramNutriment.Coeff_formulation)
+                        nouveauNutriment.Valeur = valCaract.kkj * Val(paramNutriment.Coeff_formulation)
                         newProd.ListeNutriments.Add(nouveauNutriment)
                         If Not listeCodeNutriments.Contains(nouveauNutriment.Code_nutriment) Then
                             listeCodeNutriments.Add(nouveauNutriment.Code_nutriment)

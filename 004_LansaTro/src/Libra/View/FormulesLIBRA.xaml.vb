@@ -350,7 +350,7 @@ Partial Class FormulesLIBRA
                     ' Confirmation is asked only when the target product already has a formulation
                     ' code; a product without one takes the code directly.
                     If Not IsNothing(_targetItem.Code_formulation) Then
-                        If FunctionsApplication.MsgBox(_targetItem.Nom & " : " & GestionTraduction.Traduire("Confirmez-vous le changement de code formulation de ce produit ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
+                        If FunctionsApplication.MsgBox(_targetItem.Nom & " : " & GestionTraduction.Traduire("Confirmez-vous le changement de code formulation de ce produit ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
                             continuer = True
                         End If
                     Else
@@ -500,7 +500,7 @@ Partial Class FormulesLIBRA
                                 End If
                             Next
                         Else
-                            FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas de MS !!!", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.OkOnly, Nothing)
+                            FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas de MS !!!", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                         End If
                         Try
                             dgDetails.ItemsSource = Nothing
@@ -634,7 +634,7 @@ Partial Class FormulesLIBRA
 
         If Not IsNothing(dgProduits.SelectedItem) Then
             Dim continuer As Boolean = False
-            Dim param As New Views.Param_Produit()
+            Dim param As New Param_Produit()
             ' The product form opens as national only when the checkbox is visible and checked;
             ' otherwise it opens as regional.
             If chkProduitsNationaux.Visibility = Windows.Visibility.Visible Then
@@ -648,7 +648,7 @@ Partial Class FormulesLIBRA
             End If
 
             param.Init(Me, dgProduits.SelectedItem)
-            Dim nvfenetre As New Views.WindowVide With {.Content = param}
+            Dim nvfenetre As New WindowVide With {.Content = param}
             nvfenetre.ShowDialog()
 
         End If
@@ -678,7 +678,7 @@ Partial Class FormulesLIBRA
         If Not IsNothing(dgDetails.ItemsSource) Then
             For Each data As Nutriment In dgDetails.ItemsSource
                 If data.Couleur = 2 Then
-                    If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Tous les nutriments ne sont pas renseignés dans ", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN) & NOM_APPLI & ", " & GestionTraduction.Traduire("voulez-vous procéder quand même ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.No Then
+                    If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Tous les nutriments ne sont pas renseignés dans ", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant) & NOM_APPLI & ", " & GestionTraduction.Traduire("voulez-vous procéder quand même ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.No Then
                         Exit Sub
                     Else
                         Exit For
@@ -702,7 +702,7 @@ Partial Class FormulesLIBRA
         ' is just checked.
         If Not IsNothing(dgProduits.SelectedItem) AndAlso Not IsNothing(dgFormules.SelectedItem) Then
             If dgProduits.SelectedItem.Code_formulation <> dgFormules.SelectedItem.Code_formulation Then
-                If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Confirmez-vous le changement de code formulation de ce produit ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
+                If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Confirmez-vous le changement de code formulation de ce produit ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
                     Dim code_formulation As String = dgProduits.SelectedItem.Code_formulation
                     ' Any other product holding the formula's code loses it, so in the grid that
                     ' code ends up on the selected product only.
@@ -944,7 +944,7 @@ Partial Class FormulesLIBRA
 
         dgFormules.ItemsSource = listeFormules
         Mouse.OverrideCursor = Input.Cursors.Arrow
-        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Récupération terminée", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.OkOnly, Nothing)
+        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Récupération terminée", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
 
         ' For the InGraind type the import file is never touched.
         If _exportController.TypeExport <> TypeExport.InGraind Then
@@ -1070,7 +1070,7 @@ Partial Class FormulesLIBRA
 
                 Next
             Else
-                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas de MS !!!", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.OkOnly, Nothing)
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas de MS !!!", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
             End If
             ' Clearing and resetting ItemsSource makes the grid read the changed values again.
             dgDetails.ItemsSource = Nothing
@@ -1093,7 +1093,7 @@ Partial Class FormulesLIBRA
             Exit Sub
         End If
 
-        If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pourrez plus récupérer ces produits (sauf en les redemandant à la formulation).", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN) & vbNewLine & GestionTraduction.Traduire("Voulez-vous continuer ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.AUCUN), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.No Then
+        If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pourrez plus récupérer ces produits (sauf en les redemandant à la formulation).", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant) & vbNewLine & GestionTraduction.Traduire("Voulez-vous continuer ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.No Then
             Exit Sub
         End If
 

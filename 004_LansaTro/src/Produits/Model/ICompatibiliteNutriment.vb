@@ -2,6 +2,8 @@ Namespace Produits.Model
 Public Interface ICompatibiliteNutriment
 
     Property NomNutriment() As String
+    Property CodeNutriment() As Integer
+    Property ParametreNutriment() As ParametresNutriment
     ''' <summary>
     ''' Valeur is nullable, so a missing value stays distinct from zero.
     ''' </summary>

@@ -4,6 +4,9 @@ Namespace Produits.Model
 Public Interface ICompatibiliteProduit
 
     Property CodeProduit As Integer
+    Property Nom As String
+    Property CodeUser As Integer
+    Property CodeRegion As Integer
     Property Id As Id
     Property Code_formulation As String
     Property Conseil_incorporation As String

@@ -202,7 +202,7 @@ Namespace Produits.Model
         ''' <summary>
         ''' Writes are ignored. The value always comes from the code given to the constructor.
         ''' </summary>
-        Public Property CodeNutriment As Integer
+        Public Property CodeNutriment As Integer Implements ICompatibiliteNutriment.CodeNutriment
             Get
                 Return _code
             End Get
@@ -240,7 +240,7 @@ Namespace Produits.Model
         End Property
 
         Private _ParametreNutriment As ParametresNutriment
-        Public Property ParametreNutriment As ParametresNutriment
+        Public Property ParametreNutriment As ParametresNutriment Implements ICompatibiliteNutriment.ParametreNutriment
             Get
                 Return _ParametreNutriment
             End Get

@@ -57,15 +57,14 @@ Namespace Produits.Model
 
          ' The EvreMex product code is always Nothing for regional rows; the adapter and
          ' formula codes come from the row.
-         Dim mineralProprietes As MineralProprietes = New MineralProprietes(Nud_mineral:=produit.Mineral_carte,
-                                                                            Gamme:=GetGammeMineral(produit.Code_gamme_mineral, produit.GammeMineralX),
-                                                                            mineral_carte:=mineralCarte,
-                                                                            commentaire_renutrition:="",
-                                                                            code_evremex_adaptateur:=produit.Code_evremex_base,
-                                                                            code_evremex_formule:=produit.Code_evremex_formule,
-                                                                            code_evremex_produit:=Nothing,
-                                                                            RangesDeRationnement:=listeTypes,
-                                                                            ObjectifsProduits:=listeObjectifs)
+         Dim mineralProprietes As MineralProprietes = New MineralProprietes(mineralOptimisation:=produit.Mineral_carte,
+                                                                            gammeMineral:=GetGammeMineral(produit.Code_gamme_mineral, produit.GammeMineralX),
+                                                                            mineralALaCarte:=mineralCarte,
+                                                                            codeBase:=produit.Code_evremex_base,
+                                                                            codeFormule:=produit.Code_evremex_formule,
+                                                                            codeProduitEmpilement:=Nothing, codeRecette:=Nothing,
+                                                                            listeTypesFourrage:=listeTypes,
+                                                                            listeObjectifs:=listeObjectifs)
 
          '-----ProduitProprietes-----
          Dim produitProprietes As ProduitProprietes = New ProduitProprietes(New NomProduit(produit.Nom),
@@ -199,9 +198,9 @@ Namespace Produits.Model
             techniciensProprietes = New TechniciensProprietes(Eleveur:=GetEleveurCommun(id),
                                                               Regional:=False,
                                                               obsolete:=New Obsolete(False, Nothing),
-                                                              simulation:=False,
-                                                              nouveauNutrimentGenerique:=True,
-                                                              FormuleParDefaut:=False)
+                                                              Transfert_manuel:=False,
+                                                              affiche:=True,
+                                                              archivage_manuel:=False)
          Else
             techniciensProprietes = New TechniciensProprietes
          End If
@@ -213,11 +212,11 @@ Namespace Produits.Model
          Dim proprietesRation As ProprietesRation =
             New ProprietesRation(prix:=prix,
                                  ingestibilite:=Nothing,
-                                 ingestibilite_verif:=False)
+                                 ingestibiliteActive:=False)
 
-         Dim dateProduit As DateProduit = New DateProduit(creation:=Date.Now,
-                                                   modif:=Nothing,
-                                                   archive:=Nothing)
+         Dim dateProduit As DateProduit = New DateProduit(dateCreation:=Date.Now,
+                                                   dateModification:=Nothing,
+                                                   dateDerniereUtilisation:=Nothing)
 
          'Mineral
          Dim mineralDisponible As Boolean = Not EstMineralDisponible(id, False)
@@ -234,15 +233,14 @@ Namespace Produits.Model
                                 3,
                                 False, mineralDisponible)
          Dim mineralProduit As MineralProprietes =
-            New MineralProprietes(Nud_mineral:=False,
-                                  Gamme:=Nothing,
-                                  mineral_carte:=mineralALaCarte,
-                                  commentaire_renutrition:="",
-                                  code_evremex_adaptateur:=Nothing,
-                                  code_evremex_formule:=Nothing,
-                                  code_evremex_produit:=Nothing,
-                                  RangesDeRationnement:=Nothing,
-                                  ObjectifsProduits:=Nothing)
+            New MineralProprietes(mineralOptimisation:=False,
+                                  gammeMineral:=Nothing,
+                                  mineralALaCarte:=mineralALaCarte,
+                                  codeBase:=Nothing,
+                                  codeFormule:=Nothing,
+                                  codeProduitEmpilement:=Nothing, codeRecette:=Nothing,
+                                  listeTypesFourrage:=Nothing,
+                                  listeObjectifs:=Nothing)
 
 
          ' GetMarque with code 0 never returns Nothing: it yields brand 0 with an empty name when
@@ -251,20 +249,20 @@ Namespace Produits.Model
             New ProduitProprietes(Nom:=New NomProduit(""),
                                        Categorie:=Nothing,
                                        Marque:=GetMarque(0, Nothing),
-                                       formulation:="",
-                                       Gescom:="")
+                                       codeFormulation:="",
+                                       codeGescom:="")
 
          Dim nutrimentsProduits As List(Of NutrimentProduit) = AjouterNutrimentParDefaut(id.Location)
 
          Dim ajout As Boolean = False
-         Return New ProduitMetier(id:=id,
+         Return New ProduitMetier(codeProduit:=id,
                                   techniciensProprietes:=techniciensProprietes,
                                   proprietesRation:=proprietesRation,
-                                  dates:=dateProduit,
+                                  datesProduit:=dateProduit,
                                   origine:=Nothing,
-                                  proprietesProduit:=produitProprietes, mineralProprietes:=mineralProduit,
+                                  produitProprietes:=produitProprietes, mineralProprietes:=mineralProduit,
                                   listeNutriments:=nutrimentsProduits,
-                                  ajout:=ajout)
+                                  produitRation:=ajout)
 
       End Function
 

@@ -791,7 +791,7 @@ Public Class ProduitMetier
 		End Set
 	End Property
 
-	Public Property Nom As String
+	Public Property Nom As String Implements ICompatibiliteProduit.Nom
 		Get
 			Return GetNom()
 		End Get
@@ -818,7 +818,7 @@ Public Class ProduitMetier
 		End Set
 	End Property
 
-	Public Property CodeUser As Integer
+	Public Property CodeUser As Integer Implements ICompatibiliteProduit.CodeUser
 		Get
 			Return _CodeProduit.CodeUser
 		End Get
@@ -827,7 +827,7 @@ Public Class ProduitMetier
 		End Set
 	End Property
 
-	Public Property CodeRegion As Integer
+	Public Property CodeRegion As Integer Implements ICompatibiliteProduit.CodeRegion
 		Get
 			Return _CodeProduit.CodeRegion
 		End Get
