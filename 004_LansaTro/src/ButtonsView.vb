@@ -386,4 +386,13 @@ Public MustInherit Class ButtonsView
         End Set
     End Property
 
+
+    Public Sub AfficherBtnNouveauPrix()
+        AfficheBtnNouveauPrix = Visibility.Visible
+    End Sub
+
+    Public Sub CacherBtnNouveauPrix()
+        AfficheBtnNouveauPrix = Visibility.Collapsed
+    End Sub
+
 End Class

@@ -31,4 +31,11 @@ Partial Public Module Declarations
         DeleteOnClient = 3
     End Enum
 
+
+    ''' <summary>Publication of the 2022 EvreMex specification (see CDCEvremex.Disponible).</summary>
+    Public PUBLICATION_CDC_EVREMEX_2022 As CDCEvremex = New CDCEvremex()
+
+    ''' <summary>Publication of the options stacking specification (see CDCEmpilementOptions.Disponible).</summary>
+    Public PUBLICATION_CDC_Empilement As CDCEmpilementOptions = New CDCEmpilementOptions()
+
 End Module

@@ -1703,4 +1703,16 @@ Public Class EleveurViewModel
     End Sub
 
 
+    ''' <summary>
+    ''' The farmers of the technician and region of paramDB, by name, as ElementUser; inactive ones
+    ''' only when inactif is True, as GetListeElements does for the base.
+    ''' </summary>
+    Public Shared Function GetListeElementsEntite(inactif As Boolean, paramDB As ParametresApplication.Base.ParamDB) As List(Of ElementUser)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Return (From elv In Db.Eleveur
+                Where elv.Code_user = paramDB.CodeUser AndAlso elv.Code_region_user = paramDB.CodeRegion AndAlso (inactif OrElse elv.Inactif = False)
+                Order By elv.Nom_exploitation
+                Select elv).ToList().Select(Function(elv) New ElementUser(elv.Code_eleveur, elv.Code_user, elv.Code_region_user, elv.Nom_exploitation)).ToList()
+    End Function
+
 End Class

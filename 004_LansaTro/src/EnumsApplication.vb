@@ -656,6 +656,7 @@ Public Class EnumsApplication
         Visualiser = 2
         ModifierPrix = 3
         ModifierParamRation = 4
+        Rien = 5
     End Enum
 
     ''' <summary>

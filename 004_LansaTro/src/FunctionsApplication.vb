@@ -1891,4 +1891,18 @@ Module FunctionsApplication
 
 #End Region
 
+
+    ''' <summary>
+    ''' Nothing equals only Nothing. Otherwise both lists hold the same number of items, equal by
+    ''' IsEquals in the same order.
+    ''' </summary>
+    Public Function IsListesEquals(Of T)(ByVal liste1 As List(Of T), ByVal liste2 As List(Of T)) As Boolean
+        If IsNothing(liste1) OrElse IsNothing(liste2) Then Return IsNothing(liste1) AndAlso IsNothing(liste2)
+        If liste1.Count <> liste2.Count Then Return False
+        For i As Integer = 0 To liste1.Count - 1
+            If Not IsEquals(liste1(i), liste2(i)) Then Return False
+        Next
+        Return True
+    End Function
+
 End Module

@@ -425,4 +425,10 @@ Public Class NutrimentRepository
     End Function
 
 
+
+    ''' <summary>The nutrients listed for a category in the local base, in display order.</summary>
+    Public Shared Function GetListeElementsByCategorieLocal(codeCategorie As Integer) As List(Of Nutriment)
+        Return NutrimentCategorieRepository.GetListeElementsByCategorie(codeCategorie).Select(Function(source) source.NutrimentX).ToList()
+    End Function
+
 End Class

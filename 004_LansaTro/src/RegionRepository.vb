@@ -335,4 +335,17 @@ Public Class RegionRepository
 
 #End Region
 
+
+    ''' <summary>The regions whose manager is this technician.</summary>
+    Public Shared Function GetListeRegionsTechnicienResponsable(codeTechnicien As Integer) As List(Of Region)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Return (From source In db.Region Where source.Code_technicien_responsable = codeTechnicien Select source).ToList()
+    End Function
+
+    ''' <summary>The regions this technician is linked to, once per RegionTechnicien row.</summary>
+    Public Shared Function GetListeRegionsTechnicienDisponible(codeTechnicien As Integer) As List(Of Region)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Return (From tr In db.RegionTechnicien Where tr.Code_technicien = codeTechnicien Select tr.RegionX).ToList()
+    End Function
+
 End Class

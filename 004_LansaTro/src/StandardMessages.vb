@@ -59,4 +59,13 @@ Module StandardMessages
         End Select
     End Function
 
+    ''' <summary>The text of a validation question; the deletion question is the one the lists ask for a selected element.</summary>
+    Public Function RenvoieMessage(ByVal message As EnumsApplication.TypeMessageValidation) As String
+        Select Case message
+            Case EnumsApplication.TypeMessageValidation.DemandeDeSuppression
+                Return Traduire("Voulez-vous supprimer l'élément sélectionné ?", False, False, "")
+        End Select
+        Return ""
+    End Function
+
 End Module

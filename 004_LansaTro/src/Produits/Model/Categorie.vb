@@ -76,5 +76,14 @@ Namespace Produits.Model
 
 #End Region
 
+
+        ''' <summary>
+        ''' Mineral objectives belong to the mineral and feed activator categories, as the product
+        ''' sheet's minerals settings button does.
+        ''' </summary>
+        Public Shared Function EstUnTypeAvecObjectif(code As Integer) As Boolean
+            Return {CodesCategories.Mineral, CodesCategories.ActivateurAlimentaire}.Contains(code)
+        End Function
+
     End Class
 End Namespace

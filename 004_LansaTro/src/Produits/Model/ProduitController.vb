@@ -137,9 +137,9 @@ Namespace Produits.Model
                     NiveauReservationOk = True
                 End If
                 Dim listeLocations = New List(Of ElementMondial)
-                listeLocations.Add(New ElementMondial(Location.NATION, GestionTraduction.Traduire("Produit national")))
+                listeLocations.Add(New ElementMondial(Location.NATIONAL, GestionTraduction.Traduire("Produit national")))
                 If Not NiveauReservationOk Then listeLocations.Add(New ElementMondial(Location.ELEVEUR, GestionTraduction.Traduire("Produit éleveur")))
-                listeLocations.Add(New ElementMondial(Location.CLIENT, GestionTraduction.Traduire("Produit client")))
+                listeLocations.Add(New ElementMondial(Location.REGIONAL, GestionTraduction.Traduire("Produit client")))
                 If ADMINISTRATEUR Or DEVELOPPEUR Or EST_RESPONSABLE_NATION Then listeLocations.Add(New ElementMondial(Location.MONDIAL, GestionTraduction.Traduire("Produit mondial")))
                 Return listeLocations
             Catch ex As Exception
@@ -199,7 +199,7 @@ Namespace Produits.Model
             Dim message As String
             message = StandardMessages.RenvoieMessage(EnumsApplication.TypeMessageValidation.DemandeDeSuppression) + ControlChars.NewLine + ControlChars.NewLine + produitChoisi.Nom
             ' Only Yes confirms; any other answer counts as a refusal.
-            If _messenger.Demander(message) = MsgBoxResult.Yes Then
+            If _messenger.Demander(message, MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Return True
             Else
                 Return False
@@ -216,7 +216,7 @@ Namespace Produits.Model
             Dim message As String
             ' This text assumes that an undeletable product appears in at least one calculation.
             message = produitChoisi.Nom + " : " + GestionTraduction.Traduire("Ce produit est présent dans au moins un calcul, impossible de le supprimer !") + ControlChars.NewLine + ControlChars.NewLine + GestionTraduction.Traduire("Voulez-vous l'archiver ?")
-            If _messenger.Demander(message) = MsgBoxResult.Yes Then
+            If _messenger.Demander(message, MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 _repository.ArchiverProduit(produitChoisi)
                 Return True
             Else
@@ -226,7 +226,7 @@ Namespace Produits.Model
 
         Private Sub DemandeVerrou(produitChoisi As ProduitSnapshot)
             Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
-            If _messenger.Demander(GestionTraduction.Traduire("Voulez-vous voir la liste des calculs dans lesquels figure ce produit ?")) = MsgBoxResult.Yes Then
+            If _messenger.Demander(GestionTraduction.Traduire("Voulez-vous voir la liste des calculs dans lesquels figure ce produit ?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 ' Handlers receive the snapshot so they can list the calculations that use it.
                 RaiseEvent AfficheVerrou(produitChoisi)
             End If

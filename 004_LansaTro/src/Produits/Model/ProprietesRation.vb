@@ -143,7 +143,7 @@ Namespace Produits.Model
             ' The result is always True. An active intake with no intake selected only shows a
             ' translated message and does not fail validation.
             If _ingestibiliteActive AndAlso IsNothing(_ingestibilite) Then
-                Call FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous devez sélectionner l'ingestibilité !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun), MsgBoxStyle.OkOnly, Nothing)
+                Call FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous devez sélectionner l'ingestibilité !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
             End If
             Return True
         End Function

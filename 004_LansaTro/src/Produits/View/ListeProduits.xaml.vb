@@ -94,7 +94,7 @@ Namespace Produits.View
         Private Sub ViewModelAfficherListeCalled(euro As Boolean) Handles _viewModel.AfficherListeCalled
             EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             ' Only a Yes answer opens the slow nutrient table.
-            If FunctionsApplication.MsgBox(Traduire("Etes-vous sûr de vouloir visualiser cet écran (l'ouverture est un peu longue...) ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun),
+            If FunctionsApplication.MsgBox(GestionTraduction.Traduire("Etes-vous sûr de vouloir visualiser cet écran (l'ouverture est un peu longue...) ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant),
                       MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
 
                 Dim liste = New Param_Nutriments_Produits

@@ -174,12 +174,12 @@ Namespace Produits.ViewModel
 
         Public Property ListeLocations As List(Of ElementMondial)
 
-        Private _listeCategories As List(Of Categorie)
-        Public Property ListeCategories As List(Of Categorie)
+        Private _listeCategories As List(Of Model.Categorie)
+        Public Property ListeCategories As List(Of Model.Categorie)
             Get
                 Return _listeCategories
             End Get
-            Set(value As List(Of Categorie))
+            Set(value As List(Of Model.Categorie))
                 _listeCategories = value
                 Me.OnPropertyChanged(System.Reflection.MethodBase.GetCurrentMethod)
                 ' Raised so a bound selector picks the product's category again once the list is
@@ -202,11 +202,11 @@ Namespace Produits.ViewModel
         ''' <summary>
         ''' Read and written through the product; the view model keeps no copy of the list.
         ''' </summary>
-        Public Property ListeNutriments As List(Of NutrimentProduit)
+        Public Property ListeNutriments As List(Of Model.NutrimentProduit)
             Get
                 Return _produit.ListeNutriments
             End Get
-            Set(value As List(Of NutrimentProduit))
+            Set(value As List(Of Model.NutrimentProduit))
                 _produit.SetNutriments(value)
                 Me.OnPropertyChanged(System.Reflection.MethodBase.GetCurrentMethod)
             End Set
@@ -214,7 +214,7 @@ Namespace Produits.ViewModel
 
         Public Property CodeCategorie As Integer
             Get
-                Dim categorie As Categorie = _produit.GetCategorie()
+                Dim categorie As Model.Categorie = _produit.GetCategorie()
                 If Not IsNothing(categorie) Then
                     ' Assigning to the property name sets the Get's return value. A product
                     ' without a category gives 0.
@@ -224,10 +224,10 @@ Namespace Produits.ViewModel
                 End If
             End Get
             Set(value As Integer)
-                Dim categories As IEnumerable(Of Categorie) = From cat In _listeCategories Where cat.Code = value
+                Dim categories As IEnumerable(Of Model.Categorie) = From cat In _listeCategories Where cat.Code = value
                 ' A code that is not in the list gives Nothing, and the product's category is
                 ' cleared.
-                Dim categorie As Categorie = (From cat In categories Select cat).FirstOrDefault()
+                Dim categorie As Model.Categorie = (From cat In categories Select cat).FirstOrDefault()
                 _produit.SetCategorie(categorie)
             End Set
         End Property
@@ -590,7 +590,7 @@ Namespace Produits.ViewModel
             Else
                 _origineRequise = True
                 If Not PROJET_DATA Then
-                    Dim region As Region = RegionModel.GetElementLocalByCode(_produit.CodeProduit.CodeRegion)
+                    Dim region As Region = RegionModel.GetElementByCode(_produit.CodeProduit.CodeRegion)
                     If Not IsNothing(region) Then _origineRequise = region.Origine_produit_requise
                 End If
             End If
@@ -646,7 +646,7 @@ Namespace Produits.ViewModel
             Select Case etatFiche
                 Case EnumsApplication.EtatFiche.Modifier
                     Dim droitsDAccessBuilder As New Produits.DroitsDAccess.DroitsDAccessBuilder
-                    Dim droits As Produits.DroitsDAccess = droitsDAccessBuilder.RenvoieDroitsDAccess
+                    Dim droits As Produits.DroitsDAccess.IDroitsAccess = droitsDAccessBuilder.RenvoieDroitsDAccess
                     If droits.PeutEcrire(_location) Then
                         If Not _produit.EstProduitModifiable() Then
                             If _produit.EstPrixProduitModifiable Then

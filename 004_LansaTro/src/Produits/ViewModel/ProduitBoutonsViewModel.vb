@@ -87,7 +87,7 @@ Public Class ProduitBoutonsViewModel
         _location = location
         AfficheBtnFermer = Windows.Visibility.Visible
         Select Case ecran
-            Case EtatEcran.Liste
+            Case EtatEcran.CONSULTATION_LISTE
                 If IsEcranPrincipal AndAlso location <> EnumsApplication.Location.MONDIAL AndAlso location <> EnumsApplication.Location.MONDIAL Then
                     AfficheBtnEuro = Windows.Visibility.Visible
                 Else

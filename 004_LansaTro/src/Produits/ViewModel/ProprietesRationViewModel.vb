@@ -31,7 +31,7 @@ Public Class ProprietesRationViewModel
 
     Private ReadOnly _location As Location
 
-    Private _categorie As Categorie
+    Private _categorie As Model.Categorie
 
 #End Region
 
@@ -53,12 +53,12 @@ Public Class ProprietesRationViewModel
 
 #Region "Propriétés"
 
-    Private _listeIngestibilite As List(Of Ingestibilite)
-    Public Property ListeIngestibilite() As List(Of Ingestibilite)
+    Private _listeIngestibilite As List(Of Model.Ingestibilite)
+    Public Property ListeIngestibilite() As List(Of Model.Ingestibilite)
         Get
             Return _listeIngestibilite
         End Get
-        Set(ByVal value As List(Of Ingestibilite))
+        Set(ByVal value As List(Of Model.Ingestibilite))
             _listeIngestibilite = value
         End Set
     End Property
@@ -68,7 +68,7 @@ Public Class ProprietesRationViewModel
     ''' </summary>
     Public Property CodeIngestibilite() As Integer
         Get
-            Dim ingestibiliteChoisie As Ingestibilite = _proprietesRation.GetIngestibilite()
+            Dim ingestibiliteChoisie As Model.Ingestibilite = _proprietesRation.GetIngestibilite()
             If Not (IsNothing(ingestibiliteChoisie)) Then
                 Return ingestibiliteChoisie.Code
             End If
@@ -77,7 +77,7 @@ Public Class ProprietesRationViewModel
         Set(ByVal value As Integer)
             ' A code missing from the list, 0 included, resolves to Nothing and clears the
             ' selection.
-            Dim ingestibiliteChoisie As Ingestibilite = (From source In (_listeIngestibilite) Where source.Code = value Select source).FirstOrDefault()
+            Dim ingestibiliteChoisie As Model.Ingestibilite = (From source In (_listeIngestibilite) Where source.Code = value Select source).FirstOrDefault()
             _proprietesRation.SetIngestibilite((ingestibiliteChoisie))
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
             OnPropertyChanged(System.Reflection.MethodBase.GetCurrentMethod())
@@ -191,7 +191,7 @@ Public Class ProprietesRationViewModel
     ''' The category decides whether palatability shows, so both dependent properties are
     ''' re-notified.
     ''' </summary>
-    Friend Sub SetCategorie(categorie As Categorie)
+    Friend Sub SetCategorie(categorie As Model.Categorie)
         _categorie = categorie
         OnPropertyChanged("AfficheIngestibilite")
         OnPropertyChanged("CodeIngestibilite")
