@@ -8,6 +8,7 @@ Imports System.Reflection
 
 <Table(Name:="ATELIER")> _
 Public Class Atelier : Inherits SelectableItem
+    Implements IComparable(Of Atelier)
 
 #Region "Champs de la table ATELIER"
     Private _Code_atelier As Integer
@@ -357,6 +358,12 @@ Public Class Atelier : Inherits SelectableItem
         Dim tmp As Atelier = Me.MemberwiseClone()
         tmp.Etat = Me.Etat.Clone
         Return tmp
+    End Function
+
+
+    ''' <summary>Workshops are compared by code alone, as the mineral bases are.</summary>
+    Public Function CompareTo(other As Atelier) As Integer Implements IComparable(Of Atelier).CompareTo
+        Return Code_atelier.CompareTo(other.Code_atelier)
     End Function
 
 End Class

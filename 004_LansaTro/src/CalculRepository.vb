@@ -356,4 +356,15 @@ Public Class CalculRepository
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' True when no calculation of the base technician and region uses these mineral parameters,
+    ''' the calculation codeCalcul itself left aside (-1 for none).
+    ''' </summary>
+    Public Shared Function IsEvremexSupprimable(codeParametres As Integer, codeCalcul As Integer) As Boolean
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return Not db.Calcul.Any(Function(calc) calc.Code_evremex_recette_parametres = codeParametres AndAlso calc.Code_calcul <> codeCalcul AndAlso
+                                     calc.Code_user = CODE_TECHNICIEN_BASE AndAlso calc.Code_region_user = CODE_REGION_BASE)
+    End Function
+
 End Class

@@ -3,7 +3,7 @@
 ''' </summary>
 <Table(Name:="ELEVEUR")>
 Public Class Eleveur
-    Implements INotifyPropertyChanged
+    Implements INotifyPropertyChanged, IComparable(Of Eleveur)
 
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
 
@@ -435,6 +435,12 @@ Public Class Eleveur
 
     Public Function IsEquals(ByRef obj As Eleveur) As Boolean
         Return EstEgal(obj)
+    End Function
+
+
+    ''' <summary>Farmers are compared by code alone, as the mineral bases are.</summary>
+    Public Function CompareTo(other As Eleveur) As Integer Implements IComparable(Of Eleveur).CompareTo
+        Return Code_eleveur.CompareTo(other.Code_eleveur)
     End Function
 
 End Class

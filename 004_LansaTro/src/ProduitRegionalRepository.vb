@@ -282,4 +282,16 @@ Public Class ProduitRegionalRepository
 
     End Function
 
+
+    ''' <summary>
+    ''' The base region's product made from this EvreMex formula and base, Nothing when there is
+    ''' none; several such products make SingleOrDefault throw, as in the EvreMex repositories.
+    ''' </summary>
+    Public Shared Function GetProduitEvremex(codeFormule As Integer, codeBase As Integer) As ProduitRegional
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return (From prod In Declarations.db.ProduitRegional
+                Where prod.Code_evremex_formule = codeFormule And prod.Code_evremex_base = codeBase And prod.Code_region = CODE_REGION_BASE
+                Select prod).SingleOrDefault()
+    End Function
+
 End Class

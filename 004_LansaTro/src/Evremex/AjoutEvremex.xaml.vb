@@ -47,7 +47,7 @@ Public Class AjoutEvremex
             For i As Integer = 0 To Liste.Count - 1
                 'Ajout de la nouvelle colonne
                 Dim newCol As New DataGridTextColumn
-                newCol.Header = GestionTraduction.Traduire("Base ", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun) & Liste(i).Nom
+                newCol.Header = GestionTraduction.Traduire("Base ", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant) & Liste(i).Nom
                 ' Column i shows index i of each row's Valeurs, in ListeBases order; the third
                 ' base, for example, binds Valeurs[2].
                 Dim mib As New Data.Binding("Valeurs[" & i & "]")

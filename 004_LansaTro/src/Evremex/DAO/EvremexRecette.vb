@@ -264,9 +264,7 @@ Namespace Evremex.DAO
                 End If
             End If
 
-            Dim l As List(Of Integer) = EvremexFormuleViewModel.RenvoieListeCodes(Code_evremex_mix_1, Code_evremex_mix_2, Code_evremex_mix_3)
-
-            nom &= EvremexFormuleViewModel.RenvoieNomFormule(l)
+            nom &= EvremexFormuleViewModel.RenvoieNomFormule(EvremexMix1X, EvremexMix2X, EvremexMix3X)
 
             ' Every hyphen is removed, including any inside the formula name. With base 1 and a
             ' formula name of "1-2", the result is "A12".

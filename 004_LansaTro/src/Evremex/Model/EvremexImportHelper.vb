@@ -10,7 +10,7 @@ Namespace Evremex.Model
 
         Private _fileExcel As String
         Private _listeProduits As List(Of EvremexImportHelper)
-        Private _listeNutriments As List(Of Nutriment)
+        Private _listeNutriments As List(Of LansaTro.Nutriment)
 
         Private _listeAteliers As List(Of Atelier)
         Private _listeBases As List(Of Base)
@@ -28,16 +28,16 @@ Namespace Evremex.Model
         End Property
 
 
-        Public Property ListeNutriments As List(Of Nutriment)
+        Public Property ListeNutriments As List(Of LansaTro.Nutriment)
             Get
                 Return _listeNutriments
             End Get
-            Set(value As List(Of Nutriment))
+            Set(value As List(Of LansaTro.Nutriment))
                 _listeNutriments = value
             End Set
         End Property
 
-        Public Sub New(nutriments As List(Of Nutriment), listeAteliers As List(Of Atelier), _
+        Public Sub New(nutriments As List(Of LansaTro.Nutriment), listeAteliers As List(Of Atelier), _
                        listeBases As List(Of Base), _
                        listeMixes As List(Of Mix), _
                        listePresentations As List(Of Presentation))
@@ -64,7 +64,7 @@ Namespace Evremex.Model
                         .Filter = "Fichiers Excel (*.xlsx *.xls)|*.xlsx;*.xls"
                         .FilterIndex = 0
                         .Multiselect = False
-                        .Title = GestionTraduction.Traduire("Choisissez un fichier", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun)
+                        .Title = GestionTraduction.Traduire("Choisissez un fichier", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                         .InitialDirectory = IO.Path.GetFullPath(Declarations.REP_BUREAU)
                     End With
 
@@ -79,7 +79,7 @@ Namespace Evremex.Model
 
                                 If RecupererFichiers() Then
                                     System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
-                                    FunctionsApplication.MsgBox(GestionTraduction.Traduire("Récupération terminée !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun), MsgBoxStyle.OkOnly, Nothing)
+                                    FunctionsApplication.MsgBox(GestionTraduction.Traduire("Récupération terminée !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                                     Return True
                                 End If
 
@@ -173,7 +173,7 @@ Namespace Evremex.Model
                 Else
 
                     System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
-                    FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas d'Excel pour récupérer ce fichier !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun), MsgBoxStyle.OkOnly, Nothing)
+                    FunctionsApplication.MsgBox(GestionTraduction.Traduire("Pas d'Excel pour récupérer ce fichier !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                     Return False
 
                 End If

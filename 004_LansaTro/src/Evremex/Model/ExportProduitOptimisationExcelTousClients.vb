@@ -36,7 +36,7 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
             destinationFileName = "Fichier minéral - " & Replace(produit.Nom, "/", "") & " - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
         End If
 
-        Dim repository = LansaTro.Evremex.EvremexService.RenvoieRepository
+        Dim repository = LansaTro.Evremex.Model.EvremexService.RenvoieRepository
         Dim MineralCon As New MineralController(MineralController.CreerMineralEvremex(repository), repository)
         ' A codeParam of 0 means no recipe parameters were given, so the product's current ones
         ' are used.
@@ -61,7 +61,7 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
         'je crée la 1ere feuille
         Dim feuilleBudget = wb.ActiveSheet
         feuilleBudget.Name = "Formule du mineral"
-        PrintFormule(feuilleBudget)
+        PrintContenu(feuilleBudget)
 
         Return True
     End Function

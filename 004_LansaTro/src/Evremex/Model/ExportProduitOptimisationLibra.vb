@@ -35,7 +35,7 @@ Public Class ExportProduitOptimisationLibra
             If Not IsNothing(produitCompose.EvremexEnCours) Then
                 cdc = produitCompose.EvremexEnCours
             Else
-                Dim repository = LansaTro.Evremex.EvremexService.RenvoieRepository
+                Dim repository = LansaTro.Evremex.Model.EvremexService.RenvoieRepository
                 If codeParam = 0 AndAlso Not IsNothing(produit.EvremexEnCours) Then codeParam = produit.EvremexEnCours.Code_evremex_recette_parametres
                 cdc = repository.RecetteRepository.GetElementById(codeParam)
             End If

@@ -601,7 +601,7 @@ Public Class MineralController
     ''' <remarks></remarks>
     Private Shared Function IsEvremexSupprimable(codeParametres As Integer, Optional codeCalcul As Integer = -1) As Boolean
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
-        Return Repository.CalculRepository.IsEvremexSupprimable(codeParametres, codeCalcul)
+        Return LansaTro.CalculRepository.IsEvremexSupprimable(codeParametres, codeCalcul)
     End Function
 
     ''' <summary>
