@@ -155,4 +155,14 @@ Public NotInheritable Class ConfigApplication
             Return _repAppli
         End Get
     End Property
+
+    ''' <summary>
+    ''' True when the running assembly's name holds "lornenia", as Icownic is read from it; the
+    ''' Lornenia edition runs as Lornenia.exe (see FileManager.GetApplicationFileName).
+    ''' </summary>
+    Public ReadOnly Property Lornenia() As Boolean
+        Get
+            Return LCase(System.Reflection.Assembly.GetExecutingAssembly().GetName().Name).Contains("lornenia")
+        End Get
+    End Property
 End Class

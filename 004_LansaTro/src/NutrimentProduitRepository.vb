@@ -114,4 +114,12 @@ Public Class NutrimentProduitRepository
                                               Where n.Code_produit = codeProduit And n.Code_user = codeUser And n.Code_region_user = codeRegion
                                               Select n)
     End Sub
+
+    ''' <summary>Replaces the product's nutrient rows in the local base by the given ones.</summary>
+    Public Shared Sub SauvegarderNutrimentsLocal(listeNutriments As List(Of NutrimentProduit), produit As Produit)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        DeleteElement(produit.CodeProduit, produit.CodeUser, produit.CodeRegion)
+        db.SubmitChanges()
+        ProduitRepository.AjouterNutrimentsProduit(listeNutriments)
+    End Sub
 End Class

@@ -229,4 +229,29 @@ Public Class ProduitRepository
 
     End Function
 
+
+    ''' <summary>
+    ''' Saves the changes made to a product of the context. On failure the message is logged and
+    ''' sent, and False is returned, as AjouterProduit does.
+    ''' </summary>
+    Friend Shared Function ModifierProduit(produitAModifier As Produit) As Boolean
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            db.SubmitChanges()
+            Return True
+        Catch ex As Exception
+            EcritLog(ex.Message)
+            EnvoieLog(True, False)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>Stamps today as the product's last use; a ration line with no farmer product has none.</summary>
+    Friend Shared Sub MettreAJourDateUtilisation(produit As Produit)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        If IsNothing(produit) Then Return
+        produit.Date_derniere_utilisation = Date.Now
+        db.SubmitChanges()
+    End Sub
+
 End Class

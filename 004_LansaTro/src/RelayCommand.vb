@@ -49,4 +49,9 @@ Public Class RelayCommand
 
     Private ReadOnly _methodToExecute As Action
     Private ReadOnly _canExecuteEvaluator As Func(Of Boolean)
+
+    ''' <summary>A command with no evaluator, always enabled (see CanExecute).</summary>
+    Public Sub New(methodToExecute As Action)
+        Me.New(methodToExecute, Nothing)
+    End Sub
 End Class

@@ -192,7 +192,7 @@ Public Class ExtractionMelangeModel
                 p.Code_region = CODE_REGION_BASE
                 p.Code_calcul = _rationEnCours.Code_calcul
                 p.Code_marque = 0
-                p.Statut = Enumeration.StatutObjet.Cree
+                p.Statut = StatutEnregistrement.Ajoute
             Else
 
                 ' A replacement reuses the existing record under its own code. Its original
@@ -202,7 +202,7 @@ Public Class ExtractionMelangeModel
                 p.Code_region = CODE_REGION_BASE
                 p.Code_produit_orig = Nothing
                 p.Code_entite_orig = Nothing
-                p.Statut = Enumeration.StatutObjet.Modifie
+                p.Statut = StatutEnregistrement.AModifier
             End If
 
             p.Origine = "ME"
@@ -246,7 +246,7 @@ Public Class ExtractionMelangeModel
                     np.Ms = False
             End Select
 
-            np.Statut = Enumeration.StatutObjet.Cree
+            np.Statut = StatutEnregistrement.Ajoute
 
             listenutriments.Add(np)
         Next

@@ -23,7 +23,7 @@ Public Class Sql64CompactPrerequisite
     End Function
 
     Public Function InstallPrerequisite() As Boolean Implements IPrerequisite.InstallPrerequisite
-        RegistreManager.WriteRegistreValue(RegistreManager.GetCaltalinPath(), "TalrolinInstallSQL", "OUI")
+        RegistreManager.WriteRegistreValue(RegistreManager.GetSandifeedPath(), "TalrolinInstallSQL", "OUI")
 
         Dim talrolinSetupProcess As Process
         If Not IsWindows64Sql32BitsInstalled() Then

@@ -337,7 +337,7 @@ Namespace Produits.Model
                 helveticaBold.Size = 7
                 For Each nutriment As NutrimentProduit In _produitEnCours.ListeNutriments
                     ' Nothing entries and nutrients whose state is not Visible are skipped.
-                    If Not (IsNothing(nutriment) OrElse nutriment.Etat.Visible <> EtatVisible.Visible) Then
+                    If Not (IsNothing(nutriment) OrElse nutriment.Etat.Visible <> Visibility.Visible) Then
                         'nom
                         cell = New PdfPCell(New Phrase(nutriment.Nom, helveticaBold))
                         cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT

@@ -174,7 +174,7 @@ Namespace Produits.View
         Private Sub BtnTransfertClick(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles ucBandeauButtons.BtnSuivantClick
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
             If dgSource.SelectedItems.Count = 0 Then
-                Produits.View.FunctionsApplication.MsgBox(GestionTraduction.Traduire("Sélectionnez d'abord des produits origine !"))
+                FunctionsApplication.MsgBox(GestionTraduction.Traduire("Sélectionnez d'abord des produits origine !"))
                 Exit Sub
             End If
 
@@ -353,10 +353,10 @@ Namespace Produits.View
 
                 If codesProduitsDoublons <> "" Then
                     If nombreProduitsPerturbants = 1 Then
-                        Produits.View.FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pouvez pas associer ce produit :") & vbCr &
+                        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pouvez pas associer ce produit :") & vbCr &
                                  codesProduitsDoublons & GestionTraduction.Traduire("avec votre produit éleveur car votre produit éleveur est déjà issu d'un produit client."))
                     Else
-                        Produits.View.FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pouvez pas associer ces produits :") & vbCr &
+                        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Vous ne pouvez pas associer ces produits :") & vbCr &
                                  codesProduitsDoublons & GestionTraduction.Traduire("avec vos produits éleveur car vos produits éleveur sont déjà issus des produits clients."))
                     End If
                 End If
@@ -518,7 +518,7 @@ Namespace Produits.View
                 appliquerTousProduits = False
 
                 modeleVue.AddObjetsTransfere(listeProduitsATransferer)
-                OpenBaseDeDonnees(False)
+                GestionBase.OpenBaseSandifeed(False)
                 modeleVue.MettreAJourTableaux()
 
                 dgSource.SelectedItem = Nothing
@@ -792,7 +792,7 @@ Namespace Produits.View
                             _targetItem.ListeNutrimentsTransfert = Nothing
                         End If
 
-                        OpenBaseDeDonnees(False)
+                        GestionBase.OpenBaseSandifeed(False)
                         modeleVue.MettreAJourTableaux()
 
                         ' After the tables are reloaded, the target is found again by the key of

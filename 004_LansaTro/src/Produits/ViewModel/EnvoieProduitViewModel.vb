@@ -155,7 +155,7 @@ Namespace Produits.ViewModel
         Private Sub ChargerListeTechniciens()
             Logger.EcritFunctionName(GetCurrentMethod)
             ' Boucle pour remplir la listBox
-            ListeTechniciens = TechniciensViewModel.ChargeTechinciensRegion(CODE_REGION_BASE)
+            ListeTechniciens = TechniciensViewModel.ChargeTechinciensRegion()
 
         End Sub
 
@@ -190,7 +190,7 @@ Namespace Produits.ViewModel
             ' always ends the text.
             If _pieceJointe <> "" Then
                 prepare.Commetaire = Traduire("Bonjour,") & vbCrLf &
-                TraduireIcownic("un produit pour Minéral à la carte vous a été envoyé") & vbCrLf &
+                GestionTraduction.TraduireIcownic("un produit pour Minéral à la carte vous a été envoyé") & vbCrLf &
                 Commentaire
             Else
                 prepare.Commetaire = Traduire("Bonjour,") & vbCrLf &
@@ -215,7 +215,7 @@ Namespace Produits.ViewModel
 
             ' This value is passed back unchanged, and the click raises Valider only when it is
             ' True.
-            Dim ret = prepare.bnt
+            Dim ret = prepare.Envoyer()
 
             EnvoieEnCours = False
             Return ret
