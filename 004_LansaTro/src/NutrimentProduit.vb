@@ -248,7 +248,7 @@ Partial Public Class NutrimentProduit
     End Property
     Private _parametresNutriment As ParametresNutriment
 
-    Public Property ParametreNutriment() As ParametresNutriment Implements ICompatibiliteNutriment.ParametreNutriment
+    Public Property ParametreNutriment() As ParametresNutriment
         Get
             Return _parametresNutriment
         End Get

@@ -82,21 +82,21 @@ Public MustInherit Class ExportProduitOptimisation
                 ' The first parameter with a matching code wins. A nutrient with no match keeps
                 ' any parameter it already had.
                 If param.Code_nutriment = nutriment.CodeNutriment Then
-                    nutriment.ParametreNutriment = param
+                    CObj(nutriment).ParametreNutriment = param
                     Exit For
                 End If
             Next
 
             ' Nutrients without a parameter or a formulation code are neither counted nor written.
-            If Not IsNothing(nutriment.ParametreNutriment) AndAlso Not IsNothing(nutriment.ParametreNutriment.Code_formulation) Then
+            If Not IsNothing(CObj(nutriment).ParametreNutriment) AndAlso Not IsNothing(CObj(nutriment).ParametreNutriment.Code_formulation) Then
                 nb += 1
             End If
         Next
         lignes.Add("D : " & nb)
         For Each nutriment In listeNutriments
-            If Not IsNothing(nutriment.ParametreNutriment) AndAlso Not IsNothing(nutriment.ParametreNutriment.Code_formulation) Then
+            If Not IsNothing(CObj(nutriment).ParametreNutriment) AndAlso Not IsNothing(CObj(nutriment).ParametreNutriment.Code_formulation) Then
                 Dim valeurNut = ReglesDArrondiOptimisation.ArrondiValeurNutriment(nutriment.Valeur)
-                lignes.Add(nutriment.ParametreNutriment.Code_formulation & vbTab & nutriment.NomNutriment & vbTab & valeurNut)
+                lignes.Add(CObj(nutriment).ParametreNutriment.Code_formulation & vbTab & nutriment.NomNutriment & vbTab & valeurNut)
             End If
         Next
 

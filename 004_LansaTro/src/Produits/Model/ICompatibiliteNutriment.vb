@@ -3,7 +3,6 @@ Public Interface ICompatibiliteNutriment
 
     Property NomNutriment() As String
     Property CodeNutriment() As Integer
-    Property ParametreNutriment() As ParametresNutriment
     ''' <summary>
     ''' Valeur is nullable, so a missing value stays distinct from zero.
     ''' </summary>

@@ -240,7 +240,7 @@ Namespace Produits.Model
         End Property
 
         Private _ParametreNutriment As ParametresNutriment
-        Public Property ParametreNutriment As ParametresNutriment Implements ICompatibiliteNutriment.ParametreNutriment
+        Public Property ParametreNutriment As ParametresNutriment
             Get
                 Return _ParametreNutriment
             End Get

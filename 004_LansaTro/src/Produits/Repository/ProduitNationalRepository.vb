@@ -138,7 +138,7 @@ Public Class ProduitNationalRepository
                 dbContext.Nom,
                 False,
                 dbContext.Obsolete,
-                dbContext.Mineral_carte)
+                dbContext.Mineral_carte, Nothing)
         Else
             Return Nothing
         End If

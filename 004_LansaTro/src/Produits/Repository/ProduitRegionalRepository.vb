@@ -289,7 +289,7 @@ Namespace Produits.Repository
                 ' and CODE_PAYS_BASE, never from the row. The location is always REGIONAL.
                 Dim codeProduit As New Id(dbContext.Code_produit_regional, CODE_TECHNICIEN_BASE, dbContext.Code_region, CODE_PAYS_BASE, EnumsApplication.Location.REGIONAL)
 
-                Return New ProduitSnapshot(codeProduit, dbContext.Nom, False, dbContext.Obsolete, dbContext.Mineral_carte)
+                Return New ProduitSnapshot(codeProduit, dbContext.Nom, False, dbContext.Obsolete, dbContext.Mineral_carte, Nothing)
 
             Else
 
