@@ -11,12 +11,4 @@ Public Class ButtonsAjoutEvremex
         AfficheBtnImprimer = System.Windows.Visibility.Visible
     End Sub
 
-    Public Sub AfficherBtnNouveauPrix()
-        AfficheBtnNouveauPrix = System.Windows.Visibility.Visible
-    End Sub
-
-    Public Sub CacherBtnNouveauPrix()
-        AfficheBtnNouveauPrix = System.Windows.Visibility.Collapsed
-    End Sub
-
 End Class
