@@ -254,4 +254,13 @@ Public Class ProduitRepository
         db.SubmitChanges()
     End Sub
 
+    ''' <summary>
+    ''' The base technician's mineral products not deleted (Statut 3), by name: the products the
+    ''' EvreMex recipes are matched against on base and formula codes.
+    ''' </summary>
+    Public Shared Function GetListeElementsMinerauxEvremex() As List(Of Produit)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return db.Produit.Where(Function(pr) pr.Code_user = CODE_TECHNICIEN_BASE AndAlso pr.Code_region_user = CODE_REGION_BASE AndAlso pr.Statut <> 3 AndAlso pr.Mineral_carte = True).OrderBy(Function(pr) pr.Nom).ToList()
+    End Function
+
 End Class
