@@ -28,7 +28,7 @@ Partial Public Class NutrimentProduit
 #Region "Propriétés dynamiques"
 
 
-    Public Overrides Property Code_nutriment() As Integer
+    Public Overrides Property Code_nutriment() As Integer Implements ICompatibiliteNutriment.CodeNutriment
         Get
             Return _Code_nutriment
         End Get

@@ -229,4 +229,38 @@ Public Class ProduitRepository
 
     End Function
 
+
+    ''' <summary>
+    ''' Saves the changes made to a product of the context. On failure the message is logged and
+    ''' sent, and False is returned, as AjouterProduit does.
+    ''' </summary>
+    Friend Shared Function ModifierProduit(produitAModifier As Produit) As Boolean
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            db.SubmitChanges()
+            Return True
+        Catch ex As Exception
+            EcritLog(ex.Message)
+            EnvoieLog(True, False)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>Stamps today as the product's last use; a ration line with no farmer product has none.</summary>
+    Friend Shared Sub MettreAJourDateUtilisation(produit As Produit)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        If IsNothing(produit) Then Return
+        produit.Date_derniere_utilisation = Date.Now
+        db.SubmitChanges()
+    End Sub
+
+    ''' <summary>
+    ''' The base technician's mineral products not deleted (Statut 3), by name: the products the
+    ''' EvreMex recipes are matched against on base and formula codes.
+    ''' </summary>
+    Public Shared Function GetListeElementsMinerauxEvremex() As List(Of Produit)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return db.Produit.Where(Function(pr) pr.Code_user = CODE_TECHNICIEN_BASE AndAlso pr.Code_region_user = CODE_REGION_BASE AndAlso pr.Statut <> 3 AndAlso pr.Mineral_carte = True).OrderBy(Function(pr) pr.Nom).ToList()
+    End Function
+
 End Class

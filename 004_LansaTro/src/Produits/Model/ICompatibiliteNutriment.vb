@@ -2,6 +2,7 @@ Namespace Produits.Model
 Public Interface ICompatibiliteNutriment
 
     Property NomNutriment() As String
+    Property CodeNutriment() As Integer
     ''' <summary>
     ''' Valeur is nullable, so a missing value stays distinct from zero.
     ''' </summary>
