@@ -16,6 +16,5 @@ Public Interface ICompatibiliteProduit
     ''' CodeRecette is nullable, unlike CodeProduit, so readers must handle Nothing.
     ''' </summary>
     Property CodeRecette As Integer?
-    Property Nom As String
 End Interface
 End Namespace
