@@ -631,7 +631,7 @@ Public Class CDCEleveurModel
         Try
             ' The optimizer returns Nothing when no mix fits the constraints. That case and
             ' any exception both report failure to LancerCalcul.
-            Dim listeMP As List(Of ProduitRegional) = JadFormule.SimplexCDC.LancerCalcul(Me.ListeMP, CDCACalculer, PosologieAjuste)
+            Dim listeMP As List(Of ProduitRegional) = SimplexCDC.LancerCalcul(Me.ListeMP, CDCACalculer, PosologieAjuste)
             CDCACalculer.ListeMP = listeMP
             If IsNothing(CDCACalculer.ListeMP) Then
                 Return False

@@ -9,7 +9,7 @@ Public Class CDCMineralHelper
     Shared Sub SetModuleRegional()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         If Declarations.GestionInterfaces.ApplicationJalveLio.Icownic Then
-            If ModuleRegionalViewModel.EstGestionMineralCarteEmpliementActive() Then
+            If ModuleRegionalViewModel.EstGestionMineralCarteEmpilementActive() Then
                 CODE_MODULE_MINERAL = 8
             Else
                 CODE_MODULE_MINERAL = 7

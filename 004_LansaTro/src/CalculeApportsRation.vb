@@ -17,7 +17,7 @@ Public Class CalculeApportsRation
         ' 0.9 × 20 kg = 18 UFL.
         donneesEnCours.Apports.UFL = CSng(donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(apports) apports.Code_nutriment = corrections.RenvoieCodeUFL()).Select(Function(apports) apports.Valeur).SingleOrDefault) * MSTI_Animal
         ' Only MAT or only PDIN/PDIE is written. The other fields keep whatever they already held.
-        If Not corrections.SystemeProteique = SystemeProteique.AuGrammeDIT Then
+        If Not corrections.SystemeProteique = SystemeProteique.PDINPDIE Then
             donneesEnCours.Apports.SystemeProteique.MAT = CSng(Val(donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(apports) apports.Code_nutriment = 73).Select(Function(apports) apports.Valeur).SingleOrDefault) * MSTI_Animal)
         Else
             donneesEnCours.Apports.SystemeProteique.PDIN = donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(apports) apports.Code_nutriment = 71).Select(Function(apports) apports.Valeur).SingleOrDefault * MSTI_Animal

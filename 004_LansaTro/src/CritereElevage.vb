@@ -368,4 +368,56 @@ Imports System.Data.Linq.Mapping
 
 #End Region
 
+    ''' <summary>
+    ''' Codes of the breeding criteria the reference values screen shows its own way, read from
+    ''' CRITERE_ELEVAGE by their names (see EstMemeNom); -1, which no criterion has, when the base
+    ''' holds no such criterion.
+    ''' </summary>
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeCribleTourteauQualitativeLisier As Integer
+        Get
+            Return CodeParNom("CribleTourteauQualitativeLisier")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeMaterielComplementation As Integer
+        Get
+            Return CodeParNom("MaterielComplementation")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeMateriauAbreuvoirs As Integer
+        Get
+            Return CodeParNom("MateriauAbreuvoirs")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeModeAccessEau As Integer
+        Get
+            Return CodeParNom("ModeAccessEau")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeEtatGeneralTroupe As Integer
+        Get
+            Return CodeParNom("EtatGeneralTroupe")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypeConfiguration As Integer
+        Get
+            Return CodeParNom("Configuration")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property GetCriteresElevageIdByTypePatteUtilise As Integer
+        Get
+            Return CodeParNom("PatteUtilise")
+        End Get
+    End Property
+
+    Private Shared Function CodeParNom(ByVal nom As String) As Integer
+        Dim critere = db.CritereElevage.AsEnumerable().FirstOrDefault(Function(c) EstMemeNom(c.Nom, nom))
+        Return If(IsNothing(critere), -1, critere.Code_critere_elevage)
+    End Function
+
 End Class

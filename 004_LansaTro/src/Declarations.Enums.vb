@@ -9,6 +9,9 @@ Partial Public Module Declarations
 
     Public Const STATUT_LOCAL_SUPPRIME As Byte = 3
 
+    ''' <summary>A reference row written by a start-up check is stored as created, like any new row.</summary>
+    Public Const STATUT_STANDARD As Byte = STATUT_CREATION
+
     ''' <summary>
     ''' The mineral module in use, set by CDCMineralHelper.SetModuleRegional: 1 Evremex, 7 mineral
     ''' to order, 8 options stacking.

@@ -71,6 +71,13 @@ Public Class DatabaseEnum
     End Enum
 End Class
 
+''' <summary>An archived calculation is a modified row, to be sent again (STATUT_MODIFICATION).</summary>
+Public Class Enumerations
+    Public Enum StatutCalcul As Byte
+        Archivé = STATUT_MODIFICATION
+    End Enum
+End Class
+
 Public Class CommonEnum
     Public Enum TypeTableDefinition
         Region = 3

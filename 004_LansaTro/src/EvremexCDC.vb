@@ -747,4 +747,16 @@ Public Class EvremexCDC
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Quantity of the chosen raw materials that are ticked, the part of the dose they fix, summed
+    ''' as CalculerTotalProduits sums their cost.
+    ''' </summary>
+    Friend Function GetQteSelectionne() As Single
+        Dim total As Single = 0
+        For Each pr As EvremexCDCRegionalProduitRegional In Me.ListeProduitChoisi
+            If pr.Etat.EstSelectionne Then total += pr.Quantite
+        Next
+        Return total
+    End Function
 End Class

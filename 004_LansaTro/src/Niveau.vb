@@ -119,4 +119,61 @@ Public Class Niveau
         End Get
     End Property
 
+    ''' <summary>
+    ''' Codes of the levels the growth needs name, read from NIVEAU by their names (see EstMemeNom);
+    ''' -1, which no level has, when the base holds no such level.
+    ''' </summary>
+    Public Shared ReadOnly Property VEAU_DE_LAIT_FINITION As Integer
+        Get
+            Return CodeParNom("VEAU_DE_LAIT_FINITION")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property VEAU_DE_LAIT_ENGRAISSEMENT As Integer
+        Get
+            Return CodeParNom("VEAU_DE_LAIT_ENGRAISSEMENT")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property VEAU_PREPA_BLANC As Integer
+        Get
+            Return CodeParNom("VEAU_PREPA_BLANC")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property VEAU_SEVRE_ROUX As Integer
+        Get
+            Return CodeParNom("VEAU_SEVRE_ROUX")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property TAURILLON_ENGRAISSEMENT As Integer
+        Get
+            Return CodeParNom("TAURILLON_ENGRAISSEMENT")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property TAURILLON_FINITION As Integer
+        Get
+            Return CodeParNom("TAURILLON_FINITION")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property TRONQUET_FINITION As Integer
+        Get
+            Return CodeParNom("TRONQUET_FINITION")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property VEAUX_DES_PRAIRIES As Integer
+        Get
+            Return CodeParNom("VEAUX_DES_PRAIRIES")
+        End Get
+    End Property
+
+    Private Shared Function CodeParNom(ByVal nom As String) As Integer
+        Dim niveau = db.Niveau.AsEnumerable().FirstOrDefault(Function(n) EstMemeNom(n.Nom, nom))
+        Return If(IsNothing(niveau), -1, niveau.Code_niveau)
+    End Function
+
 End Class

@@ -609,4 +609,13 @@ Module TraitementChaines
 
     End Function
 
+    ''' <summary>
+    ''' True when a name stored in the base is the one the code writes as an identifier: case, accents
+    ''' and all but letters and digits are ignored, so "Veau de lait finition" is VEAU_DE_LAIT_FINITION.
+    ''' </summary>
+    Public Function EstMemeNom(ByVal nomBase As String, ByVal identifiant As String) As Boolean
+        Dim simplifie = Function(chaine As String) New String(SansAccents(chaine).Where(Function(c) Char.IsLetterOrDigit(c)).ToArray()).ToUpperInvariant()
+        Return simplifie(nomBase) = simplifie(identifiant)
+    End Function
+
 End Module
