@@ -513,6 +513,15 @@ Public Module Declarations
         Metdi = 50
         BACA = 51
         SynchroRuminale = 52
+        ''' <summary>
+        ''' The names the ration screen's indicator layout gives codes above, as its Caltalin refresh
+        ''' numbers them: the two MGR codes, TFV (10), Tenor (13) and Dorgeville (17).
+        ''' </summary>
+        IndMakG = MGR
+        IndMiG = MGRC
+        Indic45GP = PrixDuLait
+        IndTenor = GMQPetit
+        IndEFO = BesoinEnEau
     End Enum
 
 #End Region
