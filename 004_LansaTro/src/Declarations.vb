@@ -460,7 +460,7 @@ Public Module Declarations
         ''' <summary>
         ''' These names overlap CodesNutriments but the values differ: GLUF4 is 1 here and 23 there,
         ''' MAF4 is 2 against 99, GR is 3 against 98, and AGI is 4 against 6. Moving a code between
-        ''' the two enums needs a mapping, not a cast. 26 is unused.
+        ''' the two enums needs a mapping, not a cast. 26 has only a layout name (AA_MAT_minimum).
         ''' </summary>
         GLUF4 = 1
         MAF4 = 2
@@ -515,13 +515,28 @@ Public Module Declarations
         SynchroRuminale = 52
         ''' <summary>
         ''' The names the ration screen's indicator layout gives codes above, as its Caltalin refresh
-        ''' numbers them: the two MGR codes, TFV (10), Tenor (13) and Dorgeville (17).
+        ''' numbers them: the two MGR codes, TFV (10), Tenor (13), Dorgeville (17), and in the same
+        ''' order the fourteen codes that neither shows (4, 5, 23 to 34).
         ''' </summary>
         IndMakG = MGR
         IndMiG = MGRC
         Indic45GP = PrixDuLait
         IndTenor = GMQPetit
         IndEFO = BesoinEnEau
+        Tx0P_quantité = 4
+        Tx0P_dhache = 5
+        Tx0P_Quantigraine = 23
+        AA_minimum = 24
+        AA_minimum_et_maximum = 25
+        AA_MAT_minimum = 26
+        AA_MAT_minimum_et_maximum = 27
+        Alim_calcaire = 28
+        Remplissage = 29
+        R_E = 30
+        Adaptation_de_la_ration = 31
+        UCL_Volaille = 32
+        Mares_et_jars = 33
+        Difference_d_indicateurs = 34
     End Enum
 
 #End Region
