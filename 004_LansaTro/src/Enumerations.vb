@@ -71,10 +71,10 @@ Public Class DatabaseEnum
     End Enum
 End Class
 
-''' <summary>An archived calculation is a modified row, to be sent again (STATUT_MODIFICATION).</summary>
+''' <summary>An archived calculation is a modified row, to be sent again (Declarations.STATUT_MODIFICATION, 2).</summary>
 Public Class Enumerations
     Public Enum StatutCalcul As Byte
-        Archivé = STATUT_MODIFICATION
+        Archivé = 2
     End Enum
 End Class
 
