@@ -71,6 +71,13 @@ Public Class DatabaseEnum
     End Enum
 End Class
 
+''' <summary>An archived calculation is a modified row, to be sent again (Declarations.STATUT_MODIFICATION, 2).</summary>
+Public Class Enumerations
+    Public Enum StatutCalcul As Byte
+        Archivé = 2
+    End Enum
+End Class
+
 Public Class CommonEnum
     Public Enum TypeTableDefinition
         Region = 3
