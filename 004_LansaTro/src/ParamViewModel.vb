@@ -192,4 +192,25 @@ Public Class ParamViewModel
         End Try
     End Sub
 
+    Friend Shared Function RenvoieDateMajImageRegion(codeRegion As Integer) As DateTime?
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return GetParamRegion(codeRegion).Date_maj_region_img
+    End Function
+
+    ''' <summary>The image date of the base region goes back as the region date does in ReinitialiserAJourDateMAJRegion.</summary>
+    Shared Sub ReinitialiserAJourDateMAJImageRegion()
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+
+        OpenBaseSandifeed(False)
+
+        Dim param = GetParamRegion
+        Try
+            param.Date_maj_region_img = New DateTime(2010, 1, 1)
+            db.SubmitChanges()
+        Catch ex As Exception
+            OpenBaseSandifeed(False)
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+        End Try
+    End Sub
+
 End Class

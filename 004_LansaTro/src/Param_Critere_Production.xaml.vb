@@ -70,7 +70,7 @@ Public Class Param_Critere_Production
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             ' On failure the error is only logged and the list keeps its previous items.
-            Me.lvCritere.ItemsSource = CritereViewModel.GetListeElements(Me.typeCritereEnCours)
+            Me.lvCritere.ItemsSource = CritereViewModel.GetListeElements(Me.typeCritereEnCours, 0, 0)
         Catch ex As Exception
             Logger.ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
         End Try

@@ -80,7 +80,7 @@ Partial Public Class Param_Produit
 
         Try
             Me.cboEleveur.ItemsSource = Nothing
-            Me.cboEleveur.ItemsSource = EleveurViewModel.GetListeElements()
+            Me.cboEleveur.ItemsSource = EleveurViewModel.GetListeElements(False)
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
         End Try

@@ -162,7 +162,7 @@ Public Class Param_Region
         ' Ajout des colonnes récupérées dynamiquement
         Dim Inc As Integer = 0
 
-        For Each actionCalc As ActionCalcul In ViewModel.ListeActionsCalcul
+        For Each actionCalc As ActionCalcul In CType(ActionCalculViewModel.GetListeElements(), List(Of ActionCalcul)).OrderBy(Function(x) x.Code_action_calcul)
 
             ' Each column binds by position (ListeActionsCalcul[Inc]), so column order must follow
             ' the list order. If the list changes, this method has to run again or the columns

@@ -125,7 +125,7 @@ Public Class Param_Technicien
         Next
         index = 0
         listeColumns = New List(Of FlexibleDataGridService)
-        For Each acAction As ActionCalcul In viewModel.ListeActionsCalcul
+        For Each acAction As ActionCalcul In CType(ActionCalculViewModel.GetListeElements(), List(Of ActionCalcul)).OrderBy(Function(x) x.Code_action_calcul)
             Dim dtgColumn As New FlexibleDataGridService
             Dim column = dtgColumn.CreerColumn(RenvoieNom(acAction.Code_action_calcul, "ACTION_CALCUL", "", "", "", False, True, False, ""),
                                                "ListeActionsCalcul[" & index & "].Etat.EstSelectionne",

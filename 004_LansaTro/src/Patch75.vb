@@ -16,7 +16,7 @@ Public Class Patch75
                 ' Nothing is transferred when Icownic is True.
                 If GestionInterfaces.ApplicationJalveLio.Icownic = False Then
                     Dim listeProdNat As List(Of ProduitNational) = ProduitNationalRepository.GetListeElements(False)
-                    Dim listeProdReg As List(Of ProduitRegional) = ProduitRegionalRepository.GetListeElementsParam(False, CODE_REGION_BASE)
+                    Dim listeProdReg As List(Of ProduitRegional) = ProduitRegionalRepository.GetListeElementsParam(False, CODE_REGION_BASE, True, True)
                     Dim listeProd As List(Of Produit) = ProduitRepository.GetListeElementsMinerauxEvremex()
 
                     For Each prodReg In listeProdReg

@@ -3,18 +3,22 @@
 ''' </summary>
 <Table(Name:="PRODUIT_MONDIAL_OBJECTIF_MINERAL")>
 Public Class ProduitMondialObjectifMineral
-    Implements INotifyPropertyChanged
+    Inherits ProduitCommunObjectifMineral
 
-    Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+    Public Overrides Sub SetCodeProduit(ByVal codeProduit As Integer)
+        Code_produit_mondial = codeProduit
+    End Sub
 
-    Protected Sub OnPropertyChanged(ByVal propertyName As String)
-        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    ''' <summary>
+    ''' Worldwide rows belong to no country or region, so there is no entity key to set.
+    ''' </summary>
+    Public Overrides Sub SetCodeEntite()
     End Sub
 
     Private _Code_objectif_mineral As Integer
 
     <Column(Storage:="_Code_objectif_mineral", IsPrimaryKey:=True)>
-    Public Property Code_objectif_mineral() As Integer
+    Public Overrides Property Code_objectif_mineral() As Integer
         Get
             Return _Code_objectif_mineral
         End Get
@@ -57,7 +61,7 @@ Public Class ProduitMondialObjectifMineral
     Private _Statut As Nullable(Of Byte)
 
     <Column(Storage:="_Statut", CanBeNull:=True)>
-    Public Property Statut() As Nullable(Of Byte)
+    Public Overrides Property Statut() As Nullable(Of Byte)
         Get
             Return _Statut
         End Get

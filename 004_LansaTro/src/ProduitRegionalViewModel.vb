@@ -604,7 +604,7 @@ Public Class ProduitRegionalViewModel
         Try
             ' Region 0 means the base region.
             If codeRegion = 0 Then codeRegion = CODE_REGION_BASE
-            Dim listeProduits As List(Of ProduitRegional) = ProduitRegionalRepository.GetListeElementsParam(False, codeRegion, toutesLesmarques)
+            Dim listeProduits As List(Of ProduitRegional) = ProduitRegionalRepository.GetListeElementsParam(False, codeRegion, toutesLesmarques, False)
             For Each produit As ProduitRegional In listeProduits
                 produit.Couleur = 1
                 If Not IsNothing(listeProduitsTransferes) Then

@@ -74,7 +74,7 @@ Public Class TraductionApplicationViewModel
                 lListeCodesApplicationsJALVELIO = New List(Of Integer)
                 lListeCodesApplicationsJALVELIO.Add(lTechnicien.Code_application_jalvelio)
             Else
-                lListeCodesPresentations = (From source In TechnicienRepository.GetListePresentationsByTechnicien(CODE_TECHNICIEN_INI, -1) Select source.Code_presentation).ToList
+                lListeCodesPresentations = (From source In TechnicienRepository.GetListePresentationsByTechnicien(CODE_TECHNICIEN_INI) Select source.Code_presentation).ToList
                 ' The base region's presentations are used only when the technician has none.
                 If lListeCodesPresentations.Count = 0 Then
                     lListeCodesPresentations = (From source In RegionRepository.GetListePresentationsByRegion(CODE_REGION_BASE) Select source.Code_presentation).ToList
@@ -90,7 +90,7 @@ Public Class TraductionApplicationViewModel
             Next
         Else
             ' Developers and administrators see every local variant.
-            _listeSolutions = ApplicationJalvelioRepository.GetListeAllElementsLocal(True)
+            _listeSolutions = ApplicationJalvelioRepository.GetListeAllElements
         End If
 
         ' There is no early exit, so if several variants match, the last one wins. If none match,

@@ -66,7 +66,7 @@ Public Class VerifierMAJImagesRegionaux
     End Function
 
     Public Overrides Function GetPrepareMAJ() As PreparationMaj
-        Return New PrepareMajRegional(CodeRegion)
+        Return New PrepareMajRegional
     End Function
 
     Public Overrides Function RenvoieAdditifMAJLocal() As String
