@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Record status and workshop codes under the names the road-book and growth-chart screens use;
-''' each is the program's own value (Declarations). Vaches de rattrapage, vaches de boucherie and
-''' brebis allaitantes externes have no code anywhere in the program and are not here.
+''' each is the program's own value (Declarations). Vaches de boucherie take the code 3 their screen
+''' names (VachesDeBoucherie.CODE_ATELIER_BE); vaches de rattrapage and brebis allaitantes externes
+''' have no code anywhere in the program and are not here.
 ''' </summary>
 Public NotInheritable Class Constantes
     Public Const ENREGISTREMENT_CREATION As Byte = StatutEnregistrement.Ajoute
@@ -9,4 +10,5 @@ Public NotInheritable Class Constantes
     Public Const ATELIER_GENISSES_ELEVAGE As Integer = Declarations.ATELIER_GENISSES_ELEVAGE
     Public Const ATELIER_CHEVRE_LAITIERE As Integer = Declarations.ATELIER_CHEVRES_LAITIERES
     Public Const ATELIER_BREBIS_ALLAITANTE As Integer = Declarations.ATELIER_BREBIS_ALLAITANTES
+    Public Const ATELIER_VACHES_DE_BOUCHERIE As Integer = Declarations.ATELIER_BOVINS_ENGRAISSEMENT
 End Class

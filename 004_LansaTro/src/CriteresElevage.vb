@@ -17,6 +17,8 @@ Public Class CriteresElevage
         _effetAdaptation = (From crit In source Where crit.Code_critere_elevage = 6 Select crit.Valeur).SingleOrDefault
         _humidite = (From crit In source Where crit.Code_critere_elevage = 9 Select crit.Valeur).SingleOrDefault
         _thi = (From crit In source Where crit.Code_critere_elevage = 10 Select crit.Valeur).SingleOrDefault
+        _paturage = (From crit In source Where crit.Code_critere_elevage = 13 Select crit.Valeur).SingleOrDefault <> 0
+        _flushing = (From crit In source Where crit.Code_critere_elevage = 14 Select crit.Valeur).SingleOrDefault <> 0
         ' Presence is tested with Any, so a code 8 entry wins over code 12 even when its value is
         ' 0. Code 12 is read only when code 8 is absent.
         If Not (From crit In source Where crit.Code_critere_elevage = 8 Select crit.Valeur).Any Then
@@ -99,6 +101,20 @@ Public Class CriteresElevage
     Public ReadOnly Property EffetAdaptation As Single
         Get
             Return _effetAdaptation
+        End Get
+    End Property
+
+    ''' <summary>Grazing (code 13) and flushing (code 14) are set when their value is not 0.</summary>
+    Private _paturage As Boolean
+    Public ReadOnly Property Paturage As Boolean
+        Get
+            Return _paturage
+        End Get
+    End Property
+    Private _flushing As Boolean
+    Public ReadOnly Property Flushing As Boolean
+        Get
+            Return _flushing
         End Get
     End Property
 

@@ -461,4 +461,33 @@ Public Class TechnicienRepository
 
 #End Region
 
+    ''' <summary>The inactive technicians, those the personal data cleaning looks at.</summary>
+    Public Shared Function GetListeElementsInactifs() As List(Of Technicien)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return (From tech In db.Technicien Where tech.Inactif = True Select tech).ToList
+    End Function
+
+    ''' <summary>The regions this technician is manager of.</summary>
+    Public Shared Function RenvoieListeRegionsResponsable(ByVal codeTechnicien As Integer) As List(Of Region)
+        Return RegionRepository.GetListeRegionsTechnicienResponsable(codeTechnicien)
+    End Function
+
+    ''' <summary>The region's manager becomes the administrator technician (TechnicienModel.RenvoieCodeTechnicienAdministrateur).</summary>
+    Public Shared Sub AttribuerRegionAAdministrateur(ByVal codeRegion As Integer)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Dim region = (From source In db.Region Where source.Code_region = codeRegion Select source).Single
+            region.Code_technicien_responsable = TechnicienModel.RenvoieCodeTechnicienAdministrateur()
+            db.SubmitChanges()
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+        End Try
+    End Sub
+
+    Public Shared Sub SupprimerTechnicien(ByVal codeTechnicien As Integer)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        db.Technicien.DeleteAllOnSubmit(From tech In db.Technicien Where tech.Code_technicien = codeTechnicien)
+        db.SubmitChanges()
+    End Sub
+
 End Class

@@ -17,6 +17,7 @@ Public Class dtoIndicateurs
     Public actionSandibpro As Boolean = False
     Public actionTwinboost As Boolean = False
     Public actionCarnelite As Boolean = False
+    Public ActionValoproFib As Boolean = False
     ''' <summary>
     ''' Production, breed and level codes start at 0. A 0 production code matches none of the cases
     ''' in IndicateurBesoinEau or IndicateurECMMSI, so both of those results stay 0.

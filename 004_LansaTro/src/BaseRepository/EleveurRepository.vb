@@ -496,5 +496,17 @@ Public Class EleveurRepository
                 Select source).FirstOrDefault()
     End Function
 
+    ''' <summary>
+    ''' Farmers followed by a deleted technician are given back to their owner as their technician,
+    ''' as GestionBase does for the base's own farmers.
+    ''' </summary>
+    Public Shared Sub NettoyerTechnicien(ByVal codeTechnicien As Integer)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        For Each elv In (From source In Db.Eleveur Where source.Code_technicien = codeTechnicien Select source).ToList
+            elv.Code_technicien = elv.Code_user
+        Next
+        Db.SubmitChanges()
+    End Sub
+
 End Class
 End Namespace
