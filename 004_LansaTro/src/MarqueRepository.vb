@@ -35,7 +35,7 @@ Public Class MarqueRepository
             Using base As New Baseminenix
                 ' The cross join filtered on equal Code_presentation acts as an inner join, so
                 ' brands without a presentation never appear here.
-                Dim query = From marque_presentation In base.Marque.SelectMany(Function(source) base.Presentation, _
+                Dim query = From marque_presentation In base.Marque.AsEnumerable.SelectMany(Function(source) base.Presentation, _
                                                                         (Function(source, sourcePr) New With {.source = source, .sourcePr = sourcePr})) _
                           Where marque_presentation.source.Code_presentation = marque_presentation.sourcePr.Code_presentation _
                           AndAlso marque_presentation.sourcePr.Code_application_jalvelio = codeSolution _

@@ -122,4 +122,27 @@ Public Class NutrimentProduitRepository
         db.SubmitChanges()
         ProduitRepository.AjouterNutrimentsProduit(listeNutriments)
     End Sub
+    ''' <summary>
+    ''' Replaces the product's nutrient rows with the shown rows that have a value, as the regional
+    ''' product screen does; the previous value is taken from the snapshot nutrimentsSource. The
+    ''' list is the product's NutrimentProduit rows or a ration's NutrimentsRationEnCours rows.
+    ''' </summary>
+    Public Shared Sub SauvegarderNutriments(ByVal listeNutriments As Object, ByVal produit As Produit, ByVal nutrimentsSource As List(Of NutrimentProduit))
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Dim nutListe As New List(Of NutrimentProduit)
+        For Each nut In listeNutriments
+            If nut.Etat.Visible = 0 AndAlso Not IsNothing(nut.Valeur) Then
+                Dim codeNutriment As Integer = nut.Code_nutriment
+                Dim nutSource = If(IsNothing(nutrimentsSource), Nothing, (From np In nutrimentsSource Where np.Code_nutriment = codeNutriment).SingleOrDefault)
+                nutListe.Add(New NutrimentProduit With {.Code_produit = produit.Code_produit, .Code_user = produit.Code_user, .Code_region_user = produit.Code_region_user,
+                                                        .Code_nutriment = codeNutriment, .Valeur = nut.Valeur, .Ms = nut.Ms, .Gere_par = nut.Gere_par,
+                                                        .Valeur_precedente = If(IsNothing(nutSource), Nothing, nutSource.Valeur), .Statut = 1})
+            End If
+        Next
+        db.NutrimentProduit.DeleteAllOnSubmit(From np In db.NutrimentProduit Where np.Code_produit = produit.Code_produit And np.Code_user = produit.Code_user And np.Code_region_user = produit.Code_region_user)
+        db.SubmitChanges()
+        db.NutrimentProduit.InsertAllOnSubmit(nutListe)
+        db.SubmitChanges()
+    End Sub
+
 End Class

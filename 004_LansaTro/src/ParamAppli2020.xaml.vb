@@ -184,8 +184,8 @@ Partial Public Class ParamAppli2020
         Dim technicienActuel As Technicien = view.Proprietaire
         Dim paysActuel As Pays = cboPays.SelectedItem
         Dim regionActuelle As Region = cboRegion.SelectedItem
-        ValiderChangementUtilisateurApplication(view.Utilisateur, True)
-        ValiderChangementProprietaireBase(technicienActuel, False, regionActuelle, paysActuel, cboLogo.SelectedItem, chkCentralisation.IsChecked.GetValueOrDefault())
+        UsersManager.ValiderChangementUtilisateurApplication(view.Utilisateur, True)
+        UsersManager.ValiderChangementProprietaireBase(technicienActuel, False, regionActuelle, paysActuel, cboLogo.SelectedItem, chkCentralisation.IsChecked.GetValueOrDefault())
 
         ' From this point, only a language change below can set majLibelles and trigger the
         ' restart prompt.

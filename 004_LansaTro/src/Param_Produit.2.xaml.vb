@@ -661,4 +661,12 @@ Partial Public Class Param_Produit
     End Function
 
 
+    ''' <summary>
+    ''' Saves the product for good (not only for the open calculation), as the "NON" answer and the
+    ''' screen without a calculation ask.
+    ''' </summary>
+    Private Function SauvegarderProduitRation() As Boolean
+        Return EnregistrerModifications(False)
+    End Function
+
 End Class

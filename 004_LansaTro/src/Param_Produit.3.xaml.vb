@@ -381,4 +381,10 @@ Partial Public Class Param_Produit
 
 #End Region
 
+    ''' <summary>Lists the calculations that hold the product, in the lock panel.</summary>
+    Private Sub ChargerVerrou(codesCalculs As List(Of Integer))
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        dgCalculs.ItemsSource = CalculRepository.GetListeCalculByCodes(codesCalculs)
+    End Sub
+
 End Class

@@ -182,4 +182,9 @@ Public MustInherit Class ProduitCommunViewModel
     End Function
 #End Region
 
+    ''' <summary>The brands of the current application, for the product screen's brand list.</summary>
+    Public Shared Function ChargerListeMarque() As List(Of Marque)
+        Return MarqueRepository.GetElementByCodeSolution(GestionInterfaces.ApplicationJalveLio.Code_application)
+    End Function
+
 End Class

@@ -11,10 +11,10 @@ Public Class TableauRationnement
             _rationEnCours = value
             ' The criterion is optional. Without it, PoidsReferenceRation keeps its previous
             ' value. Two criteria with this code make SingleOrDefault throw.
-            Dim pasPoidsRef = (From source In _rationEnCours.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.POIDS_REFERENCE Select source).SingleOrDefault
+            Dim pasPoidsRef = (From source In _rationEnCours.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.PoidsVif Select source).SingleOrDefault
 
             If Not IsNothing(pasPoidsRef) Then
-                _poidsReferenceRation = CType((From source In _rationEnCours.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.POIDS_REFERENCE Select source).SingleOrDefault.Valeur, Integer)
+                _poidsReferenceRation = CType((From source In _rationEnCours.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.PoidsVif Select source).SingleOrDefault.Valeur, Integer)
             End If
         End Set
     End Property
@@ -415,7 +415,7 @@ Public Class TableauRationnement
     End Function
 
     Private Sub SetCriteres(ByVal ligne As LigneRationnement)
-        Dim rationPoids As CalculCritere = (From source In ligne.RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.POIDS_REFERENCE Select source).SingleOrDefault
+        Dim rationPoids As CalculCritere = (From source In ligne.RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.PoidsVif Select source).SingleOrDefault
         rationPoids.Valeur = ligne.Poids
     End Sub
 
@@ -1210,7 +1210,7 @@ Public Class TableauRationnement
     Public Function VerifierCoherence(ByVal rationAVerifier As Ration) As Boolean
         Call Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-        Dim critereReference As CalculCritere = (From source In rationAVerifier.CriteresViewModel.ListeCalculCritere Where source.Code_critere = Criteres.Code.POIDS_REFERENCE Select source).SingleOrDefault
+        Dim critereReference As CalculCritere = (From source In rationAVerifier.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.PoidsVif Select source).SingleOrDefault
 
         If IsNothing(critereReference) OrElse Not critereReference.Valeur = Me.PoidsReferenceRation Then
             Return False
