@@ -19,9 +19,9 @@ Partial Module Impression
 
             Dim etapeMultiCalcul As EtapeCalcul
             If myBouton.Code_bouton = 6 Then ' COMPLEMENTATION MULTIPARES
-                etapeMultiCalcul = RationEnCours.ListeEtapesCalcul.Where(Function(rat) rat.Numero = RationMigration.NiveauEtape.CI_COMPLEMENTATION_MULTIPARES).Select(Function(rat) rat).SingleOrDefault
+                etapeMultiCalcul = RationEnCours.ListeEtapesCalcul.Where(Function(rat) rat.Numero = 7).Select(Function(rat) rat).SingleOrDefault
             Else ' COMPLEMENTATION PRIMIPARES
-                etapeMultiCalcul = RationEnCours.ListeEtapesCalcul.Where(Function(rat) rat.Numero = RationMigration.NiveauEtape.CI_COMPLEMENTATION_PRIMIPARES).Select(Function(rat) rat).SingleOrDefault
+                etapeMultiCalcul = RationEnCours.ListeEtapesCalcul.Where(Function(rat) rat.Numero = 8).Select(Function(rat) rat).SingleOrDefault
             End If
 
             Dim nbProduitsMultiCalcul As Integer = 0

@@ -431,4 +431,14 @@ Public Class NutrimentRepository
         Return NutrimentCategorieRepository.GetListeElementsByCategorie(codeCategorie).Select(Function(source) source.NutrimentX).ToList()
     End Function
 
+    ''' <summary>
+    ''' The code of the nutrient whose abbreviation is this one (case ignored); 0, which no
+    ''' nutrient has, when there is none.
+    ''' </summary>
+    Public Shared Function GetCodeByAbbreviation(abbreviation As String) As Integer
+        Return (From source In db.Nutriment
+                Where source.Abbreviation.ToUpper = abbreviation.ToUpper
+                Select source.Code_nutriment).FirstOrDefault()
+    End Function
+
 End Class

@@ -71,8 +71,8 @@ Public Class Param_CDC
 
         ucBandeauButtons.MiseAJourAffichageBoutonAction(_viewModel.EcranEnCours, lvCDC.SelectedIndex, Declarations.Location.MONDIAL)
 
-        ' "Copy from" is offered on every screen except Accueil.
-        If _viewModel.EcranEnCours <> EcranParam_CDC.Accueil Then
+        ' "Copy from" is offered on every screen except the list, where the screen opens.
+        If _viewModel.EcranEnCours <> EtatEcran.CONSULTATION_LISTE Then
             ucBandeauButtons.AfficherBtnCopierDepuis()
         End If
 

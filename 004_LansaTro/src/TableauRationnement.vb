@@ -258,7 +258,7 @@ Public Class TableauRationnement
         Me.Melange = RationEnCours.Quantite_melange
 
         Dim referenceEtape As EtapeCalcul = (From source In ration.ListeEtapesCalcul Where source.Code_etape_calcul = EtapeEnCours.NOURRISAGE Select source).SingleOrDefault
-        Dim selectionEtape As EtapeCalcul = (From source In ration.ListeEtapesCalcul Where source.Code_etape_calcul = EtapeEnCours.SELECTION Select source).SingleOrDefault
+        Dim selectionEtape As EtapeCalcul = (From source In ration.ListeEtapesCalcul Where source.Code_etape_calcul = Declarations.CodesEtapesCalcul.etape85 Select source).SingleOrDefault
 
         Me.ListeLignes = New List(Of LigneRationnement)
 
@@ -344,7 +344,7 @@ Public Class TableauRationnement
 
                 ListeLignes(i).RationLigne = Me.RationEnCours.Clone
 
-                ListeLignes(i).RationLigne.EtapeEnCours = ListeLignes(i).RationLigne.ListeEtapesCalcul.Where(Function(source) source.Code_etape_calcul = EtapeEnCours.SELECTION).SingleOrDefault
+                ListeLignes(i).RationLigne.EtapeEnCours = ListeLignes(i).RationLigne.ListeEtapesCalcul.Where(Function(source) source.Code_etape_calcul = Declarations.CodesEtapesCalcul.etape85).SingleOrDefault
 
                 ' Throws if no level matches the row's CodeNiveauCI, because .Donnees is read on
                 ' the result.
@@ -381,7 +381,7 @@ Public Class TableauRationnement
             If ListeLignes(i).Poids <> PoidsReference Then
                 ListeLignes(i).RationLigne = Me.RationEnCours.Clone
 
-                ListeLignes(i).RationLigne.EtapeEnCours = ListeLignes(i).RationLigne.ListeEtapesCalcul.Where(Function(source) source.Code_etape_calcul = EtapeEnCours.SELECTION).SingleOrDefault
+                ListeLignes(i).RationLigne.EtapeEnCours = ListeLignes(i).RationLigne.ListeEtapesCalcul.Where(Function(source) source.Code_etape_calcul = Declarations.CodesEtapesCalcul.etape85).SingleOrDefault
 
                 ListeLignes(i).RationLigne.EtapeEnCours.Donnees = (From source As NiveauCI In selectionEtape.ListeNiveauCI
                                                                    Where source.Code_niveau_CI = ListeLignes(i).CodeNiveauCI
