@@ -80,7 +80,7 @@ Partial Public Class Param_Produit
 
         Try
             Me.cboEleveur.ItemsSource = Nothing
-            Me.cboEleveur.ItemsSource = EleveurViewModel.GetListeElements()
+            Me.cboEleveur.ItemsSource = EleveurViewModel.GetListeElements(False)
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
         End Try
@@ -660,5 +660,13 @@ Partial Public Class Param_Produit
         Return True
     End Function
 
+
+    ''' <summary>
+    ''' Saves the product for good (not only for the open calculation), as the "NON" answer and the
+    ''' screen without a calculation ask.
+    ''' </summary>
+    Private Function SauvegarderProduitRation() As Boolean
+        Return EnregistrerModifications(False)
+    End Function
 
 End Class
