@@ -372,6 +372,13 @@ Namespace Evremex.Repository
         End Sub
 
         ''' <summary>
+        ''' National products carry no recipe of their own, so only the call is logged.
+        ''' </summary>
+        Public Sub SauvegarderProduit(mineralEvremex As Model.MineralEvremex) Implements IProduitRepository.SauvegarderProduit
+            EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        End Sub
+
+        ''' <summary>
         ''' Returns Nothing on error after logging through ErrorMessage, unlike the other methods.
         ''' </summary>
         Friend Function ChargerListeProduits() As List(Of Model.ProduitSnapshot) Implements IProduitRepository.ChargerListeProduits

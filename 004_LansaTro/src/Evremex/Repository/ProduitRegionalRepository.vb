@@ -275,6 +275,13 @@ Public Class ProduitRegionalRepository
         Return Nothing
     End Function
 
+''' <summary>
+    ''' Regional products carry no recipe of their own, so only the call is logged.
+    ''' </summary>
+    Public Sub SauvegarderProduit(mineralEvremex As MineralEvremex) Implements IProduitRepository.SauvegarderProduit
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+    End Sub
+
 #Region "Conversion"
     ''' <summary>
     ''' Value requires both formula and base codes. The rows loaded by ChargerListeProduits always

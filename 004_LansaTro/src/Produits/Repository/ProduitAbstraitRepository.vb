@@ -1108,6 +1108,11 @@ Namespace Produits.Repository
 
 #End Region
 
+        Public Function ValiderCategorieProduits() As Boolean Implements IProduitRepository.ValiderCategorieProduits
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+            Return True
+        End Function
+
 #Region "Archivage"
 
         ''' <summary>

@@ -112,5 +112,33 @@ Public Class ProduitMondialRepository
             Return EnumsApplication.Location.MONDIAL
         End Get
     End Property
+
+    Public Sub ArchiverProduit(produitAArchiver As ProduitSnapshot) Implements Produits.Repository.IProduitRepository.ArchiverProduit
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Function GetListeProduitsSansNutriments() As List(Of ProduitSnapshot) Implements Produits.Repository.IProduitRepository.GetListeProduitsSansNutriments
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function SupprimerProduit(codeProduit As Id) As Boolean Implements Produits.Repository.IProduitRepository.SupprimerProduit
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function EstProduitSupprimable(produitChoisi As ProduitSnapshot) As Boolean Implements Produits.Repository.IProduitRepository.EstProduitSupprimable
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function GetProduit(snapshot As ProduitSnapshot) As ProduitMetier Implements Produits.Repository.IProduitRepository.GetProduit
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function GetProduitByNom(nom As String, id As Id) As ProduitSnapshot Implements Produits.Repository.IProduitRepository.GetProduitByNom
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function EnregistreProduit(produit As ProduitMetier, sauvegardeRation As Boolean, nomAChange As Boolean) As Boolean Implements Produits.Repository.IProduitRepository.EnregistreProduit
+        Throw New NotImplementedException()
+    End Function
 End Class
 End Namespace

@@ -417,6 +417,101 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
+        ''' Updates the stored row of the product as AjouterProduit fills it (Statut 2 for a
+        ''' modification), then saves its lists again.
+        ''' </summary>
+        Private Function ModifierProduit(produit As ProduitMetier) As Boolean
+
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+
+            Try
+
+                Using bdd As New Database.ProduitDbContext
+
+                    Dim produitRegional As Database.ProduitRegional =
+                            (From source In bdd.ProduitRegional
+                             Where source.Code_produit_regional = produit.CodeProduit.CodeElement And source.Code_region = produit.CodeRegion
+                             Select source).Single
+
+                    With produitRegional
+                        .Code_categorie = produit.GetCategorie?.Code
+                        .Code_evremex_base = produit.MineralProprietes?.CodeBase
+                        .Code_evremex_formule = produit.MineralProprietes?.CodeFormule
+                        .Code_entite_orig = produit.Origine?.CodeProduit?.CodeEntite
+                        .Code_formulation = produit.Code_formulation
+                        .Code_gamme_mineral = produit.MineralProprietes?.GammeMineral?.CodeElement
+                        .Code_ingestibilite = produit.ProprietesRation?.Ingestibilite?.Code
+                        .Code_marque = produit.ProduitPropriete?.Marque?.CodeElement
+                        .Code_produit_empliement = produit.MineralProprietes.CodeProduitEmpilement
+                        .Code_produit_orig = produit.Origine?.CodeProduit?.CodeElement
+                        .Conseil_incorporation = produit.MineralProprietes?.MineralALaCarte?.ConseilIncorporation
+                        .Contraint = produit.MineralProprietes?.MineralALaCarte?.Contraint
+                        .Date_modif = DateTime.Now
+                        .Ingestibilite = produit.ProprietesRation?.IngestibiliteActive
+                        .Mineral_carte = produit.MineralProprietes?.EstProduitMineral
+                        .Mineral_carte_mp = produit.MineralProprietes?.MineralALaCarte?.Mineral_carte_mp
+                        .Mini_incorporation = produit.MineralProprietes?.MineralALaCarte?.MiniIncorporation
+                        .Nb_decimales = produit.MineralProprietes?.MineralALaCarte?.Nb_decimales
+                        .Nom = produit.Nom
+                        .Obsolete = produit.TechniciensProprietes?.Obsolete?.EstObsolete
+                        .Origine = produit.Origine?.LocationTxt
+                        .Prix_kg = produit.ProprietesRation?.Prix?.GetPrix
+                        .Prix_ms = produit.ProprietesRation?.Prix?.GetPrixMsChoisi
+                        .Code_gescom = produit.ProduitPropriete?.CodeGescom
+                        .Statut = 2
+                    End With
+
+                    bdd.SubmitChanges()
+
+                End Using
+
+                Return SauvegarderListesProduit(produit)
+
+            Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return False
+            End Try
+
+        End Function
+
+        ''' <summary>
+        ''' Products of the base region whose category asks for a nutrient they have no value for,
+        ''' sorted by name, as the technician-level repository lists them.
+        ''' </summary>
+        Public Function GetListeProduitsSansNutriments() As List(Of ProduitSnapshot) Implements IProduitRepository.GetListeProduitsSansNutriments
+
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+
+            Try
+
+                Using bdd As New Database.ProduitDbContext
+
+                    Dim listeProduits As List(Of Database.ProduitRegional) = (From pr In bdd.ProduitRegional
+                                                                            Where pr.Code_region = CODE_REGION_BASE AndAlso pr.Obsolete = False AndAlso pr.Mineral_carte = False
+                                                                            Select pr).ToList
+
+                    Dim listeNutriments As List(Of Database.NutrimentProduitRegional) = (From source In bdd.NutrimentProduitRegional
+                                                                                       Where source.Code_region = CODE_REGION_BASE
+                                                                                       Select source).ToList
+
+                    Dim listeNutrimentCategories As List(Of Database.NutrimentCategorie) = bdd.NutrimentCategorie.ToList
+
+                    Return DbContextToSnapshot((From pr In listeProduits
+                                                Where listeNutrimentCategories.Any(Function(nc) nc.Code_categorie = pr.Code_categorie AndAlso
+                                                    Not listeNutriments.Any(Function(np) np.Code_produit_regional = pr.Code_produit_regional AndAlso np.Code_nutriment = nc.Code_nutriment))
+                                                Order By pr.Nom
+                                                Select pr).ToList)
+
+                End Using
+
+            Catch ex As Exception
+                Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return Nothing
+            End Try
+
+        End Function
+
+        ''' <summary>
         ''' The lists are saved in this order: nutrients, types, objectives. The first failure stops
         ''' the sequence, and lists saved before it remain committed.
         ''' </summary>
