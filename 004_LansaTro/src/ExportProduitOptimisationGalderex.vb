@@ -20,7 +20,7 @@ Public Class ExportProduitOptimisationGalderex
             Dim modelCDC As New CDCEleveurModel
             cdc = modelCDC.ChargerFromBase(produitCompose.Id)
             If IsNothing(cdc) Then
-                MsgBox(Traduire("Impossible de charger le produit", False, False, "", EnumsApplication.CodesApplicationJalvelio.Aucun), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(GestionTraduction.Traduire("Impossible de charger le produit", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                 Return ""
             End If
         End If

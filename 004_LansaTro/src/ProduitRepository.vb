@@ -263,4 +263,22 @@ Public Class ProduitRepository
         Return db.Produit.Where(Function(pr) pr.Code_user = CODE_TECHNICIEN_BASE AndAlso pr.Code_region_user = CODE_REGION_BASE AndAlso pr.Statut <> 3 AndAlso pr.Mineral_carte = True).OrderBy(Function(pr) pr.Nom).ToList()
     End Function
 
+    ''' <summary>
+    ''' The technician's product made from the given mineral base and formula, or Nothing.
+    ''' </summary>
+    Public Shared Function GetProduitByFormule(codeBase As Integer, codeFormule As Integer) As Produit
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Return db.Produit.Where(Function(pr) pr.Code_evremex_base = codeBase AndAlso pr.Code_evremex_formule = codeFormule AndAlso
+                                    pr.Code_user = CODE_TECHNICIEN_BASE AndAlso pr.Code_region_user = CODE_REGION_BASE AndAlso pr.Statut <> 3).FirstOrDefault
+    End Function
+
+    ''' <summary>
+    ''' Shows the mineral product in the lists again.
+    ''' </summary>
+    Public Shared Sub SetMineralAffiche(produit As Produit)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        produit.Affiche = True
+        db.SubmitChanges()
+    End Sub
+
 End Class

@@ -539,4 +539,7 @@ Partial Public Class Ration
     ''' </summary>
     Public Property ModeleX As Modele
 
+    ''' <summary>The mineral mix settings put into this ration.</summary>
+    Public Property EvremexEnCours As LansaTro.Evremex.DAO.EvremexRecetteParametres
+
 End Class

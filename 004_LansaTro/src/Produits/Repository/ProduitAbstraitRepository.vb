@@ -673,6 +673,73 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
+        ''' Met à jour en DB le produit existant comme AjouterProduit le remplit (Statut 2 pour une modification), puis ses listes
+        ''' </summary>
+        Private Function ModifierProduit(produit As Model.ProduitMetier) As Boolean
+
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+
+            Try
+                Using maBase As New Database.ProduitDbContext
+
+                    Dim produitx As Database.Produit = (From source In maBase.Produit
+                                                        Where source.Code_produit = produit.CodeProduit.CodeElement AndAlso
+                                                        source.Code_user = produit.CodeUser AndAlso
+                                                        source.Code_region_user = produit.CodeRegion
+                                                        Select source).Single
+
+                    With produitx
+                        .Affiche = produit.TechniciensProprietes?.Affiche
+                        .Archivage_manuel = produit.TechniciensProprietes?.Archivage_manuel
+                        .Base_cdc = produit.MineralProprietes?.MineralALaCarte?.BaseCDC
+                        .CodeRecette = produit.CodeRecette
+                        .Code_calcul = produit.ProprietesRation?.CodeCalcul
+                        .Code_categorie = produit.GetCategorie()?.Code
+                        .Code_evremex_base = produit.MineralProprietes?.CodeBase
+                        .Code_evremex_formule = produit.MineralProprietes?.CodeFormule
+                        .Code_eleveur = produit.TechniciensProprietes?.Eleveur?.CodeElement
+                        .Code_entite_orig = produit.Origine?.CodeProduit?.CodeEntite
+                        .Code_formulation = produit.Code_formulation
+                        .Code_gamme_mineral = produit.MineralProprietes?.GammeMineral?.CodeElement
+                        .Code_ingestibilite = produit.ProprietesRation?.Ingestibilite?.Code
+                        .Code_marque = produit.ProduitPropriete?.Marque?.CodeElement
+                        .Code_produit_empliement = produit.MineralProprietes.CodeProduitEmpilement
+                        .Code_produit_orig = produit.Origine?.CodeProduit?.CodeElement
+                        .Conseil_incorporation = produit.MineralProprietes?.MineralALaCarte?.ConseilIncorporation
+                        .Contraint = produit.MineralProprietes?.MineralALaCarte?.Contraint
+                        .Date_archivage = produit.TechniciensProprietes?.Obsolete?.DateArchivage
+                        .Date_derniere_utilisation = produit.DatesProduit?.DateDerniereUtilisation
+                        .Date_modif = Date.Now
+                        .Ingestibilite = produit.ProprietesRation?.IngestibiliteActive
+                        .Mineral_carte = produit.MineralProprietes?.EstProduitMineral
+                        .Mineral_carte_mp = produit.MineralProprietes?.MineralALaCarte?.Mineral_carte_mp
+                        .Mini_incorporation = produit.MineralProprietes?.MineralALaCarte?.MiniIncorporation
+                        .Nb_decimales = produit.MineralProprietes?.MineralALaCarte?.Nb_decimales
+                        .Nom = produit.Nom
+                        .Obsolete = produit.TechniciensProprietes?.Obsolete?.EstObsolete
+                        .Origine = produit.Origine?.LocationTxt
+                        .Posologie = produit.MineralProprietes?.MineralALaCarte?.Posologie
+                        .Prix_kg = produit.ProprietesRation?.Prix?.GetPrix
+                        .Prix_ms = produit.ProprietesRation?.Prix?.GetPrixMsChoisi
+                        .Regional = produit.TechniciensProprietes?.Regional
+                        .Transfert_manuel = produit.TechniciensProprietes?.Transfert_manuel
+                        .Statut = 2
+                    End With
+
+                    maBase.SubmitChanges()
+
+                End Using
+
+                Return Me.SauvegarderListesProduit(produit)
+
+            Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return False
+            End Try
+
+        End Function
+
+        ''' <summary>
         ''' Sauvegarde toutes les listes du produit
         ''' </summary>
         ''' <param name="produit"></param>
