@@ -204,7 +204,7 @@ Public Class ParamApplication
 
         ' An empty name is taken from the technician record instead.
         If NOM_TECHNICIEN_BASE = "" Then
-            Dim technicien As TechnicienModel = TechnicienModel.GetElementByCode(CODE_TECHNICIEN_BASE)
+            Dim technicien As Technicien = TechnicienModel.GetElementByCode(CODE_TECHNICIEN_BASE)
             NOM_TECHNICIEN_BASE = technicien.NomPrenom
         End If
 

@@ -695,7 +695,7 @@ Namespace Produits.ViewModel
             ' being copied.
             SauvegarderEtatInitial(produit)
             Dim produitSource As New ProduitSnapshot(_produit.CodeProduit, _produit.Nom, _produit.TechniciensProprietes.Regional, _produit.TechniciensProprietes.Obsolete.EstObsolete, False, Nothing)
-            produit.CopierDepuis(_produitController.ParamDB, produitSource)
+            produit.CopierDepuis(_produitController.ParamDB, produitSource, EstOrigineAAttribuer())
             ' _produit is declared WithEvents, so this assignment moves the ProduitChanged and
             ' CategorieChanged handlers from the old product to the new one.
             _produit = produit
