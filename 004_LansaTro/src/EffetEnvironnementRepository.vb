@@ -19,4 +19,20 @@ Public Class EffetEnvironnementRepository
                 Select source).SingleOrDefault
     End Function
 
+    ''' <summary>
+    ''' Removes the breeder's environment rows for every production, matched on the breeder's own
+    ''' user and region codes as the breeder's criteria are removed.
+    ''' </summary>
+    Public Shared Sub SupprimerEffetEnvironnementEleveur(eleveur As Eleveur)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Declarations.db.EffetEnvironnementEleveur.DeleteAllOnSubmit(From source In Declarations.db.EffetEnvironnementEleveur
+                                                                        Where source.Code_eleveur = eleveur.Code_eleveur And source.Code_user = eleveur.Code_user And source.Code_region_user = eleveur.Code_region_user)
+            Declarations.db.SubmitChanges()
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            GestionBase.DiscardInsertsAndDeletes()
+        End Try
+    End Sub
+
 End Class

@@ -233,6 +233,28 @@ Namespace ExtractionMelangeVue
             Return nutrimentsDuPremierProduit
         End Function
 
+        ''' <summary>
+        ''' Price per kg of dry matter: each product's price (the calculation's own price first)
+        ''' weighted by its share of the blend's dry matter, as the blend sheet computes it. The
+        ''' price per kg as fed follows from the blend's dry matter.
+        ''' </summary>
+        Private Sub RecalculerPrix()
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+            Me._prixMS = 0
+            For Each produit In Me._listeProduitsChoisi
+                If Val(produit.Quantite_MB) <> 0 Then
+                    Dim prix As Single
+                    If IsNothing(produit.ProduitCalculInfoX.Prix_kg) Then
+                        prix = Val(produit.ProduitX.Prix_kg)
+                    Else
+                        prix = Val(produit.ProduitCalculInfoX.Prix_kg)
+                    End If
+                    Me._prixMS += prix * Val(produit.Quantite_MS) / Me._quantiteMS
+                End If
+            Next
+            Me._prixMB = Me._prixMS * Me._valeurMS / 100
+        End Sub
+
         Public Function RenvoieListeNutriments() As List(Of NutrimentCalcul)
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             Return Me._listeNutriments
