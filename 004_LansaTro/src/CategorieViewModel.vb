@@ -282,4 +282,17 @@ Public Class CategorieViewModel
             Return est
         End Get
     End Property
+
+    ''' <summary>
+    ''' The categories offered on the product sheet, as product categories with their ingestibility.
+    ''' </summary>
+    Public Shared Function GetListeElementsEntite() As List(Of Produits.Model.Categorie)
+        Dim liste As New List(Of Produits.Model.Categorie)
+        For Each cat As Categorie In GetListeElements(False)
+            Dim ingestibilite As Produits.Model.Ingestibilite = Nothing
+            If Not IsNothing(cat.IngestibiliteX) Then ingestibilite = New Produits.Model.Ingestibilite(cat.Code_ingestibilite, cat.IngestibiliteX.NomTraduction, cat.IngestibiliteX.Valeur)
+            liste.Add(New Produits.Model.Categorie(cat.Code_categorie, cat.NomTraduction, cat.Ingestibilite, ingestibilite))
+        Next
+        Return liste
+    End Function
 End Class

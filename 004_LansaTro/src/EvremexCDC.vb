@@ -493,7 +493,7 @@ Public Class EvremexCDC
         Try
             Me.ListeNutrimentsComplete = New List(Of NutrimentProduit)
 
-            For Each nutriment As Nutriment In NutrimentRepository.GetListeElementsByCategorie(8)
+            For Each nutriment As Nutriment In NutrimentRepository.GetListeElementsByCategorieLocal(8)
                 Dim valeur As Nullable(Of Single) = Nothing
                 For Each cpp As EvremexCDCRegionalProduitRegional In Me.ListeProduitChoisi
                     If cpp.Etat.EstSelectionne Then
