@@ -91,6 +91,69 @@ Namespace Produits.Model
       End Function
 
       ''' <summary>
+      ''' Builds a technician product from its stored row, as the regional version does, with the
+      ''' row's own user and region in the id and ELEVEUR location. The dry matter used by the
+      ''' price is the stored value of nutrient 1.
+      ''' </summary>
+      Friend Function ChargerDepuisBase(produit As Database.Produit, listeNutrimentsBase As List(Of Database.NutrimentProduit), listeTypes As List(Of Integer), listeObjectifs As List(Of Integer)) As ProduitMetier
+         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+
+         Dim id As Id = New Id(produit.Code_produit, produit.Code_user, produit.Code_region_user, CODE_PAYS_BASE, Location.ELEVEUR)
+         Dim techniciensProprietes As New TechniciensProprietes(GetEleveur(produit.Code_eleveur, produit.Code_user, produit.Code_region_user, Nothing),
+                                                                produit.Regional.GetValueOrDefault(False),
+                                                                New Obsolete(produit.Obsolete, produit.Date_archivage),
+                                                                produit.Transfert_manuel.GetValueOrDefault(False),
+                                                                produit.Affiche,
+                                                                produit.Archivage_manuel)
+
+         Dim MS As Single = (From source In listeNutrimentsBase Where source.Code_nutriment = 1 Select source.Valeur).FirstOrDefault
+         Dim prix As Prix = New Prix(produit.Prix_kg, produit.Prix_ms, MS, produit.Nb_decimales)
+         Dim proprietesRation As New ProprietesRation(prix, GetIngestibilite(produit.Code_ingestibilite, Nothing), produit.Ingestibilite)
+
+         Dim dateProduit As DateProduit = New DateProduit(produit.Date_creation, produit.Date_modif, produit.Date_derniere_utilisation)
+         Dim origine As ProduitSnapshot = Nothing
+         If Not IsNothing(produit.Code_produit_orig) Then
+            origine = RenvoieOrigine(produit.Code_produit_orig.GetValueOrDefault(), produit.Code_entite_orig.GetValueOrDefault(), produit.Origine)
+         End If
+
+         Dim mineralCarte As MineralALaCarte = New MineralALaCarte(produit.Mini_incorporation,
+                                                                   produit.Conseil_incorporation,
+                                                                   produit.Contraint,
+                                                                   produit.Mineral_carte_mp,
+                                                                   produit.Posologie, produit.Base_cdc,
+                                                                   produit.Nb_decimales,
+                                                                   False, Not EstMineralDisponible(id, produit.Mineral_carte))
+
+         Dim mineralProprietes As MineralProprietes = New MineralProprietes(mineralOptimisation:=produit.Mineral_carte,
+                                                                            gammeMineral:=GetGammeMineral(produit.Code_gamme_mineral, Nothing),
+                                                                            mineralALaCarte:=mineralCarte,
+                                                                            codeBase:=produit.Code_evremex_base,
+                                                                            codeFormule:=produit.Code_evremex_formule,
+                                                                            codeProduitEmpilement:=produit.Code_produit_empliement, codeRecette:=produit.CodeRecette,
+                                                                            listeTypesFourrage:=listeTypes,
+                                                                            listeObjectifs:=listeObjectifs)
+
+         Dim produitProprietes As ProduitProprietes = New ProduitProprietes(New NomProduit(produit.Nom),
+                                               GetCategorie(produit.Code_categorie, Nothing),
+                                               GetMarque(produit.Code_marque, Nothing),
+                                               produit.Code_formulation,
+                                               Nothing)
+
+         Dim nutriments As List(Of NutrimentProduit) = ChargerListeNutrimentsDepuisBase(listeNutrimentsBase, Location.ELEVEUR)
+
+         Return New ProduitMetier(id,
+                                 techniciensProprietes,
+                                 proprietesRation,
+                                 dateProduit,
+                                 origine,
+                                 produitProprietes,
+                                 mineralProprietes,
+                                 nutriments,
+                                 False)
+
+      End Function
+
+      ''' <summary>
       ''' Returns one entry per known nutrient, in display order, not one per stored row. A Nothing
       ''' input gives an empty list, not Nothing.
       ''' </summary>

@@ -289,6 +289,36 @@ Namespace Produits.Repository
         ''' <param name="id"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
+        ''' <summary>
+        ''' Charge le produit complet (nutriments, types de fourrage et objectifs minéraux) du snapshot
+        ''' </summary>
+        Public Function GetProduit(snapshot As ProduitSnapshot) As ProduitMetier Implements IProduitRepository.GetProduit
+
+            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+
+            Try
+                Dim id As Id = snapshot.CodeProduit
+                Dim produit As Database.Produit
+                Using maBase As Database.ProduitDbContext = Me.RenvoieSource()
+                    produit = (From source In maBase.Produit
+                               Where source.Code_produit = id.CodeElement AndAlso
+                               source.Code_user = id.CodeUser AndAlso
+                               source.Code_region_user = id.CodeRegion
+                               Select source).Single
+                End Using
+
+                Return New ProduitBuilder().ChargerDepuisBase(produit,
+                                                              GetListeNutriments(id.CodeElement, id.CodeUser, id.CodeRegion),
+                                                              GetListeTypesFourrage(id.CodeElement, id.CodeUser, id.CodeRegion).Select(Function(source) source.Code_type_fourrage).ToList,
+                                                              GetListeObjectifsMineral(id.CodeElement, id.CodeUser, id.CodeRegion).Select(Function(source) source.Code_objectif_mineral).ToList)
+
+            Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return Nothing
+            End Try
+
+        End Function
+
         Public Function GetProduitSnapshot(id As Id) As ProduitSnapshot Implements IProduitRepository.GetProduitSnapshot
 
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
