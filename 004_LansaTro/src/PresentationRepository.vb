@@ -55,4 +55,19 @@ Public Class PresentationRepository
             Return New List(Of Presentation)
         End Try
     End Function
+
+    ''' <summary>
+    ''' The presentation whose name is the company's, read like GetElementByCode.
+    ''' </summary>
+    Friend Shared Function GetElementBySociete(ByVal societe As String) As Presentation
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Try
+            Return (From element In Declarations.db.Presentation
+                    Where element.Nom = societe
+                    Select element).FirstOrDefault()
+        Catch e As Exception
+            Logger.ErrorMessage(e, System.Reflection.MethodBase.GetCurrentMethod())
+            Return Nothing
+        End Try
+    End Function
 End Class

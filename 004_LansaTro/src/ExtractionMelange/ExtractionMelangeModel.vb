@@ -360,6 +360,26 @@ Public Class ExtractionMelangeModel
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Prints the product sheet of the blend as it would be created, without storing it.
+    ''' </summary>
+    Friend Sub ImprimerProduitMelange()
+
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+
+        If Not ValiderCreation() Then Exit Sub
+
+        Dim produitMelange As Produit = CreerProduit(False, "")
+        Dim listeCompo As List(Of NutrimentProduit) = CreerListeNutriments(produitMelange)
+        ' Each line gets its nutrient attached so that the printout can show it.
+        For Each ligne In listeCompo
+            ligne.NutrimentX = (From source In db.Nutriment Where source.Code_nutriment = ligne.Code_nutriment Select source).SingleOrDefault()
+        Next
+
+        Impression.ImprimeFicheProduit(produitMelange, produitMelange.CodeProduit, Declarations.Location.ELEVEUR, listeCompo)
+
+    End Sub
+
     Private Function ValiderCreation() As Boolean
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
