@@ -458,4 +458,12 @@ Partial Public Class Param_Eleveur
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' Opens the sheet straight in add mode, as Init does for the product page, with no parent page.
+    ''' </summary>
+    Public Sub InitAjoutEleveur()
+        EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        BtnAjouterClick(Me.ucBandeauButtons, New RoutedEventArgs)
+    End Sub
 End Class
