@@ -602,7 +602,7 @@ Public Class ExtractionMelange
                     NP.Valeur = ligne.ValeurMB
                     NP.Ms = False
             End Select
-            NP.Statut = StatutNutrimentProduit.VALIDE
+            NP.Statut = StatutEnregistrement.Ajoute
             ListeNP.Add(NP)
         Next
 
@@ -655,7 +655,7 @@ Public Class ExtractionMelange
                 ' blend made here.
                 resultat.Code_produit_orig = Nothing
                 resultat.Code_entite_orig = Nothing
-                resultat.Statut = StatutProduit.Valide
+                resultat.Statut = StatutEnregistrement.AModifier
             End If
 
             resultat.Date_modif = Date.Now
