@@ -1362,4 +1362,8 @@ Public Module Declarations
     ''' </summary>
     Public MAJ_TECHNICIEN_VERIFIE As Boolean = False
 
+    ''' <summary>Graph colours (CouleursGraphe.RenvoieCouleur) of a supply under the requirement: red beyond the tolerance, orange within it.</summary>
+    Public Const COULEUR_RATION_CORRIGEE_FORTEMEMT_SOUS_ALIMENTATION As GraphColor = GraphColor.Red
+    Public Const COULEUR_RATION_CORRIGEE_SOUS_ALIMENTATION As GraphColor = GraphColor.Orange
+
 End Module

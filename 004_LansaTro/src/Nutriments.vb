@@ -263,6 +263,7 @@ Public Class Nutriments
         _glFlash = (From source In listeNutriments Where source.Code_nutriment = 147 Select source.Valeur).SingleOrDefault
         _BACA = (From source In listeNutriments Where source.Code_nutriment = 34 Select source.Valeur).SingleOrDefault
         _mg = (From source In listeNutriments Where source.Code_nutriment = CodesNutriments.MG Select source.Valeur).SingleOrDefault
+        _apport3NOP = (From source In listeNutriments Where source.Code_nutriment = 157 Select source.Valeur).SingleOrDefault
     End Sub
 
     Private _mg As Single
@@ -270,6 +271,15 @@ Public Class Nutriments
     Public ReadOnly Property MG As Single
         Get
             Return _mg
+        End Get
+    End Property
+
+    Private _apport3NOP As Single
+
+    ''' <summary>3-NOP of the ration, nutrient 157 (CDC3NOP).</summary>
+    Public ReadOnly Property Apport_3NOP As Single
+        Get
+            Return _apport3NOP
         End Get
     End Property
 

@@ -293,6 +293,11 @@ Partial Public Class Ration
         result.SetListeNutrimentsCompleteEtapeEnCours(donnees.ListeNutrimentsCompleteEtapeEnCours)
         result.SetListeNutrimentsEtapeEnCours(donnees.ListeNutrimentsEtapeEnCours)
         result.SetListeNutrimentsRationEnCours(ListeNutrimentsEnCours)
+        result.codeAtelier = ProductionX.Code_atelier
+        If Not IsNothing(RationParent) Then
+            result.ListeIndicateursEconomiquesPremierePhase = RationParent.EtapeEnCours.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques
+            result.CriteresEngraissementPremierePhase = RationParent.PeriodeEngraissementViewModel
+        End If
 
         Return result
 

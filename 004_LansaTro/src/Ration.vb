@@ -31,6 +31,7 @@ Partial Public Class Ration
     Public RationAlternative As Ration
     Public EquationsMineraux As List(Of EquationBesoinMineral)
     Public EquationsOligo As List(Of EquationBesoinOligo)
+    Public CoefficientHeterogenite As Single?
 
     Public SynchroniserEtape2 As Boolean = False
     Public Etape2Change As Boolean = False

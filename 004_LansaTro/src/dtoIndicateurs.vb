@@ -137,5 +137,9 @@ Public Class dtoIndicateurs
     Public ListeNutrimentsEtapeEnCours As List(Of NutrimentCalcul)
     Public ListeNutrimentsRationEnCours As List(Of NutrimentsRationEnCours)
     Public ListeNutriments As List(Of NutrimentProduit)
+    Public codeAtelier As Integer
+    ''' <summary>The first phase's economic indicators and fattening criteria, for the second phase of a two-phase ration.</summary>
+    Public ListeIndicateursEconomiquesPremierePhase As IndicateursEconomiques
+    Public CriteresEngraissementPremierePhase As PeriodeEngraissementViewModel
 
 End Class

@@ -129,7 +129,7 @@ Namespace Rations.Indicateurs.Model
         End Function
 
         Private Function CalculerTauxReduction() As Single
-            Return CalculerEtapesTauxReduction()
+            Return MyBase.CalculerTauxReduction()
         End Function
     End Class
 
