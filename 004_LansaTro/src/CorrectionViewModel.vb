@@ -28,6 +28,14 @@ Public Class CorrectionViewModel
 
     Public Property OptionCalcul As IOptionCalcul = New OptionCalculStandard
 
+    ''' <summary>
+    ''' True when the requirements must first be worked out at mid-lactation (MSTI_ML): only the
+    ''' early-lactation Cristal System phosphorus requirement (CalculeBesoinsVLDL) reads them.
+    ''' </summary>
+    Public Function RecalculBesoinsML() As Boolean
+        Return Code_production = CodesProductions.VLDL AndAlso CorrectionsCalcul.CristalSystem
+    End Function
+
     Public Function Clone() As Object Implements ICloneable.Clone
         Dim copie = DirectCast(Me.MemberwiseClone(), CorrectionViewModel)
         copie.CorrectionsCalcul = CType(FunctionsApplication.CloneObjet(Me.CorrectionsCalcul), CorrectionsCalcul)
