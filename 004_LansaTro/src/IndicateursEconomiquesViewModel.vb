@@ -7,6 +7,23 @@ Public Class IndicateursEconomiquesViewModel
     Public Property ListeIndicateurEconomique As New List(Of CalculLigneIndicateurEconomique)
     Public Property ListeIndicateurEconomiqueASauvegarder As New List(Of CalculLigneIndicateurEconomique)
 
+    ''' <summary>
+    ''' The economic lines shown for the production and the ration's phase (typeR: 0 single-phase,
+    ''' 1 first phase, 2 second phase), chosen as GestionDonnees.RenvoieElementIndicateurEconomique
+    ''' chooses one line: a single-phase ration with a fattening period chosen takes that period's
+    ''' lines.
+    ''' </summary>
+    Public Sub ChargerListeIndicateursEconomiques(typeR As Integer, codeProduction As Integer, codeCalcul As Integer, periodes As PeriodeEngraissementViewModel, rationBiPhase As Boolean)
+        Dim codePeriode As Integer = 0
+        If Not IsNothing(periodes) AndAlso Not IsNothing(periodes.Donnees) AndAlso Not IsNothing(periodes.ListePeriodesEngraissement) AndAlso periodes.ListePeriodesEngraissement.Count > 0 Then
+            codePeriode = periodes.Donnees.CodePeriodeChoisi
+        End If
+        Dim lignes = (From lg In db.LigneIndicateurEconomiqueProduction
+                      Where lg.Code_production = codeProduction And lg.Phase = typeR And (codePeriode = 0 Or typeR <> 0 Or lg.Code_periode = codePeriode)
+                      Order By lg.Code_ligne_indicateur_economique).ToList()
+        ListeIndicateurEconomique = lignes.Select(Function(lg) New CalculLigneIndicateurEconomique With {.Code_calcul = codeCalcul, .Code_ligne_indicateur_economique = lg.Code_ligne_indicateur_economique}).ToList()
+    End Sub
+
     Public Function Clone() As Object Implements ICloneable.Clone
         Return Me.MemberwiseClone()
     End Function
