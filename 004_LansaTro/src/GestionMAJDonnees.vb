@@ -27,7 +27,8 @@ Public Class GestionMAJDonnees
     Public Sub VerifierMAJTechnicien(Optional ByVal forcer As Boolean = False)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         RecupererMAJ(New VerifierMAJTechnicien, New TypeMAJProduction, forcer)
-        MAJ_TECHNICIEN_VERIFIE = True
+        ' Offline nothing was checked, so GestionMAJEcranPrincipal tries again later.
+        If CONNEXION_ADSL_OUVERTE Then MAJ_TECHNICIEN_VERIFIE = True
     End Sub
 
     ''' <summary>The data files of every level, world first, the base's region last.</summary>
@@ -64,13 +65,13 @@ Public Class GestionMAJDonnees
 
             If IsNothing(dateMaj) Then
                 If Not CONNEXION_ADSL_OUVERTE Then Return False
-                dateMaj = verifier.RenvoieDateMajInternet(typeMaj, True, forcer)
+                dateMaj = verifier.RenvoieDateMajInternet(typeMaj, False, forcer)
                 If dateMaj = DateTime.MinValue Then Return False
                 Dim dateBase As Date? = verifier.RenvoieDateMajBase()
                 If Not forcer AndAlso Not IsNothing(dateBase) AndAlso dateMaj <= dateBase Then Return False
                 LireMarqueur(REP_TEMP & CStr(verifier.GetNomFichierDate(typeMaj)))
                 If File.Exists(repLocal & "\" & nomArchive) Then File.Delete(repLocal & "\" & nomArchive)
-                If Not Connexion.LectureFichier(verifier.RenvoieSousDossier(), nomArchive, repLocal & "\", True) OrElse Not File.Exists(repLocal & "\" & nomArchive) Then Return False
+                If Not Connexion.LectureFichier(verifier.RenvoieSousDossier(), nomArchive, repLocal & "\", False) OrElse Not File.Exists(repLocal & "\" & nomArchive) Then Return False
             End If
 
             ' The previous files are removed, so only the tables of this archive are loaded.
@@ -92,7 +93,8 @@ Public Class GestionMAJDonnees
                 ecran = New RecuperationMAJ(typeMaj, "", verifier.RenvoieSousDossierLocal(), Nothing, forcer, fichiers)
             ElseIf verifier.CodeRegion <> 0 Then
                 Dim regions = (From source In db.ParamRegion Where source.Code_region = verifier.CodeRegion Select source).ToList
-                If regions.Count = 0 Then regions.Add(New ParamRegion With {.Code_region = verifier.CodeRegion})
+                ' Before its first update the region has no ParamRegion row yet.
+                If regions.Count = 0 Then regions.Add(New ParamRegion With {.RegionX = RegionModel.GetElementByCode(verifier.CodeRegion), .Code_region = verifier.CodeRegion})
                 ecran = New RecuperationMAJ(typeMaj, "", "", regions, forcer, fichiers)
             Else
                 ecran = New RecuperationMAJ(typeMaj, verifier.RenvoieSousDossierLocal(), forcer, fichiers)
@@ -110,8 +112,8 @@ Public Class GestionMAJDonnees
     End Function
 
     ''' <summary>
-    ''' Reads the lines that EnvoieMajInternet writes after the date: the categories of a national
-    ''' update (ListeCategoriesAMAJ) and the ECRASER_PRODUITS flag of a regional one.
+    ''' Reads the categories that EnvoieMajInternet lists after the date of a national update, the
+    ''' ones whose products may be updated (ListeCategoriesAMAJ, read by ListeProduitsMajAuto).
     ''' </summary>
     Private Sub LireMarqueur(ByVal fichierDate As String)
         If Not File.Exists(fichierDate) Then Exit Sub
@@ -122,11 +124,10 @@ Public Class GestionMAJDonnees
             If ligne = "CATEGORIES" Then
                 categories = True
                 ListeCategoriesAMAJ = New List(Of Integer)
-            ElseIf ligne = "ECRASER_PRODUITS" Then
-                categories = False
-                ECRASER_PRODUITS = True
             ElseIf categories AndAlso IsNumeric(ligne) Then
                 ListeCategoriesAMAJ.Add(CInt(ligne))
+            Else
+                categories = False
             End If
         Next
     End Sub

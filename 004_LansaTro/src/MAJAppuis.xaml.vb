@@ -23,7 +23,7 @@ Partial Public Class MAJAppuis
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("Aucun appui technique à envoyer !"))
             Exit Sub
         End If
-        Dim repDestination As String = Connexion.ControleURLAccessibleEcriture(URLEcriture.SolviviaNouveau)
+        Dim repDestination As String = Connexion.ControleURLAccessibleEcriture(URLEcriture.Synchronisation)
         If repDestination = "" Then
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("Le site FTP n'est pas accessible, impossible de continuer !"))
             Exit Sub
@@ -40,9 +40,10 @@ Partial Public Class MAJAppuis
             ' The first line is the date GestionMAJAppuis compares with the one in the ini file.
             File.WriteAllText(REP_TEMP & nomFichierDate, Date.Now.ToString & vbNewLine)
 
-            ' The date file goes after the archive, so it never announces an archive not yet there.
-            If Connexion.EcritureFichier(REP_TEMP & nomArchive, nomArchive, "appuis/" & LANGUE_TXT, False) AndAlso
-               Connexion.EcritureFichier(REP_TEMP & nomFichierDate, nomFichierDate, "appuis/" & LANGUE_TXT, False) Then
+            ' Written where GestionMAJAppuis reads them (the synchronisation connection). The date
+            ' file goes after the archive, so it never announces an archive not yet there.
+            If Connexion.EcritureFichier(REP_TEMP & nomArchive, nomArchive, "appuis/" & LANGUE_TXT, True) AndAlso
+               Connexion.EcritureFichier(REP_TEMP & nomFichierDate, nomFichierDate, "appuis/" & LANGUE_TXT, True) Then
                 FunctionsApplication.MsgBox(TraitementChaines.Traduire("Envoi effectué !"))
             Else
                 FunctionsApplication.MsgBox(TraitementChaines.Traduire("Le site FTP n'est pas accessible, impossible de continuer !"))
