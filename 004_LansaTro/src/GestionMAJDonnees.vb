@@ -156,10 +156,13 @@ Public Class GestionMAJDonnees
             Dim entete As String() = lecteur.ReadLine().Split(ControlChars.Tab)
             Dim colonnes As New List(Of Integer)
             Dim noms As New List(Of String)
+            Dim types As New List(Of String)
+            Dim schema As New FichierMajParcer(chemin, 0)
             For i = 0 To entete.Length - 1
                 If champs.Contains(UCase(entete(i))) Then
                     colonnes.Add(i)
                     noms.Add("[" & entete(i) & "]")
+                    types.Add(LCase(schema.RenvoieTypeCurrentTable(nomFichier, entete(i))))
                 End If
             Next
             If colonnes.Count = 0 Then Exit Sub
@@ -181,7 +184,7 @@ Public Class GestionMAJDonnees
                 Dim valeurs(colonnes.Count - 1) As Object
                 For i = 0 To colonnes.Count - 1
                     Dim valeur As String = If(colonnes(i) < ligne.Length, ligne(colonnes(i)), "")
-                    valeurs(i) = If(valeur = "", Nothing, Replace(valeur, "☺", vbNewLine))
+                    valeurs(i) = ValeurTypee(Replace(valeur, "☺", vbNewLine), types(i))
                 Next
                 Try
                     db.ExecuteCommand(requete, valeurs)
@@ -191,4 +194,25 @@ Public Class GestionMAJDonnees
             End While
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The text as GenerationFichier wrote it (in the culture ChangerCultureInfo sets) back to a
+    ''' value of the column's type; "" is null. Without a known type only Vrai/Faux/True/False are
+    ''' read as booleans.
+    ''' </summary>
+    Private Shared Function ValeurTypee(ByVal valeur As String, ByVal typeColonne As String) As Object
+        If valeur = "" Then Return Nothing
+        If typeColonne = "bit" OrElse typeColonne = "" Then
+            Select Case valeur
+                Case "True", "Vrai" : Return True
+                Case "False", "Faux" : Return False
+            End Select
+        End If
+        Select Case typeColonne
+            Case "datetime" : If IsDate(valeur) Then Return CDate(valeur)
+            Case "int", "bigint", "smallint", "tinyint" : If IsNumeric(valeur) Then Return CLng(valeur)
+            Case "real", "float", "numeric", "decimal", "money" : If IsNumeric(valeur) Then Return CDbl(valeur)
+        End Select
+        Return valeur
+    End Function
 End Class
