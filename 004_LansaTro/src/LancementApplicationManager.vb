@@ -71,12 +71,11 @@ Public Class LancementApplicationManager
     End Sub
 
     ''' <summary>
-    ''' The data checks run after a base is opened: workshops, products without origin or category,
-    ''' breeders without a Gescom code. parentPage owns the screens they may open.
+    ''' The data checks run after a base is opened (as after a base change): products without origin
+    ''' or category, breeders without a Gescom code. parentPage owns the screens they may open.
     ''' </summary>
     Public Sub VerifierCoherenceDonnees(Optional ByVal parentPage As Object = Nothing)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
-        AtelierViewModel.VerifierCoherenceAtelier()
         VerificationProduitsSansOrigine(parentPage)
         VerificationProduitsCatInconnu(parentPage)
         If PROJET_DATA Then EleveurViewModel.VerificationEleveursSansCodeGescom(parentPage)
