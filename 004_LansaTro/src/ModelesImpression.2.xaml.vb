@@ -21,10 +21,10 @@ Partial Public Class ModelesImpression
 
     Dim ActualCanvas As Canvas
     Dim ActualComboRation As ComboBox
-    Dim lineHorizontal As System.Windows.Shapes.Line
-    Dim lineVertical As System.Windows.Shapes.Line
-    Dim marginHorizontal As System.Windows.Shapes.Line
-    Dim marginVertical As System.Windows.Shapes.Line
+    Dim lineHorizontal As New System.Windows.Shapes.Line
+    Dim lineVertical As New System.Windows.Shapes.Line
+    Dim marginHorizontal As New System.Windows.Shapes.Line
+    Dim marginVertical As New System.Windows.Shapes.Line
     Dim activeBouton As UcBouton
     Dim boutonCaracteristique As UcBouton
 
@@ -514,5 +514,283 @@ Partial Public Class ModelesImpression
     ''' <summary>Sets the level (breeder, regional or national) whose templates the page edits.</summary>
     Public Sub SetModele(ecran As Location)
         EcranModeleEnCours = ecran
+    End Sub
+    Private zindex As Integer
+    Private CodeEleveurEnCours As Integer = -1
+    Private CodeAtelierEnCours As Integer = -1
+    Private QteMBEnCours As Single = -1
+
+    ''' <summary>Opens the breeder templates from a ration; the ration's breeder, workshop and added
+    ''' quantity are handed to the characteristics panel.</summary>
+    Public Sub Init(parent As CalculRation, codeEleveur As Integer, codeAtelier As Integer, qteMB As Single)
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        ParentPage = parent
+        CodeEleveurEnCours = codeEleveur
+        CodeAtelierEnCours = codeAtelier
+        QteMBEnCours = qteMB
+        SetModele(Location.ELEVEUR)
+        ChargerListeElement()
+        AfficherEcran(EtatEcran.CONSULTATION_LISTE)
+    End Sub
+
+    ''' <summary>Codes of the productions linked to a template at its level.</summary>
+    Private Function GetListeProductionsModele(ecran As Location, modele As Object) As List(Of Integer)
+        Select Case ecran
+            Case Location.ELEVEUR
+                Return ModeleProductionRepository.GetListeProductions(CType(modele, Modele).Code_modele)
+            Case Location.REGIONAL
+                Dim codeModele As Integer = CType(modele, ModeleRegional).Code_modele_regional
+                Return (From np In db.ModeleRegionalProduction Where np.Code_modele_regional = codeModele And np.Code_region = CODE_REGION_BASE Select np.Code_production).ToList
+            Case Location.NATIONAL
+                Dim codeModele As Integer = CType(modele, ModeleNational).Code_modele_national
+                Return (From np In db.ModeleNationalProduction Where np.Code_modele_national = codeModele And np.Code_pays = CODE_PAYS_BASE Select np.Code_production).ToList
+        End Select
+        Return New List(Of Integer)
+    End Function
+
+    ''' <summary>Codes of the buttons allowed for the given productions and saved for the application.</summary>
+    Private Function GetListeBoutonsProductions(codesProductions As IEnumerable(Of Integer)) As List(Of Integer)
+        Dim codes As New List(Of Integer)
+        For Each codeProduction In codesProductions
+            Dim codesBoutons = BoutonViewModel.GetListeCodesByProduction(codeProduction)
+            If Not IsNothing(codesBoutons) Then codes.AddRange(codesBoutons)
+        Next
+        Dim boutonsEnreg = BoutonViewModel.GetListeElements(False)
+        If IsNothing(boutonsEnreg) Then Return New List(Of Integer)
+        Return (From bouton In boutonsEnreg Where codes.Contains(bouton.Code_bouton) Select bouton.Code_bouton).Distinct.ToList
+    End Function
+
+    Private Function GetListeBoutonsDispo(ecran As Location, modele As Object) As List(Of Integer)
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Dim codesProductions = GetListeProductionsModele(ecran, modele)
+        If IsNothing(codesProductions) Then codesProductions = New List(Of Integer)
+        Return GetListeBoutonsProductions(codesProductions)
+    End Function
+
+    ''' <summary>Lists every production, ticking those of the template (or of the one copied).</summary>
+    Private Sub ChargeProductions(modeleCopie As Object, typeModeleCopie As Location)
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Try
+            Dim codesProductions As List(Of Integer)
+            If IsNothing(modeleCopie) Then
+                codesProductions = GetListeProductionsModele(EcranModeleEnCours, ModeleEnCours)
+            Else
+                codesProductions = GetListeProductionsModele(typeModeleCopie, modeleCopie)
+            End If
+            ProductionEnCours = ProductionViewModel.GetListeElements()
+            For Each production In ProductionEnCours
+                production.Etat.EstSelectionne = Not IsNothing(codesProductions) AndAlso codesProductions.Contains(production.Code_production)
+            Next
+            lvProductions.ItemsSource = ProductionEnCours
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+        End Try
+    End Sub
+
+    Private Sub ChkProductionsClick(sender As Object, e As EventArgs)
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        RefreshListBoutons()
+    End Sub
+
+    ''' <summary>Lists the buttons of the ticked productions that are on no page yet.</summary>
+    Private Sub RefreshListBoutons()
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        If IsNothing(ProductionEnCours) Then Return
+        Dim codes = GetListeBoutonsProductions(From p In ProductionEnCours Where p.Etat.EstSelectionne Select p.Code_production)
+        Dim places = (From c In New Canvas() {Canvas1, Canvas2, Canvas3} From b In c.Children.OfType(Of UcBouton)() Where Not IsNothing(b.bouton) Select b.bouton.Code_bouton).ToList
+        Dim boutons = BoutonViewModel.GetListeElements(False)
+        If IsNothing(boutons) Then Return
+        lbButtons.ItemsSource = (From b In boutons Where codes.Contains(b.Code_bouton) AndAlso Not places.Contains(b.Code_bouton)).ToList
+    End Sub
+
+    ''' <summary>Width and height in percent of the page: the application's own size, else the button's.</summary>
+    Private Function RenvoieLargeur(bouton As BoutonApplicationJalvelio) As Integer
+        Dim largeur As Integer = Val(bouton.Largeur_pc)
+        If largeur = 0 AndAlso Not IsNothing(bouton.BoutonX) Then largeur = Val(bouton.BoutonX.Largeur_pc)
+        Return largeur
+    End Function
+
+    Private Function RenvoieHauteur(bouton As BoutonApplicationJalvelio) As Integer
+        Dim hauteur As Integer = Val(bouton.Hauteur_pc)
+        If hauteur = 0 AndAlso Not IsNothing(bouton.BoutonX) Then hauteur = Val(bouton.BoutonX.Hauteur_pc)
+        Return hauteur
+    End Function
+
+    Private Sub Deplace(bouton As UcBouton, y As Single, x As Single)
+        bouton.Xpos = x
+        bouton.Ypos = y
+        Canvas.SetLeft(bouton, x)
+        Canvas.SetTop(bouton, y)
+        Canvas.SetBottom(bouton, y + bouton.Height)
+        Canvas.SetRight(bouton, x + bouton.Width)
+    End Sub
+
+    ''' <summary>
+    ''' Snaps the left or right edge of the moved button to an edge of another button of the page
+    ''' within 10 (the pointer distance of the corner test above). Returns the new left, or 0 when
+    ''' nothing is near; BoutonX tells the left edge was aligned. No margin snapping (isMag False).
+    ''' </summary>
+    Private Function IsMagneticX(x As Single, bouton As UcBouton, ByRef BoutonX As Boolean, ByRef isMag As Boolean) As Integer
+        isMag = False
+        For Each autre In ActualCanvas.Children.OfType(Of UcBouton)()
+            If autre.Equals(bouton) Then Continue For
+            For Each bord As Single In {Canvas.GetLeft(autre), Canvas.GetLeft(autre) + autre.Width}
+                If Math.Abs(x - bord) < 10 Then
+                    BoutonX = True
+                    Return bord
+                End If
+                If Math.Abs(x + bouton.Width - bord) < 10 Then
+                    BoutonX = False
+                    Return bord - bouton.Width
+                End If
+            Next
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>Same rule as IsMagneticX for the top and bottom edges; isMagBottom tells the top edge was aligned.</summary>
+    Private Function IsMagneticY(y As Single, bouton As UcBouton, ByRef isMagBottom As Boolean, ByRef isMag As Boolean) As Integer
+        isMag = False
+        For Each autre In ActualCanvas.Children.OfType(Of UcBouton)()
+            If autre.Equals(bouton) Then Continue For
+            For Each bord As Single In {Canvas.GetTop(autre), Canvas.GetTop(autre) + autre.Height}
+                If Math.Abs(y - bord) < 10 Then
+                    isMagBottom = True
+                    Return bord
+                End If
+                If Math.Abs(y + bouton.Height - bord) < 10 Then
+                    isMagBottom = False
+                    Return bord - bouton.Height
+                End If
+            Next
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>Pressing a button makes it the active one, brings it to the front and, on a
+    ''' scalable button, locks the corner under the pointer for resizing.</summary>
+    Private Sub BoutonMouseDown(sender As Object, e As MouseButtonEventArgs)
+        activeBouton = sender
+        Dim m As Windows.Point = Mouse.GetPosition(ActualCanvas)
+        Dim left As Single = Canvas.GetLeft(activeBouton)
+        Dim top As Single = Canvas.GetTop(activeBouton)
+        Dim right As Single = left + activeBouton.Width
+        Dim bottom As Single = top + activeBouton.Height
+        LockedCorner = Corner.Rien
+        If activeBouton.IsScalable Then
+            If Math.Abs(m.X - left) < 10 And Math.Abs(m.Y - top) < 10 Then
+                LockedCorner = Corner.NW
+            ElseIf Math.Abs(m.X - right) < 10 And Math.Abs(m.Y - bottom) < 10 Then
+                LockedCorner = Corner.SE
+            ElseIf Math.Abs(m.X - right) < 10 And Math.Abs(m.Y - top) < 10 Then
+                LockedCorner = Corner.NE
+            ElseIf Math.Abs(m.X - left) < 10 And Math.Abs(m.Y - bottom) < 10 Then
+                LockedCorner = Corner.SW
+            End If
+        End If
+        zindex += 1
+        Panel.SetZIndex(activeBouton, zindex)
+        activeBouton.CaptureMouse()
+    End Sub
+
+    Private Sub BoutonMouseUp(sender As Object, e As MouseButtonEventArgs)
+        CType(sender, UcBouton).ReleaseMouseCapture()
+        LockedCorner = Corner.Rien
+        For Each ligne In {lineHorizontal, lineVertical, marginHorizontal, marginVertical}
+            If ActualCanvas.Children.Contains(ligne) Then ActualCanvas.Children.Remove(ligne)
+        Next
+    End Sub
+
+    Private Sub BoutonMouseMove(sender As Object, e As MouseEventArgs)
+        ' Without a pressed button, the button under the pointer becomes the active one.
+        If e.LeftButton <> MouseButtonState.Pressed Then activeBouton = sender
+    End Sub
+
+    Private Sub BoutonMouseWheel(sender As Object, e As MouseWheelEventArgs)
+        activeBouton = sender
+    End Sub
+
+    Private Sub BoutonMouseEnter(sender As Object, e As MouseEventArgs)
+        If e.LeftButton <> MouseButtonState.Pressed Then activeBouton = sender
+        If CType(sender, UcBouton).IsScalable Then CType(sender, UcBouton).MontreEchelle()
+    End Sub
+
+    Private Sub BoutonMouseLeave(sender As Object, e As MouseEventArgs)
+        If e.LeftButton = MouseButtonState.Pressed Then Return
+        CType(sender, UcBouton).HideEchelle()
+        Mouse.OverrideCursor = Cursors.Arrow
+    End Sub
+
+    ''' <summary>A right click opens the characteristics of the button.</summary>
+    Private Sub BoutonRightButtonMouseDown(sender As Object, e As MouseButtonEventArgs)
+        boutonCaracteristique = sender
+        If ucCaracteristiqueBouton.Afficher(boutonCaracteristique.ListeCaracteristiques, EcranModeleEnCours, boutonCaracteristique.RationSelected,
+                                            CodeEleveurEnCours, CodeAtelierEnCours, QteMBEnCours) Then
+            grdListeCaracteristiques.Visibility = Visibility.Visible
+        End If
+        e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Rewrites the buttons of the template: the old rows are removed, then each button of each page
+    ''' is stored with its position in percent of the page (the inverse of Ouvrir), its scale and
+    ''' its characteristics.
+    ''' </summary>
+    Private Sub SauvegarderBoutons()
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        If Not SupprimerBoutons() Then Return
+        Try
+            Dim pages As Canvas() = {Canvas1, Canvas2, Canvas3}
+            For page As Integer = 0 To 2
+                For Each uc In pages(page).Children.OfType(Of UcBouton)()
+                    Dim mb As Object
+                    Select Case EcranModeleEnCours
+                        Case Location.ELEVEUR
+                            mb = New ModeleBouton With {.Code_modele = ModeleEnCours.Code_modele, .Code_user = CODE_TECHNICIEN_BASE, .Code_region_user = CODE_REGION_BASE}
+                        Case Location.REGIONAL
+                            mb = New ModeleRegionalBouton With {.Code_modele_regional = ModeleEnCours.Code_modele_regional, .Code_region = CODE_REGION_BASE}
+                        Case Location.NATIONAL
+                            mb = New ModeleNationalBouton With {.Code_modele_national = ModeleEnCours.Code_modele_national, .Code_pays = CODE_PAYS_BASE}
+                        Case Else
+                            Continue For
+                    End Select
+                    mb.Code_bouton = uc.bouton.Code_bouton
+                    mb.Code_illustration = uc.bouton.Code_illustration
+                    mb.No_page = page
+                    mb.Xpos = CInt(Canvas.GetLeft(uc) * 100 / pages(page).Width)
+                    mb.Ypos = CInt(Canvas.GetTop(uc) * 100 / pages(page).Height)
+                    mb.Echelle = uc.Echelle
+                    mb.Statut = 1
+                    If Not IsNothing(uc.ListeCaracteristiques) Then
+                        For Each car In uc.ListeCaracteristiques
+                            car.No_page = page
+                            Select Case EcranModeleEnCours
+                                Case Location.ELEVEUR
+                                    car.Code_modele = ModeleEnCours.Code_modele
+                                    db.CaracteristiqueModeleBouton.InsertOnSubmit(car)
+                                Case Location.REGIONAL
+                                    car.Code_modele_regional = ModeleEnCours.Code_modele_regional
+                                    db.CaracteristiqueModeleRegionalBouton.InsertOnSubmit(car)
+                                Case Location.NATIONAL
+                                    car.Code_modele_national = ModeleEnCours.Code_modele_national
+                                    db.CaracteristiqueModeleNationalBouton.InsertOnSubmit(car)
+                            End Select
+                        Next
+                    End If
+                    Select Case EcranModeleEnCours
+                        Case Location.ELEVEUR
+                            db.ModeleBouton.InsertOnSubmit(mb)
+                        Case Location.REGIONAL
+                            db.ModeleRegionalBouton.InsertOnSubmit(mb)
+                        Case Location.NATIONAL
+                            db.ModeleNationalBouton.InsertOnSubmit(mb)
+                    End Select
+                Next
+            Next
+            db.SubmitChanges()
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+        End Try
     End Sub
 End Class
