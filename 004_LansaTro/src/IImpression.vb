@@ -295,4 +295,25 @@ Public MustInherit Class IImpression
         Next
         Return table
     End Function
+
+    ''' <summary>
+    ''' Draws the graduations of a Y axis on the frame edge at x (in mm): a 2 mm tick every spacingY
+    ''' from valeurDebut, scaleY mm apart, labelled outside the frame (left, or right with aDroite).
+    ''' </summary>
+    Friend Sub ImprimerGraduationsY(valeurDebut As Single, spacingY As Single, scaleY As Single, height As Single, x As Single, top As Single, aDroite As Boolean)
+        If scaleY <= 0 Then Return
+        canvas.SetFontAndSize(bf_helv, 10)
+        Dim hauteurTexte As Single = Utilities.PointsToMillimeters(10)
+        For k As Integer = 0 To CInt(Math.Floor(height / scaleY))
+            Dim y As Single = top + height - k * scaleY
+            Dim tick As New Rectangle(ConvertX(x - 1), ConvertY(y), ConvertX(x + 1), ConvertY(y))
+            tick.Border = Rectangle.TOP_BORDER
+            tick.BorderWidth = Utilities.MillimetersToPoints(0.3)
+            doc.Add(tick)
+            Dim label As String = Format(valeurDebut + k * spacingY, "##0.##")
+            Dim textWidth As Single = Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
+            Dim xTexte As Single = If(aDroite, x + 2, x - 2 - textWidth)
+            AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(xTexte), ConvertY(y + hauteurTexte / 2), 0)
+        Next
+    End Sub
 End Class

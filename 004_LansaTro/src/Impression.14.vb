@@ -261,4 +261,104 @@ Partial Module Impression
 
     End Sub
 
+    ''' <summary>
+    ''' Prints the heifer ration table like ImprimerRationBovin: one row per feed, a per-mix column
+    ''' when a mix quantity is set, and one column per body-weight class around the reference
+    ''' weight. Each feed is scaled for a class by the factor CalculBilanRationnement gives its kind:
+    ''' forages, the 8/9/11 group, or the first or second concentrate; other feeds keep their amount.
+    ''' </summary>
+    Private Sub ImprimerRationGenisses(ByVal myBouton As ModeleBouton, ByVal noPage As Integer)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Try
+            Dim myDonneesModele = RenvoieDonneesModele(noPage, True)
+            Dim lireCaracteristique = Function(codeCaracteristique As Integer) (From car In db.CaracteristiqueModeleBouton
+                                                                                Where car.Code_bouton = myBouton.Code_bouton And
+                                                                                      car.Code_modele = myBouton.Code_modele And
+                                                                                      car.Code_user = CODE_TECHNICIEN_BASE And
+                                                                                      car.Code_region_user = CODE_REGION_BASE And
+                                                                                      car.Code_caracteristique = codeCaracteristique And
+                                                                                      car.No_page = noPage
+                                                                                Select car.Valeur).SingleOrDefault
+            Dim pm = lireCaracteristique(6)
+            Dim Valeur_pv_min = Val(lireCaracteristique(14))
+            Dim Valeur_pv_pas = Val(lireCaracteristique(15))
+            If Valeur_pv_min = 0 And Valeur_pv_pas = 0 Then
+                MsgBox(Traduire("Erreur dans le modèle, poids ref. et pas non renseignés !", False))
+                Exit Sub
+            End If
+
+            Dim msti, mbti As Single
+            Dim multMSFI(5), multMSMALI(5), multMSCI(2, 5) As Single
+            If Not GestionCalcul.CalculBilanRationnement(RationEnCours, Valeur_pv_min, Valeur_pv_pas, Val(pm), msti, mbti, multMSFI, multMSMALI, multMSCI) Then Exit Sub
+
+            ImprimerLogo(myBouton, Traduire("RATIONNEMENT ", False) & RationEnCours.ProductionX.Nom)
+
+            Dim classes As New List(Of Integer)
+            For NoPv As Integer = 1 To 5
+                If Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas > 0 Then classes.Add(NoPv)
+            Next
+            Dim colCount As Integer = classes.Count + If(Val(pm) > 0, 2, 1)
+            Dim table As New PdfPTable(colCount)
+            table.TotalWidth = iTextSharp.text.Utilities.MillimetersToPoints(18 * (colCount + 2) * myBouton.Ech)
+            table.SetWidths((New Single() {3}).Concat(Enumerable.Repeat(1.0F, colCount - 1)).ToArray)
+
+            helveticaBold.Size = 8 * myBouton.Ech
+            helvetica.Size = 8 * myBouton.Ech
+            table.AddCell(New PdfPCell(New Phrase(Traduire("Composition en kg MB", False), helveticaBold)))
+            If Val(pm) > 0 Then table.AddCell(New PdfPCell(New Phrase(Traduire("Par mélange", False), helveticaBold)))
+            For Each NoPv In classes
+                table.AddCell(New PdfPCell(New Phrase(Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas & Traduire(" kgPV", False), helveticaBold)))
+            Next
+
+            Dim total_produit_mb As Single = 0
+            Dim total_produit_ms As Single = 0
+            For Each enreg In myDonneesModele.ListeProduitCumulee
+                total_produit_mb += Val(enreg.Quantite_MB)
+                total_produit_ms += Val(enreg.Quantite_MS)
+            Next
+
+            Dim totalMB(5), totalMS(5) As Single
+            Dim numeroConcentre As Integer = 0
+            Dim ajouterValeur = Sub(valeur As String)
+                                    Dim cellule As New PdfPCell(New Phrase(valeur, helvetica))
+                                    cellule.HorizontalAlignment = PdfPCell.ALIGN_RIGHT
+                                    table.AddCell(cellule)
+                                End Sub
+            For Each produit In myDonneesModele.ListeProduitCumulee
+                table.AddCell(New PdfPCell(New Phrase(produit.ProduitX.Nom, helvetica)))
+                If Val(pm) > 0 Then ajouterValeur(Format(Val(produit.Quantite_MB) / total_produit_mb * pm, If(produit.ProduitX.Code_categorie = 8, "###0.00", "###0.0")))
+                Dim categorie As Integer = produit.ProduitX.Code_categorie
+                If {1, 2, 6, 7}.Contains(categorie) Then numeroConcentre += 1
+                For Each NoPv In classes
+                    Dim coeff As Single = 1
+                    Select Case categorie
+                        Case 3, 4, 5, 10
+                            coeff = multMSFI(NoPv)
+                        Case 8, 9, 11
+                            coeff = multMSMALI(NoPv)
+                        Case 1, 2, 6, 7
+                            If numeroConcentre <= 2 Then coeff = multMSCI(numeroConcentre, NoPv)
+                    End Select
+                    totalMB(NoPv) += coeff * Val(produit.Quantite_MB)
+                    totalMS(NoPv) += coeff * Val(produit.Quantite_MS)
+                    ajouterValeur(Arrondi(coeff * Val(produit.Quantite_MB)))
+                Next
+            Next
+
+            table.AddCell(New PdfPCell(New Phrase(Traduire("Total MB", False), helveticaBold)))
+            If Val(pm) > 0 Then ajouterValeur(Format(Val(pm), "###0.00"))
+            For Each NoPv In classes
+                ajouterValeur(Arrondi(totalMB(NoPv)))
+            Next
+            table.AddCell(New PdfPCell(New Phrase(Traduire("Total MS", False), helveticaBold)))
+            If Val(pm) > 0 Then ajouterValeur(Format(total_produit_ms / total_produit_mb * Val(pm), "###0.00"))
+            For Each NoPv In classes
+                ajouterValeur(Arrondi(totalMS(NoPv)))
+            Next
+            table.WriteSelectedRows(0, -1, ConvertX(myBouton.Xpos + 15), ConvertY(myBouton.Ypos + 16), canvas)
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
+        End Try
+    End Sub
+
 End Module

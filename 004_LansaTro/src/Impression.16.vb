@@ -288,4 +288,47 @@ Partial Module Impression
 #End Region
 #End Region
 
+    ''' <summary>
+    ''' Prints the sieving chart: one column per sieving class (indicators 30 to 33) that has a
+    ''' reference for the production, side by side across the button, on a scale common to all
+    ''' columns from 0 to the largest bound or value, as the screen chart does.
+    ''' </summary>
+    Private Sub ImprimerTailleParticules(ByVal myBouton As ModeleBouton, Optional ByVal noPage As Integer = 3, Optional ByVal etape As EtapeCalcul = Nothing)
+        Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        Try
+            Dim myDonnees As DonneesCalcul
+            If IsNothing(etape) Then
+                myDonnees = RenvoieDonneesModele(noPage, True)
+            Else
+                myDonnees = etape.Donnees
+            End If
+            Dim colonnes As New List(Of Tuple(Of IndicateurProduction, Single))
+            For code As Integer = CodesIndicateurs.TailleParticules4 To CodesIndicateurs.TailleParticules19
+                Dim indic As IndicateurProduction = IndicateurProductionRepository.GetElement(RationEnCours.Code_production.Value, RationEnCours.Code_race.Value, code, 0, -1)
+                If Not IsNothing(indic) Then colonnes.Add(Tuple.Create(indic, GestionCalcul.RenvoieValeurTamisage(code, myDonnees, RationEnCours)))
+            Next
+            If colonnes.Count = 0 Then Exit Sub
+
+            Dim maxValeur As Single = colonnes.Max(Function(c) Math.Max(CSng(c.Item1.Max), c.Item2))
+            Dim largeur As Single = RenvoieLargeur(myBouton) * PointsToMillimeters(doc.PageSize.Width) / 100 * myBouton.Ech
+            Dim hauteur As Single = RenvoieHauteur(myBouton) * PointsToMillimeters(doc.PageSize.Height) / 100 * myBouton.Ech
+            Dim largeurColonne As Single = largeur / colonnes.Count
+            Dim hauteurNom As Single = PointsToMillimeters(8 * myBouton.Ech)
+            ' The value is written above its marker, so the columns start one line lower, and the
+            ' class names take the last line.
+            Dim hauteurColonne As Single = hauteur - 2 * (hauteurNom + 2 * myBouton.Ech)
+            For i As Integer = 0 To colonnes.Count - 1
+                Dim startX As Single = myBouton.Xpos + i * largeurColonne
+                ImprimerGraphTailleParticules(myBouton, startX, myBouton.Ypos + hauteurNom + 2 * myBouton.Ech, largeurColonne, hauteurColonne, 0, maxValeur,
+                                              colonnes(i).Item1.Code_indicateur, noPage, etape)
+                Dim nom As String = colonnes(i).Item1.IndicateurX.NomAffichage
+                canvas.SetFontAndSize(bf_helv, 8 * myBouton.Ech)
+                Dim largeurNom As Single = PointsToMillimeters(canvas.GetEffectiveStringWidth(nom, True))
+                AddTextAligned(CAlign.Left, nom, ConvertX(startX + (largeurColonne - largeurNom) / 2), ConvertY(myBouton.Ypos + hauteur), 0)
+            Next
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+        End Try
+    End Sub
+
 End Module

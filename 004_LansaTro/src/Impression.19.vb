@@ -18,7 +18,7 @@ Partial Module Impression
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         Dim result = From mb In db.ModeleBouton Where mb.Code_modele = RationEnCours.Code_modele And _
-                     (mb.Code_user = CODE_TECHNICIEN_BASE Or (mb.Code_user Is Nothing And mb.Code_region_user = CODE_REGION_BASE)) And _
+                     (mb.Code_user = CODE_TECHNICIEN_BASE Or (CType(mb.Code_user, Integer?) Is Nothing And mb.Code_region_user = CODE_REGION_BASE)) And _
                       {10, 11}.Contains(mb.Code_bouton) And mb.No_page = noPage
 
         ' The query is deferred; Count runs it against the database.

@@ -471,4 +471,53 @@ Partial Module Impression
 
 #End Region
 
+    ''' <summary>
+    ''' Draws the permitted-production block (milk allowed by the energy and, in the INRA system,
+    ''' by the PDIN and PDIE supplies), as the ration screen shows it. Icownic builds print their
+    ''' own block. Nothing is printed below 0.1 of milk, as on screen.
+    ''' </summary>
+    Private Sub ImprimerProductionPermise(myBouton As ModeleBouton, Optional noPage As Integer = 3, Optional etape As EtapeCalcul = Nothing)
+        EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+        If GestionInterfaces.ApplicationJalveLio.Icownic Then
+            ImprimerProductionPermiseIcownic(myBouton, noPage, etape)
+            Exit Sub
+        End If
+        Try
+            Dim myRation As DonneesCalcul
+            If (IsNothing(etape)) Then
+                myRation = RenvoieDonneesModele(noPage, True)
+            Else
+                myRation = etape.Donnees
+            End If
+            Dim indicateurs = myRation.IndicateurDonneesViewModel.ListeIndicateursCalcul
+            If indicateurs.LaitUFL < 0.1 Then Exit Sub
+
+            Dim lignes As New List(Of String)
+            If CInt(RationEnCours.CorrectionViewModel.CorrectionsCalcul.SystemeProteique) Then
+                lignes.Add(Format(indicateurs.LaitUFL, "##0.#"))
+            Else
+                lignes.Add(Traduire("UFL : ") & Format(indicateurs.LaitUFL, "##0.#"))
+                lignes.Add(Traduire("PDIN : ") & Format(indicateurs.LaitPDIN, "##0.#"))
+                lignes.Add(Traduire("PDIE : ") & Format(indicateurs.LaitPDIE, "##0.#"))
+            End If
+
+            ' Title then one line per value, each centred in the button like the Icownic block.
+            Dim label As String = Traduire("Production permise", False, False, "")
+            canvas.SetFontAndSize(bf_helv, 12 * myBouton.Ech)
+            Dim hauteurString As Single = PointsToMillimeters(12 * myBouton.Ech)
+            Dim largeurString As Single = PointsToMillimeters(canvas.GetEffectiveStringWidth(label, True))
+            Dim milieu As Single = RenvoieLargeur(myBouton) * doc.PageSize.Width / 100 * myBouton.Ech / 2
+            AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, label, ConvertX(myBouton.Xpos - largeurString / 2) + milieu, ConvertY(myBouton.Ypos + hauteurString), 0)
+            canvas.SetFontAndSize(bf_helv_bold, 12 * myBouton.Ech)
+            Dim y As Single = myBouton.Ypos + hauteurString
+            For Each ligne In lignes
+                y += hauteurString + 2 * myBouton.Ech
+                largeurString = PointsToMillimeters(canvas.GetEffectiveStringWidth(ligne, True))
+                AddTextAligned(iTextSharp.text.Element.ALIGN_LEFT, ligne, ConvertX(myBouton.Xpos - largeurString / 2) + milieu, ConvertY(y), 0)
+            Next
+        Catch ex As Exception
+            ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+        End Try
+    End Sub
+
 End Module

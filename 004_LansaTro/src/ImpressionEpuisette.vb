@@ -708,4 +708,20 @@ Partial Public Class ImpressionEpuisette
 
     End Function
 
+    ''' <summary>
+    ''' Graduates the left side with the first series' scale. The lactation chart plots its second
+    ''' series on its own scale, which then graduates the right side.
+    ''' </summary>
+    Private Sub ImprimerAxeOrdonnes(isStadeLactation As Boolean, height As Single, width As Single, listeValeurs1 As List(Of Single), listeValeurs2 As List(Of Single), left As Single, top As Single)
+        Dim valeurDebut As Single = GetValeurDebut(listeValeurs1, listeValeurs2, isStadeLactation)
+        Dim valeurFin As Single = GetValeurFin(listeValeurs1, listeValeurs2, isStadeLactation)
+        Dim spacingY As Single = GetSpacingY(valeurDebut, valeurFin, 6, False)
+        ImprimerGraduationsY(valeurDebut, spacingY, GetScaleY(valeurDebut, valeurFin, spacingY, height), height, left, top, False)
+        If isStadeLactation AndAlso Not IsNothing(listeValeurs2) AndAlso listeValeurs2.Count > 0 Then
+            valeurDebut = GetValeurDebut(listeValeurs1, listeValeurs2, isStadeLactation, 1)
+            valeurFin = GetValeurFin(listeValeurs1, listeValeurs2, isStadeLactation, 1)
+            spacingY = GetSpacingY(valeurDebut, valeurFin, spacingY, True)
+            ImprimerGraduationsY(valeurDebut, spacingY, GetScaleY(valeurDebut, valeurFin, spacingY, height), height, left + width, top, True)
+        End If
+    End Sub
 End Class

@@ -385,5 +385,16 @@ Partial Public Class ImpressionRationnement
         Return maxValeur
     End Function
 
-
+    ''' <summary>
+    ''' Graduates both sides of the frame with the Y scale the curves use (95% of the lowest to
+    ''' 105% of the highest value).
+    ''' </summary>
+    Private Sub ImprimerAxeOrdonnes(height As Single, width As Single, listeValeurs1 As List(Of Single), listeValeurs2 As List(Of Single), left As Single, top As Single)
+        Dim valeurInitiale As Single = 0.95 * GetValeurDebut(listeValeurs1, listeValeurs2)
+        Dim valeurFinale As Single = 1.05 * GetValeurFin(listeValeurs1, listeValeurs2)
+        Dim spacingY As Single = GetSpacingY(valeurInitiale, valeurFinale, 6, False)
+        Dim scaleY As Single = GetScaleY(valeurInitiale, valeurFinale, spacingY, height)
+        ImprimerGraduationsY(valeurInitiale, spacingY, scaleY, height, left, top, False)
+        ImprimerGraduationsY(valeurInitiale, spacingY, scaleY, height, left + width, top, True)
+    End Sub
 End Class
