@@ -445,5 +445,21 @@ Public Class ImpressionCDC
         Return Me.nomFichierPDF
     End Function
 
-
+    ''' <summary>
+    ''' Fills a nutrient field of the template with the product's value, using the same field names
+    ''' and nutrient codes as the mineral sheet. Other names, or a nutrient without a value, leave
+    ''' the template text.
+    ''' </summary>
+    Private Sub SetValeurNutriment(form As AcroFields, fieldKey As String)
+        Dim codes As New Dictionary(Of String, Integer) From {
+            {"ValeurCALCIUM", 33}, {"ValeurPHOSPHORE", 31}, {"ValeurMAGNESIUM", 57}, {"ValeurSOUFRE", 44},
+            {"ValeurCUIVRE", 51}, {"ValeurCUIVREORG", 121}, {"ValeurZINC", 52}, {"ValeurZINCORG", 122},
+            {"ValeurMANGANESE", 56}, {"ValeurMANGANESEORG", 124}, {"ValeurIODE", 54}, {"ValeurCOBALT", 55},
+            {"ValeurSELENIUM", 53}, {"ValeurSELENIUMORG", 123}, {"ValeurVITA", 97}, {"ValeurVITD3", 101},
+            {"ValeurVITE", 102}, {"ValeurVITB1", 103}, {"ValeurVITAMINE B1", 103}, {"ValeurCHLORE", 43},
+            {"ValeurSODIUM", 41}, {"ValeurBACA", 34}}
+        If Not codes.ContainsKey(fieldKey) OrElse IsNothing(_listeNutriments) Then Return
+        Dim nutriment As NutrimentProduit = _listeNutriments.FirstOrDefault(Function(n) n.Code_nutriment = codes(fieldKey))
+        If Not IsNothing(nutriment) AndAlso Not IsNothing(nutriment.Valeur) Then form.SetField(fieldKey, Format(nutriment.Valeur, "##0.##"))
+    End Sub
 End Class
