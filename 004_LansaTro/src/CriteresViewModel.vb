@@ -68,4 +68,63 @@ Public Class CriteresViewModel
     ''' <summary>Set when the step 2 criteria were changed.</summary>
     Public Property Etape2Change As Boolean
     Public Property ListeGMQ As List(Of Integer)
+
+    ''' <summary>
+    ''' The production criteria of the calculation: those saved with it (Code_calcul) or, when none
+    ''' are saved, the production's criteria for its ration type, valued from the reference values
+    ''' of its level, breed and phase. The other arguments are passed on as by InitCriteres.
+    ''' </summary>
+    Public Sub ChargerCriteres(chargementCalcul As Boolean, periodes As PeriodeEngraissementViewModel, critereTypeRationChoisi As Boolean, rationBiPhase As Boolean)
+        Me.ListeCalculCritere = CalculCritereRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritere.Count = 0 Then
+            Dim references = CritereProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, CInt(Val(Me.Code_type_ration)), CInt(Val(Me.Code_niveau)), CInt(Val(Me.Code_race)), Me.Code_phase)
+            For Each cri In CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(Me.Code_production, Me.Code_type_ration, False)
+                Dim code = cri.Code_critere
+                Dim valeur = references.Where(Function(r) r.Code_critere = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+                Me.ListeCalculCritere.Add(New CalculCritere With {.Code_calcul = Me.Code_calcul, .Code_critere = code, .CritereX = cri, .Valeur = valeur.GetValueOrDefault})
+            Next
+        End If
+        InitCriteres(periodes)
+    End Sub
+
+    ''' <summary>
+    ''' The economic criteria saved with the calculation or, when none are, the production's, valued
+    ''' from the breeder's values, else the reference values of the level and breed.
+    ''' </summary>
+    Public Sub ChargerCriteresEconomiques(chargementCalcul As Boolean, periodes As PeriodeEngraissementViewModel)
+        Me.ListeCalculCritereEconomique = CalculCritereEconomiqueRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritereEconomique.Count = 0 Then
+            Dim niveau = CInt(Val(Me.Code_niveau)), race = CInt(Val(Me.Code_race))
+            Dim references = CritereEconomiqueProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, niveau, race)
+            For Each cri In CritereEconomiqueProductionRepository.ChargerListeCriteresEconomiquesByProduction(Me.Code_production, False)
+                Dim code = cri.Code_critere_economique
+                Dim valeur = CritereEconomiqueProductionEleveurRepository.ChargerValeurCritereEleveur(Me.Code_production, niveau, race, Me.Code_eleveur, code)
+                If IsNothing(valeur) Then valeur = references.Where(Function(r) r.Code_critere_economique = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+                Me.ListeCalculCritereEconomique.Add(New CalculCritereEconomique With {.Code_calcul = Me.Code_calcul, .Code_critere_economique = code, .CritereEconomiqueX = cri, .Valeur = valeur.GetValueOrDefault})
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The husbandry criteria saved with the calculation or, when none are, the production's, valued
+    ''' from the breeder's values, else the reference values of the level and breed.
+    ''' </summary>
+    Public Sub ChargerCriteresElevage(chargementCalcul As Boolean)
+        Me.ListeCalculCritereElevage = CalculCritereElevageRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritereElevage.Count = 0 Then
+            Dim niveau = CInt(Val(Me.Code_niveau)), race = CInt(Val(Me.Code_race))
+            Dim references = CritereElevageProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, niveau, race)
+            For Each cri In CritereElevageProductionRepository.ChargerListeCriteresElevageByProduction(Me.Code_production, False)
+                Dim code = cri.Code_critere_elevage
+                Dim valeur = CritereElevageProductionEleveurRepository.ChargerValeurCritereEleveur(Me.Code_production, niveau, race, Me.Code_eleveur, code)
+                If IsNothing(valeur) Then valeur = references.Where(Function(r) r.Code_critere_elevage = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+                Me.ListeCalculCritereElevage.Add(New CalculCritereElevage With {.Code_calcul = Me.Code_calcul, .Code_critere_elevage = code, .CritereElevageX = cri, .Valeur = valeur.GetValueOrDefault})
+            Next
+        End If
+    End Sub
+
+    ''' <summary>True when every production, economic and husbandry criterion lies within its bounds (CalculCritereCommun.ValiderCritere); stops at the first that doesn't.</summary>
+    Public Function ValiderCriteres() As Boolean
+        Return Me.ListeCalculCritere.Cast(Of CalculCritereCommun).Concat(Me.ListeCalculCritereEconomique).Concat(Me.ListeCalculCritereElevage).All(Function(c) c.ValiderCritere())
+    End Function
 End Class
