@@ -41,4 +41,12 @@ Public Class CorrectionViewModel
         copie.CorrectionsCalcul = CType(FunctionsApplication.CloneObjet(Me.CorrectionsCalcul), CorrectionsCalcul)
         Return copie
     End Function
+
+    ''' <summary>
+    ''' True when the production's economic criteria hold driving criteria (CRITERE_ECONOMIQUE
+    ''' Critere_conduite), which PeriodeEngraissementViewModel.ChargerListes shows apart.
+    ''' </summary>
+    Public Function IsCriteresConduites() As Boolean
+        Return CritereEconomiqueProductionRepository.ChargerListeCriteresEconomiquesByProduction(Code_production, False).Any(Function(c) c.Critere_conduite)
+    End Function
 End Class

@@ -76,14 +76,7 @@ Public Class CriteresViewModel
     ''' </summary>
     Public Sub ChargerCriteres(chargementCalcul As Boolean, periodes As PeriodeEngraissementViewModel, critereTypeRationChoisi As Boolean, rationBiPhase As Boolean)
         Me.ListeCalculCritere = CalculCritereRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
-        If Me.ListeCalculCritere.Count = 0 Then
-            Dim references = CritereProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, CInt(Val(Me.Code_type_ration)), CInt(Val(Me.Code_niveau)), CInt(Val(Me.Code_race)), Me.Code_phase)
-            For Each cri In CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(Me.Code_production, Me.Code_type_ration, False)
-                Dim code = cri.Code_critere
-                Dim valeur = references.Where(Function(r) r.Code_critere = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
-                Me.ListeCalculCritere.Add(New CalculCritere With {.Code_calcul = Me.Code_calcul, .Code_critere = code, .CritereX = cri, .Valeur = valeur.GetValueOrDefault})
-            Next
-        End If
+        If Me.ListeCalculCritere.Count = 0 Then Me.ListeCalculCritere = CriteresReference(Me.Code_production, Me.Code_type_ration)
         InitCriteres(periodes)
     End Sub
 
@@ -122,6 +115,31 @@ Public Class CriteresViewModel
             Next
         End If
     End Sub
+
+    ''' <summary>The production criteria of a production and ration type, valued from the reference values of the ration's level, breed and phase.</summary>
+    Private Function CriteresReference(codeProduction As Integer, codeTypeRation As Integer?) As List(Of CalculCritere)
+        Dim references = CritereProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(codeProduction, CInt(Val(codeTypeRation)), CInt(Val(Me.Code_niveau)), CInt(Val(Me.Code_race)), Me.Code_phase)
+        Dim liste As New List(Of CalculCritere)
+        For Each cri In CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(codeProduction, codeTypeRation, False)
+            Dim code = cri.Code_critere
+            Dim valeur = references.Where(Function(r) r.Code_critere = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+            liste.Add(New CalculCritere With {.Code_calcul = Me.Code_calcul, .Code_critere = code, .CritereX = cri, .Valeur = valeur.GetValueOrDefault})
+        Next
+        Return liste
+    End Function
+
+    ''' <summary>
+    ''' The production criteria the requirements are worked out with: the ration's criteria at the
+    ''' level given (a nonzero level stands for the milk yields, see CriteresProduction.InitCriteres)
+    ''' and its heterogeneity coefficient; for the mid-lactation calculation (ML) the milk yield is
+    ''' read from the criteria of productionACalculer.
+    ''' </summary>
+    Public Function PreparerCriteresCalculBesoins(ML As Boolean, niveau As Single, ligneCalcul As Boolean, productionACalculer As Integer, coefficientHeterogenite As Single) As CriteresProductionsBuilder
+        Dim builder = New CriteresProductionsBuilder().SetSource(Me.ListeCalculCritere).SetNiveau(CInt(niveau)).SetCoefficientHeterogenite(coefficientHeterogenite)
+        If ML Then builder.SetCriteresML(CriteresReference(productionACalculer, 0))
+        builder.Init()
+        Return builder
+    End Function
 
     ''' <summary>True when every production, economic and husbandry criterion lies within its bounds (CalculCritereCommun.ValiderCritere); stops at the first that doesn't.</summary>
     Public Function ValiderCriteres() As Boolean
