@@ -30,6 +30,10 @@ Public Class CIViewModel
     Public Sub RecalculApportsBesoinsLigneCI(ligne As TableauComplementation)
         Dim niveau As Single
         Dim donnees = DonneesLigne(ligne, niveau)
+        RecalculNiveau(donnees, niveau)
+    End Sub
+
+    Private Sub RecalculNiveau(donnees As DonneesCalcul, niveau As Single)
         donnees.ApresAjustement = False
         _ration.CalculeApports(donnees)
         If _ration.CorrectionViewModel.RecalculBesoinsML() Then _ration.CalculeBesoins(donnees, True, niveau, True)
@@ -48,6 +52,18 @@ Public Class CIViewModel
             produit.Quantite_MB = Nothing
         Next
         RecalculApportsBesoinsLigneCI(ligne)
+    End Sub
+
+    ''' <summary>
+    ''' Works out again the robot levels (days grid) of the ration's current step, as
+    ''' RecalculApportsBesoinsLigneCI does for one line; the CI steps get this instead of a full
+    ''' recalculation.
+    ''' </summary>
+    Public Sub RafraichitListeNiveaxCIRobots()
+        If IsNothing(_ration.EtapeEnCours.ListeNiveauCINbJours) Then Exit Sub
+        For Each niveau In _ration.EtapeEnCours.ListeNiveauCINbJours.Where(Function(n) Not IsNothing(n.Donnees))
+            RecalculNiveau(niveau.Donnees, niveau.Valeur)
+        Next
     End Sub
 
 End Class
