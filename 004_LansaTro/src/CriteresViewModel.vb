@@ -68,4 +68,81 @@ Public Class CriteresViewModel
     ''' <summary>Set when the step 2 criteria were changed.</summary>
     Public Property Etape2Change As Boolean
     Public Property ListeGMQ As List(Of Integer)
+
+    ''' <summary>
+    ''' The production criteria of the calculation: those saved with it (Code_calcul) or, when none
+    ''' are saved, the production's criteria for its ration type, valued from the reference values
+    ''' of its level, breed and phase. The other arguments are passed on as by InitCriteres.
+    ''' </summary>
+    Public Sub ChargerCriteres(chargementCalcul As Boolean, periodes As PeriodeEngraissementViewModel, critereTypeRationChoisi As Boolean, rationBiPhase As Boolean)
+        Me.ListeCalculCritere = CalculCritereRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritere.Count = 0 Then Me.ListeCalculCritere = CriteresReference(Me.Code_production, Me.Code_type_ration)
+        InitCriteres(periodes)
+    End Sub
+
+    ''' <summary>
+    ''' The economic criteria saved with the calculation or, when none are, the production's, valued
+    ''' from the breeder's values, else the reference values of the level and breed.
+    ''' </summary>
+    Public Sub ChargerCriteresEconomiques(chargementCalcul As Boolean, periodes As PeriodeEngraissementViewModel)
+        Me.ListeCalculCritereEconomique = CalculCritereEconomiqueRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritereEconomique.Count = 0 Then
+            Dim niveau = CInt(Val(Me.Code_niveau)), race = CInt(Val(Me.Code_race))
+            Dim references = CritereEconomiqueProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, niveau, race)
+            For Each cri In CritereEconomiqueProductionRepository.ChargerListeCriteresEconomiquesByProduction(Me.Code_production, False)
+                Dim code = cri.Code_critere_economique
+                Dim valeur = CritereEconomiqueProductionEleveurRepository.ChargerValeurCritereEleveur(Me.Code_production, niveau, race, Me.Code_eleveur, code)
+                If IsNothing(valeur) Then valeur = references.Where(Function(r) r.Code_critere_economique = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+                Me.ListeCalculCritereEconomique.Add(New CalculCritereEconomique With {.Code_calcul = Me.Code_calcul, .Code_critere_economique = code, .CritereEconomiqueX = cri, .Valeur = valeur.GetValueOrDefault})
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The husbandry criteria saved with the calculation or, when none are, the production's, valued
+    ''' from the breeder's values, else the reference values of the level and breed.
+    ''' </summary>
+    Public Sub ChargerCriteresElevage(chargementCalcul As Boolean)
+        Me.ListeCalculCritereElevage = CalculCritereElevageRepository.ChargerListeCriteresCalcul(Me.Code_calcul)
+        If Me.ListeCalculCritereElevage.Count = 0 Then
+            Dim niveau = CInt(Val(Me.Code_niveau)), race = CInt(Val(Me.Code_race))
+            Dim references = CritereElevageProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(Me.Code_production, niveau, race)
+            For Each cri In CritereElevageProductionRepository.ChargerListeCriteresElevageByProduction(Me.Code_production, False)
+                Dim code = cri.Code_critere_elevage
+                Dim valeur = CritereElevageProductionEleveurRepository.ChargerValeurCritereEleveur(Me.Code_production, niveau, race, Me.Code_eleveur, code)
+                If IsNothing(valeur) Then valeur = references.Where(Function(r) r.Code_critere_elevage = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+                Me.ListeCalculCritereElevage.Add(New CalculCritereElevage With {.Code_calcul = Me.Code_calcul, .Code_critere_elevage = code, .CritereElevageX = cri, .Valeur = valeur.GetValueOrDefault})
+            Next
+        End If
+    End Sub
+
+    ''' <summary>The production criteria of a production and ration type, valued from the reference values of the ration's level, breed and phase.</summary>
+    Private Function CriteresReference(codeProduction As Integer, codeTypeRation As Integer?) As List(Of CalculCritere)
+        Dim references = CritereProductionReferenceRepository.ChargerListeCriteresReferenceByProduction(codeProduction, CInt(Val(codeTypeRation)), CInt(Val(Me.Code_niveau)), CInt(Val(Me.Code_race)), Me.Code_phase)
+        Dim liste As New List(Of CalculCritere)
+        For Each cri In CritereProductionRepository.ChargerListeCriteresByProductionTypeRation(codeProduction, codeTypeRation, False)
+            Dim code = cri.Code_critere
+            Dim valeur = references.Where(Function(r) r.Code_critere = code).Select(Function(r) r.Valeur_ref).FirstOrDefault
+            liste.Add(New CalculCritere With {.Code_calcul = Me.Code_calcul, .Code_critere = code, .CritereX = cri, .Valeur = valeur.GetValueOrDefault})
+        Next
+        Return liste
+    End Function
+
+    ''' <summary>
+    ''' The production criteria the requirements are worked out with: the ration's criteria at the
+    ''' level given (a nonzero level stands for the milk yields, see CriteresProduction.InitCriteres)
+    ''' and its heterogeneity coefficient; for the mid-lactation calculation (ML) the milk yield is
+    ''' read from the criteria of productionACalculer.
+    ''' </summary>
+    Public Function PreparerCriteresCalculBesoins(ML As Boolean, niveau As Single, ligneCalcul As Boolean, productionACalculer As Integer, coefficientHeterogenite As Single) As CriteresProductionsBuilder
+        Dim builder = New CriteresProductionsBuilder().SetSource(Me.ListeCalculCritere).SetNiveau(CInt(niveau)).SetCoefficientHeterogenite(coefficientHeterogenite)
+        If ML Then builder.SetCriteresML(CriteresReference(productionACalculer, 0))
+        builder.Init()
+        Return builder
+    End Function
+
+    ''' <summary>True when every production, economic and husbandry criterion lies within its bounds (CalculCritereCommun.ValiderCritere); stops at the first that doesn't.</summary>
+    Public Function ValiderCriteres() As Boolean
+        Return Me.ListeCalculCritere.Cast(Of CalculCritereCommun).Concat(Me.ListeCalculCritereEconomique).Concat(Me.ListeCalculCritereElevage).All(Function(c) c.ValiderCritere())
+    End Function
 End Class
