@@ -61,6 +61,7 @@ Public Class Basesandeasy
     Public CritereElevageProductionEleveur As Table(Of CritereElevageProductionEleveur)
     Public CritereElevageProductionReference As Table(Of CritereElevageProductionReference)
     Public CritereProduction As Table(Of CritereProduction)
+    Public CritereProductionEleveur As Table(Of CritereProductionEleveur)
     Public CritereProductionReference As Table(Of CritereProductionReference)
     Public DonneeAnimalEpuisette As Table(Of DonneeAnimalEpuisette)
     Public EffetEnvironnementCalcul As Table(Of EffetEnvironnementCalcul)
