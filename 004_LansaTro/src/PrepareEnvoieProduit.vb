@@ -13,6 +13,23 @@ Public Class PrepareEnvoieProduit
     Property ModeEnvoie As IEnvoieProduit
     Property ArchivePath As String
     Property ArchiveName As String
+    ''' <summary>
+    ''' The product screen hands over the product's business form; the archive is built from the
+    ''' row of the same code. The attachment, destination and copy flag are kept as given.
+    ''' </summary>
+    Property ProduitMetier As Produits.Model.ProduitMetier
+        Get
+            Return _produitMetier
+        End Get
+        Set(value As Produits.Model.ProduitMetier)
+            _produitMetier = value
+            If Not IsNothing(value) Then Produit = ProduitRepository.GetElementByCode(value.CodeProduit.CodeElement)
+        End Set
+    End Property
+    Private _produitMetier As Produits.Model.ProduitMetier
+    Property PieceJointe As String = ""
+    Property Destination As String = ""
+    Property EnvoieCopieATechnicien As Boolean
 
     Public Function Envoyer() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
