@@ -42,6 +42,16 @@ Public Class Param_Categorie_Produit
         BtnAjouterClick(ucBandeauButtons, New Windows.RoutedEventArgs)
     End Sub
 
+    ''' <summary>
+    ''' Opened from the product sheet in its own window: starts in add mode as Init does, and the
+    ''' set ParentPage makes leaving close that window.
+    ''' </summary>
+    Public Sub InitSousWindow()
+        EcritFunctionName(MethodBase.GetCurrentMethod)
+        ParentPage = Me
+        BtnAjouterClick(ucBandeauButtons, New Windows.RoutedEventArgs)
+    End Sub
+
     Private Sub ChargerListeElement()
         EcritFunctionName(MethodBase.GetCurrentMethod)
         Try
