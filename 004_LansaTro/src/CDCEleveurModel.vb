@@ -643,4 +643,18 @@ Public Class CDCEleveurModel
         End Try
     End Function
 
+    ''' <summary>
+    ''' Loads the stored specification of a product (the local row of that code) into this model;
+    ''' Nothing when the product or its specification can't be loaded.
+    ''' </summary>
+    Friend Function ChargerFromBase(codeProduit As Id) As EvremexCDC
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Dim produit As Produit = ProduitRepository.GetElementByCode(codeProduit.CodeElement)
+        If IsNothing(produit) Then Return Nothing
+        Dim cdc As New EvremexCDC
+        If Not cdc.ChargerFromBase(produit) Then Return Nothing
+        CDCACalculer = cdc
+        Return cdc
+    End Function
+
 End Class

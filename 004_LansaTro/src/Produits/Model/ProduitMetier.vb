@@ -600,7 +600,7 @@ Public Class ProduitMetier
 				Dim evremexCDCcharge As EvremexCDC = cdcEleveur.ChargerFromBase(_CodeProduit)
 				If IsNothing(evremexCDCcharge) Then Exit Sub
 
-				Dim newPrix As Single = evremexCDCcharge.RecalculerPrix(_CodeProduit)
+				Dim newPrix As Single = evremexCDCcharge.CalculerPrix()
 				MettreAJourPrixMineral(newPrix)
 			Case TypeMineral.Evremex
 		End Select
