@@ -159,7 +159,7 @@ Partial Public Class DetailRation2019
         Dim ProrataNivCalcul As Single
         Dim nutriment As NutrimentCalcul
 
-        nutriment = Me.rationEnCours.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours.Where(Function(nutr As NutrimentCalcul) nutr.Code_nutriment = Declarations.Nutriment.EnergieNetteLait).Select(Function(nutr As NutrimentCalcul) nutr).SingleOrDefault()
+        nutriment = Me.rationEnCours.EtapeEnCours.Donnees.ListeNutrimentsEtapeEnCours.Where(Function(nutr As NutrimentCalcul) nutr.Code_nutriment = Declarations.CodesNutriments.UFL).Select(Function(nutr As NutrimentCalcul) nutr).SingleOrDefault()
         If Not IsNothing(nutriment) Then
             NivCalcul = nutriment.Valeur
         Else
