@@ -93,6 +93,9 @@ Public Class ApportsCalcul
         End Set
     End Property
 
+    Public Property DMO_ration As Single
+    Public Property valeurMMSansMineral As Single
+
 #End Region
 #End Region
 

@@ -19,6 +19,38 @@ Public Class DonneesCalcul
     Public Property VariableEquationViewModel As New VariableEquationViewModel
 
     ''' <summary>
+    ''' Each variable (a property of VariablesCalcul, named after a VARIABLE_EQUATION row) takes the
+    ''' value of the first source holding a property of that name.
+    ''' </summary>
+    Private Shared Function Variables(ParamArray sources() As Object) As VariablesCalcul
+        Dim v As New VariablesCalcul
+        For Each p In GetType(VariablesCalcul).GetProperties().Where(Function(x) x.CanWrite)
+            Dim nom = p.Name
+            Dim source = sources.FirstOrDefault(Function(s) Not IsNothing(s) AndAlso Not IsNothing(s.GetType().GetProperty(nom)))
+            If Not IsNothing(source) Then p.SetValue(v, CTypeDynamic(source.GetType().GetProperty(nom).GetValue(source, Nothing), p.PropertyType), Nothing)
+        Next
+        Return v
+    End Function
+
+    ''' <summary>The variables of the phosphorus and calcium requirement equations, each with its CAR (Ration.RenvoieCarPCa).</summary>
+    Public Sub RemplitListeVariablesEquation(corrections As CorrectionsCalcul, criteres As CriteresProduction, niveau As Single, codeProduction As Integer?, carP As Single, carCa As Single, codePhase As Integer)
+        Dim contexte = New With {.Niveau = niveau, .Code_production = codeProduction, .Code_phase = codePhase}
+        Me.VariableEquationViewModel.ListeVariablesP = Variables(New With {.CAR = carP}, contexte, Apports, Besoins, criteres, corrections)
+        Me.VariableEquationViewModel.ListeVariablesCa = Variables(New With {.CAR = carCa}, contexte, Apports, Besoins, criteres, corrections)
+    End Sub
+
+    ''' <summary>The variables of the indicator limit equations (Min to Max3).</summary>
+    Public Sub RemplirVariableEquationIndicateurs(corrections As CorrectionsCalcul, criteres As CriteresProduction)
+        Me.VariableEquationViewModel.ListeVariablesIndicateurs = Variables(Apports, Besoins, criteres, corrections)
+    End Sub
+
+    ''' <summary>The variables of a nutrient's Cristal System curve; P and Ca (pCa) also get their CAR.</summary>
+    Public Sub RemplitVariablesEquationCristal(nutriment As NutrimentCalcul, ration As Ration, pCa As Boolean)
+        Dim car As Single = If(pCa, Ration.RenvoieCarPCa(nutriment.Code_nutriment, Me), 0)
+        Me.VariableEquationViewModel.ListeVariablesNutrimentCristal = Variables(New With {.CAR = car}, nutriment, Apports, Besoins, ration.CriteresViewModel.criteresProduction, ration.CorrectionViewModel.CorrectionsCalcul)
+    End Sub
+
+    ''' <summary>
     ''' The lists, intakes, requirements and view models are copied, so changing the copy leaves
     ''' this step as it was.
     ''' </summary>

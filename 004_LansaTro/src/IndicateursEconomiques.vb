@@ -12,6 +12,7 @@ Public Class IndicateursEconomiques
     Public Property SCALitre As Single
     Public Property GMQPredit As Single
     Public Property DureeEngraissement As Single
+    Public Property PvDebFinition As Double
 
     Public Function Clone() As Object Implements ICloneable.Clone
         Return MemberwiseClone()

@@ -24,6 +24,22 @@ Public Class IndicateursEconomiquesViewModel
         ListeIndicateurEconomique = lignes.Select(Function(lg) New CalculLigneIndicateurEconomique With {.Code_calcul = codeCalcul, .Code_ligne_indicateur_economique = lg.Code_ligne_indicateur_economique}).ToList()
     End Sub
 
+    ''' <summary>Gives the lines shown the results of the step's data.</summary>
+    Public Sub RemplitListeIndicateursEconomiques(donnees As DonneesCalcul)
+        IndicateursEconomiquesDonneesViewModel.RemplitLignes(ListeIndicateurEconomique, donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques)
+    End Sub
+
+    ''' <summary>The lines to save: those shown, valued for each step that has data, as IndicateursViewModel.RemplitListeIndicateursCalcul does.</summary>
+    Public Sub RemplitListeIndicateursEconomiquesCalcul(etapes As List(Of EtapeCalcul), rationBiPhase As Boolean, ecranRationAlternative As Boolean)
+        ListeIndicateurEconomiqueASauvegarder = New List(Of CalculLigneIndicateurEconomique)
+        For Each etape In etapes.Where(Function(e) Not IsNothing(e.Donnees))
+            RemplitListeIndicateursEconomiques(etape.Donnees)
+            For Each ligne In ListeIndicateurEconomique
+                ListeIndicateurEconomiqueASauvegarder.Add(New CalculLigneIndicateurEconomique With {.Code_calcul = ligne.Code_calcul, .Code_ligne_indicateur_economique = ligne.Code_ligne_indicateur_economique, .Code_etape_calcul = etape.Code_etape_calcul, .Niveau = 0, .Robot = False, .Valeur = ligne.Valeur})
+            Next
+        Next
+    End Sub
+
     Public Function Clone() As Object Implements ICloneable.Clone
         Return Me.MemberwiseClone()
     End Function

@@ -2,6 +2,11 @@ Imports System.Windows.Input
 
 Public Class TableauRationnement
 
+    ' The feeding step: ChargerListeNiveauxCI fills the levels' cumulated products from step code 6 (etape45).
+    Private Enum EtapeEnCours
+        NOURRISAGE = CodesEtapesCalcul.etape45
+    End Enum
+
     Private _rationEnCours As Ration
     Public Property RationEnCours As Ration
         Get
