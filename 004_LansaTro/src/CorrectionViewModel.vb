@@ -36,6 +36,27 @@ Public Class CorrectionViewModel
         Return Code_production = CodesProductions.VLDL AndAlso CorrectionsCalcul.CristalSystem
     End Function
 
+    ''' <summary>Ideal System is offered only in the premium version (VERSION_PREMIUM; UF/PDI otherwise).</summary>
+    Public Function IdealSystemDisponible() As Boolean
+        Return VERSION_PREMIUM
+    End Function
+
+    ''' <summary>
+    ''' The protein system follows the option (IdealSystem, else OptionCalcul): the standard option
+    ''' counts in PDI; Ideal System in MAT or PMS (RATION_MAT), a ration already on one of them keeping it.
+    ''' </summary>
+    Public Sub ChargerListeCorrectionsCalcul()
+        If Not If(IdealSystem, OptionCalcul.IdealSystem()).GetValueOrDefault Then
+            CorrectionsCalcul.SystemeProteique = SystemeProteique.PDINPDIE
+        ElseIf CorrectionsCalcul.SystemeProteique = SystemeProteique.PDINPDIE Then
+            CorrectionsCalcul.SystemeProteique = If(RATION_MAT, SystemeProteique.MAT, SystemeProteique.PMS)
+        End If
+    End Sub
+
+    Public Sub ChargerListeCorrections()
+        ChargerListeCorrectionsCalcul()
+    End Sub
+
     Public Function Clone() As Object Implements ICloneable.Clone
         Dim copie = DirectCast(Me.MemberwiseClone(), CorrectionViewModel)
         copie.CorrectionsCalcul = CType(FunctionsApplication.CloneObjet(Me.CorrectionsCalcul), CorrectionsCalcul)

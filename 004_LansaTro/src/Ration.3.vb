@@ -256,4 +256,14 @@ Partial Public Class Ration
 
     End Sub
 
+    ''' <summary>Works out the fresh-matter column from the dry-matter one (ProduitCalcul.RafraichitQuantiteMSMB), of every step or of the current one.</summary>
+    Private Sub CalculerColonnesListeProduitCalcul(toutesEtapes As Boolean)
+        Dim etapes = If(toutesEtapes, ListeEtapesCalcul, New List(Of EtapeCalcul) From {EtapeEnCours})
+        For Each etape In etapes.Where(Function(e) Not IsNothing(e) AndAlso Not IsNothing(e.Donnees))
+            For Each produit In etape.Donnees.ListeProduitCalcul.Concat(etape.Donnees.ListeProduitCumulee)
+                produit.RafraichitQuantiteMSMB()
+            Next
+        Next
+    End Sub
+
 End Class

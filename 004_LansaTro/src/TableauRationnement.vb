@@ -1296,7 +1296,7 @@ Public Class TableauRationnement
             ligne.RationLigne.CoefficientHeterogenite = rationACopier.CoefficientHeterogenite
             ligne.RationLigne.CorrectionViewModel.CorrectionsCalcul = rationACopier.CorrectionViewModel.CorrectionsCalcul
             ligne.RationLigne.Dispersion_elevee = rationACopier.Dispersion_elevee
-            ligne.RationLigne.CorrectionViewModel.ListeCorrectionCalcul = CloneListe(rationACopier.CorrectionViewModel.ListeCorrectionCalcul)
+            ligne.RationLigne.CorrectionViewModel.CorrectionsCalcul = CloneObjet(rationACopier.CorrectionViewModel.CorrectionsCalcul)
             ligne.RationLigne.IndicateurViewModel = CloneObjet(rationACopier.IndicateurViewModel)
             ligne.RationLigne.ListeNutrimentsCalcul = CloneListe(rationACopier.ListeNutrimentsCalcul)
             ligne.RationLigne.ListeNutrimentsEnCours = CloneListe(rationACopier.ListeNutrimentsEnCours)
