@@ -286,6 +286,7 @@ Public Class Patch32
                                     eie2.Niveau_maximum_complementation = 60
                                 End If
 
+                                eie2.InitCIViewModel()
                                 eie2.CIViewModel.PreparerCalculCIRobots()
 
                             End If
