@@ -366,4 +366,9 @@ Public Class Atelier : Inherits SelectableItem
         Return Code_atelier.CompareTo(other.Code_atelier)
     End Function
 
+    ' Workshop codes EffetGpH names, with no value anywhere in the program: chosen after Broutards = 16.
+    Public Const NEC As Integer = 17
+    Public Const Ecorobuc As Integer = 18
+    Public Const Porc As Integer = 19
+
 End Class

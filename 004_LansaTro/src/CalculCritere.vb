@@ -277,4 +277,10 @@ Public Class CalculCritere
         ' CritereX must be loaded, or this throws NullReferenceException.
         Return Me.CritereX.NomTraduction
     End Function
+
+    ' The criteria ProductionPermisePolaris reads: PL and GMQ, as its RenvoieValeurCritere does.
+    Public Enum eCodeCritere
+        Production_Permise_PL = Declarations.CodesCriteres.PLRationDeBase
+        Production_Permise_GMQ = Declarations.CodesCriteres.GMQ
+    End Enum
 End Class

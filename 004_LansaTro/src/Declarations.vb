@@ -321,6 +321,11 @@ Public Module Declarations
         CLLL                    ' 2010/04/20 Lait longue lactation
         AEEngr                  ' 2010/04/28 Semoulette Magister / HDG 28/16 Ou brebis à l'engraissement traitées hormonales.
         CCroiss                 ' Chevrettes en croissance
+        ' Codes named by callers with no value anywhere in the program: chosen past BLFL = 56.
+        Lait = 57
+        BemAlBaisser = 58
+        Brebis = 59
+        Chevre = 60
     End Enum
 
     ' Présentation_personnalisée 2009.08.14 Pour traitement par programme automatique 
@@ -1389,5 +1394,27 @@ Public Module Declarations
     ''' <summary>Graph colours (CouleursGraphe.RenvoieCouleur) of a supply under the requirement: red beyond the tolerance, orange within it.</summary>
     Public Const COULEUR_RATION_CORRIGEE_FORTEMEMT_SOUS_ALIMENTATION As GraphColor = GraphColor.Red
     Public Const COULEUR_RATION_CORRIGEE_SOUS_ALIMENTATION As GraphColor = GraphColor.Orange
+
+    ' Passed as the step code of ListeProduitsJalvelio.Init; no value anywhere in the program: chosen.
+    Public Enum ChoixFiltresCompositionBE
+        GeneriqueEleveurIngredient = 1
+    End Enum
+
+    ' The animal-list workshop of the epuisettes (AjoutEpuisette: code 3).
+    Public Enum TypeAtelier
+        BOVIN = ATELIER_BOVINS_ENGRAISSEMENT
+    End Enum
+
+    ' Statut a row takes: a new farmer 1, rows moved to the common farmer 2 (as PatchsBase writes).
+    Public Enum eStatutParent As Byte
+        Particulier = StatutEnregistrement.Ajoute
+        Commun = StatutEnregistrement.AModifier
+    End Enum
+
+    ' Statut of the rows a patch inserts: 1, as every other patch's INSERT writes.
+    Public Enum Statut As Byte
+        VALIDE = StatutEnregistrement.Ajoute
+        Statut_Utilisateur = StatutEnregistrement.Ajoute
+    End Enum
 
 End Module

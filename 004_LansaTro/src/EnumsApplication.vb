@@ -299,6 +299,12 @@ Public Class EnumsApplication
         Metdi = 50
         BACA = 51
         SynchroRuminale = 52
+        APG = 53 ' no value anywhere in the program: chosen
+    End Enum
+
+    ' CODE_MODULE_MINERAL of the Cynobex family (CDCMineralHelper: 1 outside Icownic).
+    Public Enum ModulesMineraux
+        Cynobex = 1
     End Enum
 
     Public Enum CodesIndicateursEconomiques

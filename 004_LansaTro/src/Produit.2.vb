@@ -287,4 +287,9 @@ Public Property GammeX() As Gamme
         End If
     End Function
 
+    ' No value anywhere in the program: chosen past the statuts 0 to 3 the rows use.
+    Public Enum StatutProduit As Byte
+        NP_ORIGINE_NATIONALE = 4
+    End Enum
+
 End Class

@@ -11,6 +11,10 @@ Public Class TypeProduction
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
+    ' Production codes the callers name, with no value anywhere in the program: chosen after CodesProductions.
+    Public Const PRODUCTION_CHAIR As Integer = 61
+    Public Const vache As Integer = 62
+
     Private _Code_type_production As Integer
 
     <Column(Storage:="_Code_type_production", IsPrimaryKey:=True)>
