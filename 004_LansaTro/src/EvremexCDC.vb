@@ -334,6 +334,11 @@ Public Class EvremexCDC
     ''' <summary>Nutrient totals of the mineral per kilogram, one row per mineral nutrient; not stored.</summary>
     Public Property ListeNutrimentsComplete As List(Of NutrimentProduit)
 
+    Public Property PosologieInitial As Single?
+    Public Property ListeAllProduitsLocal As List(Of EvremexCDCProduit)
+    Public Property ListeProduitChoisiLocal As List(Of EvremexCDCProduit)
+    Public Property ListeMPResultat As List(Of Produit)
+
     Private _listeMP As List(Of ProduitRegional)
     Public Property ListeMP() As List(Of ProduitRegional)
         Get

@@ -6,6 +6,7 @@ Public MustInherit Class ExportProduitOptimisation
     Friend model As CDCEleveurModel
     Friend destinationPath As String = REP_TEMP & "Optimisation/"
     Friend destinationFileName As String
+    Friend listeMP As List(Of ProduitCommun)
 
 
     Public MustOverride Function ExtraireCDC(produit As Produits.Model.ICompatibiliteProduit, Optional cdcACalculer As EvremexCDC = Nothing, Optional ouverture As Boolean = True, Optional cdcModel As CDCEleveurModel = Nothing) As String
@@ -25,12 +26,12 @@ Public MustInherit Class ExportProduitOptimisation
 
         ' Rebuilt on every call so repeated calls do not accumulate entries. If ListeMP is
         ' Nothing, the list stays empty.
-        listeMP = New System.Collections.Generic.List(Of Produit)
+        listeMP = New System.Collections.Generic.List(Of ProduitCommun)
         ' première boucle pour compter les matieres premieres
         ' qui sont utilisées par le calcul
         If Not IsNothing(cdcACalculer.ListeMP) Then
 
-            For Each produitX As Produit In cdcACalculer.ListeMP
+            For Each produitX As ProduitRegional In cdcACalculer.ListeMP
                 If produitX.CoeffMB > 0 Then
                     count += 1
                     ' This list holds the codes of the formula materials with a positive CoeffMB.
@@ -54,7 +55,7 @@ Public MustInherit Class ExportProduitOptimisation
             Dim QuantiteTotale As Single = cdcACalculer.PosologieInitial
 
             ' Ajout des produits issus de la formule avec la bonne quantité
-            For Each produitX As Produit In cdcACalculer.ListeMP
+            For Each produitX As ProduitRegional In cdcACalculer.ListeMP
                 If produitX.CoeffMB > 0 Then
                     ' Calculer total pourcent restant à calculer
                     Dim TotalPourcent As Single = ((QuantiteTotale - quantiteTotaleProduitAjouteManuellement) * produitX.CoeffMB / QuantiteTotale) * 100
@@ -71,7 +72,7 @@ Public MustInherit Class ExportProduitOptimisation
                         End If
                     Next
 
-                    Dim ajout As Produit = produitX.Clone
+                    Dim ajout As ProduitRegional = produitX.Clone
                     ajout.CoeffMB = TotalPourcent
                     listeMP.Add(ajout)
                 End If
@@ -97,5 +98,10 @@ Public MustInherit Class ExportProduitOptimisation
 
         End If
     End Sub
+
+    ''' <summary>The product's formulation lines, as the formula export writes them, under the name of this CDC.</summary>
+    Friend Function ExtraireProduit(produitCompose As Produits.Model.ICompatibiliteProduit, cdc As EvremexCDC, Optional ouverture As Boolean = True) As List(Of String)
+        Return New Evremex.Model.ExportProduitOptimisationLibra().ExtraireProduit(produitCompose, New Evremex.DAO.EvremexRecetteParametres With {.Nom = cdc.Nom}, ouverture)
+    End Function
 
 End Class

@@ -37,7 +37,7 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
         Return True
     End Function
 
-    Private Sub PrintCompositionProduits(ByVal feuilleFormule As Object)
+    Private Sub PrintFormule(ByVal feuilleFormule As Object)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Dim nbProduits = 0

@@ -508,4 +508,8 @@ Partial Public Class ImpressionEvremex
 #End Region
 
 
+    Private Sub ImprimerMix(mix As Evremex.DAO.EvremexMix, numero As Integer)
+        Evremex.Model.ImpressionEvremex.ImprimerMix(Me, If(IsNothing(mix), Nothing, New Evremex.Model.Mix(mix.Code_evremex_mix, mix.Nom)), numero, _evremexCouleurDark)
+    End Sub
+
 End Class

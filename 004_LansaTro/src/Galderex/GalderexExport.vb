@@ -55,5 +55,28 @@ Public Class GalderexExport
         Return texteXml
     End Function
 
+    ''' <summary>
+    ''' One recipe for the product, named after the CDC, with its formulation nutrients coded as
+    ''' GalderexImport reads them back; returns the cleaned XML text.
+    ''' </summary>
+    Public Function ExporterFichier(produitCompose As Produits.Model.ICompatibiliteProduit, cdc As EvremexCDC) As String
+        If IsNothing(produitCompose.ListeNutrimentsCompatible) Then
+            produitCompose.ListeNutrimentsCompatible = NutrimentProduitRepository.GetListeElementsProduit(produitCompose.CodeProduit, produitCompose.CodeUser, produitCompose.CodeRegion).Cast(Of Produits.Model.ICompatibiliteNutriment).ToList
+        End If
+        Dim recette As New Recette With {.Code = produitCompose.CodeProduit, .Lib_ = produitCompose.Nom, .Comment = cdc.Nom, .ValCaracts = New List(Of Val)}
+        schema.Caracts = New List(Of Lib_)
+        For Each param In NutrimentRepository.GetElementsFormulation()
+            If String.IsNullOrEmpty(param.Code_formulation) Then Continue For
+            For Each nutriment In produitCompose.ListeNutrimentsCompatible
+                If nutriment.CodeNutriment = param.Code_nutriment Then
+                    schema.Caracts.Add(New Lib_ With {.Code = param.Code_formulation, .kki = nutriment.NomNutriment})
+                    recette.ValCaracts.Add(New Val With {.Code = param.Code_formulation, .kkj = ReglesDArrondiOptimisation.ArrondiValeurNutriment(nutriment.Valeur).GetValueOrDefault()})
+                End If
+            Next
+        Next
+        schema.Recettes = New List(Of Recette) From {recette}
+        xs1.Serialize(sw1, schema)
+        Return NettoyerXml(sw1)
+    End Function
 End Class
 End Namespace

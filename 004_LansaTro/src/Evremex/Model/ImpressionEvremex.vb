@@ -560,5 +560,32 @@ Partial Public Class ImpressionEvremex
         AddTextAligned(alignment, text, x, y, 0)
     End Sub
 
+    ''' <summary>
+    ''' Option slot numero (1 to 3) in the right column, 45 mm per slot from the composition line:
+    ''' heading, mix name and picture. Nothing leaves the slot with its heading only.
+    ''' </summary>
+    Friend Shared Sub ImprimerMix(p As Global.LansaTro.IImpression, mix As Mix, numero As Integer, couleur As System.Windows.Media.Color)
+        Dim xPos As Single = 112
+        Dim yPos As Single = 70 + (numero - 1) * 45
+        p.canvas.SetRGBColorFill(couleur.R, couleur.G, couleur.B)
+        p.canvas.SetFontAndSize(p.bf_helv_bold, 10)
+        p.AddTextAligned(0, GestionTraduction.Traduire("OPTION") & " " & numero & " :", p.ConvertX(xPos), p.ConvertY(yPos + Utilities.PointsToMillimeters(10)), 0)
+        p.canvas.SetRGBColorFill(0, 0, 0)
+        If IsNothing(mix) Then Return
+        p.canvas.SetFontAndSize(p.bf_helv, 8)
+        p.AddTextAligned(0, mix.Nom, p.ConvertX(xPos + 2), p.ConvertY(yPos + 6 + Utilities.PointsToMillimeters(8)), 0)
+        Dim chemin As String = mix.NomImage
+        If Not File.Exists(chemin) Then chemin = Declarations.REP_APPLI & chemin
+        If File.Exists(chemin) Then
+            Dim image As Image = Image.GetInstance(New Uri(chemin, UriKind.Absolute))
+            image.ScaleToFit(p.ConvertX(60), p.ConvertX(32))
+            image.SetAbsolutePosition(p.ConvertX(xPos + 2), p.ConvertY(yPos + 9) - image.ScaledHeight)
+            p.doc.Add(image)
+        End If
+    End Sub
+
+    Private Sub ImprimerMix(mix As Mix, numero As Integer)
+        ImprimerMix(Me, mix, numero, _evremexCouleurDark)
+    End Sub
 End Class
 End Namespace

@@ -64,5 +64,9 @@ Namespace Produits.Model
          Return New ViewModel.FicheProduitViewModel(_produitMetier, controller, _produit, params, params.Messenger)
       End Function
 
+      Friend Shared Function ChargerProduitMetierDepuisProduit(produit As Global.LansaTro.Produit) As ProduitMetier
+         Return RenvoieRepository(produit.Id.Location).GetProduit(New ProduitSnapshot(produit.Id, produit.Nom, produit.Regional.GetValueOrDefault(), produit.Obsolete, produit.Mineral_carte, produit.CodeRecette))
+      End Function
+
    End Class
 End Namespace
