@@ -125,6 +125,11 @@ Partial Public Class EpuisetteViewModel
                    AndAlso al.Code_user = CODE_TECHNICIEN_BASE AndAlso al.Code_region_user = CODE_REGION_BASE).ToList
     End Function
 
+    ''' <summary>Captions of the four food slots (Ordre_affichage 1 to 4); no caption text is stored, so they are numbered.</summary>
+    Public Function RenvoieListeAliments() As List(Of String)
+        Return Enumerable.Range(1, 4).Select(Function(i) Traduire("Aliment") & " " & i).ToList
+    End Function
+
     ''' <summary>The calculations of the unit's breeder.</summary>
     Public Function RenvoieListeCalculs() As List(Of Calcul)
         Return CalculRepository.GetListeCalculByEleveur(EpuisetteEnCours.Code_eleveur)

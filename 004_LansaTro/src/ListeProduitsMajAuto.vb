@@ -75,6 +75,9 @@ Public NotInheritable Class ListeProduitsMajAuto
         End Set
     End Property
 
+    ''' <summary>Whether the mineral-card national products are offered for update to this user; set by the caller before RemplitListeEvremexUser.</summary>
+    Public Property validerMAJProduitsEvremex As Boolean
+
 #End Region
 
 #Region "Constructor"

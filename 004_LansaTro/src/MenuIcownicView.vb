@@ -559,4 +559,12 @@ Public NotInheritable Class MenuIcownicView
         EvremexMiniVisibility = Windows.Visibility.Visible
     End Sub
 
+    ''' <summary>Product menu opened on its farmer products entry (code 1), the list a newly created farmer product belongs to.</summary>
+    Friend Sub AfficherMenuProduitEleveur()
+        ActiverProduit()
+        Dim menu As MenuModele = EcranParametrageModele.ListeMenus.First(Function(m) m.Code = 1)
+        menu.Etat.Visible = Windows.Visibility.Visible
+        EcranParametrageModele.MenuX = menu
+    End Sub
+
 End Class

@@ -226,6 +226,13 @@ Namespace Evremex.DAO
             Return Me.MemberwiseClone
         End Function
 
+        ''' <summary>Name shown for this formula on a base, built as EvremexRecette.RenvoieNomMix builds it; not stored.</summary>
+        Public Property Nom As String
+
+        Public Sub GenererNom(base As EvremexBase)
+            Nom = If(IsNothing(base), "", If(base.Code_evremex_base = 1, "A", If(base.Code_evremex_base = 2, "B", "O"))) & Replace(Formule, "-", "")
+        End Sub
+
 #End Region
 
     End Class

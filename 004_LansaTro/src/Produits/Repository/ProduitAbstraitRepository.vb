@@ -703,6 +703,31 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
+        ''' Saves a product edited from a ration; a new name is carried into PRODUIT_CALCUL_INFO for
+        ''' the base technician's non-archived calculations that use the product.
+        ''' </summary>
+        Private Function ModifierProduitRation(produit As Model.ProduitMetier, nomAChange As Boolean) As Boolean
+            If Not ModifierProduit(produit) Then Return False
+            If Not nomAChange Then Return True
+            Try
+                Dim code As Integer = produit.CodeProduit.CodeElement
+                Dim calculs As List(Of Integer) = (From c In db.Calcul, pc In db.ProduitCalcul
+                                                   Where pc.Code_produit = code AndAlso c.Code_user = CODE_TECHNICIEN_BASE AndAlso c.Code_region_user = CODE_REGION_BASE AndAlso
+                                                       c.Code_calcul = pc.Code_calcul AndAlso c.Code_user = pc.Code_user AndAlso c.Code_region_user = pc.Code_region_user AndAlso c.Archive = False
+                                                   Select c.Code_calcul).Distinct.ToList
+                For Each info In db.ProduitCalculInfo.Where(Function(i) i.Code_produit = code AndAlso i.Code_user = CODE_TECHNICIEN_BASE AndAlso i.Code_region_user = CODE_REGION_BASE AndAlso calculs.Contains(i.Code_calcul))
+                    info.Nom_produit = produit.Nom
+                    info.Statut = 2
+                Next
+                db.SubmitChanges()
+                Return True
+            Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Met à jour en DB le produit existant comme AjouterProduit le remplit (Statut 2 pour une modification), puis ses listes
         ''' </summary>
         Private Function ModifierProduit(produit As Model.ProduitMetier) As Boolean
