@@ -1,8 +1,4 @@
-''' <summary>
-''' One parameter of a depletion on its canvas: the name, then an editor for its type (a list of
-''' values, yes/no, or a number). A value the user sets raises ValeurChanged then ParametreEndEdit,
-''' both with the ParametreEpuisette as sender.
-''' </summary>
+''' <summary>A depletion parameter on its canvas: name and an editor for its type; a user edit raises ValeurChanged then ParametreEndEdit.</summary>
 Public Class EpuisetteElementControl
     Inherits UserControl
 

@@ -55,10 +55,7 @@ Public Class GalderexExport
         Return texteXml
     End Function
 
-    ''' <summary>
-    ''' One recipe for the product, named after the CDC, with its formulation nutrients coded as
-    ''' GalderexImport reads them back; returns the cleaned XML text.
-    ''' </summary>
+    ''' <summary>One recipe for the product with its formulation nutrients, coded as GalderexImport reads them.</summary>
     Public Function ExporterFichier(produitCompose As Produits.Model.ICompatibiliteProduit, cdc As EvremexCDC) As String
         If IsNothing(produitCompose.ListeNutrimentsCompatible) Then
             produitCompose.ListeNutrimentsCompatible = NutrimentProduitRepository.GetListeElementsProduit(produitCompose.CodeProduit, produitCompose.CodeUser, produitCompose.CodeRegion).Cast(Of Produits.Model.ICompatibiliteNutriment).ToList

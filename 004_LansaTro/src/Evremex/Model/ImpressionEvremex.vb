@@ -560,10 +560,7 @@ Partial Public Class ImpressionEvremex
         AddTextAligned(alignment, text, x, y, 0)
     End Sub
 
-    ''' <summary>
-    ''' Option slot numero (1 to 3) in the right column, 45 mm per slot from the composition line:
-    ''' heading, mix name and picture. Nothing leaves the slot with its heading only.
-    ''' </summary>
+    ''' <summary>Option slot numero in the right column (x 112 mm, 45 mm per slot from y 70, chosen); Nothing prints the heading only.</summary>
     Friend Shared Sub ImprimerMix(p As Global.LansaTro.IImpression, mix As Mix, numero As Integer, couleur As System.Windows.Media.Color)
         Dim xPos As Single = 112
         Dim yPos As Single = 70 + (numero - 1) * 45

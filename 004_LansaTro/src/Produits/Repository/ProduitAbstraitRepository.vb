@@ -702,10 +702,7 @@ Namespace Produits.Repository
 
         End Function
 
-        ''' <summary>
-        ''' Saves a product edited from a ration; a new name is carried into PRODUIT_CALCUL_INFO for
-        ''' the base technician's non-archived calculations that use the product.
-        ''' </summary>
+        ''' <summary>As ModifierProduit; a new name also goes to PRODUIT_CALCUL_INFO of the non-archived calculations using the product.</summary>
         Private Function ModifierProduitRation(produit As Model.ProduitMetier, nomAChange As Boolean) As Boolean
             If Not ModifierProduit(produit) Then Return False
             If Not nomAChange Then Return True
