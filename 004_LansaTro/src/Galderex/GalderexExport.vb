@@ -62,14 +62,12 @@ Public Class GalderexExport
         End If
         Dim recette As New Recette With {.Code = produitCompose.CodeProduit, .Lib_ = produitCompose.Nom, .Comment = cdc.Nom, .ValCaracts = New List(Of Val)}
         schema.Caracts = New List(Of Lib_)
-        For Each param In NutrimentRepository.GetElementsFormulation()
-            If String.IsNullOrEmpty(param.Code_formulation) Then Continue For
-            For Each nutriment In produitCompose.ListeNutrimentsCompatible
-                If nutriment.CodeNutriment = param.Code_nutriment Then
-                    schema.Caracts.Add(New Lib_ With {.Code = param.Code_formulation, .kki = nutriment.NomNutriment})
-                    recette.ValCaracts.Add(New Val With {.Code = param.Code_formulation, .kkj = ReglesDArrondiOptimisation.ArrondiValeurNutriment(nutriment.Valeur).GetValueOrDefault()})
-                End If
-            Next
+        Dim listeParametres = NutrimentRepository.GetElementsFormulation()
+        For Each nutriment In produitCompose.ListeNutrimentsCompatible
+            Dim param = listeParametres.FirstOrDefault(Function(p) p.Code_nutriment = nutriment.CodeNutriment)
+            If IsNothing(param) OrElse IsNothing(param.Code_formulation) Then Continue For
+            schema.Caracts.Add(New Lib_ With {.Code = param.Code_formulation, .kki = nutriment.NomNutriment})
+            recette.ValCaracts.Add(New Val With {.Code = param.Code_formulation, .kkj = ReglesDArrondiOptimisation.ArrondiValeurNutriment(nutriment.Valeur).GetValueOrDefault()})
         Next
         schema.Recettes = New List(Of Recette) From {recette}
         xs1.Serialize(sw1, schema)
