@@ -55,5 +55,23 @@ Public Class GalderexExport
         Return texteXml
     End Function
 
+    ''' <summary>One recipe for the product with its formulation nutrients, coded as GalderexImport reads them.</summary>
+    Public Function ExporterFichier(produitCompose As Produits.Model.ICompatibiliteProduit, cdc As EvremexCDC) As String
+        If IsNothing(produitCompose.ListeNutrimentsCompatible) Then
+            produitCompose.ListeNutrimentsCompatible = NutrimentProduitRepository.GetListeElementsProduit(produitCompose.CodeProduit, produitCompose.CodeUser, produitCompose.CodeRegion).Cast(Of Produits.Model.ICompatibiliteNutriment).ToList
+        End If
+        Dim recette As New Recette With {.Code = produitCompose.CodeProduit, .Lib_ = produitCompose.Nom, .Comment = cdc.Nom, .ValCaracts = New List(Of Val)}
+        schema.Caracts = New List(Of Lib_)
+        Dim listeParametres = NutrimentRepository.GetElementsFormulation()
+        For Each nutriment In produitCompose.ListeNutrimentsCompatible
+            Dim param = listeParametres.FirstOrDefault(Function(p) p.Code_nutriment = nutriment.CodeNutriment)
+            If IsNothing(param) OrElse IsNothing(param.Code_formulation) Then Continue For
+            schema.Caracts.Add(New Lib_ With {.Code = param.Code_formulation, .kki = nutriment.NomNutriment})
+            recette.ValCaracts.Add(New Val With {.Code = param.Code_formulation, .kkj = ReglesDArrondiOptimisation.ArrondiValeurNutriment(nutriment.Valeur).GetValueOrDefault()})
+        Next
+        schema.Recettes = New List(Of Recette) From {recette}
+        xs1.Serialize(sw1, schema)
+        Return NettoyerXml(sw1)
+    End Function
 End Class
 End Namespace
