@@ -454,6 +454,24 @@ Module FunctionsApplication
 
 
     ''' <summary>
+    ''' Writes the production criteria table of the given kind to nomFichier, header first, as
+    ''' the update export does; False when the file cannot be written.
+    ''' </summary>
+    Private Function ExtractionCritereRequete(quoi As Declarations.TypeCritere, nomFichier As String) As Boolean
+        Dim table As String = "CRITERE_PRODUCTION"
+        If quoi = Declarations.TypeCritere.CritereEconomique Then table = "CRITERE_ECONOMIQUE_PRODUCTION"
+        If quoi = Declarations.TypeCritere.CritereElevage Then table = "CRITERE_ELEVAGE_PRODUCTION"
+        Try
+            GenerationFichier.EcritEnteteTableDansFichier(table, nomFichier, Encoding.Default)
+            GenerationFichier.EcritTableDansFichier(table, nomFichier, Encoding.Default)
+            Return True
+        Catch ex As Exception
+            ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Procédure générique permettant de copier la description d'un objet dans un autre
     ''' </summary>
     Public Sub CopierRation(orig As ComboBox, dest As ComboBox)

@@ -68,6 +68,13 @@ Public Class InstallationManager
 
     Private langueISO As String
 
+    ''' <summary>True while an update archive still waits on the desktop to be installed.</summary>
+    Private ReadOnly Property MAJAInstaller As Boolean
+        Get
+            Return New Model.Application.VersionController(Services.ApplicationType.Caltalin).IsLocalUpdateAvailable()
+        End Get
+    End Property
+
     ''' <summary>
     ''' The running assembly's name in lower case, e.g. to tell a test build by its name.
     ''' </summary>

@@ -77,4 +77,21 @@ Public Class ModuleRegionalRepository
             Return New List(Of ModuleRegionalTechnicien)
         End Try
     End Function
+
+    ''' <summary>
+    ''' Codes of the modules linked (ATELIER_MODULE_REGIONAL) to the applications of the given
+    ''' presentations, as AtelierRepository does for the workshops.
+    ''' </summary>
+    Public Shared Function GetListeModulesByListePresentation(ByVal listePresentations As List(Of Integer)) As List(Of Integer)
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Try
+            Dim listeAppDispo = ApplicationJalvelioRepository.GetListeElementsByPresentation(listePresentations)
+            Return (From m In db.GetTable(Of Evremex.DAO.AtelierModuleRegional)()
+                    Where listeAppDispo.Contains(m.Code_application_jalvelio)
+                    Select m.Code_module_regional).Distinct().ToList
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
+            Return New List(Of Integer)
+        End Try
+    End Function
 End Class

@@ -188,4 +188,18 @@ Public MustInherit Class PreparationMaj
         Return True
 
     End Function
+
+    ''' <summary>
+    ''' Records in ETAT_MAJ that the table was exported for this user and region and is not yet
+    ''' synchronised. ETAT_MAJ has no date column in this program, so dateFichier is not stored.
+    ''' </summary>
+    Private Sub EcritEtatMAJTable(nomTable As String, codeUser As Integer, codeRegion As Integer, dateFichier As Date)
+        Dim etat = (From e In db.EtatMAJ Where e.Nom_table = nomTable And e.Code_user = codeUser And e.Code_region_user = codeRegion).FirstOrDefault
+        If IsNothing(etat) Then
+            etat = New EtatMAJ With {.Nom_table = nomTable, .Code_user = codeUser, .Code_region_user = codeRegion}
+            db.EtatMAJ.InsertOnSubmit(etat)
+        End If
+        etat.Synchronise = False
+        db.SubmitChanges()
+    End Sub
 End Class

@@ -56,5 +56,35 @@ Namespace Services.Config
             End Get
         End Property
 
+        Public ReadOnly Property Loginftpvs As String
+            Get
+                Return ""
+            End Get
+        End Property
+
+        Public ReadOnly Property Ftppwdvs As String
+            Get
+                Return ""
+            End Get
+        End Property
+
+        Public ReadOnly Property FtpvsUluploadFile As String
+            Get
+                Return ""
+            End Get
+        End Property
+
+        Public ReadOnly Property FtpvsUlDownloadFile As String
+            Get
+                Return ""
+            End Get
+        End Property
+
+        Public ReadOnly Property FtpvsUrlFiles As String
+            Get
+                Return ""
+            End Get
+        End Property
+
     End Class
 End Namespace

@@ -17,11 +17,11 @@ Public Class ConnexionFTPParVS
         Try
             If Not Ecriture_FTP Then Return False
             Dim section = New Config.SecuritySection()
-            _login = GestionPwd.Decrypt(Loginftpvs)
-            _pwd = GestionPwd.Decrypt(Ftppwdvs)
-            _urlUpload = GestionPwd.Decrypt(FtpvsUluploadFile)
-            _urlDownload = GestionPwd.Decrypt(FtpvsUlDownloadFile)
-            _urlFiles = GestionPwd.Decrypt(FtpvsUrlFiles)
+            _login = GestionPwd.Decrypt(section.Loginftpvs)
+            _pwd = GestionPwd.Decrypt(section.Ftppwdvs)
+            _urlUpload = GestionPwd.Decrypt(section.FtpvsUluploadFile)
+            _urlDownload = GestionPwd.Decrypt(section.FtpvsUlDownloadFile)
+            _urlFiles = GestionPwd.Decrypt(section.FtpvsUrlFiles)
             Return True
         Catch ex As Exception
 
