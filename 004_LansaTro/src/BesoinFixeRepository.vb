@@ -13,8 +13,13 @@ End Class
 Public Class BesoinFixeRepository
     ''' <summary>The fixed need of the nutrient for the production, race and level; 0 when none is given.</summary>
     Public Shared Function GetBesoin(codeNutriment As Integer, codeProduction As Integer, codeRace As Integer, codeNiveau As Integer) As Single
-        Return (From b In db.GetTable(Of BesoinFixe)()
-                Where b.Code_nutriment = codeNutriment And b.Code_production = codeProduction And b.Code_race = codeRace And b.Code_niveau = codeNiveau
-                Select b.Valeur).FirstOrDefault
+        Try
+            Return (From b In db.GetTable(Of BesoinFixe)()
+                    Where b.Code_nutriment = codeNutriment And b.Code_production = codeProduction And b.Code_race = codeRace And b.Code_niveau = codeNiveau
+                    Select b.Valeur).FirstOrDefault
+        Catch ex As Exception
+            Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return 0
+        End Try
     End Function
 End Class

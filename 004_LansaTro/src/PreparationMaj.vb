@@ -192,14 +192,11 @@ Public MustInherit Class PreparationMaj
     ''' <summary>
     ''' Records in ETAT_MAJ that the table was exported for this user and region and is not yet
     ''' synchronised. ETAT_MAJ has no date column in this program, so dateFichier is not stored.
+    ''' SQL rather than the EtatMAJ entity, whose mapped key leaves out Nom_table.
     ''' </summary>
     Private Sub EcritEtatMAJTable(nomTable As String, codeUser As Integer, codeRegion As Integer, dateFichier As Date)
-        Dim etat = (From e In db.EtatMAJ Where e.Nom_table = nomTable And e.Code_user = codeUser And e.Code_region_user = codeRegion).FirstOrDefault
-        If IsNothing(etat) Then
-            etat = New EtatMAJ With {.Nom_table = nomTable, .Code_user = codeUser, .Code_region_user = codeRegion}
-            db.EtatMAJ.InsertOnSubmit(etat)
+        If db.ExecuteCommand("UPDATE ETAT_MAJ SET Synchronise = 0 WHERE Nom_table = {0} AND Code_user = {1} AND Code_region_user = {2}", nomTable, codeUser, codeRegion) = 0 Then
+            db.ExecuteCommand("INSERT INTO ETAT_MAJ (Code_region_user, Code_user, Nom_table, Synchronise) VALUES ({0}, {1}, {2}, 0)", codeRegion, codeUser, nomTable)
         End If
-        etat.Synchronise = False
-        db.SubmitChanges()
     End Sub
 End Class
