@@ -188,4 +188,15 @@ Public MustInherit Class PreparationMaj
         Return True
 
     End Function
+
+    ''' <summary>
+    ''' Records in ETAT_MAJ that the table was exported for this user and region and is not yet
+    ''' synchronised. ETAT_MAJ has no date column in this program, so dateFichier is not stored.
+    ''' SQL rather than the EtatMAJ entity, whose mapped key leaves out Nom_table.
+    ''' </summary>
+    Private Sub EcritEtatMAJTable(nomTable As String, codeUser As Integer, codeRegion As Integer, dateFichier As Date)
+        If db.ExecuteCommand("UPDATE ETAT_MAJ SET Synchronise = 0 WHERE Nom_table = {0} AND Code_user = {1} AND Code_region_user = {2}", nomTable, codeUser, codeRegion) = 0 Then
+            db.ExecuteCommand("INSERT INTO ETAT_MAJ (Code_region_user, Code_user, Nom_table, Synchronise) VALUES ({0}, {1}, {2}, 0)", codeRegion, codeUser, nomTable)
+        End If
+    End Sub
 End Class
