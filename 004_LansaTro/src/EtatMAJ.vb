@@ -43,7 +43,7 @@ Public Class EtatMAJ
 
     Private _Nom_table As String
 
-    <Column(Storage:="_Nom_table")>
+    <Column(Storage:="_Nom_table", IsPrimaryKey:=True)>
     Public Property Nom_table() As String
         Get
             Return _Nom_table

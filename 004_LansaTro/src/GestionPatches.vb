@@ -22,6 +22,8 @@ Module GestionPatches
 
         AppliquerPatches6069()
 
+        AppliquerPatches7083()
+
     End Sub
 
 #End Region
@@ -185,6 +187,56 @@ Module GestionPatches
 
         Dim patch65 As New Patch65
         patch65.VerifierPatch()
+
+        Dim patch66 As New Patch66
+        patch66.VerifierPatch()
+
+        Dim patch67 As New Patch67
+        patch67.VerifierPatch()
+
+        Dim patch68 As New Patch68
+        patch68.VerifierPatch()
+
+        Dim patch69 As New Patch69
+        patch69.VerifierPatch()
+    End Sub
+
+    Public Sub AppliquerPatches7083()
+        Dim patch70 As New Patch70
+        patch70.VerifierPatch()
+
+        Dim patch71 As New Patch71
+        patch71.VerifierPatch()
+
+        Dim patch72 As New Patch72
+        patch72.VerifierPatch()
+
+        Dim patch73 As New Patch73
+        patch73.VerifierPatch()
+
+        Dim patch74 As New Patch74
+        patch74.VerifierPatch()
+
+        Dim patch75 As New Patch75
+        patch75.VerifierPatch()
+
+        Dim patch76 As New Patch76
+        patch76.VerifierPatch()
+
+        Dim patch77 As New Patch77
+        patch77.VerifierPatch()
+
+        Dim patch80 As New Patch80
+        patch80.VerifierPatch()
+
+        Dim patch81 As New Patch81
+        patch81.VerifierPatch()
+
+        Dim patch82 As New Patch82
+        patch82.VerifierPatch()
+
+        Dim patch83 As New Patch83
+        patch83.VerifierPatch()
     End Sub
 
 #End Region

@@ -192,7 +192,6 @@ Public MustInherit Class PreparationMaj
     ''' <summary>
     ''' Records in ETAT_MAJ that the table was exported for this user and region and is not yet
     ''' synchronised. ETAT_MAJ has no date column in this program, so dateFichier is not stored.
-    ''' SQL rather than the EtatMAJ entity, whose mapped key leaves out Nom_table.
     ''' </summary>
     Private Sub EcritEtatMAJTable(nomTable As String, codeUser As Integer, codeRegion As Integer, dateFichier As Date)
         If db.ExecuteCommand("UPDATE ETAT_MAJ SET Synchronise = 0 WHERE Nom_table = {0} AND Code_user = {1} AND Code_region_user = {2}", nomTable, codeUser, codeRegion) = 0 Then
