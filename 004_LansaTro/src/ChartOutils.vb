@@ -57,6 +57,13 @@ Module ChartOutils
         AddPoidsLines(chart, table, Function(ab) ab.UFL)
     End Sub
 
+    ''' <summary>
+    ''' The columns of bilan are the ration's rationing lines, whose requirement and supply are drawn.
+    ''' </summary>
+    Public Sub AddUFLRationnementLines(chart As XYLineChart, bilan As List(Of BilanRationnement), ration As Ration)
+        AddUFLRationnementLines(chart, ration.TableauRationnement.ListeLignes)
+    End Sub
+
     Public Sub AddPMSRationnementLines(chart As XYLineChart, table As List(Of LigneRationnement))
         AddPoidsLines(chart, table, Function(ab) ab.SystemeProteique.PMS)
     End Sub
@@ -79,6 +86,33 @@ Module ChartOutils
     Public Sub AddEpuisetteStadeLactationLines(chart As XYLineChart, listeDates As List(Of Date), listeValeurs1 As List(Of Single), nom1 As String,
                                                listeValeurs2 As List(Of Single), nom2 As String)
         AddEpuisetteLines(chart, listeDates, listeValeurs1, nom1, listeValeurs2, nom2, False)
+    End Sub
+
+    ''' <summary>
+    ''' The step's share of each sieving class (indicators 30 to 33, nutrients 136 to 133), the
+    ''' products' fresh-matter mean as GestionCalcul.RenvoieValeurTamisage takes it, and dashed
+    ''' bounds at minValeur and maxValeur.
+    ''' </summary>
+    Public Sub AddTailleDesParticulesLines(chart As XYLineChart, etapeCalcul As EtapeCalcul, minValeur As Single, maxValeur As Single)
+        If IsNothing(etapeCalcul) OrElse IsNothing(etapeCalcul.Donnees) Then Exit Sub
+        Dim produits = etapeCalcul.Donnees.ListeProduitCumulee
+        Dim totalMB = produits.Sum(Function(p) CSng(Val(p.Quantite_MB)))
+        Dim classes = NouvelleLigne(TraitementChaines.Traduire("Taille des particules", False, False, ""), Brushes.Blue)
+        Dim codes = {136, 135, 134, 133}
+        For i = 0 To codes.Length - 1
+            Dim code = codes(i)
+            Dim valeur = If(totalMB > 0, produits.Sum(Function(p) If(p.ListeNutrimentsProduit, New List(Of NutrimentsRationEnCours)).Where(Function(n) n.Code_nutriment = code).Sum(Function(n) n.ValeurMB) * Val(p.Quantite_MB)) / totalMB, 0)
+            classes.Points.Add(New Point(i + 1, valeur))
+        Next
+        chart.Lignes.Add(classes)
+        For Each borne In {minValeur, maxValeur}
+            Dim ligne = NouvelleLigne(Format(borne, "0.##"), Brushes.Gray)
+            ligne.StrokeDashArray = New DoubleCollection({4, 2})
+            ligne.Points.Add(New Point(1, borne))
+            ligne.Points.Add(New Point(codes.Length, borne))
+            chart.Lignes.Add(ligne)
+        Next
+        chart.RedrawPlotLines()
     End Sub
 
     ''' <summary>

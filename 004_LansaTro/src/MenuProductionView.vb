@@ -106,6 +106,16 @@ Public Class MenuProductionView
     End Function
 
     ''' <summary>
+    ''' After the ration's production changed: the lists that follow the production are reloaded
+    ''' and the choices below it cleared, the breed included, as on the ration.
+    ''' </summary>
+    Public Sub ChangerProduction()
+        RaceChoisie = Nothing
+        OnPropertyChanged("RaceChoisie")
+        ProductionChoisie = _productionChoisie
+    End Sub
+
+    ''' <summary>
     ''' Lets the choice be changed again.
     ''' </summary>
     Public Sub Actiter()

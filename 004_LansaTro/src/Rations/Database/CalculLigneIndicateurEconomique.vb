@@ -126,5 +126,24 @@ Partial Public Class CalculLigneIndicateurEconomique
         End Set
     End Property
 
+    Public ReadOnly Property LigneIndicateurEconomiqueX As LigneIndicateurEconomique
+        Get
+            Return New LigneIndicateurEconomique With {.Code_ligne_indicateur_economique = Code_ligne_indicateur_economique}
+        End Get
+    End Property
+
+End Class
+
+''' <summary>
+''' An economic indicator line (LIGNE_INDICATEUR_ECONOMIQUE), named through the translations.
+''' </summary>
+Public Class LigneIndicateurEconomique
+    Public Property Code_ligne_indicateur_economique As Integer
+
+    Public ReadOnly Property NomTraduction As String
+        Get
+            Return GestionDonnees.RenvoieNom(Code_ligne_indicateur_economique, "LIGNE_INDICATEUR_ECONOMIQUE")
+        End Get
+    End Property
 End Class
 End Namespace
