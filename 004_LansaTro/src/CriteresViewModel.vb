@@ -141,6 +141,17 @@ Public Class CriteresViewModel
         Return builder
     End Function
 
+    Public Property ListeCalculCritereInitial As List(Of CalculCritere)
+    Public Property ListeCalculCritereEconomiqueInitial As List(Of CalculCritereEconomique)
+    Public Property ListeCalculCritereElevageInitial As List(Of CalculCritereElevage)
+
+    ''' <summary>Keeps a copy of the three criteria lists as they stand once the calculation is loaded.</summary>
+    Public Sub SauvegarderListesCriteresInitial()
+        ListeCalculCritereInitial = FunctionsApplication.CloneListe(Of CalculCritere)(ListeCalculCritere)
+        ListeCalculCritereEconomiqueInitial = FunctionsApplication.CloneListe(Of CalculCritereEconomique)(ListeCalculCritereEconomique)
+        ListeCalculCritereElevageInitial = FunctionsApplication.CloneListe(Of CalculCritereElevage)(ListeCalculCritereElevage)
+    End Sub
+
     ''' <summary>True when every production, economic and husbandry criterion lies within its bounds (CalculCritereCommun.ValiderCritere); stops at the first that doesn't.</summary>
     Public Function ValiderCriteres() As Boolean
         Return Me.ListeCalculCritere.Cast(Of CalculCritereCommun).Concat(Me.ListeCalculCritereEconomique).Concat(Me.ListeCalculCritereElevage).All(Function(c) c.ValiderCritere())

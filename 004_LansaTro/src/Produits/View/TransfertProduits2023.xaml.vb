@@ -1145,7 +1145,7 @@ Namespace Produits.View
                     Try
                         _logger.CloseLog()
                         If GestionInterfaces.ApplicationJalveLio.Lornenia Then
-                            NavigationService.Navigate(New View.ProduitVide())
+                            NavigationService.Navigate(New ProduitVide())
                         Else
                             NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
                         End If
