@@ -267,6 +267,51 @@ Partial Public Class ModelesImpression
         End If
     End Sub
 
+    ''' <summary>
+    ''' The data printed on each page, as the printing reads it: the ration (step 4.5) or the
+    ''' complementation step at one of its levels (NIVEAU_CI of the ticked productions).
+    ''' </summary>
+    Private Sub ChargerListeNiveauCI()
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Dim etapes = {Declarations.CodesEtapesCalcul.etape45, Declarations.CodesEtapesCalcul.etape8}.Select(Function(c) New KeyValuePair(Of Integer, String)(c, GestionDonnees.RenvoieNom(CInt(c), "ETAPE_CALCUL"))).ToList
+        Dim productions = If(ProductionEnCours, New List(Of Production)).Where(Function(p) p.Etat.EstSelectionne).Select(Function(p) p.Code_production).ToList
+        Dim niveaux = db.NiveauCI.Where(Function(n) n.Code_etape_calcul = Declarations.CodesEtapesCalcul.etape8 AndAlso productions.Contains(n.Code_production)).OrderBy(Function(n) n.Code_production).ThenBy(Function(n) n.Ordre_affichage).ToList
+        For Each cbo In {cboRation_Page1, cboRation_Page2, cboRation_Page3}
+            cbo.DisplayMemberPath = "Value"
+            cbo.SelectedValuePath = "Key"
+            cbo.ItemsSource = etapes
+        Next
+        For Each cbo In {cboNiveau_Page1, cboNiveau_Page2, cboNiveau_Page3}
+            cbo.DisplayMemberPath = "Valeur"
+            cbo.SelectedValuePath = "Code_niveau_CI"
+            cbo.ItemsSource = niveaux
+        Next
+    End Sub
+
+    ''' <summary>Shows the template's choice for each page.</summary>
+    Private Sub ChargerRation()
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        If IsNothing(ModeleEnCours) Then Exit Sub
+        For Each page In {Tuple.Create(cboRation_Page1, cboNiveau_Page1, ModeleEnCours.Code_etape_page1, ModeleEnCours.Code_niveau_CI_page1),
+                          Tuple.Create(cboRation_Page2, cboNiveau_Page2, ModeleEnCours.Code_etape_page2, ModeleEnCours.Code_niveau_CI_page2),
+                          Tuple.Create(cboRation_Page3, cboNiveau_Page3, ModeleEnCours.Code_etape_page3, ModeleEnCours.Code_niveau_CI_page3)}
+            If Not IsNothing(page.Item3) Then page.Item1.SelectedValue = CInt(page.Item3)
+            If Not IsNothing(page.Item4) Then page.Item2.SelectedValue = CInt(page.Item4)
+        Next
+    End Sub
+
+    ''' <summary>Writes each page's choice into the template; a level only goes with the complementation step.</summary>
+    Private Sub SauvegarderRation()
+        Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        If IsNothing(ModeleEnCours) Then Exit Sub
+        ModeleEnCours.Code_etape_page1 = cboRation_Page1.SelectedValue
+        ModeleEnCours.Code_etape_page2 = cboRation_Page2.SelectedValue
+        ModeleEnCours.Code_etape_page3 = cboRation_Page3.SelectedValue
+        ModeleEnCours.Code_niveau_CI_page1 = If(cboRation_Page1.SelectedIndex = 1, cboNiveau_Page1.SelectedValue, Nothing)
+        ModeleEnCours.Code_niveau_CI_page2 = If(cboRation_Page2.SelectedIndex = 1, cboNiveau_Page2.SelectedValue, Nothing)
+        ModeleEnCours.Code_niveau_CI_page3 = If(cboRation_Page3.SelectedIndex = 1, cboNiveau_Page3.SelectedValue, Nothing)
+    End Sub
+
     Private Sub ChkImageFondClick(sender As Object, e As RoutedEventArgs) Handles chkImageFond.Click
         MiseAJoursImageFond()
     End Sub
