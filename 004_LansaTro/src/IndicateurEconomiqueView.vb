@@ -19,7 +19,7 @@ Public Class IndicateurEconomiqueView
         ' The litre price is criterion 1 for milk productions and 3 for meat ones, as in BilletBanque.
         Dim codePrix = If({20, 22, 24, 26, 28, 52}.Contains(codeProduction), 3, 1)
         Dim prix = If(criteres, New List(Of CalculCritereEconomique)).FirstOrDefault(Function(c) c.Code_critere_economique = codePrix)
-        troisChiffres = Not IsNothing(prix) AndAlso prix.nbDecimales.GetValueOrDefault >= 3
+        troisChiffres = Not IsNothing(prix) AndAlso If(prix.nbDecimales, If(prix.CritereEconomiqueX?.NB_decimales, 0)) >= 3
         If IsNothing(donnees) OrElse IsNothing(donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateurEconomique) Then Exit Sub
 
         Dim phase = If(ration.RationBiPhase, If(ration.PremierePhase, 1, 2), 0)
