@@ -338,4 +338,12 @@ Partial Public Class ModelesImpression
 
 #End Region
 
+    ''' <summary>The templates of this version hold no free fields: there is no list to load.</summary>
+    Private Sub ChargerListeChampsLibres()
+    End Sub
+
+    ''' <summary>The templates of this version hold no crop rotations: there is no list to load.</summary>
+    Private Sub ChargerListeAssolements()
+    End Sub
+
 End Class

@@ -188,4 +188,24 @@ Partial Public Class Param_Contraintes
 
 #End Region
 
+    ''' <summary>
+    ''' The chosen production's levels head the columns; one row per nutrient that has a fixed need
+    ''' for the production and breed, with its value at each level.
+    ''' </summary>
+    Private Sub ChargerListeContraintes()
+        Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+        Try
+            listeNiveau = (From n In Declarations.db.NiveauProduction Where n.Code_production = ProductionEnCours.Code_production Order By n.Code_niveau).ToList()
+            Dim besoins = (From b In Declarations.db.GetTable(Of BesoinFixe)() Where b.Code_production = ProductionEnCours.Code_production And b.Code_race = RaceEnCours.Code_race).ToList()
+            Dim valeur = Function(codeNutriment As Integer, i As Integer) If(i < listeNiveau.Count, besoins.Where(Function(b) b.Code_nutriment = codeNutriment And b.Code_niveau = listeNiveau(i).Code_niveau).Select(Function(b) CType(b.Valeur, Single?)).FirstOrDefault, Nothing)
+            listeNutriment = (From n In Declarations.db.Nutriment.ToList() Where besoins.Any(Function(b) b.Code_nutriment = n.Code_nutriment) Order By n.Nom
+                              Select New Contrainte With {.Code_nutriment = n.Code_nutriment, .Nutriment = n.Nom, .Niveau1 = valeur(n.Code_nutriment, 0), .Niveau2 = valeur(n.Code_nutriment, 1), .Niveau3 = valeur(n.Code_nutriment, 2), .Niveau4 = valeur(n.Code_nutriment, 3)}).ToList()
+            ValeurSource = listeNutriment
+            dgContraintes.ItemsSource = listeNutriment
+            grdContraintes.Visibility = Windows.Visibility.Visible
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+        End Try
+    End Sub
+
 End Class

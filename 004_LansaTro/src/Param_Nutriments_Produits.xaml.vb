@@ -31,6 +31,11 @@ Partial Public Class Param_Nutriments_Produits
 
     End Sub
 
+    ''' <summary>From the product list: the table loads the location's products itself, so only the location is kept.</summary>
+    Public Sub Init(page As Page, quoi As Declarations.Location, produits As List(Of Produits.Model.ProduitMetier), archives As Boolean, mineraux As Boolean, horsEuro As Boolean)
+        Init(TryCast(page, Param_Produit), quoi)
+    End Sub
+
     ''' <summary>
     ''' Retourne un event à mettre dans les page children
     ''' </summary>
