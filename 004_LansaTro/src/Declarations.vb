@@ -727,6 +727,13 @@ Public Module Declarations
     Public REP_APPLI As String
     Public REP_TRADUCTION As String
 
+    'Images (REP_PP) and translated labels (REP_TRADUC...) that the markup binds by name
+    Public ReadOnly REP_PP As New RepertoireParNom(Function(nom) FunctionsApplication.LoadImageFromFile("/Images/" & nom & ".png"))
+    Public ReadOnly REP_TRADUC As New RepertoireParNom(Function(nom) TraitementChaines.Traduire(nom.Replace("_", " ")))
+    Public ReadOnly REP_TRADUC_BOUTONS As RepertoireParNom = REP_TRADUC
+    Public ReadOnly REP_TRADUC_ABRV As RepertoireParNom = REP_TRADUC
+    Public ReadOnly REP_TRADUC_LABELS As RepertoireParNom = REP_TRADUC
+
     'Nom de la base (on utilise aussi Nom_base)
     Public ANCIEN_NOM_BASE As String
 
