@@ -10,6 +10,12 @@ Partial Public Class Verilait
 
 #End Region
 
+    ''' <summary>
+    ''' True asks for the short form that Camembert shows (value and name, no dial); Verilait
+    ''' shows only its value, so both forms are the same.
+    ''' </summary>
+    Public Property Collapsed As Boolean
+
 #Region "Constructeur"
 
     Public Sub New()
