@@ -729,7 +729,7 @@ Public Module Declarations
 
     'Images (REP_PP) and translated labels (REP_TRADUC...) that the markup binds by name
     Public ReadOnly REP_PP As New RepertoireParNom(Function(nom) FunctionsApplication.LoadImageFromFile("/Images/" & nom & ".png"))
-    Public ReadOnly REP_TRADUC As New RepertoireParNom(Function(nom) TraitementChaines.Traduire(nom.Replace("_", " ")))
+    Public ReadOnly REP_TRADUC As New RepertoireParNom(Function(nom) TraitementChaines.Traduire(RepertoireParNom.Libelle(nom)))
     Public ReadOnly REP_TRADUC_BOUTONS As RepertoireParNom = REP_TRADUC
     Public ReadOnly REP_TRADUC_ABRV As RepertoireParNom = REP_TRADUC
     Public ReadOnly REP_TRADUC_LABELS As RepertoireParNom = REP_TRADUC

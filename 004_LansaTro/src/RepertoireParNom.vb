@@ -17,4 +17,13 @@ Public Class RepertoireParNom
         result = regle(binder.Name)
         Return True
     End Function
+
+    ''' <summary>
+    ''' The words a member name stands for: underscores read as spaces, a capital after a
+    ''' lower-case letter starts a new word in lower case ("CumulerProduits_CI" gives
+    ''' "Cumuler produits CI").
+    ''' </summary>
+    Public Shared Function Libelle(ByVal nom As String) As String
+        Return Text.RegularExpressions.Regex.Replace(nom.Replace("_", " "), "(?<=[a-z])[A-Z]", Function(m) " " & LCase(m.Value))
+    End Function
 End Class
