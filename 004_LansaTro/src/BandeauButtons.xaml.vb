@@ -619,6 +619,91 @@ Public Class BandeauButtons
     Private ButtonsView As ButtonsView
 
 
+    ''' <summary>
+    ''' Set by a screen's XAML on the band. SetCurrentValue keeps the buttons' bindings, so the view
+    ''' installed by the next InitXxx still shows or hides them. A button's popup is its tooltip.
+    ''' </summary>
+    Public Property PrintVisibility As Visibility
+        Get
+            Return btnImprimer.Visibility
+        End Get
+        Set(value As Visibility)
+            btnImprimer.SetCurrentValue(VisibilityProperty, value)
+        End Set
+    End Property
+
+    Public Property SupprimerVisibility As Visibility
+        Get
+            Return btnSupprimer.Visibility
+        End Get
+        Set(value As Visibility)
+            btnSupprimer.SetCurrentValue(VisibilityProperty, value)
+        End Set
+    End Property
+
+    Public Property FermerVisibility As Visibility
+        Get
+            Return btnFermer.Visibility
+        End Get
+        Set(value As Visibility)
+            btnFermer.SetCurrentValue(VisibilityProperty, value)
+        End Set
+    End Property
+
+    Public Property MenuVisibility As Visibility
+        Get
+            Return btnMenu.Visibility
+        End Get
+        Set(value As Visibility)
+            btnMenu.Visibility = value
+        End Set
+    End Property
+
+    Public Property PopupPrintTexte As String
+        Get
+            Return CStr(btnImprimer.ToolTip)
+        End Get
+        Set(value As String)
+            btnImprimer.ToolTip = value
+        End Set
+    End Property
+
+    Public Property PopupSupprimerTexte As String
+        Get
+            Return CStr(btnSupprimer.ToolTip)
+        End Get
+        Set(value As String)
+            btnSupprimer.ToolTip = value
+        End Set
+    End Property
+
+    Public Property PopupMenuTexte As String
+        Get
+            Return CStr(btnMenu.ToolTip)
+        End Get
+        Set(value As String)
+            btnMenu.ToolTip = value
+        End Set
+    End Property
+
+    Public Property PopupPrintVisibility As Visibility
+        Get
+            Return If(ToolTipService.GetIsEnabled(btnImprimer), Visibility.Visible, Visibility.Collapsed)
+        End Get
+        Set(value As Visibility)
+            ToolTipService.SetIsEnabled(btnImprimer, value = Visibility.Visible)
+        End Set
+    End Property
+
+    Public Property PopupSupprimerVisibility As Visibility
+        Get
+            Return If(ToolTipService.GetIsEnabled(btnSupprimer), Visibility.Visible, Visibility.Collapsed)
+        End Get
+        Set(value As Visibility)
+            ToolTipService.SetIsEnabled(btnSupprimer, value = Visibility.Visible)
+        End Set
+    End Property
+
     ''' <summary>The import button has no visibility in the buttons view; it is shown directly.</summary>
     Public Sub AfficherBtnImport()
         btnImport.Visibility = Visibility.Visible

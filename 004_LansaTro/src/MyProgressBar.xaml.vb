@@ -33,6 +33,16 @@ Public Class MyProgressBar
 
     End Sub
 
+    ''' <summary>Whether the header line (Entete) shows under the bar.</summary>
+    Public Property EnteteVisible As Visibility
+        Get
+            Return lblProgress.Visibility
+        End Get
+        Set(value As Visibility)
+            lblProgress.Visibility = value
+        End Set
+    End Property
+
 #Region "Functions"
 
     Public Sub NettoyerProgressBar()
