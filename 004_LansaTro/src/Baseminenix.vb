@@ -36,7 +36,7 @@ Public Class Baseminenix
     End Sub
 
     Public Sub New(ByVal database As String)
-        MyBase.New(New System.Data.SqlServerCe.SqlCeConnection(database))
+        MyBase.New(New System.Data.SqlServerCe.SqlCeConnection(If(database.Contains("="), database, "Data Source=" & database)))
     End Sub
 
 End Class

@@ -237,8 +237,9 @@ Public Class Basesandeasy
         Me.New(REPERTOIRE_BASE & "\" & NOM_BASE)
     End Sub
 
+    ''' <summary>The database file, or a whole connection string.</summary>
     Public Sub New(ByVal database As String)
-        MyBase.New(New System.Data.SqlServerCe.SqlCeConnection(database))
+        MyBase.New(New System.Data.SqlServerCe.SqlCeConnection(If(database.Contains("="), database, "Data Source=" & database)))
     End Sub
 
 End Class
