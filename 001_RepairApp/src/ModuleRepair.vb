@@ -18,8 +18,7 @@ Module ModuleRepair
         Dim dossierAppTemp As String = dossierProgramme + "ApplicationTemp"
         Dim dossierTemp As String = dossierProgramme + "temp"
         Dim fichierDownload As String = "majcaltalin.zip"
-        ' The log lives in the temp folder. If that folder does not exist yet, InitLog swallows
-        ' the error and the messages from this run reach no file.
+        ' The log lives in the temp folder, which InitLog creates when it does not exist yet.
         InitLog()
         '----------------------------------------------
         'RECUPERE LES FICHIERS IMPORTANTS POUR L'EXE
@@ -358,6 +357,7 @@ Module ModuleRepair
         Dim fs As FileStream = Nothing
         Try
             Dim logpath As String = "err.txt"
+            Directory.CreateDirectory(_okok + "\" + _path)
             ' OpenOrCreate followed by SetLength(0) empties the log from any previous run.
             fs = New FileStream(_okok + "\" + _path + "\" + logpath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             fs.SetLength(0)

@@ -54,12 +54,12 @@ Public Class RepairTests
     End Sub
 
     <Fact>
-    Public Sub RepairWithoutTempFolderCompletesWithoutLog()
+    Public Sub RepairWithoutTempFolderCreatesItAndWritesTheLog()
         Dim root As String = NewProgramFolder(False)
         RunRepair(root)
         Dim prog As String = root & "/SOLVIVIA Innovation/Caltalin/"
         Assert.True(File.Exists(prog & "Donnees/lisezmoi.txt"))
         Assert.True(Directory.Exists(prog & "temp"))
-        Assert.False(File.Exists(prog & "temp/err.txt"))
+        Assert.Contains("L'application est installé", File.ReadAllText(prog & "temp/err.txt"))
     End Sub
 End Class
