@@ -98,8 +98,8 @@ Public Class Installer
     Private Shared Sub DeleteIcons()
 
 
-        For Each Repertoire In {Environment.GetFolderPath(Environment.SpecialFolder.Desktop)}
-            For Each Names In {"Sandifeed", "Vigafeed", "Ration"}
+        For Each Repertoire In {Environment.GetFolderPath(Environment.SpecialFolder.Desktop), Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory)}
+            For Each Names In {"Sandifeed", "Sandifeed - Version de test", "Vigafeed", "Ration"}
                 Try
                     If Dir(Repertoire & "\" & Names & ".appref-ms") <> "" Then
                         File.Delete(Repertoire & "\" & Names & ".appref-ms")
@@ -122,6 +122,9 @@ Public Class Installer
         For Each Repertoire In {Environment.GetFolderPath(Environment.SpecialFolder.Programs)}
             If Directory.Exists(Repertoire & "\SOLVIVIA Innovation\Sandifeed") Then
                 Directory.Delete(Repertoire & "\SOLVIVIA Innovation\Sandifeed", True)
+            End If
+            If Directory.Exists(Repertoire & "\SOLVIVIA Innovation\SandifeedTest") Then
+                Directory.Delete(Repertoire & "\SOLVIVIA Innovation\SandifeedTest", True)
             End If
         Next
 
