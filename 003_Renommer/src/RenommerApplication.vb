@@ -11,6 +11,7 @@ Module RenommerApplication
     Dim applicationPath As String
 
     Dim applicationName As String = ""
+    Dim deplacementIncomplet As Boolean = False
     Sub Main()
         Try
 
@@ -41,8 +42,7 @@ Module RenommerApplication
                 End
             End Try
 
-            ' err.txt lives in root\temp. If that folder is missing, InitLog swallows the error
-            ' and the log is never written to a file.
+            ' err.txt lives in root\temp, which InitLog creates when it is missing.
             InitLog()
             applicationPath = GetApplicationPath()
             EcritLog(applicationPath)
@@ -140,7 +140,11 @@ Module RenommerApplication
                 ' nothing could be moved out, staging is skipped.
                 If MoveFolder(applicationPath, applicationTempFolder) Then
                     EcritLog("Dossier deplace : " & applicationPath)
-                    MoveFolder(applicationPath & "ApplicationTemp", applicationPath)
+                    deplacementIncomplet = False
+                    If Not MoveFolder(applicationPath & "ApplicationTemp", applicationPath) OrElse deplacementIncomplet Then
+                        EcritLog("Installation incomplete")
+                        Return False
+                    End If
                     EcritLog("Dossier deplace : " & applicationPath & "ApplicationTemp")
 
 
@@ -150,6 +154,7 @@ Module RenommerApplication
         Catch ex As Exception
             MsgBox(ex.Message)
             EcritLog(ex.Message)
+            Return False
         End Try
         EcritLog("Installation fini")
         Return True
@@ -206,6 +211,7 @@ Module RenommerApplication
 
                                 EcritLog(ex2.Message)
                                 EcritLog("Fichier n'est pas deplace : " & file)
+                                deplacementIncomplet = True
                             End Try
                         End Try
                     End If
@@ -239,6 +245,7 @@ Module RenommerApplication
                             EcritLog("Nettoyage fini : " & source & "/" & name)
                         Catch ex2 As Exception
                             EcritLog(ex2.Message)
+                            deplacementIncomplet = True
                         End Try
 
 
@@ -260,6 +267,7 @@ Module RenommerApplication
 
                         EcritLog(ex2.Message)
                         EcritLog("Fichier n'est pas deplace : " & IO.Path.Combine(source, applicationName))
+                        deplacementIncomplet = True
                     End Try
                 End Try
                 EcritLog("Ficher exe n'existe pas")
@@ -337,6 +345,7 @@ Module RenommerApplication
         Dim logFile As String = "err.txt"
         Dim TraceStream As FileStream = Nothing
         Try
+            Directory.CreateDirectory(currentFolder & "\" & dossierTemp)
             ' OpenOrCreate with SetLength(0) discards the previous run's log. FileShare.ReadWrite
             ' lets EnvoieLogInstallation copy the file while this stream holds it open.
             TraceStream = New FileStream(currentFolder & "\" & dossierTemp & "\" & logFile, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
