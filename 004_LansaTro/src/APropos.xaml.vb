@@ -56,7 +56,7 @@ Partial Public Class APropos
     Private Sub Image1_MouseLeave(sender As Object, e As MouseEventArgs) Handles Image1.MouseLeave
         ' Mouse.OverrideCursor applies to the whole application, so it must be reset on leave or
         ' the hand stays over every control.
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     Private Sub Image1_MouseMove(sender As Object, e As MouseEventArgs) Handles Image1.MouseMove
@@ -83,7 +83,7 @@ Partial Public Class APropos
     End Sub
 
     Private Sub imgCynobex_MouseLeave(sender As Object, e As MouseEventArgs) Handles imgCynobex.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
 
     End Sub
 
