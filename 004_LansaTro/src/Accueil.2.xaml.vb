@@ -64,13 +64,14 @@ Partial Public Class Accueil
         ' Cet appel est requis par le concepteur.
         GestionApplication.EcritLog(MyClass.GetType.Name & ":New")
         Try
-            ' A failure in InitializeComponent is only logged. Construction goes on to
-            ' TraduireForm, and only an error there reaches the message box.
+            ' A failure in InitializeComponent is logged, then passed on to the message box below.
+            ' Otherwise construction goes on to TraduireForm, whose errors also reach it.
             Try
                 InitializeComponent()
                 ' Ajoutez une initialisation quelconque après l'appel InitializeComponent().
             Catch e As Exception
                 Logger.ErrorWithoutMessage(e, System.Reflection.MethodBase.GetCurrentMethod)
+                Throw
             End Try
             GestionApplication.TraduireForm(Me)
         Catch e As Exception
@@ -133,10 +134,9 @@ Partial Public Class Accueil
 
             Else
                 MsgBox(TraitementChaines.TradSansBase("La base") & " " & sender.Header & " " & TraitementChaines.TradSansBase("n'existe pas, il va falloir indiquer où se trouve cette base !"), MsgBoxStyle.OkOnly, Nothing)
-                ' The result of this call is not kept, so reussi stays False on this path.
-                ' ApresChangementBase then skips the product and breeder checks even if a base
-                ' gets opened here.
-                GestionBase.ChangerBase("")
+                ' The result of this call is kept in reussi, so ApresChangementBase runs the
+                ' product and breeder checks when a base gets opened here.
+                reussi = GestionBase.ChangerBase("")
             End If
             ApresChangementBase(reussi)
         Catch ex As Exception
@@ -482,8 +482,7 @@ Partial Public Class Accueil
 
     ''' <summary>
     ''' The wait cursor is set before the Yes/No question, so it stays up while the box is open.
-    ''' Both answers reach the reset below, but an exception skips that reset and leaves the wait
-    ''' cursor in place.
+    ''' Both answers reach the reset below, and an exception also clears the override.
     ''' </summary>
     Private Sub ForcerRecupAppuis(sender As Object, e As RoutedEventArgs)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
@@ -512,8 +511,9 @@ Partial Public Class Accueil
             ' This runs on every non-failing path, including "No" and nothing to fetch, so the
             ' label never stays visible after the handler.
             lblPatience.Visibility = Windows.Visibility.Collapsed
-            System.Windows.Input.Mouse.OverrideCursor = Cursors.Arrow
+            System.Windows.Input.Mouse.OverrideCursor = Nothing
         Catch ex As Exception
+            System.Windows.Input.Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, Nothing)
             GestionApplication.EcritLog(ex.ToString)
         End Try
