@@ -236,14 +236,14 @@ Partial Public Class Accueil
     End Sub
 
     ''' <summary>
-    ''' End runs after the Try block, so the process stops even when QuitterAppli throws or returns
-    ''' False. End skips the Closing handler and WPF shutdown.
+    ''' End runs after the Try block, so the process stops even when QuitterAppli throws. When it
+    ''' returns False the sub leaves without ending. End skips the Closing handler and WPF shutdown.
     ''' </summary>
     Private Sub BtnQuitteClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Try
-            QuitterAppli()
+            If Not QuitterAppli() Then Exit Sub
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, Nothing)
             EcritLog(ex.ToString)
@@ -386,9 +386,10 @@ Partial Public Class Accueil
                     Dim aLienHeracles As New LienHeracles()
                     aLienHeracles.SetAlarm(TraitementChaines.Traduire("Cet éleveur n'a pas de correspondance dans HERACLES. ", False, False, "") & TraitementChaines.Traduire("Associez-le depuis cet écran...", False, False, ""))
                     fraCadreCentral.Navigate(aLienHeracles)
+                    Exit Sub
                 End If
 
-                ' The lookup is repeated, and its result alone decides what follows. If it still
+                ' The lookup is repeated, and its result alone decides what follows. If it now
                 ' finds nothing, End stops the process immediately, without Closing or
                 ' QuitterAppli.
                 Eleveur = EleveurViewModel.GetElementByCodeHeracles(CODE_HERACLES_ELEVEUR, -1, -1)
