@@ -677,6 +677,7 @@ Public Class AccueilView
         End If
 
         ' Menu item specifique a la prise en compte de l'application Icownic
+        MnuParametresIcownicVisibility = Visibility.Collapsed
         If l_EstApplicationIcownic = True Then
             MnuSandifeedOnlyVisibility = Visibility.Collapsed
             MnuIcownicOnlyVisibility = Visibility.Visible
