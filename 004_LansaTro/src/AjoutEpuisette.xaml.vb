@@ -590,6 +590,7 @@ Public Class AjoutEpuisette
                                 If Not EnregistrerModifications() Then
                                     Return False
                                 End If
+                                Return BtnFermerClick(ucBandeauButtons.btnEnregistrer, New RoutedEventArgs)
                             ' MessageBoxResult.Cancel is 2: stay on the page, and a navigation in
                             ' progress is cancelled.
                             Case 2
