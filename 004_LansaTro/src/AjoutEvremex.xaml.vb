@@ -263,8 +263,8 @@ Public Class AjoutEvremex
             Dim lstMix3 As List(Of EvremexMix) = ViewModel.GetListeMix3()
             cboMix3.ItemsSource = lstMix3
 
-            ' Here row 3 follows only whether any third additive is available.
-            If lstMix3.Count = 0 Then
+            ' Row 3 is shown only when a third additive is available and Mix 2 is filled.
+            If lstMix3.Count = 0 OrElse IsNothing(cboMix2.SelectedItem) Then
                 grdMix3.Visibility = Windows.Visibility.Collapsed
             Else
                 grdMix3.Visibility = Windows.Visibility.Visible
