@@ -41,13 +41,13 @@ Public Class ApplicationLorneniaParClient
 
     ''' <summary>
     ''' From a name, the code is taken from the matching presentation and stays 0 when none matches.
-    ''' From a code, the name is never filled in, so Societe and Logo_application return "".
+    ''' From a code, the name is taken from the matching presentation and stays "" when none matches.
     ''' </summary>
     Private Sub InitProprietesPresentation()
         If _societe = "" AndAlso _codePresentation <> 0 Then
             Dim presentation = PresentationRepository.GetElementByCode(_codePresentation)
             If Not IsNothing(presentation) Then
-                _codePresentation = presentation.Code_presentation
+                _societe = presentation.Nom
             End If
         ElseIf _codePresentation = 0 And _societe <> "" Then
             Dim presentation = PresentationRepository.GetElementBySociete(_societe)
