@@ -338,7 +338,7 @@ Public Class Atelier : Inherits SelectableItem
         Else
             If Not IsNothing(ListeIndicateurs) Then Return False
         End If
-        If Statut <> obj.Statut Then Return False
+        If Not Nullable.Equals(Statut, obj.Statut) Then Return False
         Return True
     End Function
 
