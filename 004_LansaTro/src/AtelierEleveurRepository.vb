@@ -86,8 +86,8 @@ Public Class AtelierEleveurRepository
             Dim nb As Integer = (From listeAt In db.AtelierEleveur, app In db.AtelierApplicationJALVELIO
                                  Where listeAt.Code_eleveur = codeEleveur And listeAt.Code_user = CODE_TECHNICIEN_BASE And listeAt.Code_region_user = CODE_REGION_BASE _
                                           And listeAt.Code_atelier = codeAtelier And app.Code_atelier = listeAt.Code_atelier And app.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application).Count
-            ' Only exactly one matching link counts as present; zero or several return False.
-            If nb = 1 Then Return True
+            ' One or more matching links count as present; zero returns False.
+            If nb > 0 Then Return True
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
@@ -173,6 +173,8 @@ Public Class AtelierEleveurRepository
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
