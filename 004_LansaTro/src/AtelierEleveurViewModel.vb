@@ -26,11 +26,11 @@ Public Class AtelierEleveurViewModel
     Public Shared Function IsAtelierPresent(ByVal codeEleveur As Integer, ByVal codeAtelier As Integer) As Boolean
         GestionApplication.EcritLog(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & ":" & System.Reflection.MethodBase.GetCurrentMethod().Name)
         Try
-            ' True only when exactly one matching row exists. Zero rows, several rows or an error
+            ' True when at least one matching row exists. Zero rows or an error
             ' give False.
             If (From listeAt In db.AtelierEleveur
                 Where (listeAt.Code_eleveur = codeEleveur) And (listeAt.Code_user = CODE_TECHNICIEN_BASE) And (listeAt.Code_region_user = CODE_REGION_BASE) And (listeAt.Code_atelier = codeAtelier)
-                ).Count = 1 Then Return True
+                ).Count >= 1 Then Return True
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, Nothing)
             GestionApplication.EcritLog(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & ":" & System.Reflection.MethodBase.GetCurrentMethod().Name & ": " & ex.Message)
