@@ -71,7 +71,8 @@ Public Class AtelierRepository
             'On vérifie d'abord si le technicien a des ateliers de spécifiés dans ses droits d'accès
             Dim listeatelieratechnicien = (From source In db.AtelierTechnicien
                                            Where source.Code_technicien = GestionInterfaces.CodeTechnicienDroitDAccess And
-                                           source.Code_region = CODE_REGION_BASE
+                                           source.Code_region = CODE_REGION_BASE And
+                                           source.Inactif = False
                                            Select source).ToList
 
             'S'il n'y en a pas, en met tous ceux de la region par defaut
@@ -81,9 +82,8 @@ Public Class AtelierRepository
                             Where source.Inactif.GetValueOrDefault = False
                                     Select source.Code_atelier).ToList
             Else
-               ' Only the technician's own rows are used here, even when all of them are inactive.
-               ' In that case the list is empty, and callers read an empty list as no restriction
-               ' at all.
+               ' Only the technician's own active rows are used here. When none of them is active,
+               ' the region defaults above apply instead.
                listeAtelierDispo = (From source In listeatelieratechnicien
                                     Where Not source.Inactif
                                     Select source.Code_atelier).ToList
