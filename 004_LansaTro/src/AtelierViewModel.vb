@@ -152,12 +152,14 @@ Public Class AtelierViewModel
                         ' In test mode the first workshop still in use stops the loop with False
                         ' and no message is shown.
                         If test Then
+                            DiscardInsertsAndDeletes()
                             Return False
                         End If
                     End If
                 Else
                     message &= apSel.Nom & vbCrLf
                     If test Then
+                        DiscardInsertsAndDeletes()
                         Return False
                     End If
                 End If
@@ -268,6 +270,7 @@ Public Class AtelierViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
@@ -279,6 +282,7 @@ Public Class AtelierViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
