@@ -113,8 +113,9 @@ Public Class CalculViewModel
                 myBaseConnector.LanceRequete("Delete from Nutriment_Calcul where Code_calcul = " & codeCalcul & " And Code_user = " & codeUser & " And Code_region_user = " & codeRegionUser)
                 myBaseConnector.LanceRequete("Delete from Calcul_periode_engraissement where Code_calcul = " & codeCalcul & " And Code_user = " & codeUser & " And Code_region_user = " & codeRegionUser)
                 myBaseConnector.LanceRequete("Delete from Commentaire_calcul where Code_calcul = " & codeCalcul & " And Code_user = " & codeUser & " And Code_region_user = " & codeRegionUser)
-                ' CDC rows are removed through their own repository, still before the Calcul row.
-                BaseRepository.CDCCalculRepository.SupprimerCDCSQL(codeCalcul, codeUser, codeRegionUser)
+                ' CDC rows are removed through their own repository, still before the Calcul row,
+                ' which stays when they could not be removed.
+                If Not BaseRepository.CDCCalculRepository.SupprimerCDCSQL(codeCalcul, codeUser, codeRegionUser) Then Return False
                 myBaseConnector.LanceRequete("Delete from Calcul where Code_calcul = " & codeCalcul & " And Code_user = " & codeUser & " And Code_region_user = " & codeRegionUser)
 
                 Return True

@@ -2,7 +2,7 @@
 Namespace BaseRepository
 Public Class CDCCalculRepository
 
-    Friend Shared Sub SupprimerCDCSQL(ByVal codeCalcul As Integer, ByVal code_user As Integer, ByVal code_region_user As Integer)
+    Friend Shared Function SupprimerCDCSQL(ByVal codeCalcul As Integer, ByVal code_user As Integer, ByVal code_region_user As Integer) As Boolean
 
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
@@ -27,13 +27,18 @@ Public Class CDCCalculRepository
                 myBaseConnector.LanceRequete("Delete from " + "EVREMEX_CDC" + " where " + "Code_evremex_cdc" + " = " + CStr(idCDC) + " And " + "Code_user" + " = " + CStr(code_user) + " And " + "Code_region_user" + " = " + CStr(code_region_user))
 
             Next
+            Return True
 
         Catch ex As Exception
+
+            GestionApplication.EcritLog(ex.Message)
+            GestionApplication.EnvoieLog(True, False)
+            Return False
 
         End Try
 
 
-    End Sub
+    End Function
 
 
     Friend Shared Function Enregistrer(ByVal evremexCDC As EvremexCDC) As Boolean
