@@ -45,7 +45,7 @@ Public Class CDCNationalModel
             _elementSource.CopyFrom(_elementEnCours)
             If Not _elementSource.IsModification Then
                 ' Ajout
-                BaseRepository.CDCNationalRepository.AjouterCDC(_elementSource)
+                If Not BaseRepository.CDCNationalRepository.AjouterCDC(_elementSource) Then Return False
             Else
                 ' Modification
                 BaseRepository.CDCNationalRepository.ModifierCDC(_elementSource)

@@ -43,7 +43,7 @@ Namespace BaseRepository
 
         End Sub
 
-        Friend Shared Sub AjouterCDC(ByVal elementSource As EvremexCDCNational)
+        Friend Shared Function AjouterCDC(ByVal elementSource As EvremexCDCNational) As Boolean
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
             Try
@@ -54,12 +54,15 @@ Namespace BaseRepository
                 elementSource.Statut = CByte(1)
                 db.EvremexCDCNational.InsertOnSubmit(elementSource)
                 db.SubmitChanges()
+                Return True
 
             Catch ex As Exception
+                If db.GetChangeSet().Inserts.Contains(elementSource) Then db.EvremexCDCNational.DeleteOnSubmit(elementSource)
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
+                Return False
             End Try
-        End Sub
+        End Function
 
         ''' <summary>
         ''' Returns False on failure. Only the specification row is deleted here;
@@ -75,6 +78,7 @@ Namespace BaseRepository
                 Return True
 
             Catch ex As Exception
+                If db.GetChangeSet().Deletes.Contains(elementSelectionne) Then db.EvremexCDCNational.InsertOnSubmit(elementSelectionne)
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
                 Return False
@@ -133,14 +137,17 @@ Namespace BaseRepository
         Friend Shared Sub SauvegarderListeProductions(ByVal code_evremex_CDC_National As Integer, ByVal listeProductions As List(Of Production))
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
+            Dim Ajouts As New List(Of EvremexCDCNationalProduction)
+            Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
             Try
 
+                If Not connexionOuverte Then db.Connection.Open()
+                db.Transaction = db.Connection.BeginTransaction()
                 ' The delete is submitted on its own, so delete and insert are two separate saves.
                 ' SupprimerProductions catches its own errors, so the inserts still run if it
                 ' fails.
                 Call SupprimerProductions(code_evremex_CDC_National)
 
-                Dim Ajouts As New List(Of EvremexCDCNationalProduction)
                 For Each element As Production In listeProductions
                     ' Only selected productions are stored, so a list with none selected leaves
                     ' the specification with no productions.
@@ -154,10 +161,18 @@ Namespace BaseRepository
                 db.EvremexCDCProductionNational.InsertAllOnSubmit(Ajouts)
 
                 db.SubmitChanges()
+                db.Transaction.Commit()
 
             Catch ex As Exception
+                If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
+                For Each ajout As EvremexCDCNationalProduction In Ajouts
+                    If db.GetChangeSet().Inserts.Contains(ajout) Then db.EvremexCDCProductionNational.DeleteOnSubmit(ajout)
+                Next
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
+            Finally
+                db.Transaction = Nothing
+                If Not connexionOuverte Then db.Connection.Close()
             End Try
 
         End Sub
@@ -191,11 +206,14 @@ Namespace BaseRepository
         Friend Shared Sub SauvegarderListeNutriments(ByVal code_evremex_CDC_National As Integer, ByVal listeNutriments As List(Of EvremexCDCNutrimentCommun))
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
+            Dim Ajouts As New List(Of EvremexCDCNationalNutriment)
+            Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
             Try
 
+                If Not connexionOuverte Then db.Connection.Open()
+                db.Transaction = db.Connection.BeginTransaction()
                 Call SupprimerNutriments(code_evremex_CDC_National)
 
-                Dim Ajouts As New List(Of EvremexCDCNationalNutriment)
                 For Each element As EvremexCDCNutrimentCommun In listeNutriments
                     ' A nutrient is kept if it has at least one limit. For example, Mini Nothing
                     ' and Maxi 5 is stored, while both Nothing drops the row.
@@ -209,10 +227,18 @@ Namespace BaseRepository
                 db.EvremexCDCNutrimentNational.InsertAllOnSubmit(Ajouts)
 
                 db.SubmitChanges()
+                db.Transaction.Commit()
 
             Catch ex As Exception
+                If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
+                For Each ajout As EvremexCDCNationalNutriment In Ajouts
+                    If db.GetChangeSet().Inserts.Contains(ajout) Then db.EvremexCDCNutrimentNational.DeleteOnSubmit(ajout)
+                Next
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
+            Finally
+                db.Transaction = Nothing
+                If Not connexionOuverte Then db.Connection.Close()
             End Try
 
         End Sub
