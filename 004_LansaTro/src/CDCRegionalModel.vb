@@ -43,7 +43,7 @@ Public Class CDCRegionalModel
             _elementSource.CopyFrom(_elementEnCours)
             If Not _elementSource.IsModification Then
                 ' Ajout
-                BaseRepository.CDCRegionalRepository.AjouterCDC(_elementSource)
+                If Not BaseRepository.CDCRegionalRepository.AjouterCDC(_elementSource) Then Return False
             Else
                 ' Modification
                 BaseRepository.CDCRegionalRepository.ModifierCDC(_elementSource)

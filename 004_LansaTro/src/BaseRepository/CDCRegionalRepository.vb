@@ -68,7 +68,7 @@ Public Class CDCRegionalRepository
         End Try
     End Function
 
-    Friend Shared Sub AjouterCDC(elementSource As EvremexCDCRegional)
+    Friend Shared Function AjouterCDC(elementSource As EvremexCDCRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             ' SetCodeCDC runs before InsertOnSubmit so that whatever it sets is part of the
@@ -78,11 +78,16 @@ Public Class CDCRegionalRepository
             elementSource.Statut = StatutEnregistrement.Ajoute
             db.EvremexCDCRegional.InsertOnSubmit(elementSource)
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            If db.GetChangeSet().Inserts.Contains(elementSource) Then
+                db.EvremexCDCRegional.DeleteOnSubmit(elementSource)
+            End If
             EnvoieLog(False, False)
+            Return False
         End Try
-    End Sub
+    End Function
 
 
     Friend Shared Function SupprimerCDC(ByVal elementSelectionne As EvremexCDCRegional) As Boolean
@@ -189,6 +194,11 @@ Public Class CDCRegionalRepository
 
         Try
             SupprimerProductions(code_evremex_CDC_regional)
+            If (From source In db.EvremexCDCProductionRegional
+                Where source.Code_evremex_CDC_regional = code_evremex_CDC_regional AndAlso _
+                source.Code_region = CODE_REGION_BASE).Any() Then
+                Exit Sub
+            End If
             Dim listetoAddInDb As New List(Of EvremexCDCRegionalProduction)
 
             For Each item In listeProductions
