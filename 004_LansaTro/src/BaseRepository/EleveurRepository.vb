@@ -123,8 +123,8 @@ Public Class EleveurRepository
     End Function
 
     ''' <summary>
-    ''' Returns the first farmer with this Heracles client code, or Nothing if none matches or on
-    ''' error.
+    ''' Returns the first farmer of the user and region with this Heracles client code, or Nothing
+    ''' if none matches or on error.
     ''' </summary>
     Public Shared Function GetElementByCodeHeracles(ByVal codeElement As String, ByVal codeUser As Integer, ByVal codeRegionUser As Integer) As Eleveur
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
@@ -139,7 +139,7 @@ Public Class EleveurRepository
 
         Try
             Dim r = (From source In Db.Eleveur
-                    Where source.Code_client_heracles = codeElement
+                    Where source.Code_client_heracles = codeElement AndAlso source.Code_user = codeUser AndAlso source.Code_region_user = codeRegionUser
                     Select source
                     ).FirstOrDefault
 
@@ -371,8 +371,9 @@ Public Class EleveurRepository
             bRetour = True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
-            ' Only pending inserts and deletes are discarded here, so the product changes made
-            ' above can stay pending in the shared context.
+            ' Pending updates are discarded before pending inserts and deletes, whose discard
+            ' submits, so the product changes made above are not saved or left pending.
+            GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
         End Try
 
@@ -392,6 +393,7 @@ Public Class EleveurRepository
             Db.SubmitChanges()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
         End Try
 
