@@ -23,7 +23,7 @@ Public Class EpuisetteRepository
                     Where
                         If(ep.Code_user = calcul.Code_user And ep.Code_region_user = calcul.Code_region_user And
                         calcul.Code_calcul = ep.Code_calcul, False)
-                    Select ep Order By ep.Date_releve Distinct).ToList()
+                    Select ep Distinct Order By ep.Date_releve).ToList()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return Nothing
