@@ -45,10 +45,10 @@ Public Class EvremexConditionnementRegionalModel
             _elementSource.CopyFrom(_elementEnCours)
             If Not _elementSource.IsModification Then
                 ' Ajout
-                BaseRepository.EvremexRegionalRepository.AjouterConditionnement(_elementSource)
+                If Not BaseRepository.EvremexRegionalRepository.AjouterConditionnement(_elementSource) Then Return False
             Else
                 ' Modification
-                BaseRepository.EvremexRegionalRepository.ModifierConditionnement(_elementSource)
+                If Not BaseRepository.EvremexRegionalRepository.ModifierConditionnement(_elementSource) Then Return False
             End If
             Return True
         Else

@@ -65,9 +65,10 @@ Public Class EvremexRegionalConditionnementRepository
             End Using
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
-            ' Errors are logged and reported but not rethrown, so the caller cannot tell whether
-            ' the save happened.
+            ' Errors are logged and reported, then rethrown so the caller knows the save did not
+            ' happen.
             GestionApplication.EnvoieLog(False, False)
+            Throw
         End Try
     End Sub
 
@@ -89,6 +90,7 @@ Public Class EvremexRegionalConditionnementRepository
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
             GestionApplication.EnvoieLog(False, False)
+            Throw
         End Try
     End Sub
 

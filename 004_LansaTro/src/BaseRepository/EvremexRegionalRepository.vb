@@ -33,7 +33,7 @@ Public Class EvremexRegionalRepository
         End Try
     End Function
 
-    Friend Shared Sub ModifierConditionnement(ByVal elementSource As EvremexConditionnementRegional)
+    Friend Shared Function ModifierConditionnement(ByVal elementSource As EvremexConditionnementRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             ' Statut 2 flags the edited row for sync. It is set before SubmitChanges so the flag
@@ -41,16 +41,18 @@ Public Class EvremexRegionalRepository
             ' shared context.
             elementSource.Statut = 2
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
             GestionApplication.EnvoieLog(False, False)
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
-    ''' Errors are logged and sent, but the caller is not told the insert failed.
+    ''' Errors are logged and sent, and False tells the caller the insert failed.
     ''' </summary>
-    Friend Shared Sub AjouterConditionnement(ByVal elementSource As EvremexConditionnementRegional)
+    Friend Shared Function AjouterConditionnement(ByVal elementSource As EvremexConditionnementRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             ' The code and region must be set before InsertOnSubmit. Statut 1 flags the row as new
@@ -60,11 +62,13 @@ Public Class EvremexRegionalRepository
             elementSource.Statut = 1
             db.EvremexConditionnementRegional.InsertOnSubmit(elementSource)
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
             GestionApplication.EnvoieLog(False, False)
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' The element must be tracked by the shared context. Returns False when the delete fails.
