@@ -53,7 +53,7 @@ Namespace BaseRepository
                         And itc.Code_user = CODE_TECHNICIEN_BASE _
                         And itc.Code_region_user = CODE_REGION_BASE _
                         And calcul.Code_calcul = itc.Code_calcul _
-                        Select it Order By it.Nom).Distinct.ToList
+                        Select it).Distinct.OrderBy(Function(i) i.Nom).ToList
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return Nothing
