@@ -47,9 +47,15 @@ Public Class ParametreAtelierRepository
     ''' </summary>
     Public Shared Sub SauvegarderAteliers(codeParametre As Integer, listeAteliers As List(Of Atelier))
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        Dim connexionDejaOuverte = db.Connection.State = System.Data.ConnectionState.Open
         Try
-            ' This commits on its own, so the old links are gone before the new ones are queued.
-            SupprimerAteliers(codeParametre)
+            If Not connexionDejaOuverte Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
+
+            ' Old links are deleted and new ones inserted within a single transaction.
+            db.ParametreAtelier.DeleteAllOnSubmit(From ar In db.ParametreAtelier _
+                                                  Where ar.Code_parametre = codeParametre)
+            db.SubmitChanges()
 
             For Each atelierCourant In listeAteliers
                 If atelierCourant.Etat.EstSelectionne Then
@@ -59,9 +65,14 @@ Public Class ParametreAtelierRepository
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If Not connexionDejaOuverte Then db.Connection.Close()
         End Try
 
     End Sub
