@@ -81,17 +81,19 @@ Public Class ParametreAtelierRepository
     ''' Deletes every workshop link of the parameter and commits at once. On failure, pending
     ''' inserts and deletes on the shared context are discarded.
     ''' </summary>
-    Public Shared Sub SupprimerAteliers(codeParametre As Integer)
+    Public Shared Function SupprimerAteliers(codeParametre As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
             db.ParametreAtelier.DeleteAllOnSubmit(From ar In db.ParametreAtelier _
                                                   Where ar.Code_parametre = codeParametre)
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
 
 #End Region
 

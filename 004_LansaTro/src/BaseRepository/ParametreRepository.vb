@@ -88,10 +88,12 @@ Public Class ParametreRepository
         Try
 
             ' Supprimer les associations dans les tables de liaison
-            ParametreAtelierRepository.SupprimerAteliers(item.Code_parametre)
-            ParametreTypeEpuisetteRepository.SupprimerTypeEpuisettes(item.Code_parametre)
-
-            SupprimerTraduction(item.Code_parametre)
+            If Not ParametreAtelierRepository.SupprimerAteliers(item.Code_parametre) OrElse
+               Not ParametreTypeEpuisetteRepository.SupprimerTypeEpuisettes(item.Code_parametre) OrElse
+               Not SupprimerTraduction(item.Code_parametre) Then
+                DiscardInsertsAndDeletes()
+                Return False
+            End If
 
             ' Supprimer
             db.Parametre.DeleteOnSubmit(item)

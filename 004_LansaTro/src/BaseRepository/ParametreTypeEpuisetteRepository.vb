@@ -37,17 +37,19 @@ Public Class ParametreTypeEpuisetteRepository
     ''' </summary>
     ''' <param name="codeParametre">Le parametre dont il faut supprimer les types epuisette</param>
     ''' <remarks></remarks>
-    Public Shared Sub SupprimerTypeEpuisettes(codeParametre As Integer)
+    Public Shared Function SupprimerTypeEpuisettes(codeParametre As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         Try
             ' With no matching rows nothing is deleted and the submit has no work to do.
             db.ParametreTypeEpuisette.DeleteAllOnSubmit(db.ParametreTypeEpuisette.Where(Function(ar) ar.Code_parametre = codeParametre))
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Indique si un parametre est lié à des types epuisette
