@@ -9,10 +9,18 @@ Public Class ParametreTypeEpuisetteRepository
     ''' <remarks></remarks>
     Public Shared Sub SauvegarderTypeEpuisettes(codeParametre As Integer, listeTypesEpuisette As List(Of TypeEpuisette))
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+        Dim connexionOuverteIci As Boolean = False
         Try
+            If db.Connection.State <> System.Data.ConnectionState.Open Then
+                db.Connection.Open()
+                connexionOuverteIci = True
+            End If
+            db.Transaction = db.Connection.BeginTransaction()
             ' Old links are deleted and submitted first, in their own SubmitChanges, so the
             ' selected types are inserted against an empty set and no duplicate links arise.
-            SupprimerTypeEpuisettes(codeParametre)
+            ' Both submits share one transaction, so the deletion is undone if the insert fails,
+            ' and nothing is inserted if the deletion fails.
+            If Not SupprimerTypeEpuisettes(codeParametre) Then Exit Sub
             For Each monAction As TypeEpuisette In listeTypesEpuisette
                 ' Only selected types are linked; unselected ones stay removed, so an empty or
                 ' all-unselected list leaves the parameter with no links.
@@ -24,11 +32,17 @@ Public Class ParametreTypeEpuisetteRepository
             Next
             ' All inserts go to the database in this one submit, each with Statut set to 1.
             db.SubmitChanges()
+            db.Transaction.Commit()
 
         Catch ex As Exception
             ' Errors are logged and not rethrown, so the caller gets no sign that saving failed.
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            If db.Transaction IsNot Nothing Then db.Transaction.Dispose()
+            db.Transaction = Nothing
+            If connexionOuverteIci Then db.Connection.Close()
         End Try
     End Sub
 
