@@ -1,6 +1,7 @@
 Imports System.Linq.Expressions
 Imports LansaTro.ModelMetier
 Imports System.Data.Linq
+Imports System.Data
 
 Namespace BaseRepository
 Public Class SystemeElevageEleveurRepository
@@ -13,13 +14,17 @@ Public Class SystemeElevageEleveurRepository
                     se.Code_region_user = eleveur.Code_region_user
                 Select se.Code_systeme_elevage).ToList()
         Catch ex As Exception
-            Return New List(Of Integer)
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Throw
         End Try
     End Function
 
     Friend Shared Sub SauvegarderListeSE(codeEleveur As Integer, codeUser As Integer, codeRegionUser As Integer,
                                          ByVal listeSE As List(Of SystemeElevage))
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Dim connexionOuverte As Boolean = db.Connection.State = ConnectionState.Open
+        If Not connexionOuverte Then db.Connection.Open()
+        db.Transaction = db.Connection.BeginTransaction()
         Try
             SupprimerSE(codeEleveur, codeUser, codeRegionUser)
             For Each se As SystemeElevage In listeSE
@@ -34,8 +39,17 @@ Public Class SystemeElevageEleveurRepository
             Next
             'on soumet les changements à la bdd
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
+            db.Transaction.Rollback()
+            For Each ajout As SystemeElevageEleveur In db.GetChangeSet().Inserts.OfType(Of SystemeElevageEleveur)().ToList()
+                db.SystemeElevageEleveur.DeleteOnSubmit(ajout)
+            Next
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Throw
+        Finally
+            db.Transaction = Nothing
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
     End Sub
 
@@ -48,6 +62,7 @@ Public Class SystemeElevageEleveurRepository
             db.SubmitChanges()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Throw
         End Try
     End Sub
 
