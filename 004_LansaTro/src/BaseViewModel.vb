@@ -36,7 +36,10 @@ Public Class BaseViewModel
     Public Shared Sub AjouterParamBase()
     	Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
-            ' Called only when no row could be read, so BASE ends up with its single row.
+            ' Called when no single row could be read: a row already there is kept as PARAM_BASE,
+            ' so a row is inserted only into an empty table.
+            PARAM_BASE = db.Base.FirstOrDefault()
+            If Not IsNothing(PARAM_BASE) Then Exit Sub
             PARAM_BASE = New Base
             PARAM_BASE.SetBaseInfo()
             db.Base.InsertOnSubmit(PARAM_BASE)
@@ -185,7 +188,6 @@ Public Class BaseViewModel
     Public Shared Sub VerifierBaseTest()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         
-        If Not VERSION_TEST Then Exit Sub
         Try
             PARAM_BASE = GetElement
             If IsNothing(PARAM_BASE) Then Exit Sub
