@@ -75,8 +75,8 @@ Partial Public Class BilletBanque
 
         End Select
 
-        If IsNumeric(txtPrix.Text) Then
-            crecprix.Valeur = Single.Parse(txtPrix.Text)
+        If Single.TryParse(txtPrix.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) Then
+            crecprix.Valeur = Single.Parse(txtPrix.Text, System.Globalization.CultureInfo.InvariantCulture)
         ElseIf txtPrix.Text <> "" Then
             MsgBox(Traduire("Le prix du litre doit être numérique !"))
         Else
@@ -130,9 +130,9 @@ Partial Public Class BilletBanque
             If troisChiffres = True Then
                 ' Val reads the digits that remain after cleaning, for example "abc7" gives 7, and
                 ' ".5" is shown as "0.5" because of the required 0 before the point.
-                txtPrix.Text = Format(Val(textTest), "##0.###")
+                txtPrix.Text = Val(textTest).ToString("##0.###", System.Globalization.CultureInfo.InvariantCulture)
             Else
-                txtPrix.Text = Format(Val(textTest), "##0.##")
+                txtPrix.Text = Val(textTest).ToString("##0.##", System.Globalization.CultureInfo.InvariantCulture)
             End If
             txtPrix.Select(Math.Max(0, CaretTest - caractereRetire), 0)
             txtPrix.UpdateLayout()
@@ -140,8 +140,8 @@ Partial Public Class BilletBanque
 
         txtPrix.Select(Math.Max(CaretTest - caractereRetire, 0), 0)
 
-        If Not IsNothing(rationEnCours.PrixLitre) Then
-            If IsNumeric(txtPrix.Text) OrElse txtPrix.Text = "" Then
+        If Not IsNothing(rationEnCours) Then
+            If Double.TryParse(txtPrix.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) OrElse txtPrix.Text = "" Then
                 If txtPrix.Text <> "" Then
                     ' The event below is raised only when the stored price really differs from the
                     ' typed one.
@@ -184,8 +184,8 @@ Partial Public Class BilletBanque
 
         ' For a production code outside both lists, crecprix stays a new object that is not in
         ' criteresEconomiquesEnCours, so the parsed value is not kept there.
-        If IsNumeric(txtPrix.Text) Then
-            crecprix.Valeur = Single.Parse(txtPrix.Text)
+        If Single.TryParse(txtPrix.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) Then
+            crecprix.Valeur = Single.Parse(txtPrix.Text, System.Globalization.CultureInfo.InvariantCulture)
         ElseIf txtPrix.Text <> "" Then
             MsgBox(Traduire("Le prix du litre doit être numérique !"))
         Else
