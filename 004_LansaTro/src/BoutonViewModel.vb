@@ -149,7 +149,10 @@ Public Class BoutonViewModel
 	Public Shared Sub SauvegarderBoutons(ByVal codeProduction As Integer, ByVal listeBoutonsASauvegarder As List(Of Bouton))
 		Call Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
+		Dim connexionFermee As Boolean = (db.Connection.State = System.Data.ConnectionState.Closed)
 		Try
+			If connexionFermee Then db.Connection.Open()
+			db.Transaction = db.Connection.BeginTransaction()
 			Dim listeBoutons As New List(Of BoutonProduction)
 
 			' Only selected buttons become rows. An empty selection deletes every row for this
@@ -175,7 +178,7 @@ Public Class BoutonViewModel
 				End If
 			Next
 
-			' Deletions are committed before any insert is queued. listeElementsEnBase is a
+			' Deletions are submitted in the transaction before any insert is queued. listeElementsEnBase is a
 			' deferred query, so the Contains check below re-runs against the database and sees
 			' the rows left after the deletes.
 			db.SubmitChanges()
@@ -189,18 +192,26 @@ Public Class BoutonViewModel
 			Next
 
 			db.SubmitChanges()
+			db.Transaction.Commit()
 		Catch ex As Exception
 			Call Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
-			' If the second SubmitChanges fails, the deletions from the first are already saved;
-			' only still-pending changes are discarded.
+			If db.Transaction IsNot Nothing AndAlso db.Transaction.Connection IsNot Nothing Then db.Transaction.Rollback()
+			' If the second SubmitChanges fails, the deletions from the first are rolled back;
+			' still-pending changes are discarded.
 			Call GestionBase.DiscardInsertsAndDeletes()
+		Finally
+			db.Transaction = Nothing
+			If connexionFermee Then db.Connection.Close()
 		End Try
 	End Sub
 
 	Public Shared Sub SauvegarderProductions(ByVal codeBouton As Integer, ByVal listeProductionsASauvegarder As List(Of Production))
 		Call Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
+		Dim connexionFermee As Boolean = (db.Connection.State = System.Data.ConnectionState.Closed)
 		Try
+			If connexionFermee Then db.Connection.Open()
+			db.Transaction = db.Connection.BeginTransaction()
 			Dim listeProductions As New List(Of BoutonProduction)
 
 			' Only selected productions become rows. An empty selection deletes every row for this
@@ -224,7 +235,7 @@ Public Class BoutonViewModel
 				End If
 			Next
 
-			' Deletions are committed before any insert is queued, so the deferred query below
+			' Deletions are submitted in the transaction before any insert is queued, so the deferred query below
 			' re-runs against the rows left after the deletes.
 			db.SubmitChanges()
 
@@ -236,9 +247,14 @@ Public Class BoutonViewModel
 			Next
 
 			db.SubmitChanges()
+			db.Transaction.Commit()
 		Catch ex As Exception
 			Call Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+			If db.Transaction IsNot Nothing AndAlso db.Transaction.Connection IsNot Nothing Then db.Transaction.Rollback()
 			Call GestionBase.DiscardInsertsAndDeletes()
+		Finally
+			db.Transaction = Nothing
+			If connexionFermee Then db.Connection.Close()
 		End Try
 	End Sub
 End Class
