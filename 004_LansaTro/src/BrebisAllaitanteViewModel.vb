@@ -132,9 +132,9 @@ Public Class BrebisAllaitanteViewModel
                 If Not transition.Type_transition = 3 Then
 
                     Dim Code_Prod As Integer = transition.Code_produit
-                    ' Single() throws when a product has no quantity row or has several. The catch
-                    ' below then abandons the rest of both tables.
-                    Dim MSTotalCalcul As Single = (From item In db.QuantiteCalcul Where item.Code_calcul = calculLactation.Code_calcul And item.Code_user = CODE_TECHNICIEN_BASE And item.Code_region_user = CODE_REGION_BASE And item.Code_produit = Code_Prod Select item.Quantite_MB).Single()
+                    ' SingleOrDefault means a missing row gives 0 here instead of throwing. Several
+                    ' rows still throw, and the catch below then abandons the rest of both tables.
+                    Dim MSTotalCalcul As Single = Val((From item In db.QuantiteCalcul Where item.Code_calcul = calculLactation.Code_calcul And item.Code_user = CODE_TECHNICIEN_BASE And item.Code_region_user = CODE_REGION_BASE And item.Code_produit = Code_Prod Select item.Quantite_MB).SingleOrDefault())
 
                     For j As Integer = 1 To 6
 
