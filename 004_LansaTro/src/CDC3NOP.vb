@@ -157,8 +157,8 @@ Public Class CDC3NOP
                 CreeNutrimentProduitNational()
             End If
 
-        Catch
-
+        Catch ex As Exception
+            Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
         End Try
 
     End Sub
@@ -212,6 +212,7 @@ Public Class CDC3NOP
                         myBaseConnector.LanceRequete(sel_null)
 
                     Catch ex As Exception
+                        Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
 
                     End Try
 
@@ -261,6 +262,7 @@ Public Class CDC3NOP
                         myBaseConnector.LanceRequete(sel_null)
 
                     Catch ex As Exception
+                        Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
 
                     End Try
 
@@ -310,6 +312,7 @@ Public Class CDC3NOP
                         myBaseConnector.LanceRequete(sel_null)
 
                     Catch ex As Exception
+                        Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
 
                     End Try
 
