@@ -190,9 +190,6 @@ Public Class CDCCalculViewModel
                 _cdcSelectionne = value
                 OnPropertyChanged("CDCSelectionne")
                 OnPropertyChanged("AfficheCDC")
-                ' The choice is pushed into the model immediately, so LancerCalcul and Enregistrer
-                ' work on it.
-                _model.CDCACalculer = _cdcSelectionne
                 If Not IsNothing(_cdcSelectionne) Then
                     CDCValide = True
                 Else
@@ -203,6 +200,9 @@ Public Class CDCCalculViewModel
                         _model.CDCACalculer.TarifEnCours.NettoyerSelection()
                     End If
                 End If
+                ' The choice is pushed into the model immediately, so LancerCalcul and Enregistrer
+                ' work on it.
+                _model.CDCACalculer = _cdcSelectionne
 
             End If
         End Set
