@@ -109,7 +109,10 @@ Public Class CDCEleveurModel
                 Dim Total As Single = CDCACalculer.GetQteSelectionne()
                 If Total >= CDCACalculer.Posologie Then
                     MsgBox(Traduire("La somme des quantités ne peut être supérieur à posologie !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+                    Return False
                 End If
+            Else
+                Return False
             End If
             Return True
         End If
@@ -287,6 +290,9 @@ Public Class CDCEleveurModel
             End If
 
         Catch ex As Exception
+            EcritLog(ex.Message)
+            EnvoieLog(True, False)
+            Throw
         End Try
 
     End Sub
@@ -369,6 +375,9 @@ Public Class CDCEleveurModel
             MettreAJourRation()
 
         Catch ex As Exception
+            EcritLog(ex.Message)
+            EnvoieLog(True, False)
+            Throw
         End Try
     End Sub
 
@@ -594,12 +603,12 @@ Public Class CDCEleveurModel
                 Next
             Next
             'Calcul par rapport à la posologieAjusté * apportMP
-            'valeur pour 100 kg MS
-            nutriment.Valeur = ((((PosologieAjuste * nutriment.Valeur) / 1000) + nutriment.ApportMP) / CDCACalculer.Posologie) * 1000
-            ' Valeur has already been replaced by the blended figure on the line above, so
-            ' this multiplies PosologieAjuste by the blended value, not by the raw mix value.
+            ' AppCumule is computed before Valeur is replaced by the blended figure below, so
+            ' this multiplies PosologieAjuste by the raw mix value.
             nutriment.AppCumule = ((PosologieAjuste * nutriment.Valeur) / 1000) + nutriment.ApportRation
             nutriment.AppCumule = nutriment.AppCumule + nutriment.ApportMP
+            'valeur pour 100 kg MS
+            nutriment.Valeur = ((((PosologieAjuste * nutriment.Valeur) / 1000) + nutriment.ApportMP) / CDCACalculer.Posologie) * 1000
             ' For a CDC reloaded from the ration, only the ration supply is checked against
             ' the limits.
             If _cdcSauvegarde Then

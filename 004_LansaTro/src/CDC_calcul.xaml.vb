@@ -145,7 +145,11 @@ Partial Public Class CDC_calcul
     Private Sub ucBandeauButtons_BtnValiderClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnEnregistrerClick
 
         EcritFunctionName([Reflection].MethodBase.GetCurrentMethod)
-        _viewModel.Enregistrer()
+        Try
+            _viewModel.Enregistrer()
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, [Reflection].MethodBase.GetCurrentMethod)
+        End Try
     End Sub
 
     Private Sub ucBandeauButtons_BtnCalculerClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnCalculerClick
@@ -205,7 +209,11 @@ Partial Public Class CDC_calcul
     Private Sub ucBandeauButtons_BtnSupprimerClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnSupprimerClick
         If MsgBox(Traduire("Voulez-vous supprimer l'optimisation ?", False, False, ""), MsgBoxStyle.OkOnly, Nothing) Then
 
-            _viewModel.SupprimerOptimisation()
+            Try
+                _viewModel.SupprimerOptimisation()
+            Catch ex As Exception
+                Logger.ErrorMessage(ex, [Reflection].MethodBase.GetCurrentMethod)
+            End Try
 
             MettreAJourAffichageBoutons()
 
