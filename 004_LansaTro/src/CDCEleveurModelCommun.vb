@@ -163,6 +163,7 @@ Partial Public MustInherit Class CDCEleveurModelCommun
         Catch ex As Exception
             GestionApplication.EcritLog(ex.Message)
             GestionApplication.EnvoieLog()
+            Throw
         End Try
 
     End Sub
@@ -254,6 +255,9 @@ Partial Public MustInherit Class CDCEleveurModelCommun
             End If
 
         Catch ex As Exception
+            GestionApplication.EcritLog(ex.Message)
+            GestionApplication.EnvoieLog()
+            Throw
         End Try
     End Sub
 
@@ -516,6 +520,7 @@ Partial Public MustInherit Class CDCEleveurModelCommun
                 End If
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod)
+                Return False
 
             End Try
 
