@@ -16,6 +16,7 @@ Public Class CDCEquations
                 myBaseConnector.LanceRequete(_sql)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
