@@ -78,13 +78,13 @@ Public Class CDCJalvelio
                     Dim myConnectionString As String = _
                                   "Persist Security Info=False; Data Source=" & REPERTOIRE_BASE & "\" & NOM_BASE
 
-                    Dim myConnection As New System.Data.SqlServerCe.SqlCeConnection(myConnectionString)
+                    Dim listeChamps As New List(Of String)
+                    Using myConnection As New System.Data.SqlServerCe.SqlCeConnection(myConnectionString)
                     command.Connection = myConnection
                     myConnection.Open()
 
                     reader = command.ExecuteReader()
                     ' parcours du reader
-                    Dim listeChamps As New List(Of String)
                     Dim nomChamp As String
                     While reader.Read()
                         nomChamp = reader.Item(0)
@@ -93,6 +93,7 @@ Public Class CDCJalvelio
                         listeChamps.Add(UCase(nomChamp))
                     End While
                     reader.Close()
+                    End Using
                     ' si on trouve CODE_PRODUCTION c'est que c'est une table du calcul
                     If listeChamps.Contains("CODE_PRODUCTION") Then
                         _sql = "insert into " & table & " ("
