@@ -207,7 +207,7 @@ Partial Public Class CDC_calcul
     End Sub
 
     Private Sub ucBandeauButtons_BtnSupprimerClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnSupprimerClick
-        If MsgBox(Traduire("Voulez-vous supprimer l'optimisation ?", False, False, ""), MsgBoxStyle.OkOnly, Nothing) Then
+        If MsgBox(Traduire("Voulez-vous supprimer l'optimisation ?", False, False, ""), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
 
             Try
                 _viewModel.SupprimerOptimisation()
