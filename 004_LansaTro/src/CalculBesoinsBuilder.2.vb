@@ -94,7 +94,7 @@ Public Class CalculBesoinsGPBuilder : Inherits CalculBesoinsBuilder
 End Class
 Public Class CalculBesoinsGEViandeBuilder : Inherits CalculBesoinsBuilder
     Sub New()
-        Me.calculBesoins = New CalculeBesoinsGELait
+        Me.calculBesoins = New CalculeBesoinsGEViande
     End Sub
 End Class
 Public Class CalculBesoinsGELaitBuilder : Inherits CalculBesoinsBuilder
