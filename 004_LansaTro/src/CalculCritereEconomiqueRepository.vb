@@ -60,13 +60,20 @@ Public Class CalculCritereEconomiqueRepository
 
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-        ' All base technician and region rows of this calculation are deleted first, so the list
-        ' fully replaces them.
-        myBaseConnector.LanceRequete("Delete from Calcul_critere_economique where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
+        ' All base technician and region rows of this calculation are updated, inserted or deleted
+        ' in the same submit, so the list fully replaces them.
+        Dim existants = (From crit In db.CalculCritereEconomique Where crit.Code_calcul = codeCalcul And crit.Code_user = CODE_TECHNICIEN_BASE And crit.Code_region_user = CODE_REGION_BASE).ToList
 
         GestionApplication.EcritLog("CritereEconomique")
 
         For Each calcCrit As CalculCritereEconomique In ListeCalculCritere
+            Dim existant = existants.FirstOrDefault(Function(e) e.Code_critere_economique = calcCrit.Code_critere_economique)
+            If Not IsNothing(existant) Then
+                existant.Valeur = calcCrit.Valeur
+                existant.Statut = CByte(1)
+                existants.Remove(existant)
+                Continue For
+            End If
             Dim toInsert As New CalculCritereEconomique With {
             .Code_calcul = codeCalcul,
             .Code_critere_economique = calcCrit.Code_critere_economique,
@@ -77,6 +84,7 @@ Public Class CalculCritereEconomiqueRepository
             }
             db.CalculCritereEconomique.InsertOnSubmit(toInsert)
         Next
+        db.CalculCritereEconomique.DeleteAllOnSubmit(existants)
 
         Try
             db.SubmitChanges()
