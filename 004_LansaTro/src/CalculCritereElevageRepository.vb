@@ -40,11 +40,7 @@ Public Class CalculCritereElevageRepository
     ''' </summary>
     Public Shared Sub SauvegarderCriteresCalcul(ListeCalculCritere As List(Of CalculCritereElevage), codeCalcul As Integer, effetEnvironnement As EffetEnvironnementCalcul)
         Ecritfunctionname(System.Reflection.MethodBase.GetCurrentMethod)
-        ' Suppression des couples Variable / Valeur liés au calcul
-        myBaseConnector.LanceRequete("Delete from Calcul_critere_elevage where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
-
-        ' The delete has already run outside the db change set. Only the inserts below wait for
-        ' SubmitChanges.
+        ' The delete runs below, in the same transaction as the inserts sent by SubmitChanges.
         EcritLog("CritereElevage")
 
         For Each critereCommun As CalculCritereElevage In ListeCalculCritere
@@ -76,11 +72,21 @@ Public Class CalculCritereElevageRepository
 
             End If
         Next
+        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
         Try
+            If Not connexionOuverte Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
+            ' Suppression des couples Variable / Valeur liés au calcul
+            db.ExecuteCommand("Delete from Calcul_critere_elevage where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
     End Sub
 
