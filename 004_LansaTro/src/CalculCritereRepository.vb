@@ -38,11 +38,12 @@ Public Class CalculCritereRepository
     ''' </summary>
     Public Shared Sub SauvegarderCriteresCalcul(ListeCalculCritere As List(Of CalculCritere), codeCalcul As Integer)
         EcritLog("CalculCritere")
-        ' Suppression des couples Variable / Valeur liés au calcul
-        myBaseConnector.LanceRequete("Delete from Calcul_critere where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
+        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        If Not connexionOuverte Then db.Connection.Open()
+        db.Transaction = db.Connection.BeginTransaction()
 
-        ' The delete above goes through myBaseConnector, outside the db change set, so it is not
-        ' part of the SubmitChanges below. An empty list leaves the calculation with no base
+        ' The delete below runs in the same transaction as the SubmitChanges, so a failure
+        ' keeps the previous criteria. An empty list leaves the calculation with no base
         ' criteria.
         For Each critereCommun As CalculCritere In ListeCalculCritere
             Dim calculCritereR As New CalculCritere With {
@@ -56,10 +57,18 @@ Public Class CalculCritereRepository
             db.CalculCritere.InsertOnSubmit(calculCritereR)
         Next
         Try
+            ' Suppression des couples Variable / Valeur liés au calcul
+            db.ExecuteCommand("Delete from Calcul_critere where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            db.Transaction.Rollback()
             DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction.Dispose()
+            db.Transaction = Nothing
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
     End Sub
 End Class
