@@ -143,7 +143,7 @@ Partial Public Class CalculRation
                                 TexteAvertissement += TraitementChaines.Traduire("Le GMQ que vous saisissez correspond au GMQ de la bande.", False, False, "")
                                 ' The message appears only outside loading, when two-phase is
                                 ' offered and the corrections are not on the conduct criteria.
-                                If Me.RationEnCours.ChargementCalcul = False And CritConduiteBiPhase.TypeRationDisponible = True And Me.RationEnCours.CorrectionViewModel.IsCriteresConduites() = False Then
+                                If Me.RationEnCours.ChargementCalcul = False AndAlso Not IsNothing(CritConduiteBiPhase) AndAlso CritConduiteBiPhase.TypeRationDisponible = True AndAlso Me.RationEnCours.CorrectionViewModel.IsCriteresConduites() = False Then
                                     ' Errors from the message box are ignored so the selection
                                     ' change still completes.
                                     Try
