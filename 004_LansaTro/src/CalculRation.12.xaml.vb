@@ -441,8 +441,8 @@ Partial Public Class CalculRation
     Public Function FermeturePage(bouton As Boolean) As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         ' Set before any window is closed so that parentWindow_Closing does not run this method a
-        ' second time. It is set back to False only when the user refuses to abandon, which is the
-        ' only path that returns False.
+        ' second time. It is set back to False when the user refuses to abandon, which is the
+        ' only path that returns False, and when the page goes back to step 4.5 instead of closing.
         fermeture = True
         If Not RationEnCours.EcranPlanRationnement And Not RationEnCours.EcranRationAlternative Then
             ' On step 1 the ration is dropped without asking for confirmation.
@@ -463,6 +463,7 @@ Partial Public Class CalculRation
                 If Declarations.GestionInterfaces.ApplicationJalveLio.Icownic AndAlso (RationEnCours.EtapeEnCours.Code_etape_calcul = 11 Or RationEnCours.EtapeEnCours.Code_etape_calcul = 13 Or RationEnCours.EtapeEnCours.Code_etape_calcul = 15 Or RationEnCours.EtapeEnCours.Code_etape_calcul = 16) Then
                     RationEnCours.SetEtapeByNumero(4.5)
                     ValiderChangementEtape(True)
+                    fermeture = False
                 Else
 
                     If FunctionsApplication.MsgBox(TraitementChaines.Traduire("Etes-vous sûr de vouloir abandonner les calculs en cours ?"), vbYesNo, Declarations.NOM_APPLI_AFFICHAGE) = MsgBoxResult.Yes Then
