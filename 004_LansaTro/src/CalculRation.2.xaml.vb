@@ -143,10 +143,11 @@ Partial Public Class CalculRation
                 ucBandeauButtons.AfficherBtnImprimer()
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                Exit Sub
             End Try
 
-            ' This runs after the Try whether or not it succeeded, so it uses whichever
-            ' TableauRationnement is on the ration at that point.
+            ' This runs only when the Try succeeded, so it uses the TableauRationnement built
+            ' above.
             RationEnCours.TableauRationnement.CalculerRationnement()
             ucComplementationBE.RafraichitPlanRationnement()
             ucComplementationBE.RafraichiGraphes()
@@ -172,7 +173,7 @@ Partial Public Class CalculRation
         ' the step check and the quantity check.
         If Val(ucComplementationBE.txtPas.Text) < 5 Or Val(ucComplementationBE.txtPas.Text) > 100 Then
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("Le pas doit être compris entre 5 et 100 !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
-        ElseIf Val(ucComplementationBE.txtQuantiteMelange.Text) = 0 Or Val(ucComplementationBE.txtQuantiteMelange.Text) > 5000 Then
+        ElseIf Val(ucComplementationBE.txtQuantiteMelange.Text) < 1 Or Val(ucComplementationBE.txtQuantiteMelange.Text) > 5000 Then
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("La quantité par mélange doit être comprise entre 1 et 5000 !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
         Else
 
