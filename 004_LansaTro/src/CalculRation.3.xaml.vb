@@ -152,6 +152,7 @@ Partial Public Class CalculRation
                 ' Products are matched on Code_produit. SingleOrDefault throws when two products
                 ' in ListeProduitCalcul share the same code.
                 Dim copie = (From prod In RationEnCours.EtapeEnCours.Donnees.ListeProduitCalcul Where prod.Code_produit = origine.Code_produit Select prod).SingleOrDefault
+                If IsNothing(copie) Then Continue For
                 copie.Quantite_MS = origine.Quantite_MS
                 copie.Quantite_MB = origine.Quantite_MB
             Next
@@ -557,16 +558,19 @@ Fin:
             Dim outputFrame1 As BitmapFrame = BitmapFrame.Create(target1)
             encoder1.Frames.Add(outputFrame1)
             ' FileMode.Create overwrites an existing file of the same name.
-            Dim file1 As System.IO.FileStream = File.Open(fileName, FileMode.Create)
-            encoder1.Save(file1)
-            file1.Close()
+            Using file1 As System.IO.FileStream = File.Open(fileName, FileMode.Create)
+                encoder1.Save(file1)
+            End Using
             imgAvecLogo.Visibility = Windows.Visibility.Visible
             imgSansLogo.Visibility = Windows.Visibility.Collapsed
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod())
+            imgAvecLogo.Visibility = Windows.Visibility.Visible
+            imgSansLogo.Visibility = Windows.Visibility.Collapsed
+            Return False
         End Try
-        ' Returns True even when the capture or the file write failed; the exception is only
-        ' logged.
+        ' Returns True once the capture is written; on failure the exception is logged and
+        ' False is returned.
         Return True
 
     End Function

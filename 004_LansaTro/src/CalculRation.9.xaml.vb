@@ -256,7 +256,7 @@ Partial Public Class CalculRation
                 Else
                     fileNameImpression = fileNameImpressionEtape78
                 End If
-                InitialiserImpression(fileNameImpression, False)
+                If Not InitialiserImpression(fileNameImpression, False) Then Exit Sub
                 Dim impression As New ImpressionEtape45()
                 impression.SetFileName(fileNameImpression)
                 impression.Imprimer("", True)
@@ -271,11 +271,11 @@ Partial Public Class CalculRation
         Call Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
 
         Try
-            Call InitialiserImpression(fileNameImpressionEtapeIcownic, True)
+            If Not InitialiserImpression(fileNameImpressionEtapeIcownic, True) Then Exit Sub
             Dim impression As New ImpressionEtape45()
             impression.SetFileName(fileNameImpressionEtapeIcownic)
             If Not RationEnCours.EtapeEnCours.Numero = 9 Then
-                Call InitialiserImpression(fileNameImpressionEtapeIcownic, True)
+                If Not InitialiserImpression(fileNameImpressionEtapeIcownic, True) Then Exit Sub
             End If
             impression.Imprimer("", True)
         Catch ex As Exception
