@@ -139,7 +139,7 @@ Partial Public Class CalculRation
         If IsNothing(cboChoixProduction.SelectedItem) = False Then
 
             If RationEnCours.CorrectionViewModel.IdealSystemDisponible() = True Then
-                chkIdealSystem.Visibility = Visibility.Collapsed
+                chkIdealSystem.Visibility = Visibility.Visible
                 chkIdealSystem.IsChecked = True
             End If
 
