@@ -94,7 +94,11 @@ Partial Public Class CalculRation
                 tbChild.Text = ""
                 Exit For
             End If
+            Dim ueAvant As Visual = ue
             EnumVisual(child, ue)
+            If ue IsNot ueAvant Then
+                Exit For
+            End If
         Next ind
     End Sub
 
