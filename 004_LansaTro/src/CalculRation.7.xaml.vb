@@ -21,10 +21,10 @@ Partial Public Class CalculRation
 
             Dim IndicateurProduction = IndicateurProductionRepository.GetElement(RationEnCours.Code_production, RationEnCours.Code_race, ligne, RationEnCours.Code_phase, -1)
 
-            ' A single indicator with no layout entry for this production, breed and phase ends
-            ' the whole method, so the indicators after it, the RoboPratik logo and the phase
-            ' label below are not updated.
-            If IsNothing(IndicateurProduction) Then Exit Sub
+            ' An indicator with no layout entry for this production, breed and phase is skipped,
+            ' and the remaining indicators, the RoboPratik logo and the phase label below are
+            ' still updated.
+            If IsNothing(IndicateurProduction) Then Continue For
 
             ' Layout coordinates are scaled down onto the canvas with a fixed offset. For example,
             ' X = 700 gives 70 + 50 = 120, and Y = 1430 gives 15 + 100 = 115.
@@ -112,8 +112,10 @@ Partial Public Class CalculRation
                         If Not IsNothing(IndPP) Then
                             IndicateurProduction = IndicateurProductionRepository.GetElement(RationEnCours.Code_production, RationEnCours.Code_race, IndPP.Code_indicateur, RationEnCours.Code_phase, -1)
 
-                            LeftCi = 70 + (IndicateurProduction.X / 14)
-                            TopCi = 15 + (IndicateurProduction.Y / 14.3)
+                            If Not IsNothing(IndicateurProduction) Then
+                                LeftCi = 70 + (IndicateurProduction.X / 14)
+                                TopCi = 15 + (IndicateurProduction.Y / 14.3)
+                            End If
                         End If
                         indiGMQvache.Visibility = Visibility.Visible
                         Canvas.SetLeft(indiGMQvache, LeftCi)
