@@ -230,9 +230,9 @@ Public Class BilanComplementation
     End Sub
 
     Private Sub AppuisMouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles indiIdealPro.MouseLeave, indiGR.MouseLeave, indiGLUF4.MouseLeave, indiMAF4.MouseLeave, indiMGP.MouseLeave, indiMGR.MouseLeave, indiMPI.MouseLeave, indiMPR.MouseLeave, indiEFFI4.MouseLeave
-        ' Resets the application-wide cursor override to Arrow for the whole application, not just
-        ' this page.
-        Mouse.OverrideCursor = Cursors.Arrow
+        ' Clears the application-wide cursor override, so each element shows its own cursor
+        ' again.
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     Private Sub IndiGLUF4MouseRightButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles indiGLUF4.MouseRightButtonUp

@@ -156,9 +156,7 @@ Partial Public Class CalculRation
         , imgRecommendationGMQ.MouseLeave, imgRecommendationGMQ2019.MouseLeave
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
-        ' Arrow is set as an override, not released with Nothing, so the override stays active
-        ' after leaving.
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     ''' <summary>
@@ -201,7 +199,7 @@ Partial Public Class CalculRation
     Private Sub GrdCriteresInfoMouseLeave(sender As Object, e As MouseEventArgs) Handles grdCriteresInfo.MouseLeave
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     ''' <summary>

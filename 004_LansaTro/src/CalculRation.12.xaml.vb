@@ -226,7 +226,7 @@ Partial Public Class CalculRation
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub DgCriteresProductionMouseLeave(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles dgCriteresElevage.MouseLeave, dgCriteresProduction.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
     ''' <summary>
     ''' This handler has the same help lookup as the breeding criteria grid, but only for criterion

@@ -291,13 +291,14 @@ Partial Public Class CalculRation
             End If
 
             ' Assigning ItemsSource can raise SelectionChanged, whose handler writes
-            ' RationEnCours.ModeleX, and ModeleX is read again just below.
+            ' RationEnCours.ModeleX, so the current model is kept aside first.
+            Dim modeleChoisi = RationEnCours.ModeleX
             cboChoixImpression.ItemsSource = listeModeles
-            If Not IsNothing(RationEnCours.ModeleX) Then
+            If Not IsNothing(modeleChoisi) Then
                 ' Selecting raises SelectionChanged, which pushes the model to Code_modele and to
                 ' the linked rations. The item only shows as selected if it is part of
                 ' listeModeles.
-                cboChoixImpression.SelectedItem = RationEnCours.ModeleX
+                cboChoixImpression.SelectedItem = modeleChoisi
             Else
                 cboChoixImpression.SelectedItem = Nothing
             End If
@@ -375,8 +376,8 @@ Partial Public Class CalculRation
 
     Private Sub AppuisMouseLeave(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles indiGR.MouseLeave, indiBaca.MouseLeave, indiEFFI4.MouseLeave, indiIdealPro.MouseLeave, indiEffiMat.MouseLeave, indiVerilait.MouseLeave, indiGpH.MouseLeave, indiECMMSI.MouseLeave, chkIdealSystem.MouseLeave, indiMGR.MouseLeave, indiMGP.MouseLeave, indiMPR.MouseLeave, indiMPI.MouseLeave, indiGLUF4.MouseLeave, indiMAF4.MouseLeave,
         ucMAFlashIcownic.MouseLeave, ucGLRumIcownic.MouseLeave, ucGLPassIcownic.MouseLeave, ucGLFlashIcownic.MouseLeave, ucMGRumIcownic.MouseLeave, ucMGPassIcownic.MouseLeave, ucMARumIcownic.MouseLeave, ucMAPassIcownic.MouseLeave, ucSynchroRuminaleIcownic.MouseLeave, ucRisqueAcidogeneIcownic.MouseLeave, ucBACAIcownic.MouseLeave, cboActionCalcul.MouseLeave
-        ' This resets to Arrow rather than Nothing, so an override stays in force after leaving.
-        Mouse.OverrideCursor = Cursors.Arrow
+        ' Clearing the override lets each element show its own cursor again after leaving.
+        Mouse.OverrideCursor = Nothing
     End Sub
 
 

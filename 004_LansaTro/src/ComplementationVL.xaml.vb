@@ -839,7 +839,7 @@ Partial Public Class ComplementationVL
 
   Private Sub ImgPVJBMouseLeave(sender As Object, e As MouseEventArgs) Handles imgCI1.MouseLeave, imgCI1Icownic.MouseLeave, imgCI1IcownicEn.MouseLeave
     EcritFunctionName(MethodBase.GetCurrentMethod)
-    Mouse.OverrideCursor = Cursors.Arrow
+    Mouse.OverrideCursor = Nothing
   End Sub
 
   Private Sub ImgCI1LeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles imgCI1.MouseLeftButtonDown, imgCI1Icownic.MouseLeftButtonDown, imgCI1IcownicEn.MouseLeftButtonDown
@@ -856,7 +856,7 @@ Partial Public Class ComplementationVL
 
   Private Sub GrdCriteresInfoMouseLeave(ByVal sender As Object, ByVal e As Input.MouseEventArgs) Handles CIBorder.MouseLeave
     EcritFunctionName(MethodBase.GetCurrentMethod)
-    Mouse.OverrideCursor = Cursors.Arrow
+    Mouse.OverrideCursor = Nothing
   End Sub
 
   Private Sub GrdCriteresInfoMouseLeftButtonDown(ByVal sender As Object, ByVal e As Input.MouseButtonEventArgs) Handles CIBorder.MouseLeftButtonDown

@@ -250,7 +250,7 @@ Partial Public Class DetailRation
     ''' Changer la forme du pointeur à la sortie de la souris (appuis)
     ''' </summary>
     Private Sub AppuisMouseLeave(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles indiCO2.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     ''' <summary>
@@ -301,7 +301,7 @@ Partial Public Class DetailRation
     ''' Changer la forme du pointeur à la sortie de la souris (indicateurs MG)
     ''' </summary>
     Private Sub IndiMGPassMouseLeave(sender As System.Object, e As System.Windows.Input.MouseEventArgs) Handles indiVerilait.MouseLeave, indiMGR.MouseLeave, indiMGPass.MouseLeave, indiAGIR.MouseLeave, indiAGIP.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     ''' <summary>

@@ -72,7 +72,7 @@ Public Class MenuIcownic
     End Sub
 
     Private Sub btnEleveur_MouseLeave(sender As System.Object, e As MouseEventArgs) Handles btnEleveur.MouseLeave, txtEleveur.MouseLeave, btnRation.MouseLeave, txtRation.MouseLeave, btnProduit.MouseLeave, txtProduit.MouseLeave, lvSousMenu.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
 End Class

@@ -718,7 +718,7 @@ Partial Public Class ModelesImpression
     Private Sub BoutonMouseLeave(sender As Object, e As MouseEventArgs)
         If e.LeftButton = MouseButtonState.Pressed Then Return
         CType(sender, UcBouton).HideEchelle()
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     ''' <summary>A right click opens the characteristics of the button.</summary>

@@ -262,7 +262,7 @@ Partial Public Class OptipHibre
                                  ByVal e As System.Windows.Input.MouseEventArgs
                                 ) Handles grapheTailleDesParticules.MouseLeave,
                                           grapheOptipHibre.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
 #End Region

@@ -21,7 +21,7 @@ Partial Public Class CO2
     End Sub
 
     Private Sub AppuisMouseLeave(sender As Object, e As MouseEventArgs) Handles Me.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     Private Sub appuisRightButtonUp(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseRightButtonUp

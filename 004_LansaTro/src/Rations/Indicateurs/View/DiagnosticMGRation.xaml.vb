@@ -77,7 +77,7 @@ Namespace Rations.Indicateurs.View
         End Sub
 
         Private Sub IndiMGPassMouseLeave(sender As Object, e As Input.MouseEventArgs) Handles indiAGIR.MouseLeave, indiAGIP.MouseLeave
-            Mouse.OverrideCursor = Cursors.Arrow
+            Mouse.OverrideCursor = Nothing
         End Sub
 
         Private Sub IndiAGIPMouseRightButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles indiAGIP.MouseRightButtonUp

@@ -35,7 +35,7 @@ Namespace Rations.Indicateurs.View
         End Sub
 
         Private Sub ImpactClimatique_MouseLeave(sender As Object, e As Input.MouseEventArgs) Handles Me.MouseLeave
-            Mouse.OverrideCursor = Cursors.Arrow
+            Mouse.OverrideCursor = Nothing
         End Sub
 
         Private Sub ImpactClimatique_MouseRightButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.MouseRightButtonUp
