@@ -174,7 +174,7 @@ Partial Public Class CalculRation
                 Case 4
                     Call ImprimerPageIcownic()
                 Case 4.5
-                    Call InitialiserImpression(fileNameImpressionEtapeIcownic, True)
+                    Call ImprimerPageIcownic()
                     RationEnCours.SetEtapeByNumero(9)
                     Call InitNewEtape()
                 Case 9
@@ -392,6 +392,7 @@ Partial Public Class CalculRation
             End If
         Catch ex As Exception
             Call Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod)
+            Mouse.OverrideCursor = Cursors.Arrow
         End Try
 
         Try
