@@ -205,14 +205,14 @@ Public Class CalculRepository
         End Try
     End Function
     ''' <summary>
-    ''' Returns the distinct Code_calcul_prec values, including Nothing when some calculations have
-    ''' none. Exceptions are not caught here.
+    ''' Returns the distinct Code_calcul_prec values, Nothing left out because a NOT IN against
+    ''' Nothing matches no row. Exceptions are not caught here.
     ''' </summary>
     Public Shared Function RenvoieListeCalculsPrecedaux() As List(Of Nullable(Of Integer))
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         Dim listeResultat As List(Of Nullable(Of Integer)) = (From cal In db.Calcul Select cal.Code_calcul_prec).ToList()
-        Dim listeIntermediaire As List(Of Nullable(Of Integer)) = listeResultat.Distinct.ToList()
+        Dim listeIntermediaire As List(Of Nullable(Of Integer)) = listeResultat.Where(Function(code) code.HasValue).Distinct.ToList()
 
         Return listeIntermediaire
     End Function
@@ -276,8 +276,8 @@ Public Class CalculRepository
 
     ''' <summary>
     ''' Collects every Code_calcul_fin and Code_calcul_prec referenced by any calculation, so
-    ''' callers can drop calculations that another one points to. The list can contain Nothing,
-    ''' because Nothing is kept by Distinct. No Try here: a database error reaches the caller.
+    ''' callers can drop calculations that another one points to. Nothing values are left out,
+    ''' because a NOT IN against Nothing matches no row. No Try here: a database error reaches the caller.
     ''' </summary>
     Public Shared Function RenvoieListeCalculsEnfant() As List(Of Nullable(Of Integer))
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
@@ -289,7 +289,7 @@ Public Class CalculRepository
         listeIntermediaire.AddRange(listeResultatPrec)
 
 
-        Return listeIntermediaire.Distinct.ToList()
+        Return listeIntermediaire.Where(Function(code) code.HasValue).Distinct.ToList()
     End Function
 
     ''' <summary>
