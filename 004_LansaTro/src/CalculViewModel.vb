@@ -4,6 +4,9 @@
 ''' </summary>
 Public Class CalculViewModel
 
+    ' Codes of the calculations whose linked calculations are being removed in the current call chain.
+    Private Shared calculsEnSuppression As New HashSet(Of Integer)
+
 
 #Region "Suppression"
 
@@ -70,24 +73,29 @@ Public Class CalculViewModel
 
             ' The linked end calculation is removed first, through the same deletability check.
             ' This calculation is still deleted even when the linked one is kept.
-            If Not IsNothing(calculTemp.Code_calcul_fin) AndAlso calculTemp.Code_calcul_fin Then
-                ' Skipping a calculation that points to itself stops it from recursing into itself
-                ' forever.
-                If calculTemp.Code_calcul <> calculTemp.Code_calcul_fin Then
+            calculsEnSuppression.Add(codeCalcul)
+            Try
+                If Not IsNothing(calculTemp.Code_calcul_fin) AndAlso calculTemp.Code_calcul_fin Then
+                    ' Skipping a calculation that points to itself stops it from recursing into itself
+                    ' forever.
+                    If calculTemp.Code_calcul <> calculTemp.Code_calcul_fin AndAlso Not calculsEnSuppression.Contains(CInt(calculTemp.Code_calcul_fin)) Then
 
-                    SupprimerCalcul(calculTemp.Code_calcul_fin, codeUser, codeRegionUser)
+                        SupprimerCalcul(calculTemp.Code_calcul_fin, codeUser, codeRegionUser)
 
+                    End If
                 End If
-            End If
 
-            ' The previous calculation goes too, so links are followed in both directions.
-            If Not IsNothing(calculTemp.Code_calcul_prec) AndAlso calculTemp.Code_calcul_prec Then
-                If calculTemp.Code_calcul <> calculTemp.Code_calcul_prec Then
+                ' The previous calculation goes too, so links are followed in both directions.
+                If Not IsNothing(calculTemp.Code_calcul_prec) AndAlso calculTemp.Code_calcul_prec Then
+                    If calculTemp.Code_calcul <> calculTemp.Code_calcul_prec AndAlso Not calculsEnSuppression.Contains(CInt(calculTemp.Code_calcul_prec)) Then
 
-                    SupprimerCalcul(calculTemp.Code_calcul_prec, codeUser, codeRegionUser)
+                        SupprimerCalcul(calculTemp.Code_calcul_prec, codeUser, codeRegionUser)
 
+                    End If
                 End If
-            End If
+            Finally
+                calculsEnSuppression.Remove(codeCalcul)
+            End Try
 
 
             Try
