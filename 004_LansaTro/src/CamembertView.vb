@@ -74,6 +74,9 @@ Public Class CamembertView
         Me.afficheCamembert = Visibility.Visible
         Me.afficheCamembertRonde = Visibility.Collapsed
         Me.afficheNomRonde = Visibility.Collapsed
+        Me.afficheMin = Visibility.Visible
+        Me.afficheMax = Visibility.Visible
+        Me.afficheValeur = Visibility.Visible
         ' Exactly one of the two needle images is visible, depending on the application variant.
         If GestionInterfaces.ApplicationJalveLio.Icownic Then
             Me.aiguilleIcownic = Visibility.Visible
@@ -245,24 +248,24 @@ Public Class CamembertView
         ' calcul le min max du camembert dans le contexte de la ration
         donneesEnCours.RemplirVariableEquationIndicateurs(newRation.CorrectionViewModel.CorrectionsCalcul, newRation.CriteresViewModel.criteresProduction)
         ' The six threshold equations are evaluated in a fixed order: Min, Min2, Min3, Max, Max2,
-        ' Max3. The Select below matches each result by the equation's text, not its position. If
-        ' two thresholds share the same text, only the first matching case is assigned and the
-        ' other variable stays 0. For example, Min = Max2 = "10" sets varMin only.
-        For Each Str As String In New String() {hut.Min, hut.Min2, hut.Min3, hut.Max, hut.Max2, hut.Max3}
+        ' Max3. The Select below matches each result by the equation's position in that order.
+        Dim equations As String() = New String() {hut.Min, hut.Min2, hut.Min3, hut.Max, hut.Max2, hut.Max3}
+        For i As Integer = 0 To equations.Length - 1
+            Dim Str As String = equations(i)
             ERREUR_EVAL = False
             Dim valeurEval = VariableEquationViewModel.EvalueEquation(Str, donneesEnCours.VariableEquationViewModel.ListeVariablesIndicateurs)
-            Select Case Str
-                Case hut.Min
+            Select Case i
+                Case 0
                     varMin = valeurEval
-                Case hut.Min2
+                Case 1
                     varMin2 = valeurEval
-                Case hut.Min3
+                Case 2
                     varMin3 = valeurEval
-                Case hut.Max
+                Case 3
                     varMax = valeurEval
-                Case hut.Max2
+                Case 4
                     varMax2 = valeurEval
-                Case hut.Max3
+                Case 5
                     varMax3 = valeurEval
             End Select
         Next
