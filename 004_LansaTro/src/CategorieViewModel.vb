@@ -173,7 +173,9 @@ Public Class CategorieViewModel
                     If (idLigneAsupprimer = 0) Then
                         ' Because SupprimerTraduction submits, the deletes queued for earlier
                         ' categories in the loop are sent at this point.
-                        SupprimerTraduction(_categorieEnCours.Code_categorie)
+                        If Not SupprimerTraduction(_categorieEnCours.Code_categorie) Then
+                            Return False
+                        End If
                         db.Categorie.DeleteOnSubmit(categ)
                     Else
                         retourMsgProduitNational = retourMsgProduitNational & categ.Nom & vbCrLf
