@@ -580,6 +580,7 @@ Partial Public Class ComplementationVL
       windowBilanlgn.Owner = MyMainWindow
       windowBilanlgn.Content = bilanlgn
 
+      Mouse.OverrideCursor = Cursors.Arrow
       windowBilanlgn.ShowDialog()
     End If
   End Sub
@@ -739,6 +740,11 @@ Partial Public Class ComplementationVL
       ligneCI = (From ci As TableauComplementation In tsbCI
                     Where ci.NiveauEnCours.Valeur = Me.RationEnCours.Niveau_maximum_complementation
                     Select ci).SingleOrDefault
+
+      If IsNothing(ligneCI) Then
+        Mouse.OverrideCursor = Cursors.Arrow
+        Exit Sub
+      End If
 
       Dim isFull As Boolean = True
 
