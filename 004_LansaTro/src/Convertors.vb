@@ -200,7 +200,7 @@ Public Class EnabledReadOnlyConverter
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
         Dim testBool As Boolean
-        If value = "" Or Not Boolean.TryParse(value, testBool) Then
+        If CStr(value) = "" Or Not Boolean.TryParse(value, testBool) Then
             Return Nothing
         Else
             Return Not Boolean.Parse(value)
@@ -468,11 +468,11 @@ Public Class DateLongConvertor
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim testFloat As Single
-        If value = "" Or Not Single.TryParse(value, testFloat) Then
+        Dim testDate As Date
+        If value = "" Or Not Date.TryParse(value, testDate) Then
             Return Nothing
         End If
-        Return Single.Parse(value)
+        Return Date.Parse(value)
     End Function
 
 End Class
