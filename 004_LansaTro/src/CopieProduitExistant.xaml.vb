@@ -169,8 +169,8 @@ Partial Public Class CopieProduitExistant
         Dim t As String = txtNom.Text.ToUpper
         If t = "" Then Exit Sub
         Dim list As Object
-        ' The search always follows the tab control's index, even when the single list is shown
-        ' instead. It selects the first item whose name starts with the typed text, ignoring case.
+        ' The search follows the tab control's index when the tabs are shown, and the single list
+        ' otherwise. It selects the first item whose name starts with the typed text, ignoring case.
         Select Case tbProduitEleveur.SelectedIndex
             Case 0
                 list = lvProduitEleveur
@@ -181,6 +181,7 @@ Partial Public Class CopieProduitExistant
             Case Else
                 list = Nothing
         End Select
+        If Not creationProduit Then list = lvProduit
         If IsNothing(list) Then Exit Sub
         If IsNothing(list.ItemsSource) Then Exit Sub
         For Each cont In DirectCast(list.ItemsSource, IEnumerable)
