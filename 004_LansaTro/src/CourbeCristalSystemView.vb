@@ -206,7 +206,8 @@ Public Class CourbeCristalSystemView
             If list(3) = 0 Then
                 AfficheValeur5 = Visibility.Collapsed
                 AfficheValeur6 = Visibility.Collapsed
-                Width3 = Delta
+                ' The top band is open: it spans the whole range (Delta), which is 500 on this scale.
+                Width3 = 500
             Else
                 If list(4) = 0 Then
                     AfficheValeur5 = Visibility.Collapsed
