@@ -43,7 +43,7 @@ Public Class CritereEconomique
         Set(value As Integer)
             If Not IsEquals(Me._No_ordre, value) Then
                 Me._No_ordre = value
-                Me.OnPropertyChanged("No_ordre")
+                Me.OnPropertyChanged("No_Ordre")
             End If
         End Set
     End Property
