@@ -18,6 +18,7 @@ Public Class CritereEconomiqueProductionEleveurRepository
             Next
             Return listeCritereEconomiqueCommun
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             Return New List(Of CritereCommunEleveur)()
         End Try
     End Function
@@ -30,16 +31,21 @@ Public Class CritereEconomiqueProductionEleveurRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Dim listeCriteres As New List(Of CritereEconomiqueProductionEleveur)
         Try
-            listeCriteres = (From val In db.CritereEconomiqueProductionEleveur
-                            Where val.Code_niveau = codeNiveau And val.Code_production = codeProduction And val.Code_race = codeRace _
-                            And val.Code_eleveur = codeEleveur And _
-                            val.Code_region_user = CODE_REGION_BASE And val.Code_user = CODE_TECHNICIEN_BASE
-                            Select val).ToList
+            listeCriteres = RequeteCriteresEleveur(codeProduction, codeNiveau, codeRace, codeEleveur)
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             listeCriteres = New List(Of CritereEconomiqueProductionEleveur)
         End Try
         Return listeCriteres
 
+    End Function
+
+    Private Shared Function RequeteCriteresEleveur(codeProduction As Integer, codeNiveau As Integer, codeRace As Integer, codeEleveur As Integer) As List(Of CritereEconomiqueProductionEleveur)
+        Return (From val In db.CritereEconomiqueProductionEleveur
+                Where val.Code_niveau = codeNiveau And val.Code_production = codeProduction And val.Code_race = codeRace _
+                And val.Code_eleveur = codeEleveur And _
+                val.Code_region_user = CODE_REGION_BASE And val.Code_user = CODE_TECHNICIEN_BASE
+                Select val).ToList
     End Function
 
     ''' <summary>
@@ -57,7 +63,7 @@ Public Class CritereEconomiqueProductionEleveurRepository
             Dim codePhase As Integer = productionConcret.Phase.Code_phase
             Dim codeTypeRation As Integer = productionConcret.TypeRation.Code_type_ration
 
-            Dim listeCritereEconomiquesEleveur = CritereEconomiqueProductionEleveurRepository.ChargerListeCriteresEleveur(codeProduction, codeNiveau,
+            Dim listeCritereEconomiquesEleveur = CritereEconomiqueProductionEleveurRepository.RequeteCriteresEleveur(codeProduction, codeNiveau,
                                              codeRace, codeEleveur)
 
             For Each critere In listeCritereEconomiquesEleveur
