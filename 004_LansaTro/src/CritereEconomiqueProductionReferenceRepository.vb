@@ -72,6 +72,8 @@ Public Class CritereEconomiqueProductionReferenceRepository
     ''' </summary>
     Public Shared Sub SauvegarderValeurs(ByVal listeValeurs As IList, ByVal codeNiveau As Integer, ByVal codeProduction As Integer, ByVal codeRace As Integer)
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        Dim connexionDejaOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim transaction As System.Data.Common.DbTransaction = Nothing
         Try
             Dim listeAInserer As New List(Of CritereEconomiqueProductionReference)
             For Each val As CritereEconomiqueProductionReference In listeValeurs
@@ -87,13 +89,16 @@ Public Class CritereEconomiqueProductionReferenceRepository
                 End If
             Next
 
+            If Not connexionDejaOuverte Then db.Connection.Open()
+            transaction = db.Connection.BeginTransaction()
+            db.Transaction = transaction
+
             'On supprime les anciennes valeurs
             db.CritereEconomiqueProductionReference.DeleteAllOnSubmit(From cp In db.CritereEconomiqueProductionReference _
                                                                       Where cp.Code_niveau = codeNiveau _
                                                                       And cp.Code_production = codeProduction _
                                                                       And cp.Code_race = codeRace)
-            ' The deletions are committed here, before any insert is queued. A later failure does
-            ' not restore them.
+            ' The deletions are sent here, inside the transaction, before any insert is queued.
             db.SubmitChanges()
 
             For Each value In listeAInserer
@@ -104,6 +109,7 @@ Public Class CritereEconomiqueProductionReferenceRepository
 
             'On commit le tout
             db.SubmitChanges()
+            transaction.Commit()
         Catch ex As Exception
             MsgBox(ex.Message)
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
@@ -111,6 +117,11 @@ Public Class CritereEconomiqueProductionReferenceRepository
             ' not send them again.
             DiscardUpdates()
             DiscardInsertsAndDeletes()
+            If transaction IsNot Nothing Then transaction.Rollback()
+        Finally
+            db.Transaction = Nothing
+            If transaction IsNot Nothing Then transaction.Dispose()
+            If Not connexionDejaOuverte Then db.Connection.Close()
         End Try
     End Sub
 End Class
