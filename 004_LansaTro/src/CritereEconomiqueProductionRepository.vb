@@ -52,9 +52,12 @@ Public Class CritereEconomiqueProductionRepository
     End Function
 
     Public Shared Sub SauvegarderCriteres(codeProduction As Integer, ListeCriteres As List(Of CritereEconomique))
+        Dim connexionDejaOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
         Try
-            ' Removes all existing links of this production and submits them before any insert, so
-            ' the saved set becomes exactly ListeCriteres.
+            If Not connexionDejaOuverte Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
+            ' Removes all existing links of this production and submits them before any insert, within
+            ' one transaction, so the saved set becomes exactly ListeCriteres.
             db.CritereEconomiqueProduction.DeleteAllOnSubmit((From crit In db.CritereEconomiqueProduction Where crit.Code_production = codeProduction))
             db.SubmitChanges()
 
@@ -65,10 +68,15 @@ Public Class CritereEconomiqueProductionRepository
                 Next
                 db.SubmitChanges()
             End If
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             ' Drops the changes still pending so a later SubmitChanges does not resubmit them.
             DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If Not connexionDejaOuverte Then db.Connection.Close()
         End Try
     End Sub
 
