@@ -18,8 +18,8 @@ Public Class CritereElevageProductionEleveurRepository
             Next
             Return listecritere_cc
         Catch ex As Exception
-            ' Any failure yields an empty list without logging, so a caller cannot tell it apart
-            ' from a farmer with no saved criteria.
+            ' Any failure is logged and yields an empty list.
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return New List(Of CritereCommunEleveur)
         End Try
     End Function
@@ -46,8 +46,8 @@ Public Class CritereElevageProductionEleveurRepository
                                                                         val.Code_region_user = CODE_REGION_BASE And val.Code_user = CODE_TECHNICIEN_BASE).Select(Function(val) val).ToList()
             Return listeCriteres
         Catch ex As Exception
-            ' Errors are swallowed here as well, and an empty list is returned.
-            Return New List(Of CritereElevageProductionEleveur)
+            ' Errors are passed on to the caller, which logs them.
+            Throw
         End Try
     End Function
 
@@ -128,8 +128,8 @@ Public Class CritereElevageProductionEleveurRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             Dim critereElevage As New CritereElevageProductionEleveur
-            ' SingleOrDefault throws when more than one row matches. The catch turns that into
-            ' Nothing, which is the same result as no stored value.
+            ' SingleOrDefault throws when more than one row matches. The catch logs that and
+            ' returns Nothing.
             critereElevage = (From val In db.CritereElevageProductionEleveur Where val.Code_niveau = codeNiveau And val.Code_production = codeProduction And _
                                                                         val.Code_race = codeRace And val.Code_eleveur = codeEleveur And _
                                                                         val.Code_region_user = CODE_REGION_BASE And val.Code_user = CODE_TECHNICIEN_BASE And _
@@ -140,6 +140,7 @@ Public Class CritereElevageProductionEleveurRepository
                 Return critereElevage.Valeur
             End If
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return Nothing
         End Try
     End Function
@@ -187,13 +188,13 @@ Public Class CritereElevageProductionEleveurRepository
                             db.CritereElevageProductionEleveur.InsertOnSubmit(critereElevage)
                         End If
                     End If
-                    ' This is the same replacement as in the save above. Here the delete and the
-                    ' insert go out in one submit, which also commits the changes for every
-                    ' earlier row.
+                    ' This is the same replacement as in the save above. The delete is submitted
+                    ' before the insert, which also commits the changes for every earlier row.
                     If codeCritereElevage = 4 Then
                         db.EffetEnvironnementEleveur.DeleteAllOnSubmit(From cal In db.EffetEnvironnementEleveur _
                                         Where cal.Code_eleveur = codeEleveur And cal.Code_user = CODE_TECHNICIEN_BASE And _
                                         cal.Code_region_user = CODE_REGION_BASE And cal.Code_production = codeProduction)
+                        db.SubmitChanges()
                         Dim effetEnvironnement As New EffetEnvironnementEleveur With {.Code_production = codeProduction, .Code_eleveur = codeEleveur, .Code_user = CODE_TECHNICIEN_BASE, .Code_region_user = CODE_REGION_BASE, _
                                                                                       .Batiment = ucSaisieEnvironnement.GetBatiment, .Eau = ucSaisieEnvironnement.GetEau, .Paille = ucSaisieEnvironnement.GetPaille, .Statut = 1}
                         db.EffetEnvironnementEleveur.InsertOnSubmit(effetEnvironnement)
