@@ -71,6 +71,8 @@ Public Class CritereElevageProductionReferenceRepository
     Public Shared Sub SauvegarderValeurs(listeValeurs As IList, codeNiveau As Integer, codeProduction As Integer, codeRace As Integer)
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
 
+        Dim transaction As System.Data.Common.DbTransaction = Nothing
+        Dim connexionOuverteIci As Boolean = False
         Try
             Dim listeValeursAEnregistrer As New List(Of CritereElevageProductionReference)
             ' Every element of the untyped list is cast to CritereElevageProductionReference. Any
@@ -83,13 +85,19 @@ Public Class CritereElevageProductionReferenceRepository
                 End If
             Next
 
+            If db.Connection.State <> System.Data.ConnectionState.Open Then
+                db.Connection.Open()
+                connexionOuverteIci = True
+            End If
+            transaction = db.Connection.BeginTransaction()
+            db.Transaction = transaction
             ' Only rows for this exact level, production and breed are replaced. Generic rows stay
             ' unless the given codes are themselves 0.
             db.CritereElevageProductionReference.DeleteAllOnSubmit(From cp As CritereElevageProductionReference _
                                                                    In db.CritereElevageProductionReference _
                                                                    Where (cp.Code_niveau = codeNiveau AndAlso cp.Code_production = codeProduction AndAlso cp.Code_race = codeRace))
             ' The deletes are submitted on their own, before any insert. If the insert step fails,
-            ' those deletions are already committed.
+            ' the whole transaction is rolled back and the deletions are undone.
             db.SubmitChanges()
             For Each critere As CritereElevageProductionReference In listeValeursAEnregistrer
                 ' Every saved row gets status 1, whatever status it arrived with.
@@ -97,13 +105,25 @@ Public Class CritereElevageProductionReferenceRepository
                 db.CritereElevageProductionReference.InsertOnSubmit(critere)
             Next
             db.SubmitChanges()
+            transaction.Commit()
         Catch ex As Exception
+            If transaction IsNot Nothing Then
+                Try
+                    transaction.Rollback()
+                Catch exRollback As Exception
+                    Logger.ErrorMessage(exRollback, MethodInfo.GetCurrentMethod())
+                End Try
+            End If
             MsgBox(ex.Message)
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod())
             ' Pending changes are discarded so the next SubmitChanges does not retry this failed
             ' set.
             GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If transaction IsNot Nothing Then transaction.Dispose()
+            If connexionOuverteIci Then db.Connection.Close()
         End Try
     End Sub
 
