@@ -55,9 +55,15 @@ Public Class CritereElevageProductionRepository
     End Function
 
     Public Shared Sub SauvegarderCriteres(codeProduction As Integer, ByVal ListeCriteres As List(Of CritereElevage))
+        Dim connexionOuverteIci As Boolean = False
         Try
-            ' Old rows are deleted and submitted on their own before any insert, so they are
-            ' already gone when the inserts run.
+            If db.Connection.State <> System.Data.ConnectionState.Open Then
+                db.Connection.Open()
+                connexionOuverteIci = True
+            End If
+            db.Transaction = db.Connection.BeginTransaction()
+            ' Old rows are deleted and submitted before any insert, inside one transaction, so
+            ' they are restored if the inserts fail.
             db.CritereElevageProduction.DeleteAllOnSubmit((From crit In db.CritereElevageProduction Where crit.Code_production = codeProduction And crit.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application))
             db.SubmitChanges()
 
@@ -72,9 +78,24 @@ Public Class CritereElevageProductionRepository
                 Next
                 db.SubmitChanges()
             End If
+            db.Transaction.Commit()
         Catch ex As Exception
+            If db.Transaction IsNot Nothing Then
+                Try
+                    db.Transaction.Rollback()
+                Catch
+                End Try
+            End If
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            If db.Transaction IsNot Nothing Then
+                db.Transaction.Dispose()
+                db.Transaction = Nothing
+            End If
+            If connexionOuverteIci Then
+                db.Connection.Close()
+            End If
         End Try
     End Sub
 
