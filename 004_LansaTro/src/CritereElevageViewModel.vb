@@ -123,6 +123,7 @@ Public Class CritereElevageViewModel
                     ' In test mode the first criterion in use ends the call with False, before the
                     ' final submit and without a message.
                     If test Then
+                        DiscardInsertsAndDeletes()
                         Return False
                     End If
                 End If
