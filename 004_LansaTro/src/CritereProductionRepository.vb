@@ -43,6 +43,7 @@ Public Class CritereProductionRepository
 
       Return listeCritere
     Catch ex As Exception
+      Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
       Return New List(Of Critere)
     End Try
 
@@ -53,6 +54,7 @@ Public Class CritereProductionRepository
     Try
       Return (From crit In db.CritereProduction Where crit.Code_production = 3 And crit.Code_type_ration = 0 Select crit.CritereX).ToList
     Catch ex As Exception
+      Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
       Return New List(Of Critere)
     End Try
   End Function
@@ -85,7 +87,10 @@ Public Class CritereProductionRepository
     End Try
   End Sub
   Public Shared Sub SauvegarderCriteres(codeProduction As Integer, codeTypeRation As Integer?, ByVal ListeCriteres As List(Of Critere))
+    Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
     Try
+      If Not connexionOuverte Then db.Connection.Open()
+      db.Transaction = db.Connection.BeginTransaction()
       ' With ration type 0 the whole production is replaced, including rows saved for specific
       ' ration types.
       If Val(codeTypeRation) = 0 Then
@@ -111,9 +116,17 @@ Public Class CritereProductionRepository
           db.SubmitChanges()
         End If
       End If
+      db.Transaction.Commit()
+      db.Transaction = Nothing
     Catch ex As Exception
       Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+      If db.Transaction IsNot Nothing Then
+        db.Transaction.Rollback()
+        db.Transaction = Nothing
+      End If
       GestionBase.DiscardInsertsAndDeletes()
+    Finally
+      If Not connexionOuverte Then db.Connection.Close()
     End Try
   End Sub
 End Class
