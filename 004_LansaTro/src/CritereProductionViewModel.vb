@@ -116,6 +116,7 @@ Public Class CritereProductionViewModel
                     ' In test mode, any criterion in use returns False at once, without the final
                     ' submit or a message.
                     If test Then
+                        DiscardInsertsAndDeletes()
                         Return False
                     End If
                 End If
