@@ -32,7 +32,7 @@ Public Class CritereCommunEleveur
         Set(ByVal value As Integer)
             If IsEquals(_Code_critere, value) = False Then
                 _Code_critere = value
-                OnPropertyChanged("_Code_critere")
+                OnPropertyChanged("Code_critere")
             End If
         End Set
     End Property
@@ -45,7 +45,7 @@ Public Class CritereCommunEleveur
         Set(ByVal value As Declarations.TypeCritere)
             If IsEquals(_type_critere, value) = False Then
                 _type_critere = value
-                OnPropertyChanged("TypeCritere")
+                OnPropertyChanged("Type_critere")
             End If
         End Set
     End Property
@@ -204,6 +204,7 @@ Public Class CritereCommunEleveur
         End Get
         Set(ByVal value As Boolean)
             _IsEnabled = value
+            OnPropertyChanged("IsEnabled")
             OnPropertyChanged("IsReadOnly")
         End Set
     End Property
