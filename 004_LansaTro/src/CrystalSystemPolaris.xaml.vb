@@ -135,7 +135,7 @@ Partial Public Class CrystalSystemIcownic
     End Sub
 
     Private Sub AppuisMouseLeave(sender As Object, e As Input.MouseEventArgs) Handles stkCystalSystem.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     Private Sub StkCystalSystemMouseRightButtonDown(sender As Object, e As MouseButtonEventArgs) Handles stkCystalSystem.MouseRightButtonDown

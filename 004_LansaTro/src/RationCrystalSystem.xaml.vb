@@ -107,7 +107,7 @@ Public Class RationCrystalSystem
         Mouse.OverrideCursor = Cursors.Help
     End Sub
     Private Sub AppuisMouseLeave(sender As Object, e As Input.MouseEventArgs) Handles stkCystalSystem.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
     Private Sub StkCystalSystemMouseRightButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles stkCystalSystem.MouseRightButtonDown
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
