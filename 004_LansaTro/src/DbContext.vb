@@ -33,6 +33,7 @@ Public Class DbContext
                 Next
             Next
 
+            MyBase.Dispose(disposing)
         End If
 
         ' Set on every call, so repeated calls skip the block above.
