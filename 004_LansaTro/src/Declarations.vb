@@ -55,7 +55,7 @@ Public Module Declarations
     Public Const KEY_ALL_ACCESS As Integer = &H2003F
     Public Const ERROR_NONE As Integer = 0
     Public Const ERROR_BADKEY As Integer = 2
-    Public Const ERROR_ACCESS_DENIED As Integer = 8
+    Public Const ERROR_ACCESS_DENIED As Integer = 5
     ''' <summary>
     ''' Same value as ERROR_NONE, so either name tests for a zero status.
     ''' </summary>

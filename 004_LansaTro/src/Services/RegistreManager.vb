@@ -60,7 +60,7 @@ Public Class RegistreManager
                    Or KEY_NOTIFY Or KEY_CREATE_LINK)
     Private Const ERROR_NONE As Integer = 0
     Private Const ERROR_BADKEY As Integer = 2
-    Private Const ERROR_ACCESS_DENIED As Integer = 8
+    Private Const ERROR_ACCESS_DENIED As Integer = 5
     Private Const ERROR_SUCCESS As Integer = 0
     Private Const REG_OPTION_NON_VOLATILE As Integer = 0
 
