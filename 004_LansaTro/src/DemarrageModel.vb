@@ -293,7 +293,7 @@ Public Class DemarrageModel
                         If Not MoveFolder(REP_EXECUTABLE + "/ApplicationTemp" + dirName, REP_EXECUTABLE + dirName) Then
                             ' Keeping correctlyInstalled False skips the cleanup below, so
                             ' ApplicationTemp stays for the next start. MoveFolder also returns
-                            ' False for a source with no files at its top level.
+                            ' False for a source with no files and no folders at its top level.
                             correctlyInstalled = False
                         End If
                     End If
@@ -306,7 +306,7 @@ Public Class DemarrageModel
             If correctlyInstalled Then
 
                 ''on supprimes les sous répertoires de la version test
-                For Each directory In System.IO.Directory.GetDirectories(REP_EXECUTABLE + "/ApplicationTemp", "*.*", System.IO.SearchOption.AllDirectories)
+                For Each directory In System.IO.Directory.GetDirectories(REP_EXECUTABLE + "/ApplicationTemp", "*.*", System.IO.SearchOption.TopDirectoryOnly)
                     ' With no ApplicationTemp folder, GetDirectories throws and the empty Catch
                     ' ends the method. This is the normal path when no update is pending.
                     System.IO.Directory.Delete(directory, True)
@@ -339,7 +339,7 @@ Public Class DemarrageModel
     ''' <param name="destination"></param>
     ''' <remarks></remarks>
     Private Shared Function MoveFolder(source As String, destination As String) As Boolean
-        ' Returns True once the loops finish, even if some subfolders failed inside their own Try.
+        ' Returns True once the loops finish, or False if any subfolder failed inside its own Try.
         ' A File.Move onto an existing file throws into the outer Catch, which leaves the
         ' remaining files and all subfolders in place.
         Try
@@ -353,7 +353,7 @@ Public Class DemarrageModel
             Dim files As String() = System.IO.Directory.GetFiles(source)
 
             ''si le dossier ne contient rien, alors on sort
-            If files.Count = 0 Then Return False
+            If files.Count = 0 AndAlso System.IO.Directory.GetDirectories(source).Count = 0 Then Return False
 
             ''liste de tous les dossiers a deplacer
             Dim directories As String() = System.IO.Directory.GetDirectories(source)
@@ -387,11 +387,12 @@ Public Class DemarrageModel
             Next
 
             ''copie des dossiers
+            Dim allMoved As Boolean = True
             For Each directory As String In directories
                 ''recuperer le chemin relatif du directory
                 Dim relativeDirectory As String = Right(directory, directory.Length - source.Length())
                 ''si le dossier n'est pas dans la liste des dossiers a ne pas copier
-                If Not excludeDirectories.Contains(relativeDirectory.ToLowerInvariant()) Then
+                If Not excludeDirectories.Contains(relativeDirectory.TrimStart("\"c, "/"c).ToLowerInvariant()) Then
 
 
                     ' A failure on one subfolder is shown and logged, then the loop moves on to
@@ -403,6 +404,7 @@ Public Class DemarrageModel
                         ''et on efface les fichiers et dossiers
                         DeleteFilesAndFoldersRecursively(source + relativeDirectory)
                     Catch ex As Exception
+                        allMoved = False
                         ''elles seront effacées au redemarrage
                         FunctionsApplication.MsgBox(ex.ToString())
                         EcritLog(ex.Message())
@@ -411,7 +413,7 @@ Public Class DemarrageModel
                 End If
             Next
 
-            Return True
+            Return allMoved
 
 
         Catch ex As Exception
