@@ -111,19 +111,19 @@ Public Class ComparaisonIcownic
             pngEncoder.Frames.Add(bitmapFrame)
 
             ' FileMode.Create overwrites any earlier snapshot at the same path.
-            Dim mstream As System.IO.FileStream = System.IO.File.Open(fileName, System.IO.FileMode.Create)
-            pngEncoder.Save(mstream)
-
-            mstream.Close()
+            Using mstream As System.IO.FileStream = System.IO.File.Open(fileName, System.IO.FileMode.Create)
+                pngEncoder.Save(mstream)
+            End Using
 
             imgAvecLogo.Visibility = Windows.Visibility.Visible
             imgSansLogo.Visibility = Windows.Visibility.Collapsed
 
         Catch ex As Exception
             ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            Return False
         End Try
 
-        ' This always returns True. A failure is only logged by ErrorWithoutMessage.
+        ' Returns True once the snapshot is written; a failure is logged and gives False.
         Return True
     End Function
 
@@ -136,7 +136,7 @@ Public Class ComparaisonIcownic
             ' The same temporary file name is reused, so each print replaces the previous image.
             Dim chemin As String = REP_TEMP & "/impressionComparaison.png"
 
-            InitialiserImpression(chemin)
+            If Not InitialiserImpression(chemin) Then Exit Sub
 
             Dim impr As New ImpressionEtape45
             impr.SetFileName(chemin)

@@ -283,7 +283,9 @@ Partial Public Class DetailRation2019
 
             ' Writes the image to fileName, and the print step below reads that same file, so this
             ' call has to come first.
-            InitialiserImpression()
+            If Not InitialiserImpression() Then
+                Exit Sub
+            End If
             ' Variables
             Dim oImpression As New ImpressionDetailRation()
 
@@ -333,16 +335,17 @@ Partial Public Class DetailRation2019
             oEncodeR.Frames.Add(bframe)
 
             ' FileMode.Create replaces any earlier image at the same fixed path on each print.
-            Dim fsDestination As System.IO.FileStream = System.IO.File.Open(fileName, IO.FileMode.Create)
-            oEncodeR.Save(fsDestination)
-            fsDestination.Close()
+            Using fsDestination As System.IO.FileStream = System.IO.File.Open(fileName, IO.FileMode.Create)
+                oEncodeR.Save(fsDestination)
+            End Using
 
         Catch ex As Exception
             ' The failure is logged without a message to the user.
             ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return False
         End Try
 
-        ' Returns True even after a caught failure.
+        ' Returns True once the image has been written.
         Return True
     End Function
 End Class
