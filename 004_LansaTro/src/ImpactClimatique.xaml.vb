@@ -18,14 +18,14 @@ Public Class ImpactClimatique
     End Sub
 
     Private Sub ImpactClimatique_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
     End Sub
 
     Private Sub ImpactClimatique_MouseRightButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles MyBase.MouseRightButtonUp
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-        ' Relies on Rafraichit having run at least once, because rationEnCours is set only there.
-        AfficheAppui(Appuis.CO2, Me, rationEnCours.ProductionX, rationEnCours.ProductionX.AtelierX, 0, Nothing)
+        ' Does nothing until Rafraichit has set a ration, because rationEnCours is set only there.
+        If rationEnCours IsNot Nothing Then AfficheAppui(Appuis.CO2, Me, rationEnCours.ProductionX, rationEnCours.ProductionX.AtelierX, 0, Nothing)
     End Sub
 
     Public Function Rafraichit(ByVal newRation As Ration) As Boolean
