@@ -230,9 +230,7 @@ Public Class EleveurViewModel
             If BaseRepository.EleveurRepository.AjouterElement(_eleveurEnCours) Then
                 Try
                     ' Associations are written after the insert because they use the new
-                    ' Code_eleveur. SauvegarderSystemesElevage and SauvegarderRaces catch their
-                    ' own errors, so only a failure in SauvegarderProductions reaches the catch
-                    ' below.
+                    ' Code_eleveur. A failure in any of them reaches the catch below.
                     SauvegarderSystemesElevage()
                     SauvegarderProductions()
                     SauvegarderRaces()
@@ -841,6 +839,7 @@ Public Class EleveurViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
@@ -886,6 +885,7 @@ Public Class EleveurViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
@@ -1638,7 +1638,7 @@ Public Class EleveurViewModel
                     For Each unSystemes In listSE
                         unSystemes.Etat.EstSelectionne = True
                     Next
-                    BaseRepository.SystemeElevageEleveurRepository.SauvegarderListeSE(eleveurCommun.Code_eleveur, eleveurCommun.Code_user, eleveurCommun.Code_region, listSE)
+                    BaseRepository.SystemeElevageEleveurRepository.SauvegarderListeSE(eleveurCommun.Code_eleveur, eleveurCommun.Code_user, eleveurCommun.Code_region_user, listSE)
                 End If
 
                 ' Production
