@@ -231,6 +231,7 @@ Class EleveursGescom
         Try
 
             Dim eleveurEdite As Eleveur = CType(e.EditingElement.DataContext, Eleveur)
+            If e.EditAction = DataGridEditAction.Commit AndAlso TypeOf e.EditingElement Is TextBox Then CType(e.EditingElement, TextBox).GetBindingExpression(TextBox.TextProperty).UpdateSource()
             ' Codes are cut to their first 15 characters, so a 17-character SIRET keeps characters
             ' 1 to 15. A Nothing value is left as it is.
             If Not IsNothing(eleveurEdite.Code_gescom) AndAlso eleveurEdite.Code_gescom.Length > 15 Then eleveurEdite.Code_gescom = Left(eleveurEdite.Code_gescom, 15)
