@@ -74,6 +74,10 @@ Public Class EnvoieBase
             ' folder and that path is attached.
             strRepBaseZip = REP_TEMP & "\" & strNomBaseZip & ".ZIP"
             If Not CompressFile(REPERTOIRE_BASE & "\" & NOM_BASE, strRepBaseZip, "", True) Then
+                Mouse.OverrideCursor = Cursors.Arrow
+                MsgBox(Traduire("Erreur lors de la compression de la base !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+                OpenBaseSandifeed(False)
+                Return
             End If
         End If
 
