@@ -106,7 +106,8 @@ Public Class EnvoieEmail
             End If
         End If
 
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
+        Return True
     End Function
 
 End Class
