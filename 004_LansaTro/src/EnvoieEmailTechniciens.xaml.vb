@@ -79,7 +79,7 @@ Public Class EnvoieEmailTechniciens
             End If
         End If
 
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
         ' Returns True whenever the subject is filled, even if some sends failed, so Valider is
         ' raised in that case too.
         Return True
