@@ -257,6 +257,7 @@ Partial Public Class EnvoieMAJ
         Try
             bdc()
         Catch ex As Exception
+            System.Windows.Input.Mouse.OverrideCursor = Cursors.Arrow
             Logger.ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
             gestionnaireCode.DesactiverModuleEnvoieMaj()
             gestionnaireCode.AppliquerModifications()
@@ -344,7 +345,10 @@ Partial Public Class EnvoieMAJ
         If Not IsNothing(prepareMAJ) Then
             If chkVersionProduction.IsChecked And VERSION_TEST Then prepareMAJ.MajVersionProduction = True
             ' Returns without sending when preparation reports failure.
-            If prepareMAJ.PrepareMaj() = False Then Exit Sub
+            If prepareMAJ.PrepareMaj() = False Then
+                System.Windows.Input.Mouse.OverrideCursor = Cursors.Arrow
+                Exit Sub
+            End If
             Dim envoiMaj As IEnvoieMaj
             ' These options are set after PrepareMaj and before the send loop, so they affect
             ' sending only, not preparation.
@@ -468,6 +472,9 @@ Partial Public Class EnvoieMAJ
     Private Sub WorkerRunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Logger.EcritFunctionName(Reflection.MethodBase.GetCurrentMethod)
         LayoutRecuperation.Visibility = Windows.Visibility.Collapsed
+        If e.Error IsNot Nothing Then
+            Logger.ErrorMessage(e.Error, Reflection.MethodBase.GetCurrentMethod)
+        End If
     End Sub
 
     Private Sub LvLocationKeyUp(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles lvLocation.KeyUp
