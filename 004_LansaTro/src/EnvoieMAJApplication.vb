@@ -10,6 +10,7 @@ Public Class EnvoieMAJApplication
     Dim _fichierAEnvoyerIcownic As FichierAEnvoyer
     Dim _fichierVersion As FichierAEnvoyer
     Dim _cheminURL As String = ""
+    Dim _preparationReussie As Boolean = True
 
     Sub New()
         ' The archives are built in the temp folder, which GetArchivePath creates if needed. The
@@ -114,14 +115,19 @@ Public Class EnvoieMAJApplication
         Dim listeFichiersNonTemporaires As List(Of String)
         Dim subFolderNames() As String
 
+        _preparationReussie = True
         Try
             If File.Exists(_fichierAEnvoyerSandifeed.GetLocalPath) Then
                 File.Delete(_fichierAEnvoyerSandifeed.GetLocalPath())
+            End If
+            If File.Exists(_fichierAEnvoyerIcownic.GetLocalPath) Then
+                File.Delete(_fichierAEnvoyerIcownic.GetLocalPath())
             End If
 
             ' Stale archives in the SandifeedRenommer\bin\debug folder, found by walking up from
             ' the application folder, are deleted before a new one is built.
             Dim parentPath As String = Directory.GetParent(GetAppPath()).FullName
+            parentPath = Directory.GetParent(parentPath).FullName
             parentPath = Directory.GetParent(parentPath).FullName
             parentPath = Directory.GetParent(parentPath).FullName
             parentPath = Directory.GetParent(parentPath).FullName + "/SandifeedRenommer/bin/debug"
@@ -157,9 +163,10 @@ Public Class EnvoieMAJApplication
 
             'determiner les données à mettre à jour
             listeFichiers = Directory.GetFiles(appDirectory)
-            ' With no files in the folder, no archive is written. EnvoieMAJ still goes on to the
+            ' With no files in the folder, no archive is written, and EnvoieMAJ stops before the
             ' upload.
             If listeFichiers.Count = 0 Then
+                _preparationReussie = False
                 Exit Sub
             End If
 
@@ -233,6 +240,7 @@ Public Class EnvoieMAJApplication
             End Using
 
         Catch ex As Exception
+            _preparationReussie = False
             MsgBox(ex.Message)
             Exit Sub
 
@@ -307,6 +315,9 @@ Public Class EnvoieMAJApplication
     ''' </summary>
     Public Function EnvoieMAJ() As Boolean Implements IEnvoieMAJDonnees.EnvoieMAJ
         PreparerFichier()
+        If Not _preparationReussie Then
+            Return False
+        End If
 
         Dim FichierCopie As Boolean = True
         FichierCopie = False
