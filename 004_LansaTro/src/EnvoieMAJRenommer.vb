@@ -3,6 +3,7 @@ Public Class EnvoieMAJRenommer
     Private _fichierAEnvoyer As FichierAEnvoyer
     Private _fichierVersion As FichierAEnvoyer
     Private _cheminURL As String = ""
+    Private _archivePreparee As Boolean = False
 
     Public Sub New()
         _fichierAEnvoyer = New FichierAEnvoyer(GetArchivePath() + GetArchiveName(), GetServerPath(), GetApplicationName())
@@ -65,6 +66,7 @@ Public Class EnvoieMAJRenommer
 
     Public Sub PreparerFichier() Implements IEnvoieMAJDonnees.PreparerFichier
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        _archivePreparee = False
         Try
             If System.IO.File.Exists(_fichierAEnvoyer.GetLocalPath) Then System.IO.File.Delete(_fichierAEnvoyer.GetLocalPath)
             Dim fileNames = System.IO.Directory.GetFiles(GetAppPath()) ' liste des noms de fichier de l'application situés dans self.appli_path
@@ -86,6 +88,7 @@ Public Class EnvoieMAJRenommer
                 zipper.ParallelDeflateThreshold = -1
                 zipper.Save(_fichierAEnvoyer.GetLocalPath)
             End Using
+            _archivePreparee = True
         Catch ex As Exception
             FunctionsApplication.MsgBox(ex.Message)
         End Try
@@ -121,6 +124,9 @@ Public Class EnvoieMAJRenommer
 
     Public Function EnvoieMAJ() As Boolean Implements IEnvoieMAJDonnees.EnvoieMAJ
         PreparerFichier()
+        If Not _archivePreparee Then
+            Return False
+        End If
 
         If SupprimerFichierVersion(_cheminURL) Then
             If Connexion.EcritureFichier(_fichierAEnvoyer.GetLocalPath, _fichierAEnvoyer.GetServerName, _cheminURL + _fichierAEnvoyer.GetServerPath, False) Then
