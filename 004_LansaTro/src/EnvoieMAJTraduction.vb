@@ -128,19 +128,22 @@ Public Class EnvoieMAJTraduction
                                         Try
                                             If Not ArchiveResteDansDossier(REP_TEMP & _fichierAEnvoyer.GetServerName(), REP_TRADUCTION) Then
                                                 EcritLog("MAJDonneesApplication:Probleme de dezzipage")
-                                                Exit Sub
+                                                bRes = False
+                                                Exit Try
                                             End If
                                             ExtractArchive(REP_TEMP & _fichierAEnvoyer.GetServerName(), REP_TRADUCTION, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                                             File.Delete(REP_TEMP & _fichierAEnvoyer.GetServerName())
                                         Catch ex As Exception
                                             EcritLog("MAJDonneesApplication:Probleme de dezzipage")
-                                            Exit Sub
+                                            bRes = False
                                         End Try
                                     End If
                                 End If
-                                DATE_MAJ_TRADUCTION_INTERNET = serverDateMaj
+                                If bRes Then
+                                    DATE_MAJ_TRADUCTION_INTERNET = serverDateMaj
 
-                                WritePrivateProfileString("APPLICATIONS", "DATE_MAJ_TRADUCTION_INTERNET", DATE_MAJ_TRADUCTION_INTERNET, NOM_FICHIER_INI)
+                                    WritePrivateProfileString("APPLICATIONS", "DATE_MAJ_TRADUCTION_INTERNET", DATE_MAJ_TRADUCTION_INTERNET, NOM_FICHIER_INI)
+                                End If
                             End If
                         End If
                     End If
