@@ -8,10 +8,10 @@ Public Class EnvoieMajFile
     Public Sub EnvoieMaj(ByVal preparation As PreparationMaj, ByVal destinationMAJ As Declarations.Location, ByVal typeMaj As ITypeMAJ) Implements IEnvoieMaj.EnvoieMaj
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         'Efface les fichiers de même noms
-        If Dir(preparation.RepDestination & "\" & preparation.GetNomArchive(typeMaj) & ".zip") <> "" Then
+        If preparation.RepDestination <> "" AndAlso Dir(preparation.RepDestination & "\" & preparation.GetNomArchive(typeMaj) & ".zip") <> "" Then
             File.Delete(preparation.RepDestination & "\" & preparation.GetNomArchive(typeMaj) & ".zip")
         End If
-        If Dir(preparation.RepDestination & "\*.TXT") <> "" Then
+        If preparation.RepDestination <> "" AndAlso Dir(preparation.RepDestination & "\*.TXT") <> "" Then
             Dim fic As String = Dir(preparation.RepDestination & "\*.txt")
             ' Dir() with no argument continues the enumeration started by the patterned Dir call.
             Do While fic <> ""
