@@ -19,8 +19,8 @@ Public Class EnvoieMajInternet
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
-        ' An empty result means the server is not writable. Nothing is uploaded then, but the
-        ' notification mails below are still sent.
+        ' An empty result means the server is not writable. Nothing is uploaded then, no
+        ' notification mail is sent, and the user is told.
         repDestinationInter = Connexion.ControleURLAccessibleEcriture(URLEcriture.SolviviaNouveau)
         If repDestinationInter <> "" Then
 
@@ -69,6 +69,10 @@ Public Class EnvoieMajInternet
             ' The marker is uploaded after the archive and after its own content is complete.
             Connexion.EcritureFichier(preparation.RenvoieRepInter(typeMaj) & "\" & preparation.GetNomFichierMAJ(typeMaj), preparation.GetNomFichierMAJ(typeMaj), repDestinationInter & "/" & preparation.GetChemin, False)
 
+        Else
+            Mouse.OverrideCursor = Cursors.Arrow
+            FunctionsApplication.MsgBox(Traduire("Le site FTP n'est pas accessible, impossible de continuer !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+            Exit Sub
         End If
 
         prenomTech = ""
