@@ -58,8 +58,9 @@ Partial Public Class EpuisetteViewModel
 
             db.Epuisette.InsertOnSubmit(EpuisetteSource)
 
-            ' The Sauvegarder methods log and discard their own failures, so this catch sees only
-            ' the parent submit; a failed child save still returns True.
+            ' SauvegarderAliments, SauvegarderParametres and SauvegarderDonneesAnimal log and
+            ' discard their own failures, then rethrow, so this catch also sees them and returns
+            ' False.
             Try
                 ' The parent row is submitted before the child saves, which key on its
                 ' Code_epuisette.
@@ -99,7 +100,7 @@ Partial Public Class EpuisetteViewModel
                 SauvegarderDonneesAnimal()
                 ' As when adding, ration and nutrients are saved only for a non-zero calculation
                 ' code.
-                If CalculEnCours.Code_calcul <> 0 Then
+                If Not IsNothing(CalculEnCours) AndAlso CalculEnCours.Code_calcul <> 0 Then
                     SauvegarderRation(ration)
                     SauvegarderNutriments()
                 End If
@@ -131,6 +132,7 @@ Partial Public Class EpuisetteViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
@@ -160,6 +162,7 @@ Partial Public Class EpuisetteViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
@@ -186,6 +189,7 @@ Partial Public Class EpuisetteViewModel
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
     End Sub
 
