@@ -12,10 +12,15 @@ Partial Public Class EpuisetteViewModel
     ''' </summary>
     Private Sub SauvegarderRation(ration As List(Of QuantiteProduitEpuisette))
         EcritFunctionName(Reflection.MethodBase.GetCurrentMethod)
+        Dim transaction As System.Data.Common.DbTransaction = Nothing
+        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
         Try
+            If Not connexionOuverte Then db.Connection.Open()
+            transaction = db.Connection.BeginTransaction()
+            db.Transaction = transaction
             db.QuantiteProduitEpuisette.DeleteAllOnSubmit((From pe As QuantiteProduitEpuisette In db.QuantiteProduitEpuisette Where pe.Code_epuisette = EpuisetteEnCours.Code_epuisette And pe.Code_user = CODE_TECHNICIEN_BASE And pe.Code_region_user = CODE_REGION_BASE))
-            ' Deletes are committed before any insert, so a failed insert leaves the old ration
-            ' already removed.
+            ' Deletes are submitted before any insert, inside one transaction, so a failed insert
+            ' rolls the deletes back.
             db.SubmitChanges()
             For Each qpe In ration
                 qpe.Code_epuisette = EpuisetteEnCours.Code_epuisette
@@ -23,10 +28,15 @@ Partial Public Class EpuisetteViewModel
                 db.QuantiteProduitEpuisette.InsertOnSubmit(qpe)
             Next
             db.SubmitChanges()
+            transaction.Commit()
         Catch ex As Exception
             ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
             ' Pending changes are cleared so a later SubmitChanges does not retry them.
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If transaction IsNot Nothing Then transaction.Dispose()
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
     End Sub
 
