@@ -208,7 +208,7 @@ Public Class EtatVersions
 
                 ' The value is a count, not a percentage: WorkerProgressChanged puts it directly
                 ' into the bar, whose maximum is the number of technicians.
-                worker.ReportProgress(numeroTechnicien + 1, Traduire("Récupération ", False, False, "") & technicien.NomPrenom)
+                worker.ReportProgress(numeroTechnicien, Traduire("Récupération ", False, False, "") & technicien.NomPrenom)
             Next
         End If
 
@@ -288,7 +288,7 @@ Public Class EtatVersions
             For cpMinor As Integer = 0 To nbrMinor
                 For cpBuild As Integer = 0 To nbrBuild
                     For cpRevision As Integer = 0 To nbrRevision
-                        Dim listView = From source In tableauEtatVersions Where source.VersionDetaillee.Major = cpMajor And source.VersionDetaillee.Minor = cpMinor And source.VersionDetaillee.Build = cpBuild And source.VersionDetaillee.Revision = cpRevision Select source Order By source.Nom
+                        Dim listView = From source In tableauEtatVersions Where Not String.IsNullOrEmpty(source.Version) And source.VersionDetaillee.Major = cpMajor And source.VersionDetaillee.Minor = cpMinor And source.VersionDetaillee.Build = cpBuild And source.VersionDetaillee.Revision = cpRevision Select source Order By source.Nom
                         Dim listTableauEtatVersions As List(Of TableauEtatVersions) = listView.ToList()
                         For Each element As TableauEtatVersions In listTableauEtatVersions
                             element.NumeroOrdre = numeroOrdre
