@@ -104,7 +104,9 @@ Public Class AjoutEvremex
         tmp.SetProduit(EnumsApplication.Location.ELEVEUR, 0, False)
         tmp.Init(Nothing, _viewModel.GetProduitCree)
         MenuIcownicView.Instance.AfficherMenuProduitEleveur()
-        navigation.Navigate(tmp)
+        If Not IsNothing(navigation) Then
+            navigation.Navigate(tmp)
+        End If
 
     End Sub
 
