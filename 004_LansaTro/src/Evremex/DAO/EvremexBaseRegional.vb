@@ -213,8 +213,8 @@ Namespace Evremex.DAO
         ''' <summary>
         ''' The limit depends on the list from GetListeBaseDispo. With exactly 4 entries, only
         ''' editing one of those 4 passes. Adding a fifth, or editing a base not in the list, fails.
-        ''' More than 4 always fails, and 0 to 3 always pass. Any exception returns False without a
-        ''' message.
+        ''' More than 4 always fails, and 0 to 3 always pass. Any exception is shown and logged,
+        ''' and returns False.
         ''' </summary>
         Private Function ValiderNombreBase() As Boolean
             Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
@@ -243,6 +243,7 @@ Namespace Evremex.DAO
 
                 Return True
             Catch ex As Exception
+                Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
                 Return False
             End Try
         End Function
