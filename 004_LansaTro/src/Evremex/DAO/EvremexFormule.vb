@@ -149,10 +149,11 @@ Namespace Evremex.DAO
                 Return Me._Code_evremex_mix_1
             End Get
             Set(ByVal value As System.Nullable(Of Integer))
-                ' Mix codes 1 to 3 assign only on change but raise no PropertyChanged, so bindings
-                ' will not refresh when they are set.
+                ' Mix codes 1 to 3 assign only on change and raise PropertyChanged when they are
+                ' set.
                 If IsEquals(Me._Code_evremex_mix_1, value) = False Then
                     Me._Code_evremex_mix_1 = value
+                    Me.OnPropertyChanged("Code_evremex_mix_1")
                 End If
             End Set
 
@@ -167,6 +168,7 @@ Namespace Evremex.DAO
             Set(ByVal value As System.Nullable(Of Integer))
                 If IsEquals(Me._Code_evremex_mix_2, value) = False Then
                     Me._Code_evremex_mix_2 = value
+                    Me.OnPropertyChanged("Code_evremex_mix_2")
                 End If
             End Set
 
@@ -181,6 +183,7 @@ Namespace Evremex.DAO
             Set(ByVal value As System.Nullable(Of Integer))
                 If IsEquals(Me._Code_evremex_mix_3, value) = False Then
                     Me._Code_evremex_mix_3 = value
+                    Me.OnPropertyChanged("Code_evremex_mix_3")
                 End If
             End Set
 
