@@ -246,6 +246,7 @@ Public Class EvremexMixRegional
             End If
             Return True
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, Nothing)
             Return False
         End Try
 
