@@ -105,8 +105,10 @@ Public Class EvremexModeEmploi
             Return _Statut
         End Get
         Set(ByVal value As Byte?)
-            ' No equality check and no PropertyChanged, so bindings miss Statut changes.
-            _Statut = value
+            If Not IsEquals(_Statut, value) Then
+                _Statut = value
+                OnPropertyChanged("Statut")
+            End If
         End Set
     End Property
 
@@ -118,11 +120,11 @@ Public Class EvremexModeEmploi
             Return _AtelierX.Entity
         End Get
         Set(ByVal value As Atelier)
-            ' The workshop key goes straight into the backing field and raises no
+            ' The workshop key is set through Code_atelier, which raises
             ' PropertyChanged("Code_atelier"). Assigning Nothing leaves the old key in place.
             _AtelierX.Entity = value
             If Not IsNothing(value) Then
-                _Code_atelier = _AtelierX.Entity.Code_atelier
+                Code_atelier = _AtelierX.Entity.Code_atelier
             End If
         End Set
     End Property
