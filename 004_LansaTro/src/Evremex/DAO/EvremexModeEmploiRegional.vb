@@ -120,9 +120,11 @@ Public Class EvremexModeEmploiRegional
             Return _Statut
         End Get
         Set(ByVal value As Byte?)
-            ' Unlike the other setters, this one does not raise PropertyChanged, so bindings are
-            ' not told of Statut changes.
-            _Statut = value
+            ' Like the other setters, this one raises PropertyChanged when the value changes.
+            If Not IsEquals(_Statut, value) Then
+                _Statut = value
+                OnPropertyChanged("Statut")
+            End If
         End Set
     End Property
 
@@ -138,12 +140,12 @@ Public Class EvremexModeEmploiRegional
             Return _AtelierX.Entity
         End Get
         Set(ByVal value As Atelier)
-            ' The workshop key is written to the backing field, bypassing the Code_atelier setter,
-            ' so no PropertyChanged("Code_atelier") is raised. Assigning Nothing clears the
+            ' The workshop key is written through the Code_atelier setter,
+            ' so PropertyChanged("Code_atelier") is raised. Assigning Nothing clears the
             ' reference but keeps the previous Code_atelier.
             _AtelierX.Entity = value
             If Not IsNothing(value) Then
-                _Code_atelier = _AtelierX.Entity.Code_atelier
+                Code_atelier = _AtelierX.Entity.Code_atelier
             End If
         End Set
     End Property
