@@ -99,9 +99,12 @@ Public Class EvremexPresentation
             Return _Statut
         End Get
         Set(ByVal value As Byte?)
-            ' Unlike the other setters, this one has no equality check and raises no
-            ' PropertyChanged, so bound controls are not told when Statut changes.
-            _Statut = value
+            ' Like the other setters, this one raises PropertyChanged only when Statut
+            ' actually changes, so bound controls are told of the new value.
+            If Not IsEquals(_Statut, value) Then
+                _Statut = value
+                OnPropertyChanged("Statut")
+            End If
         End Set
     End Property
 
