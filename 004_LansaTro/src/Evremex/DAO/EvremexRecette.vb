@@ -275,11 +275,14 @@ Namespace Evremex.DAO
         End Function
 
         ''' <summary>
-        ''' This is a shallow copy. The event backing fields are copied as well, so handlers
-        ''' subscribed to the original also receive the clone's change events.
+        ''' This is a shallow copy. The clone starts with no event handlers, so handlers
+        ''' subscribed to the original do not receive the clone's change events.
         ''' </summary>
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            Return Me.MemberwiseClone()
+            Dim copie As EvremexRecette = CType(Me.MemberwiseClone(), EvremexRecette)
+            copie.PropertyChangedEvent = Nothing
+            copie.NomEvremexChangedEvent = Nothing
+            Return copie
         End Function
 
         ''' <summary>
@@ -353,16 +356,22 @@ Namespace Evremex.DAO
                 ' Formule is read as three hyphen-separated mix codes and must have at least three
                 ' items.
                 Dim items() As String = Split(formule.Formule, "-")
-                ' An item of 0 leaves that mix unchanged rather than clearing it. For example,
-                ' "3-0-5" sets mix 1 to 3 and mix 3 to 5, and mix 2 keeps its previous value.
+                ' An item of 0 clears that mix. For example, "3-0-5" sets mix 1 to 3 and mix 3
+                ' to 5, and mix 2 is cleared.
                 If items(0) <> 0 Then
                     Code_evremex_mix_1 = items(0)
+                Else
+                    Code_evremex_mix_1 = Nothing
                 End If
                 If items(1) <> 0 Then
                     Code_evremex_mix_2 = items(1)
+                Else
+                    Code_evremex_mix_2 = Nothing
                 End If
                 If items(2) <> 0 Then
                     Code_evremex_mix_3 = items(2)
+                Else
+                    Code_evremex_mix_3 = Nothing
                 End If
             End If
             Code_evremex_base = produitRegional.Code_evremex_base.Value
