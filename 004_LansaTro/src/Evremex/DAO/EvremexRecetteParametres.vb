@@ -28,10 +28,12 @@ Namespace Evremex.DAO
     '
     Public Function Clone() As Object Implements System.ICloneable.Clone
         Dim oClone As EvremexRecetteParametres = CType(Me.MemberwiseClone, EvremexRecetteParametres)
-        ' The recipe is cloned so edits on the copy do not reach the original. A recipe must be
-        ' attached, or this call fails on Nothing. The regional recipe and the event handlers stay
+        ' The recipe is cloned so edits on the copy do not reach the original. Without an
+        ' attached recipe the copy has none either. The regional recipe and the event handlers stay
         ' shared with the original.
-        oClone.EvremexRecetteX = CType(Me.EvremexRecetteX.Clone, EvremexRecette)
+        If (IsNothing(Me.EvremexRecetteX) = False) Then
+            oClone.EvremexRecetteX = CType(Me.EvremexRecetteX.Clone, EvremexRecette)
+        End If
         Return oClone
     End Function
 
