@@ -201,8 +201,9 @@ Public Class EvremexRecetteRegional
                 ' Each property is copied on its own; one that throws is passed over and the loop
                 ' goes on with the next.
                 Try
-                    If (prop.CanWrite = True) Then
-                        prop.SetValue(Me, prop.GetValue(origin, Nothing), Nothing)
+                    Dim target As System.Reflection.PropertyInfo = Me.GetType().GetProperty(prop.Name)
+                    If (target IsNot Nothing) AndAlso (target.CanWrite = True) Then
+                        target.SetValue(Me, prop.GetValue(origin, Nothing), Nothing)
                     End If
                 Catch ex As Exception
                     ' Ne rien faire
