@@ -155,8 +155,9 @@ Namespace Evremex.DAO
                 Dim list As Reflection.PropertyInfo() = origin.GetType().GetProperties()
                 For Each prop As Reflection.PropertyInfo In list
                     Try
-                        If prop.CanWrite() Then
-                            prop.SetValue(Me, prop.GetValue(origin, Nothing), Nothing)
+                        Dim target As Reflection.PropertyInfo = Me.GetType().GetProperty(prop.Name)
+                        If (Not IsNothing(target)) AndAlso target.CanWrite() Then
+                            target.SetValue(Me, prop.GetValue(origin, Nothing), Nothing)
                         End If
                     Catch e As Exception
                     End Try
