@@ -21,13 +21,14 @@ Public Class EvremexExport
         _listeAteliers = listeAteliers
 
         _pathExport = REP_BUREAU
+        Dim maintenant As DateTime = DateTime.Now
 
         If GestionInterfaces.ApplicationJalveLio.Icownic Then
             ' Dots replace the colon in the time because a colon is not allowed in Windows file
             ' names.
-            _nomFichierExport = "Nutriments Minéraux - " & Format(DateTime.Now, "dd MMMM yyyy " & Traduire("à") & " hh.mm") & ".xlsx"
+            _nomFichierExport = "Nutriments Minéraux - " & Format(maintenant, "dd MMMM yyyy") & " " & Traduire("à") & " " & Format(maintenant, "HH.mm") & ".xlsx"
         Else
-            _nomFichierExport = "Nutriments EvreMex - " & Format(DateTime.Now, "dd MMMM yyyy " & Traduire("à") & " hh.mm") & ".xlsx"
+            _nomFichierExport = "Nutriments EvreMex - " & Format(maintenant, "dd MMMM yyyy") & " " & Traduire("à") & " " & Format(maintenant, "HH.mm") & ".xlsx"
         End If
 
 
@@ -108,12 +109,13 @@ Public Class EvremexExport
                 feuilleLigne.Name = "Formules"
 
                 'On imprime la feuille de references
-                PrintReferences(feuilleReference)
+                If Not PrintReferences(feuilleReference) Then Throw New InvalidOperationException("PrintReferences")
 
                 'on imprime la feuille des formules
-                PrintLignes(feuilleLigne)
+                If Not PrintLignes(feuilleLigne) Then Throw New InvalidOperationException("PrintLignes")
 
                 If Declarations.VERSION_EXCEL = "2007" Or Declarations.VERSION_EXCEL = "2010" Then
+                    _fileExcel = IO.Path.ChangeExtension(_fileExcel, ".xls")
                     excelBook.SaveAs(FileName:=_fileExcel, FILEFORMAT:=FormatConversion)
                 Else
                     excelBook.SaveAs(FileName:=_fileExcel)
@@ -125,6 +127,7 @@ Public Class EvremexExport
                 If lExcelLance Then
                     xlApp.QUIT()
                     ReleaseObject(xlApp)
+                    lExcelLance = False
                 End If
 
                 ' Opens the saved workbook with its default application.
@@ -132,6 +135,7 @@ Public Class EvremexExport
 
             Else
                 MsgBox(Traduire("Impossible de trouver EXCEL sur ce PC !"))
+                Return False
             End If
 
 
@@ -140,6 +144,15 @@ Public Class EvremexExport
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             GestionApplication.EcritLog(ex.Message)
             GestionApplication.EnvoieLog(True, False)
+
+            If lExcelLance AndAlso xlApp IsNot Nothing Then
+                Try
+                    xlApp.DisplayAlerts = False
+                    xlApp.QUIT()
+                    ReleaseObject(xlApp)
+                Catch
+                End Try
+            End If
 
             ' Any exception ends here, and ExporterFormules then reports the file as busy.
             Return False
@@ -362,7 +375,7 @@ Public Class EvremexExport
                         ' presentation, code and flag columns keep their style.
                         If _listeLignes(i).Formule.Obsolete Then
                             Dim stylebox8 As Object
-                            stylebox8 = feuille.Range(feuille.Cells(5 + i, 5), feuille.Cells(5 + i, 4 + _listeLignes(i).ListeNutriments.Count + _listeLignes(i).ListeModeEmploie.Count + _ligneEntete.ListeMixes.Count))
+                            stylebox8 = feuille.Range(feuille.Cells(5 + i, 5), feuille.Cells(5 + i, 5 + _listeLignes(i).ListeNutriments.Count + _listeLignes(i).ListeModeEmploie.Count + ConfigMineral.MaxMixes()))
                             stylebox8.Style = "Obsolete"
                         End If
 
