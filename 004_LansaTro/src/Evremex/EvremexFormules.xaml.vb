@@ -52,6 +52,7 @@ Namespace Evremex
             If Not _navigationCalled Then
                 ' ValiderFermeture can refuse, and then the page stays open.
                 If _viewModel.ValiderFermeture Then
+                    navigation = Nothing
                     Me.NavigationService.Navigate(Declarations.GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
                 End If
             End If
@@ -61,6 +62,11 @@ Namespace Evremex
         Private Sub NavigationServiceNavigating(ByVal sender As Object, ByVal e As NavigatingCancelEventArgs) Handles navigation.Navigating
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             _navigationCalled = True
+            If Not _viewModel.ValiderFermeture Then
+                e.Cancel = True
+                _navigationCalled = False
+                Return
+            End If
             ' Clearing the WithEvents field detaches this handler, so it runs once for each load
             ' of the page.
             navigation = Nothing
