@@ -77,10 +77,11 @@ Public Class EvremexMixViewModel
                 For i As Integer = 0 To element.Count - 1
                     ' This test does not depend on i, so a matching formula is visited three
                     ' times. The Contains check below keeps each code once.
-                    If element.Contains(codeMix1) And element.Contains(codeMix2) Then
-                        ' The third mix is the one code that is neither of the chosen two. For
-                        ' {1,4,6} with 1 and 4, that gives 6.
-                        Dim last As Integer = (From source In element Where source <> codeMix1 And source <> codeMix2 Select source).SingleOrDefault
+                    ' The formula matches only if codeMix1 and codeMix2 fill two separate entries;
+                    ' the one code left is the third mix. For {1,4,6} with 1 and 4, that gives 6.
+                    Dim reste As New List(Of Integer)(element)
+                    If reste.Remove(codeMix1) AndAlso reste.Remove(codeMix2) Then
+                        Dim last As Integer = reste(0)
                         If Not listeCodesMix3.Contains(last) Then listeCodesMix3.Add(last)
                     End If
                 Next

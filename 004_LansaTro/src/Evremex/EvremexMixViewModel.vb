@@ -73,13 +73,12 @@ Public Class EvremexMixViewModel
         For Each formule As List(Of Integer) In _listeFormules
             If (formule.Count = 3) Then
                 For i = 0 To formule.Count - 1
-                    ' If codeMix1 equals codeMix2, two codes can remain and SingleOrDefault
-                    ' throws; if none remains, for {1,1,4}, it gives 0.
-                    If ((formule.Contains(codeMix1)) And (formule.Contains(codeMix2))) Then
+                    ' The formula matches only if codeMix1 and codeMix2 fill two separate entries;
+                    ' the one code left, for {1,1,4} with 1 and 4 it is 1, is the mix.
+                    Dim reste As New List(Of Integer)(formule)
+                    If (reste.Remove(codeMix1) AndAlso reste.Remove(codeMix2)) Then
                         ' On cherche la valeur qui est ni codeMix1 ni codeMix2
-                        Dim mix As Integer = (From s As Integer In formule
-                                             Where s <> codeMix1 And s <> codeMix2
-                                             Select s).SingleOrDefault
+                        Dim mix As Integer = reste(0)
                         If Not listeCodeMix.Contains(mix) Then
                             listeCodeMix.Add(mix)
                         End If
