@@ -85,7 +85,7 @@ Public Class EvremexParametresRepository
 
         Catch ex As Exception
             ErrorMessage(ex, MethodInfo.GetCurrentMethod)
-
+            codeRet = 0
         End Try
 
         Return codeRet
