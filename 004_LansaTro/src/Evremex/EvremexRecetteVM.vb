@@ -504,6 +504,8 @@ Public Class EvremexRecetteVM
                                 If Not EnregistrerModifications() Then
                                     'Problème d'enregistrement
                                     result = False
+                                Else
+                                    result = True
                                 End If
 
                             Case MessageBoxResult.Cancel
@@ -517,7 +519,7 @@ Public Class EvremexRecetteVM
                         End Select
 
                     Else
-                        result = AfficheChoixEleveur
+                        result = True
 
                     End If
 
@@ -800,9 +802,9 @@ Public Class EvremexRecetteVM
 
         ' Refreshes the lists bound to the recipe step once the workshop is validated.
         OnPropertyChanged("ListeBases")
-        OnPropertyChanged("ListeUsine")
+        OnPropertyChanged("ListeUsines")
         OnPropertyChanged("ListeVolume")
-        OnPropertyChanged("ListeMix1")
+        OnPropertyChanged("ListeMixes")
 
         RaiseEvent AtelierValider()
 
@@ -1005,6 +1007,8 @@ Public Class EvremexRecetteVM
                                 'Probleme d'enregistrement
                                 Return False
                             End If
+                            ' A successful save closes the screen.
+                            FermerViewModel()
 
 
                         Case MessageBoxResult.Cancel
@@ -1038,8 +1042,6 @@ Public Class EvremexRecetteVM
 
                 End If
 
-                ' A successful save under Yes reaches this line and closes the screen.
-                FermerViewModel()
 
         End Select
 
