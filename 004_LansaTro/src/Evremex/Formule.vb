@@ -137,11 +137,13 @@ Public Class Formule
     End Function
 
     ''' <summary>
-    ''' The result is the sum of two comparisons, so it ranges from -2 to 2. A lower CodeFormule
-    ''' with a higher CodeBase gives 0, the same as equal. A Nothing argument throws.
+    ''' Compares CodeFormule first, then CodeBase when CodeFormule is equal.
+    ''' A Nothing argument throws.
     ''' </summary>
     Public Function CompareTo(ByVal other As Formule) As Integer Implements IComparable(Of Formule).CompareTo
-        Return CodeFormule.CompareTo(other.CodeFormule) + CodeBase.CompareTo(other.CodeBase)
+        Dim result As Integer = CodeFormule.CompareTo(other.CodeFormule)
+        If result <> 0 Then Return result
+        Return CodeBase.CompareTo(other.CodeBase)
     End Function
 End Class
 End Namespace
