@@ -104,7 +104,7 @@ Namespace Evremex
                     _rationEnCours.EtatCDCAConfirmer.AjouterProduitADesarchiever(mineral)
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
         End Sub
@@ -216,7 +216,7 @@ Namespace Evremex
                 MettreAJourRation()
 
             Catch ex As Exception
-
+                Throw
             End Try
 
         End Sub
