@@ -89,9 +89,8 @@ Public Class Conditionnement
         For Each mems In info
             Select Case mems.Name
                 Case "Code"
-                    ' Code is written as an Integer and read back as UInt16. Only values from 0 to
-                    ' 65535 convert; others throw.
-                    _code = info.GetUInt16(mems.Name)
+                    ' Code is written as an Integer and read back as an Integer.
+                    _code = info.GetInt32(mems.Name)
                 Case "Nom"
                     _nom = info.GetString(mems.Name)
                 Case "NomImpression"
