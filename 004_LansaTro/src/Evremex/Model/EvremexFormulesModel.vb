@@ -528,6 +528,7 @@ Namespace Evremex.Model
                 Next
 
                 'Pas de formule, il faut la créer
+                Dim nouvelleFormule As Boolean = IsNothing(evremexLigne.Formule)
                 If IsNothing(evremexLigne.Formule) Then
                     ' A new formula name is stored upper-cased. The grid name set below keeps the
                     ' file's casing.
@@ -538,9 +539,8 @@ Namespace Evremex.Model
                         .Nom = ligne.NomProduit.ToUpperInvariant,
                         .Obsolete = False
                     }
-                    ' New formulas are collected so that EnregistreListeProduits can insert them
-                    ' along with the lines.
-                    ListeFormulesAAjouter.Add(evremexLigne.Formule)
+                    ' New formulas are collected, once the line is kept, so that
+                    ' EnregistreListeProduits can insert them along with the lines.
                 End If
 
                 evremexLigne.Nom = ligne.NomProduit
@@ -620,6 +620,8 @@ Namespace Evremex.Model
                     evremexLigne.Code_gescom = ligne.codeProduit
                 End If
 
+                If nouvelleFormule Then ListeFormulesAAjouter.Add(evremexLigne.Formule)
+
                 Return evremexLigne
             Catch ex As Exception
                 Return Nothing
@@ -695,12 +697,15 @@ Namespace Evremex.Model
 
                     If res Then
                         TransfererFormulesVersProduitsNationaux()
+                        ChargerListeFormules()
                         Me._ModificationApportee = False
                     End If
+
+                    If Not res Then Return False
                 End If
 
-                ' This returns True even when a save step returned False. False comes only from an
-                ' exception, and then the modification flag stays set.
+                ' False is returned when a save step returned False or on an exception, and then
+                ' the modification flag stays set.
                 Return True
             Catch ex As Exception
                 EcritLog(ex.Message)
