@@ -580,11 +580,28 @@ Public Class TraductionApplication
                                     End Try
                                 End If
                                 If ExcelObjectOK Then
-                                    xlApp.Workbooks.Open(Fichier.FileName)
+                                    ' A workbook the user already has open is read as it is and left open.
+                                    Dim dejaOuvert As Boolean = False
+                                    Try
+                                        For Each wb In xlApp.Workbooks
+                                            If String.Equals(CStr(wb.FullName), Fichier.FileName, StringComparison.OrdinalIgnoreCase) Then
+                                                wb.Activate()
+                                                dejaOuvert = True
+                                            End If
+                                        Next wb
+                                        If Not dejaOuvert Then xlApp.Workbooks.Open(Fichier.FileName)
+                                    Catch exOuvrir As Exception
+                                        ' An Excel started here is quit before the error is reported.
+                                        If quitExcel Then
+                                            xlApp.QUIT
+                                            ReleaseObject(xlApp)
+                                        End If
+                                        Throw
+                                    End Try
                                     If IsNothing(xlApp.Cells(1, 1).Value) OrElse UCase(xlApp.Cells(1, 1).Value.ToString) <> "TEXTE_FR" Then
                                         Mouse.OverrideCursor = Cursors.Arrow
                                         MsgBox(Traduire("Ce fichier n'est pas un fichier de traduction !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
-                                        xlApp.ActiveWorkbook.Close(False)
+                                        If Not dejaOuvert Then xlApp.ActiveWorkbook.Close(False)
                                         If quitExcel Then
                                             xlApp.QUIT
                                             ReleaseObject(xlApp)
@@ -644,7 +661,7 @@ Public Class TraductionApplication
                                                         Else
                                                             Mouse.OverrideCursor = Cursors.Arrow
                                                             MsgBox(Traduire("Ce fichier n'est pas un fichier de traduction !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
-                                                            xlApp.ActiveWorkbook.Close(False)
+                                                            If Not dejaOuvert Then xlApp.ActiveWorkbook.Close(False)
                                                             If quitExcel Then
                                                                 xlApp.QUIT
                                                                 ReleaseObject(xlApp)
@@ -760,7 +777,7 @@ Public Class TraductionApplication
                                         colonneExcel = colonneExcel + 1
 
                                         If IsNothing(xlApp.Cells(colonneExcel, 1).Value) Then
-                                            xlApp.ActiveWorkbook.Close(False)
+                                            If Not dejaOuvert Then xlApp.ActiveWorkbook.Close(False)
                                             If quitExcel Then
                                                 xlApp.QUIT
                                                 ReleaseObject(xlApp)

@@ -31,6 +31,7 @@ Public Class Application
 End Class
 
 Public Class Workbooks
+    Implements Collections.IEnumerable
     Private ReadOnly _application As Application
     Private ReadOnly _open As New List(Of Workbook)
 
@@ -68,6 +69,16 @@ Public Class Workbooks
     Friend Sub Remove(book As Workbook)
         _open.Remove(book)
     End Sub
+
+    ''' <summary>The open workbooks, the active one last.</summary>
+    Public Function GetEnumerator() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+        Return _open.ToList().GetEnumerator()
+    End Function
+
+    Friend Sub Activate(book As Workbook)
+        _open.Remove(book)
+        _open.Add(book)
+    End Sub
 End Class
 
 Public Class Workbook
@@ -93,6 +104,16 @@ Public Class Workbook
             Return Sheets
         End Get
     End Property
+
+    Public ReadOnly Property FullName As String
+        Get
+            Return _path
+        End Get
+    End Property
+
+    Public Sub Activate()
+        Application.Workbooks.Activate(Me)
+    End Sub
 
     Public ReadOnly Property ActiveSheet As Worksheet
         Get

@@ -114,7 +114,8 @@ Namespace Evremex.Model
 
             Dim ErreurRecup As Boolean = False
 
-            Dim objBook As Object
+            Dim objBook As Object = Nothing
+            Dim dejaOuvert As Boolean = False
 
             Try
                 Dim range As Object
@@ -147,13 +148,22 @@ Namespace Evremex.Model
 
                 If doesExcelExist Then
 
-                    objBook = ObjXll.Workbooks.Open(_fileExcel)
-
                     Try
 
-                        ' ActiveWorkbook is taken to be the workbook just opened. Only its first
-                        ' sheet is read.
-                        feuillesRation = ObjXll.ActiveWorkbook.Sheets(1)
+                        For Each wb In ObjXll.Workbooks
+                            If String.Equals(CStr(wb.FullName), _fileExcel, StringComparison.OrdinalIgnoreCase) Then
+                                objBook = wb
+                                dejaOuvert = True
+                                Exit For
+                            End If
+                        Next wb
+
+                        If Not dejaOuvert Then
+                            objBook = ObjXll.Workbooks.Open(_fileExcel)
+                        End If
+
+                        ' Only the first sheet of the workbook is read.
+                        feuillesRation = objBook.Sheets(1)
 
                         ErreurRecup = ImporterFichierEvremex(feuillesRation)
 
@@ -164,7 +174,10 @@ Namespace Evremex.Model
                     End Try
 
                     ' Closes without saving, so the source file is never modified by the import.
-                    ObjXll.ActiveWorkbook.Close(False)
+                    ' A workbook that was already open in Excel is left open.
+                    If objBook IsNot Nothing AndAlso Not dejaOuvert Then
+                        objBook.Close(False)
+                    End If
 
                     If (BibliothèqueChargée) Then
                         ObjXll.QUIT()
@@ -330,14 +343,16 @@ Namespace Evremex.Model
                         Next col
 
                         'transfère les valeurs d'apres le taleau de correspondance
+                        Dim valeursNutriments(_listeNutriments.Count - 1) As Double?
                         For numNutriment = 0 To listeNutrimentsTmp.Count - 1
-                            ' Each slot takes the sheet value at the position stored in
+                            ' Each sheet value goes to the database slot stored in
                             ' _ordreCorrespondance. A header code that matches no nutrient, or a
                             ' blank category header, makes _ordreCorrespondance shorter than
                             ' listeNutrimentsTmp. This line then throws, and the file is reported
                             ' as not being a formula file.
-                            produit.ListeNutriments.Add(listeNutrimentsTmp(_ordreCorrespondance(numNutriment)))
+                            valeursNutriments(_ordreCorrespondance(numNutriment)) = listeNutrimentsTmp(numNutriment)
                         Next numNutriment
+                        produit.ListeNutriments.AddRange(valeursNutriments)
 
                         ' One usage rate per atelier column, kept in sheet order. The values are
                         ' not matched against _listeAteliers codes.
