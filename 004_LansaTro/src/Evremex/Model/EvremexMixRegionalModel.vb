@@ -240,7 +240,7 @@ Public Class EvremexMixRegionalModel
                     ' RecopierImage reuses the same file name for a new image, so the cache is
                     ' bypassed to read the current file instead of an earlier bitmap for the same
                     ' URI.
-                    bmpImage.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.None
+                    bmpImage.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.OnLoad
                     bmpImage.CreateOptions = System.Windows.Media.Imaging.BitmapCreateOptions.IgnoreImageCache
                 End If
                 bmpImage.UriSource = New Uri(_elementEnCours.Dossier_illustration & _elementEnCours.Chemin_illustration, UriKind.RelativeOrAbsolute)
