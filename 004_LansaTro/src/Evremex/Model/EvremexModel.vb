@@ -28,7 +28,7 @@ Namespace Evremex.Model
 
         ''' <summary>
         ''' Returns Nothing both when no parameters exist for the ration and when loading throws.
-        ''' The exception is neither logged nor rethrown, so callers cannot tell the two apart.
+        ''' The exception is logged but not rethrown, so callers cannot tell the two apart.
         ''' </summary>
         Friend Function ChargerFromBase(ration As Ration) As EvremexRecetteParametres
 
@@ -43,6 +43,7 @@ Namespace Evremex.Model
                     Return evremexParams
                 End If
             Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                 Return Nothing
             End Try
 
