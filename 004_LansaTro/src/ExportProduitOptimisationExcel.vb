@@ -33,9 +33,9 @@ Public MustInherit Class ExportProduitOptimisationExcel
             Dim _oBooks As Object
             Dim _oBook As Object
             Dim liste As List(Of String) = New List(Of String)()
-            ' 56 is passed to SaveAs as FileFormat only when VERSION_EXCEL is "2007" or "2010".
-            ' Other versions save in Excel's default format.
-            Dim formatSave As Integer = 56
+            ' 51, the xlsx workbook format, is passed to SaveAs as FileFormat only when
+            ' VERSION_EXCEL is "2007" or "2010". Other versions save in Excel's default format.
+            Dim formatSave As Integer = 51
             Dim oksave As Boolean = False
             Dim ok As Boolean = True
 
@@ -97,6 +97,13 @@ Public MustInherit Class ExportProduitOptimisationExcel
                             End If
                         Catch exS As Exception
                             GestionApplication.EcritLog("Exception de fermeture")
+                            Try
+                                If Not IsNothing(_oBook) Then
+                                    _oBook.Close(False)
+                                    FunctionsApplication.ReleaseObject(_oBook)
+                                End If
+                            Catch
+                            End Try
                             Mouse.OverrideCursor = Cursors.Arrow
                             Logger.ErrorMessage(exS, System.Reflection.MethodBase.GetCurrentMethod())
                             GestionApplication.EcritLog(exS.Message)

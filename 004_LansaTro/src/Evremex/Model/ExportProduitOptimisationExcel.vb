@@ -27,7 +27,7 @@ Public MustInherit Class ExportProduitOptimisationExcel
 
             Dim Workbooks = New List(Of String)
 
-            Dim FORMAT_XLSX = 56
+            Dim FORMAT_XLSX = 51
 
             Dim created As Boolean = False
             Dim IsCreate As Boolean = True
@@ -93,6 +93,13 @@ Public MustInherit Class ExportProduitOptimisationExcel
                             End If
                         Catch ex As System.Exception
                             EcritLog("Exception de fermeture")
+                            Try
+                                If Not IsNothing(xlWorkbook) Then
+                                    xlWorkbook.Close(False)
+                                    ReleaseObject(xlWorkbook)
+                                End If
+                            Catch
+                            End Try
                             System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
                             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                             EcritLog(ex.Message)
@@ -179,9 +186,9 @@ Public MustInherit Class ExportProduitOptimisationExcel
         Dim xlStyleTable = feuille.Application.ActiveWorkbook.Styles.Add("Table")
         xlStyleTable.Font.Bold = False
         ' The table body starts under the header. For example, qteMP = 3 covers rows 2 to 4. With
-        ' 0, the corners are rows 2 and 1, so the range still spans both rows.
-        Dim xlCellRecetteQte As Object = feuille.Range(feuille.Cells(2, 1), feuille.Cells(qteMP + 1, 2))
-        Dim xlCellNutriQte As Object = feuille.Range(feuille.Cells(2, 7), feuille.Cells(qteNutriments + 1, 8))
+        ' 0, only row 2 is covered, so the header row keeps its style.
+        Dim xlCellRecetteQte As Object = feuille.Range(feuille.Cells(2, 1), feuille.Cells(Math.Max(qteMP, 1) + 1, 2))
+        Dim xlCellNutriQte As Object = feuille.Range(feuille.Cells(2, 7), feuille.Cells(Math.Max(qteNutriments, 1) + 1, 8))
 
 
         For Each xlCell As Object In {xlCellRecetteQte, xlCellNutriQte}
