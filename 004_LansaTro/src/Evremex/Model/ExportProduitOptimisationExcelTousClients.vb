@@ -31,16 +31,16 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
             destinationFileName = "Fichier minéral - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
 
         Else
-            ' Slashes are removed from the product name so it cannot be read as a folder separator
-            ' in the file name.
-            destinationFileName = "Fichier minéral - " & Replace(produit.Nom, "/", "") & " - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
+            ' Characters not allowed in a file name, slashes among them, are removed from the
+            ' product name.
+            destinationFileName = "Fichier minéral - " & String.Concat((produit.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & " - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
         End If
 
         Dim repository = LansaTro.Evremex.Model.EvremexService.RenvoieRepository
         Dim MineralCon As New MineralController(MineralController.CreerMineralEvremex(repository), repository)
         ' A codeParam of 0 means no recipe parameters were given, so the product's current ones
         ' are used.
-        If codeParam = 0 AndAlso Not IsNothing(produit.EvremexEnCours) Then codeParam = produit.EvremexEnCours.Code_evremex_recette_parametres
+        If codeParam = 0 AndAlso Not IsNothing(produit) AndAlso Not IsNothing(produit.EvremexEnCours) Then codeParam = produit.EvremexEnCours.Code_evremex_recette_parametres
         mineralEnCours = MineralCon.GetEvremexByID(codeParam)
         ' A recipe passed in by the caller takes precedence over the one loaded from codeParam.
         If IsNothing(cdcACalculer) Then
