@@ -15,8 +15,8 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
             ' Without a product the name simply leaves out the product part.
             Me.destinationFileName = "Fichier optimisation - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
         Else
-            ' Slashes are removed so the name cannot point into a subfolder.
-            Me.destinationFileName = "Fichier optimisation - " & Replace(produit.Nom, "/", "") & " - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
+            ' Characters not allowed in a file name, slashes among them, are removed.
+            Me.destinationFileName = "Fichier optimisation - " & String.Concat((produit.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & " - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
         End If
 
         ExtraireCDCLibra("Fichier optimisation.xlsx", produit, cdcACalculer, Nothing, True, ouverture)

@@ -31,8 +31,9 @@ Public Class ExportProduitOptimisationGalderex
             System.IO.Directory.CreateDirectory(rep)
         End If
 
-        ' Slashes are removed from the product name so the name stays a single file name.
-        Dim fileName As String = rep & "\" & Replace(produitCompose.Nom, "/", "") & ".xml"
+        ' Characters not allowed in a file name, slashes among them, are removed from the product
+        ' name so the name stays a single file name.
+        Dim fileName As String = rep & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & ".xml"
 
         ' An existing file is never overwritten. A counter is appended until a free name is found,
         ' e.g. "Mix.xml" taken gives "Mix1.xml", then "Mix2.xml".
@@ -40,7 +41,7 @@ Public Class ExportProduitOptimisationGalderex
             Dim isOk As Boolean = False
             Dim increment As Integer = 1
             While Not isOk
-                fileName = rep & "\" & Replace(produitCompose.Nom, "/", "") & increment & ".xml"
+                fileName = rep & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & increment & ".xml"
                 If System.IO.File.Exists(fileName) Then
                     increment = increment + 1
                 Else

@@ -26,8 +26,8 @@ Partial Public Class ExportProduitOptimisationLibra
         Dim repFormulation As String = REP_TEMP & "Formulation"
         If Directory.Exists(repFormulation) = False Then Directory.CreateDirectory(repFormulation)
 
-        ' Slashes are removed from the name so it cannot point into a subfolder.
-        cheminDestination = repFormulation & "\" & Replace(produitCompose.Nom, "/", "") & ".txt"
+        ' Characters not allowed in a file name, slashes among them, are removed from the name.
+        cheminDestination = repFormulation & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & ".txt"
 
         ' An existing file is never overwritten: a counter is appended, giving Nom1.txt, then
         ' Nom2.txt, until a free name is found.
@@ -35,7 +35,7 @@ Partial Public Class ExportProduitOptimisationLibra
             Dim newNom As Boolean = False
             Dim i As Integer = 1
             While newNom = False
-                cheminDestination = repFormulation & "\" & Replace(produitCompose.Nom, "/", "") & i & ".txt"
+                cheminDestination = repFormulation & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & i & ".txt"
                 If Not File.Exists(cheminDestination) Then newNom = True
                 i += 1
 
