@@ -74,6 +74,21 @@ Public MustInherit Class IImpression
         End If
     End Sub
 
+    ''' <summary>
+    ''' Closes the document, then its file, each on its own, so a failed document close still
+    ''' frees the file.
+    ''' </summary>
+    Friend Sub FermerDocumentEtFichier()
+        Try
+            doc.Close()
+        Catch exDoc As Exception
+        End Try
+        Try
+            fichier.Close()
+        Catch exFichier As Exception
+        End Try
+    End Sub
+
     Public Overridable Sub InitialiserImpression()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         fichier = New FileStream(nomFichierPDF, FileMode.Create)

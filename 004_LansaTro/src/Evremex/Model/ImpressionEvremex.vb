@@ -46,6 +46,7 @@ Partial Public Class ImpressionEvremex
         Try
             If ImprimerFichierPDF() = False Then
                 Mouse.OverrideCursor = Cursors.Arrow
+                FermerDocumentEtFichier()
                 MsgBox(GestionTraduction.Traduire("Ce document n'a pas pu être imprimé"))
                 Exit Sub
             End If
@@ -300,12 +301,13 @@ Partial Public Class ImpressionEvremex
         txtWidth = Utilities.PointsToMillimeters(10)
         xPos = 10
 
-        ' When no price was supplied, the recipe's own price is stored in the field. A later print
-        ' on the same instance then reuses it rather than asking the recipe again.
-        If IsNothing(_prixSauvegarde) Then
-            _prixSauvegarde = _evremexRecette.RenvoiePrix()
+        ' When no price was supplied, the recipe's own price is printed. It is not stored, so a
+        ' later print on the same instance asks the current recipe again.
+        Dim prix As Single? = _prixSauvegarde
+        If IsNothing(prix) Then
+            prix = _evremexRecette.RenvoiePrix()
         End If
-        Call ImprimerTesteBandeau(xPos, yPos, Format(_prixSauvegarde, "##0.##") & " " & Declarations.SYMBOLE_MONETAIRE & GestionTraduction.Traduire("/tonne"), False)
+        Call ImprimerTesteBandeau(xPos, yPos, Format(prix, "##0.##") & " " & Declarations.SYMBOLE_MONETAIRE & GestionTraduction.Traduire("/tonne"), False)
         xPosImageCarre = xPos
         nomFichierImage = Declarations.REP_APPLI & "/Images/Evremex/" & "fotolia_122605934.jpg"
         hauteurPictos = 45
@@ -371,8 +373,8 @@ Partial Public Class ImpressionEvremex
 
 
         ' Splits on the two literal characters backslash and n, because VB does not treat "\n" as
-        ' an escape. Only one or two lines have vertical offsets: one line is drawn 4 mm down, two
-        ' lines at 1 and 7 mm.
+        ' an escape. One line is drawn 4 mm down; two or more lines start at 1 mm and are 6 mm
+        ' apart, so two lines sit at 1 and 7 mm.
         tabStrings = Split(texte, "\n")
         nbLignes = tabStrings.Length
         i = 1
@@ -382,7 +384,10 @@ Partial Public Class ImpressionEvremex
             Case 2
                 tabDeltaY = {1, 7}
             Case Else
-                tabDeltaY = {4}
+                ReDim tabDeltaY(nbLignes - 1)
+                For i = 0 To nbLignes - 1
+                    tabDeltaY(i) = 1 + 6 * i
+                Next
         End Select
         For i = 0 To tabStrings.Count - 1
             If centre = False Then

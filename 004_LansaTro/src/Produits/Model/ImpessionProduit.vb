@@ -52,6 +52,7 @@ Namespace Produits.Model
             Try
                 If Not ImprimerFichierPDF() Then
                     Mouse.OverrideCursor = Cursors.Arrow
+                    FermerDocumentEtFichier()
                     MsgBox(GestionTraduction.Traduire("Ce document n'a pas pu être imprimé"))
                     Exit Sub
                 End If
