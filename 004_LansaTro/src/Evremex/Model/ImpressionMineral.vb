@@ -64,11 +64,12 @@ Namespace Evremex.Model
 
             Try
                 Dim retour = ImprimerFichierPDF()
-                ' A False result exits here, before doc and fichier are closed and before the file
-                ' is shown.
+                ' A False result closes doc and fichier, then exits here before the file is
+                ' shown.
                 If retour = False Then
                     System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
                     FunctionsApplication.MsgBox(GestionTraduction.Traduire("Ce document n'a pas pu être imprimé"))
+                    FermerDocumentEtFichier()
                     Exit Sub
                 End If
             Catch ex As Exception
@@ -212,7 +213,8 @@ Namespace Evremex.Model
                 ' This shrinks the font by 0.1 pt from 12 until the name is narrower than 62 mm.
                 ' Width scales linearly with size, so a name 70 mm wide at 12 pt stops at about
                 ' 10.6 pt (70 × 10.6 / 12 ≈ 61.8). Here the canvas only measures text.
-                While iTextSharp.text.Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(_evremexRecette.Nom, True)) >= maxLargeur
+                Dim nomAffiche As String = If(_impressionDepuisProduitRegional, _evremexRecette.Combinaison.Formule.Nom, _evremexRecette.Nom)
+                While iTextSharp.text.Utilities.PointsToMillimeters(canvas.GetEffectiveStringWidth(nomAffiche, True)) >= maxLargeur
                     taillePolice -= 0.1
                     canvas.SetFontAndSize(bf_helv, taillePolice)
                 End While
@@ -357,8 +359,8 @@ Namespace Evremex.Model
                 colText2.Go()
 
                 colText2.SetSimpleColumn(33, 70, 550, 20)
-                colText2.SetText(New Phrase(GestionTraduction.Traduire("Le " +
-                                            Format(Date.Now, "dd/MM/yyyy")) +
+                colText2.SetText(New Phrase(GestionTraduction.Traduire("Le ") +
+                                            Format(Date.Now, "dd/MM/yyyy") +
                                             GestionTraduction.Traduire(" à ") +
                                             Format(Date.Now, "HH:mm") +
                                             GestionTraduction.Traduire(". Document non contractuel. Pour plus d'informations veuillez vous rapprocher de votre fournisseur."),
