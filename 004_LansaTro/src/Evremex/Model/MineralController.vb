@@ -560,14 +560,17 @@ Public Class MineralController
                 silence = True
             End If
 
-            ' True is returned whenever no exception occurs. That includes a mineral refused
-            ' because a calculation uses it, and a failed nutrient or recipe delete. False means
-            ' an exception was caught and pending inserts and deletes were discarded.
+            ' True is returned only when the nutrients and the recipe were deleted. False is
+            ' returned for a mineral refused because a calculation uses it, for a failed nutrient
+            ' or recipe delete, or when an exception was caught and pending inserts and deletes
+            ' were discarded.
+            Dim supprime As Boolean = False
             If IsEvremexSupprimable(codeParametres, codeRation) Then
                 ' Nutrients are deleted before the recipe. If their deletion returns False, the
                 ' recipe stays and no message is shown.
                 If Repository.NutrimentsMondialRepository.SupprimerNutriments(mineralEvremex.Code_evremex_recette_parametres) Then
                     If evremexRepository.RecetteRepository.SupprimerRecetteParID(codeParametres, codeRation) Then
+                        supprime = True
                         If Not silence Then
                             FunctionsApplication.MsgBox((GestionTraduction.Traduire("Suppression effectuée.", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))), MsgBoxStyle.OkOnly, Nothing)
                         End If
@@ -585,7 +588,7 @@ Public Class MineralController
                 End If
             End If
 
-            Return True
+            Return supprime
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
@@ -622,7 +625,12 @@ Public Class MineralController
     ''' <remarks></remarks>
     Public Function SauvegarderNbAnimaux() As Boolean
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
-        Me._repository.EleveurRepository.SetNBAnimaux(Me._mineralEvremex.Eleveur, Me._mineralEvremex.Combinaison.Atelier, _mineralEvremex.NbAnimaux)
+        ' SetNBAnimaux logs a failed save and passes it on; False then tells the caller.
+        Try
+            Me._repository.EleveurRepository.SetNBAnimaux(Me._mineralEvremex.Eleveur, Me._mineralEvremex.Combinaison.Atelier, _mineralEvremex.NbAnimaux)
+        Catch ex As Exception
+            Return False
+        End Try
         Return True
     End Function
 
@@ -967,14 +975,16 @@ Public Class MineralController
                 ' The count is taken before any removal below, so slots are still built for mixes
                 ' dropped as unavailable.
                 Dim quantiteMixesSelectionne As Integer = 0
+                Dim mixesInitiaux As List(Of Mix) = Nothing
 
                 If Not IsNothing(Me.MineralEnCours.Combinaison.Mixes) Then
                     quantiteMixesSelectionne = Me.MineralEnCours.Combinaison.Mixes.Count
+                    mixesInitiaux = New List(Of Mix)(Me.MineralEnCours.Combinaison.Mixes)
                 End If
                 For boucle = 0 To ConfigMineral.MaxMixes - 1
                     Dim mixChoisi As Mix = Nothing
-                    If Not IsNothing(Me.MineralEnCours.Combinaison.Mixes) AndAlso Me.MineralEnCours.Combinaison.Mixes.Count > boucle Then
-                        mixChoisi = Me.MineralEnCours.Combinaison.Mixes.Item(boucle)
+                    If Not IsNothing(mixesInitiaux) AndAlso mixesInitiaux.Count > boucle Then
+                        mixChoisi = mixesInitiaux.Item(boucle)
                     End If
 
                     ' Chargement ChoixMix n
