@@ -31,7 +31,10 @@ Public Class ModeEmploi
     ''' Throws NullReferenceException when other is Nothing.
     ''' </summary>
     Public Function CompareTo(ByVal other As ModeEmploi) As Integer Implements IComparable(Of ModeEmploi).CompareTo
-        Return CodeAtelier.CompareTo(other.CodeAtelier) + CodeBase.CompareTo(other.CodeBase) + CodeFormule.CompareTo(other.CodeFormule)
+        Dim result As Integer = CodeAtelier.CompareTo(other.CodeAtelier)
+        If result = 0 Then result = CodeBase.CompareTo(other.CodeBase)
+        If result = 0 Then result = CodeFormule.CompareTo(other.CodeFormule)
+        Return result
     End Function
 
 End Class
