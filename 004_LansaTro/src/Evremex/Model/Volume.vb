@@ -41,13 +41,13 @@ Namespace Evremex.Model
                 Dim entry As SerializationEntry = enumerator.Current
                 Select Case entry.Name
                     Case "Code"
-                        Code = info.GetUInt16(entry.Name)
+                        Code = info.GetInt32(entry.Name)
                     Case "Nom"
                         Nom = info.GetString(entry.Name)
                     Case "Affiche"
                         Affiche = info.GetBoolean(entry.Name)
                     Case "Valeur"
-                        Valeur = info.GetInt16(entry.Name)
+                        Valeur = info.GetInt32(entry.Name)
                 End Select
             End While
         End Sub
