@@ -60,7 +60,7 @@ Namespace Evremex.Repository
                                   source.Code_evremex_base_regional = sourceFormule.Code_evremex_base_regional AndAlso
                                   source.Code_region = CODE_REGION_BASE AndAlso
                                   source.Code_region = sourceFormule.Code_region
-                            Select source Order By source.Ordre_affichage Distinct).ToList()
+                            Select source Distinct Order By source.Ordre_affichage).ToList()
                 End Using
                 Return DbContextToModel(dbList)
             Catch e As Exception
