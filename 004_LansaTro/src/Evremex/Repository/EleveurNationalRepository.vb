@@ -97,8 +97,9 @@ Partial Public Class EleveurNationalRepository
             End Using
 
         Catch ex As Exception
-            ' The caller is not told that the save failed.
+            ' The error is logged and passed on to the caller.
             Logger.ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
+            Throw
         End Try
     End Sub
 
