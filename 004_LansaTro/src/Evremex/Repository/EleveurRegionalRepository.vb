@@ -64,8 +64,8 @@ Public Class EleveurRegionalRepository
         Try
             Using db As New EvremexDataContext()
                 ' This must use the same key as GetNBAnimaux, including Code_parametre = 1. If two
-                ' rows match, SingleOrDefault throws, the error is only logged and nothing is
-                ' saved.
+                ' rows match, SingleOrDefault throws, the error is logged and passed on to the
+                ' caller, and nothing is saved.
                 Dim parametreNBAnimaux = (From source In db.ParametreAtelierElevage Where source.Code_atelier = atelier.Code_atelier And source.Code_eleveur = eleveur.Code_eleveur And source.Code_user = eleveur.Code_user And source.Code_region_user = eleveur.Code_region_user And source.Code_parametre = 1).SingleOrDefault
                 If Not IsNothing(parametreNBAnimaux) Then
                     parametreNBAnimaux.Valeur = nbAnimaux                                ' on met à jour la valeur
@@ -88,8 +88,9 @@ Public Class EleveurRegionalRepository
             End Using
 
         Catch ex As Exception
-            ' The caller is not told that the save failed.
+            ' The error is logged, then passed on so the caller knows the save failed.
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Throw
         End Try
     End Sub
 
