@@ -104,6 +104,9 @@ Namespace Evremex.Repository
 
                     Next
                 Next
+                ' Only the connection is closed: rows read in a Using block still load their
+                ' associations after it ends, which a disposed context would refuse.
+                Me.Connection.Close()
             End If
             Me.disposedValue = True
         End Sub
