@@ -68,8 +68,9 @@ Public Class FormuleMondialRepository
                                         And sourceMode.Code_application_jalvelio = source.Code_application_jalvelio _
                                         And sourceMode.Code_atelier = atelier.Code_atelier _
                                         And sourceMode.Code_evremex_base = base.Code _
+                                        And source.Code_evremex_base = sourceMode.Code_evremex_base _
                                         And sourceMode.Valeur.HasValue
-                                     Select source).OrderBy(Function(source) source.Formule).Distinct.ToList
+                                     Select source).Distinct.OrderBy(Function(source) source.Formule).ToList
                     listeProduit = LansaTro.ProduitRegionalRepository.GetListeElementsParam(False, Declarations.CODE_REGION_BASE, True, True)
                 End Using
 
@@ -277,6 +278,7 @@ Public Class FormuleMondialRepository
                             Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application _
                             And source.Code_evremex_base = codeBase _
                             And source.Code_evremex_formule = codeFormule _
+                            And sourceNom.Code_application_jalvelio = source.Code_application_jalvelio _
                              And (sourceNom.Code_evremex_mix = source.Code_evremex_mix_1 _
                              Or sourceNom.Code_evremex_mix = source.Code_evremex_mix_2 _
                              Or sourceNom.Code_evremex_mix = source.Code_evremex_mix_3)
@@ -302,8 +304,10 @@ Public Class FormuleMondialRepository
                 listeFormuleSuppr = (From source In ctx.EvremexModeEmploi
                                      Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
                                      Select source).ToList
-                ' The whole table for this application is emptied and committed before any new row
-                ' is queued.
+                ' The whole table for this application is emptied before any new row is queued,
+                ' in the same transaction as the inserts, so a failed insert keeps the old rows.
+                ctx.Connection.Open()
+                ctx.Transaction = ctx.Connection.BeginTransaction()
                 ctx.EvremexModeEmploi.DeleteAllOnSubmit(listeFormuleSuppr)
                 ctx.SubmitChanges()
 
@@ -323,6 +327,7 @@ Public Class FormuleMondialRepository
                     Next
                 Next
                 ctx.SubmitChanges()
+                ctx.Transaction.Commit()
             End Using
             Return True
         Catch ex As Exception
@@ -358,6 +363,7 @@ Public Class FormuleMondialRepository
                 ' Only rates with a value are considered, and the first match is returned.
                 modeEmploi = (From source In ctx.EvremexModeEmploi
                               Where source.Code_atelier = code_atelier _
+                              And source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application _
                               And source.Code_evremex_base = code_evremex_base _
                               And source.Code_evremex_formule = codeFormule _
                               And source.Valeur.HasValue
