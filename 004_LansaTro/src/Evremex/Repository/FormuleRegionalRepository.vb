@@ -82,11 +82,11 @@ Namespace Evremex.Repository
                                      sourceMode.Code_application_jalvelio = source.Code_application_jalvelio And
                                      sourceMode.Code_atelier = atelier.Code_atelier And
                                      sourceMode.Code_evremex_base_regional = base.Code And
+                                     source.Code_evremex_base_regional = sourceMode.Code_evremex_base_regional And
                                      sourceMode.Valeur.HasValue And
                                      source.Code_region = CODE_REGION_BASE And
                                      sourceMode.Code_region = source.Code_region
-                                 Select source
-                                 Order By source.Formule).Distinct.ToList
+                                 Select source).Distinct.OrderBy(Function(f) f.Formule).ToList
 
                     ' The flag arguments are passed as they stand. This call does not use ctx.
                     listeProduits = LansaTro.ProduitRegionalRepository.GetListeElementsParam(False, CODE_REGION_BASE, True, True)
@@ -310,9 +310,12 @@ Namespace Evremex.Repository
                                         Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application And source.Code_region = CODE_REGION_BASE
                                         Select source).ToList()
 
-                    ' The whole dosage set for this application and base region is deleted and
-                    ' committed before the file rows are inserted. If an insert then fails, the
-                    ' region has no dosage rows until the import is run again.
+                    ' The whole dosage set for this application and base region is deleted before
+                    ' the file rows are inserted, in one transaction. If an insert then fails, the
+                    ' existing dosage rows are kept.
+                    ctx.Connection.Open()
+                    Using transaction = ctx.Connection.BeginTransaction()
+                    ctx.Transaction = transaction
                     ctx.EvremexModeEmploiRegional.DeleteAllOnSubmit(listeModesEmploi)
                     ctx.SubmitChanges()
 
@@ -330,6 +333,8 @@ Namespace Evremex.Repository
                         Next
                     Next
                     ctx.SubmitChanges()
+                    transaction.Commit()
+                    End Using
 
                 End Using
                 Return True
@@ -435,10 +440,11 @@ Namespace Evremex.Repository
                 Dim modeEmploiContenu As EvremexModeEmploiRegional
                 Using ctx As New EvremexDataContext
 
-                    ' This query also has no application filter. FirstOrDefault returns Nothing
-                    ' when no valued row exists for this workshop, base and formula.
+                    ' FirstOrDefault returns Nothing when no valued row exists for this
+                    ' application, workshop, base and formula.
                     modeEmploiContenu = (From source In ctx.EvremexModeEmploiRegional
                                 Where source.Code_region = CODE_REGION_BASE And
+                                source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application And
                                 source.Code_atelier = code_atelier And
                                 source.Code_evremex_base_regional = code_evremex_base And
                                 source.Code_evremex_formule_regional = codeFormule And
