@@ -107,7 +107,7 @@ Public Class NutrimentsMondialRepository
             End Using
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -247,7 +247,7 @@ Public Class NutrimentsMondialRepository
             End Using
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -282,7 +282,7 @@ Public Class NutrimentsMondialRepository
             Using db = New EvremexDataContext()
                 ' The delete runs in its own context and commits at once. If the later
                 ' SubmitChanges fails, the old rows are already removed and False is returned.
-                SupprimerNutriments(mineralEvremex.CodeRecette)
+                If Not SupprimerNutriments(mineralEvremex.CodeParametre) Then Return False
 
                 For Each nutriment In mineralEvremex.Combinaison.ListeNutriments
                     ' Only nutrients with a value are stored. A nutrient left empty has no row
@@ -322,6 +322,10 @@ Public Class NutrimentsMondialRepository
                            Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
                            Select source).ToList
 
+                ' The delete and the inserts below share one transaction, so a failed insert
+                ' keeps the old rows.
+                db.Connection.Open()
+                db.Transaction = db.Connection.BeginTransaction()
                 db.EvremexFormuleNutriment.DeleteAllOnSubmit(listeSupprimer)
                 db.SubmitChanges()
 
@@ -347,6 +351,7 @@ Public Class NutrimentsMondialRepository
 
                 'enregistre la liste totale des nutriments
                 db.SubmitChanges()
+                db.Transaction.Commit()
                 Return True
             End Using
         Catch ex As Exception
