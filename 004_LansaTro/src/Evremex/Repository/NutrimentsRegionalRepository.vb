@@ -99,7 +99,7 @@ Namespace Evremex.Repository
             Try
                 Using db As New EvremexDataContext
                     ' Formula, base, base region and application must all match. A formula with no
-                    ' values for this base gives an empty list, and a query failure gives Nothing.
+                    ' values for this base gives an empty list, and a query failure also gives an empty list.
                     Dim listeNutriments As List(Of EvremexFormuleRegionalNutriment) = (From source In db.EvremexFormuleRegionalNutriment
                                                                                 Where source.Code_evremex_formule_regional = codeFormule _
                                                                                     And source.Code_evremex_base_regional = codeBase _
@@ -110,7 +110,7 @@ Namespace Evremex.Repository
                 End Using
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
-                Return Nothing
+                Return New List(Of EvremexFormuleRegionalNutriment)
             End Try
         End Function
 
@@ -248,7 +248,7 @@ Namespace Evremex.Repository
                 End Using
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
-                Return Nothing
+                Return New List(Of EvremexFormuleRegionalNutriment)
             End Try
         End Function
 
@@ -284,7 +284,7 @@ Namespace Evremex.Repository
                     ' The delete runs in its own context and is committed before these inserts are
                     ' queued. If the submit below fails, the recipe is left with none of its
                     ' nutrient rows.
-                    SupprimerNutriments(mineralEvremex.CodeParametre)
+                    If Not SupprimerNutriments(mineralEvremex.CodeParametre) Then Return False
                     For Each nutriment In mineralEvremex.Combinaison.ListeNutriments
                         ' Only nutrients with a value are written. A value cleared by the user
                         ' leaves no row once the earlier delete has run.
@@ -320,8 +320,10 @@ Namespace Evremex.Repository
                                                                                 Where source.Code_application_jalvelio = Declarations.GestionInterfaces.ApplicationJalveLio.Code_application _
                                                                                     And source.Code_region = Declarations.CODE_REGION_BASE
                                                                                 Select source).ToList
+                    db.Connection.Open()
+                    db.Transaction = db.Connection.BeginTransaction()
                     ' Every regional nutrient row for this application and base region is removed
-                    ' and committed before any new row is inserted. An empty import therefore
+                    ' before any new row is inserted, within one transaction. An empty import therefore
                     ' leaves the table empty for this scope.
                     db.EvremexFormuleRegionalNutriment.DeleteAllOnSubmit(listeNutriments)
                     db.SubmitChanges()
@@ -342,13 +344,14 @@ Namespace Evremex.Repository
                                 db.EvremexFormuleRegionalNutriment.InsertOnSubmit(nutrimentDAO)
                             End If
                         Next
-                        ' Rows are committed once per file line. If a later line fails, earlier
-                        ' lines stay stored, the old data is already gone, and the method returns
-                        ' False.
+                        ' Rows are submitted once per file line inside the transaction. If a later
+                        ' line fails, nothing is committed, the old data stays, and the method
+                        ' returns False.
                         db.SubmitChanges()
                     Next
 
                     db.SubmitChanges()
+                    db.Transaction.Commit()
                 End Using
                 Return True
             Catch ex As Exception
