@@ -97,10 +97,10 @@ Namespace Evremex.Repository
                             'ON VERIFIE LA CONCORDANCE
                             If cib.CodeBase = formule.CodeBase And cib.CodeFormule = formule.CodeFormule AndAlso Not IsNothing(cib.Valeur) Then
 
-                                ' Deferred query, run at the next line. It has no country filter,
-                                ' so a product from any country with this pair blocks creation.
+                                ' Deferred query, run at the next line. Only a product of the base
+                                ' country with this pair blocks creation.
                                 Dim pdBase = From pro In db.ProduitNational
-                                             Where pro.Code_evremex_base = formule.CodeBase And pro.Code_evremex_formule = formule.CodeFormule
+                                             Where pro.Code_evremex_base = formule.CodeBase And pro.Code_evremex_formule = formule.CodeFormule And pro.Code_pays = CODE_PAYS_BASE
 
                                 If IsNothing((From pro In pdBase
                                               Select pro).SingleOrDefault) Then
@@ -202,14 +202,13 @@ Namespace Evremex.Repository
                                   Where n.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
                                   Select n).ToList
 
-                    ' Nutrient rows of all mineral products of the current country, loaded once
-                    ' and filtered per product below.
+                    ' Nutrient rows of all products of the current country, loaded once and
+                    ' filtered per product below.
                     Dim listeNutrimentsProduits = (From nt In db.NutrimentProduitNational
                                                    From pr In db.ProduitNational
                                                    Where nt.Code_pays = CODE_PAYS_BASE _
                                                     And nt.Code_produit_national = pr.Code_produit_national _
-                                                    And nt.Code_pays = pr.Code_pays _
-                                                    And pr.Mineral_carte = True
+                                                    And nt.Code_pays = pr.Code_pays
                                                    Select nt).ToList
 
 
@@ -251,8 +250,8 @@ Namespace Evremex.Repository
                                 Next
 
                                 ' A missing required nutrient is added with 0, or 95 for nutrient
-                                ' 1. The new row is not in listeNutriments, so nutP below finds
-                                ' nothing for it and the formula value is applied on a later run.
+                                ' 1. The new row is added to listeNutriments, so nutP below finds
+                                ' it and the formula value is applied on this run.
                                 If Not present Then
                                     Dim valNut As Single = 0
                                     If nutrimentR = 1 Then
@@ -274,6 +273,7 @@ Namespace Evremex.Repository
                                     ' Submitted at once so the row exists before the SQL update or
                                     ' delete below targets it.
                                     db.SubmitChanges()
+                                    listeNutriments.Add(nn)
                                 End If
 
                                 Dim nutP = (From n In listeNutriments
@@ -388,7 +388,8 @@ Namespace Evremex.Repository
                 Dim listeProduits = New List(Of ProduitNational)
                 Using db As New Basesandeasy
                     listeProduits = (From p In db.ProduitNational
-                                           Where p.Mineral_carte = True And p.Code_pays = CODE_PAYS_BASE
+                                           Where p.Mineral_carte = True And p.Code_pays = CODE_PAYS_BASE _
+                                            And p.Code_evremex_base.HasValue And p.Code_evremex_formule.HasValue
                                            Select p).ToList
                 End Using
 
