@@ -52,7 +52,7 @@ Public Class ProduitRegionalRepository
                     For Each mode In listeModes
                         If mode.CodeBase = formule.CodeBase And mode.CodeFormule = formule.CodeFormule Then
                             If Not IsNothing(mode.Valeur) Then
-                                Dim produit = (From source In contexte.ProduitRegional Where source.Code_evremex_base = formule.CodeBase And source.Code_evremex_formule = formule.CodeFormule)
+                                Dim produit = (From source In contexte.ProduitRegional Where source.Code_evremex_base = formule.CodeBase And source.Code_evremex_formule = formule.CodeFormule And source.Code_region = CODE_REGION_BASE)
                                 ' SingleOrDefault throws if several products carry these codes,
                                 ' which ends the whole run. Products inserted before that point
                                 ' stay saved because each insert is submitted on its own.
@@ -134,7 +134,7 @@ Public Class ProduitRegionalRepository
                 Dim listeElementsFormuleEvremex As List(Of EvremexFormuleRegionalNutriment) = (From source In contexte.EvremexFormuleRegionalNutriment Where source.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application And source.Code_region = CODE_REGION_BASE Select source).ToList
                 ' These lists are loaded once, so the per-line lookups below run in memory instead
                 ' of querying the database for each line.
-                Dim listeNutrimentsProduitsBase As List(Of NutrimentProduitRegional) = (From source In contexte.NutrimentProduitRegional From sourcePr In contexte.ProduitRegional Where source.Code_region = CODE_REGION_BASE And source.Code_produit_regional = sourcePr.Code_produit_regional And source.Code_region = sourcePr.Code_region And sourcePr.Mineral_carte Select source).ToList
+                Dim listeNutrimentsProduitsBase As List(Of NutrimentProduitRegional) = (From source In contexte.NutrimentProduitRegional From sourcePr In contexte.ProduitRegional Where source.Code_region = CODE_REGION_BASE And source.Code_produit_regional = sourcePr.Code_produit_regional And source.Code_region = sourcePr.Code_region Select source).ToList
                 Dim listeNutriments As List(Of Integer) = (From source In contexte.NutrimentCategorie Where source.Code_categorie = 8 Select source.Code_nutriment).ToList
 
 
@@ -170,6 +170,7 @@ Public Class ProduitRegionalRepository
                                 nouveauNutrimentProduit.Statut = 1
                                 nouveauNutrimentProduit.Gere_par = "R"
                                 contexte.NutrimentProduitRegional.InsertOnSubmit(nouveauNutrimentProduit)
+                                listeNutrimentsProduit.Add(nouveauNutrimentProduit)
                                 ' The new row is submitted at once, so it exists in the database
                                 ' before any UPDATE or DELETE statement targets it.
                                 contexte.SubmitChanges()
@@ -181,7 +182,7 @@ Public Class ProduitRegionalRepository
                                     'SI LE NUTRIMENT EST CALCULé
                                     If nutriment = elementFormule.Code_nutriment AndAlso elementFormule.Code_nutriment = nutriment Then
                                         'ON STOCKE LA VALEUR DU COEFF
-                                        Dim coeffCalcule As Single
+                                        Dim coeffCalcule As Single? = Nothing
                                         ' Only the first module row for this nutriment is used.
                                         For Each ligneModuleRegional In listeDonneesModules
                                             If ligneModuleRegional.Code_nutriment = nutriment Then
