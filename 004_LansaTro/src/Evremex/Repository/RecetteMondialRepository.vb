@@ -35,11 +35,11 @@ Implements IRecetteRepository
                                                                     ) _
                                                                     .OrderBy(Function(source) source.EvremexRecetteX.Date_creation) _
                                                                     .ToList
-            End Using
 
-            ' Each snapshot reads Date_creation.Value; a recette without a creation date throws
-            ' there and the whole call returns Nothing.
-            Return DbContextToModel(listParams)
+                ' Each snapshot reads Date_creation.Value; a recette without a creation date throws
+                ' there and the whole call returns Nothing.
+                Return DbContextToModel(listParams)
+            End Using
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             ' Nothing means an error; no match gives an empty list.
@@ -162,12 +162,18 @@ Implements IRecetteRepository
                         ' not stored.
                         If mineralEvremex.Combinaison.Mixes.Count > 0 Then
                             .Code_evremex_mix_1 = mineralEvremex.Combinaison.Mixes.Item(0).Code
+                        Else
+                            .Code_evremex_mix_1 = Nothing
                         End If
                         If mineralEvremex.Combinaison.Mixes.Count > 1 Then
                             .Code_evremex_mix_2 = mineralEvremex.Combinaison.Mixes.Item(1).Code
+                        Else
+                            .Code_evremex_mix_2 = Nothing
                         End If
                         If mineralEvremex.Combinaison.Mixes.Count > 2 Then
                             .Code_evremex_mix_3 = mineralEvremex.Combinaison.Mixes.Item(2).Code
+                        Else
+                            .Code_evremex_mix_3 = Nothing
                         End If
                         .Code_evremex_presentation = mineralEvremex.Combinaison.Formule.Presentation.Code
 
@@ -390,7 +396,6 @@ Implements IRecetteRepository
                                 And sourceCM.Code_user = CODE_TECHNICIEN_BASE _
                                 And sourceCM.Code_region_user = CODE_REGION_BASE _
                                 Select source).ToList
-            End Using
 
             Dim parametressFiltre As New List(Of EvremexRecetteParametres)
 
@@ -406,6 +411,7 @@ Implements IRecetteRepository
 
             ' An empty list when nothing matches; Nothing only when an error was caught.
             Return parametressFiltre
+            End Using
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             ' Nothing only when an error was caught.
