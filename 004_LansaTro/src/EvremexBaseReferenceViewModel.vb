@@ -62,7 +62,7 @@ Public Class EvremexBaseReferenceViewModel
         Next
 
         ' trier la liste et la renvoyer 
-        listeBasesComplete = listeBasesComplete.OrderBy(Function(x) x.NutrimentModuleRegionalX.Ordre_affichage).ToList()
+        listeBasesComplete = listeBasesComplete.OrderBy(Function(x) x.NutrimentModuleRegionalX Is Nothing).ThenBy(Function(x) If(x.NutrimentModuleRegionalX Is Nothing, Nothing, x.NutrimentModuleRegionalX.Ordre_affichage)).ToList()
         Return listeBasesComplete
 
     End Function
