@@ -310,8 +310,8 @@ Public Class NutrimentsMondialRepository
     End Function
 
     ''' <summary>
-    ''' Replaces every row of the current application in two commits: the delete first, then all
-    ''' inserts. If the insert commit fails, the delete stays and False is returned.
+    ''' Replaces every row of the current application in one transaction: the delete first, then
+    ''' all inserts. If the inserts fail, the old rows stay and False is returned.
     ''' </summary>
     Friend Function EnregistreListeNutriments(listeLignesFichier As List(Of EvremexLigne)) As Boolean Implements INutrimentsRepository.EnregistreListeNutriments
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
