@@ -149,10 +149,9 @@ Public Class BoutonViewModel
 	Public Shared Sub SauvegarderBoutons(ByVal codeProduction As Integer, ByVal listeBoutonsASauvegarder As List(Of Bouton))
 		Call Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-		Dim connexionFermee As Boolean = (db.Connection.State = System.Data.ConnectionState.Closed)
+		Dim connexionOuverteIci As Boolean = False
 		Try
-			If connexionFermee Then db.Connection.Open()
-			db.Transaction = db.Connection.BeginTransaction()
+			connexionOuverteIci = DebuterTransaction()
 			Dim listeBoutons As New List(Of BoutonProduction)
 
 			' Only selected buttons become rows. An empty selection deletes every row for this
@@ -200,18 +199,16 @@ Public Class BoutonViewModel
 			' still-pending changes are discarded.
 			Call GestionBase.DiscardInsertsAndDeletes()
 		Finally
-			db.Transaction = Nothing
-			If connexionFermee Then db.Connection.Close()
+			FinirTransaction(connexionOuverteIci)
 		End Try
 	End Sub
 
 	Public Shared Sub SauvegarderProductions(ByVal codeBouton As Integer, ByVal listeProductionsASauvegarder As List(Of Production))
 		Call Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-		Dim connexionFermee As Boolean = (db.Connection.State = System.Data.ConnectionState.Closed)
+		Dim connexionOuverteIci As Boolean = False
 		Try
-			If connexionFermee Then db.Connection.Open()
-			db.Transaction = db.Connection.BeginTransaction()
+			connexionOuverteIci = DebuterTransaction()
 			Dim listeProductions As New List(Of BoutonProduction)
 
 			' Only selected productions become rows. An empty selection deletes every row for this
@@ -253,8 +250,7 @@ Public Class BoutonViewModel
 			If db.Transaction IsNot Nothing AndAlso db.Transaction.Connection IsNot Nothing Then db.Transaction.Rollback()
 			Call GestionBase.DiscardInsertsAndDeletes()
 		Finally
-			db.Transaction = Nothing
-			If connexionFermee Then db.Connection.Close()
+			FinirTransaction(connexionOuverteIci)
 		End Try
 	End Sub
 End Class

@@ -72,10 +72,9 @@ Public Class CalculCritereElevageRepository
 
             End If
         Next
-        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionOuverte Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = DebuterTransaction()
             ' Suppression des couples Variable / Valeur liés au calcul
             db.ExecuteCommand("Delete from Calcul_critere_elevage where Code_calcul = " & codeCalcul & " And Code_user = " & CODE_TECHNICIEN_BASE & " And Code_region_user = " & CODE_REGION_BASE)
             db.SubmitChanges()
@@ -85,8 +84,7 @@ Public Class CalculCritereElevageRepository
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If Not connexionOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

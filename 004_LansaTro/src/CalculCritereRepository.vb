@@ -38,9 +38,7 @@ Public Class CalculCritereRepository
     ''' </summary>
     Public Shared Sub SauvegarderCriteresCalcul(ListeCalculCritere As List(Of CalculCritere), codeCalcul As Integer)
         EcritLog("CalculCritere")
-        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
-        If Not connexionOuverte Then db.Connection.Open()
-        db.Transaction = db.Connection.BeginTransaction()
+        Dim connexionOuverteIci As Boolean = DebuterTransaction()
 
         ' The delete below runs in the same transaction as the SubmitChanges, so a failure
         ' keeps the previous criteria. An empty list leaves the calculation with no base
@@ -66,9 +64,7 @@ Public Class CalculCritereRepository
             db.Transaction.Rollback()
             DiscardInsertsAndDeletes()
         Finally
-            db.Transaction.Dispose()
-            db.Transaction = Nothing
-            If Not connexionOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 End Class

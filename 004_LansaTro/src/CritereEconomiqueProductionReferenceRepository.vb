@@ -72,8 +72,7 @@ Public Class CritereEconomiqueProductionReferenceRepository
     ''' </summary>
     Public Shared Sub SauvegarderValeurs(ByVal listeValeurs As IList, ByVal codeNiveau As Integer, ByVal codeProduction As Integer, ByVal codeRace As Integer)
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
-        Dim connexionDejaOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
-        Dim transaction As System.Data.Common.DbTransaction = Nothing
+        Dim connexionOuverteIci As Boolean = False
         Try
             Dim listeAInserer As New List(Of CritereEconomiqueProductionReference)
             For Each val As CritereEconomiqueProductionReference In listeValeurs
@@ -89,9 +88,7 @@ Public Class CritereEconomiqueProductionReferenceRepository
                 End If
             Next
 
-            If Not connexionDejaOuverte Then db.Connection.Open()
-            transaction = db.Connection.BeginTransaction()
-            db.Transaction = transaction
+            connexionOuverteIci = DebuterTransaction()
 
             'On supprime les anciennes valeurs
             db.CritereEconomiqueProductionReference.DeleteAllOnSubmit(From cp In db.CritereEconomiqueProductionReference _
@@ -109,7 +106,7 @@ Public Class CritereEconomiqueProductionReferenceRepository
 
             'On commit le tout
             db.SubmitChanges()
-            transaction.Commit()
+            db.Transaction.Commit()
         Catch ex As Exception
             MsgBox(ex.Message)
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
@@ -117,11 +114,9 @@ Public Class CritereEconomiqueProductionReferenceRepository
             ' not send them again.
             DiscardUpdates()
             DiscardInsertsAndDeletes()
-            If transaction IsNot Nothing Then transaction.Rollback()
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
         Finally
-            db.Transaction = Nothing
-            If transaction IsNot Nothing Then transaction.Dispose()
-            If Not connexionDejaOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 End Class

@@ -52,10 +52,9 @@ Public Class CritereEconomiqueProductionRepository
     End Function
 
     Public Shared Sub SauvegarderCriteres(codeProduction As Integer, ListeCriteres As List(Of CritereEconomique))
-        Dim connexionDejaOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionDejaOuverte Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = DebuterTransaction()
             ' Removes all existing links of this production and submits them before any insert, within
             ' one transaction, so the saved set becomes exactly ListeCriteres.
             db.CritereEconomiqueProduction.DeleteAllOnSubmit((From crit In db.CritereEconomiqueProduction Where crit.Code_production = codeProduction))
@@ -75,8 +74,7 @@ Public Class CritereEconomiqueProductionRepository
             ' Drops the changes still pending so a later SubmitChanges does not resubmit them.
             DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If Not connexionDejaOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

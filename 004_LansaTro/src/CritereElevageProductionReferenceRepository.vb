@@ -71,7 +71,6 @@ Public Class CritereElevageProductionReferenceRepository
     Public Shared Sub SauvegarderValeurs(listeValeurs As IList, codeNiveau As Integer, codeProduction As Integer, codeRace As Integer)
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
 
-        Dim transaction As System.Data.Common.DbTransaction = Nothing
         Dim connexionOuverteIci As Boolean = False
         Try
             Dim listeValeursAEnregistrer As New List(Of CritereElevageProductionReference)
@@ -85,12 +84,7 @@ Public Class CritereElevageProductionReferenceRepository
                 End If
             Next
 
-            If db.Connection.State <> System.Data.ConnectionState.Open Then
-                db.Connection.Open()
-                connexionOuverteIci = True
-            End If
-            transaction = db.Connection.BeginTransaction()
-            db.Transaction = transaction
+            connexionOuverteIci = DebuterTransaction()
             ' Only rows for this exact level, production and breed are replaced. Generic rows stay
             ' unless the given codes are themselves 0.
             db.CritereElevageProductionReference.DeleteAllOnSubmit(From cp As CritereElevageProductionReference _
@@ -105,11 +99,11 @@ Public Class CritereElevageProductionReferenceRepository
                 db.CritereElevageProductionReference.InsertOnSubmit(critere)
             Next
             db.SubmitChanges()
-            transaction.Commit()
+            db.Transaction.Commit()
         Catch ex As Exception
-            If transaction IsNot Nothing Then
+            If db.Transaction IsNot Nothing Then
                 Try
-                    transaction.Rollback()
+                    db.Transaction.Rollback()
                 Catch exRollback As Exception
                     Logger.ErrorMessage(exRollback, MethodInfo.GetCurrentMethod())
                 End Try
@@ -121,9 +115,7 @@ Public Class CritereElevageProductionReferenceRepository
             GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If transaction IsNot Nothing Then transaction.Dispose()
-            If connexionOuverteIci Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

@@ -57,11 +57,7 @@ Public Class CritereElevageProductionRepository
     Public Shared Sub SauvegarderCriteres(codeProduction As Integer, ByVal ListeCriteres As List(Of CritereElevage))
         Dim connexionOuverteIci As Boolean = False
         Try
-            If db.Connection.State <> System.Data.ConnectionState.Open Then
-                db.Connection.Open()
-                connexionOuverteIci = True
-            End If
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = DebuterTransaction()
             ' Old rows are deleted and submitted before any insert, inside one transaction, so
             ' they are restored if the inserts fail.
             db.CritereElevageProduction.DeleteAllOnSubmit((From crit In db.CritereElevageProduction Where crit.Code_production = codeProduction And crit.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application))
@@ -89,13 +85,7 @@ Public Class CritereElevageProductionRepository
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
         Finally
-            If db.Transaction IsNot Nothing Then
-                db.Transaction.Dispose()
-                db.Transaction = Nothing
-            End If
-            If connexionOuverteIci Then
-                db.Connection.Close()
-            End If
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

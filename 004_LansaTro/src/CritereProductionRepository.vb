@@ -87,10 +87,9 @@ Public Class CritereProductionRepository
     End Try
   End Sub
   Public Shared Sub SauvegarderCriteres(codeProduction As Integer, codeTypeRation As Integer?, ByVal ListeCriteres As List(Of Critere))
-    Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
+    Dim connexionOuverteIci As Boolean = False
     Try
-      If Not connexionOuverte Then db.Connection.Open()
-      db.Transaction = db.Connection.BeginTransaction()
+      connexionOuverteIci = DebuterTransaction()
       ' With ration type 0 the whole production is replaced, including rows saved for specific
       ' ration types.
       If Val(codeTypeRation) = 0 Then
@@ -117,7 +116,6 @@ Public Class CritereProductionRepository
         End If
       End If
       db.Transaction.Commit()
-      db.Transaction = Nothing
     Catch ex As Exception
       Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
       If db.Transaction IsNot Nothing Then
@@ -126,7 +124,7 @@ Public Class CritereProductionRepository
       End If
       GestionBase.DiscardInsertsAndDeletes()
     Finally
-      If Not connexionOuverte Then db.Connection.Close()
+      FinirTransaction(connexionOuverteIci)
     End Try
   End Sub
 End Class

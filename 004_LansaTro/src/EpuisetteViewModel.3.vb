@@ -12,12 +12,9 @@ Partial Public Class EpuisetteViewModel
     ''' </summary>
     Private Sub SauvegarderRation(ration As List(Of QuantiteProduitEpuisette))
         EcritFunctionName(Reflection.MethodBase.GetCurrentMethod)
-        Dim transaction As System.Data.Common.DbTransaction = Nothing
-        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionOuverte Then db.Connection.Open()
-            transaction = db.Connection.BeginTransaction()
-            db.Transaction = transaction
+            connexionOuverteIci = DebuterTransaction()
             db.QuantiteProduitEpuisette.DeleteAllOnSubmit((From pe As QuantiteProduitEpuisette In db.QuantiteProduitEpuisette Where pe.Code_epuisette = EpuisetteEnCours.Code_epuisette And pe.Code_user = CODE_TECHNICIEN_BASE And pe.Code_region_user = CODE_REGION_BASE))
             ' Deletes are submitted before any insert, inside one transaction, so a failed insert
             ' rolls the deletes back.
@@ -28,15 +25,13 @@ Partial Public Class EpuisetteViewModel
                 db.QuantiteProduitEpuisette.InsertOnSubmit(qpe)
             Next
             db.SubmitChanges()
-            transaction.Commit()
+            db.Transaction.Commit()
         Catch ex As Exception
             ErrorMessage(ex, Reflection.MethodBase.GetCurrentMethod)
             ' Pending changes are cleared so a later SubmitChanges does not retry them.
             GestionBase.DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If transaction IsNot Nothing Then transaction.Dispose()
-            If Not connexionOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

@@ -141,6 +141,27 @@ Partial Module GestionBase
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Starts a transaction on the shared context, opening its connection when it is closed.
+    ''' Returns whether it was opened here, which FinirTransaction is given back.
+    ''' </summary>
+    Public Function DebuterTransaction() As Boolean
+        Dim connexionOuverteIci As Boolean = Declarations.db.Connection.State <> ConnectionState.Open
+        If connexionOuverteIci Then Declarations.db.Connection.Open()
+        Declarations.db.Transaction = Declarations.db.Connection.BeginTransaction()
+        Return connexionOuverteIci
+    End Function
+
+    ''' <summary>
+    ''' Releases the transaction that DebuterTransaction started, which rolls it back unless it was
+    ''' committed, and closes the connection when DebuterTransaction opened it.
+    ''' </summary>
+    Public Sub FinirTransaction(connexionOuverteIci As Boolean)
+        If Declarations.db.Transaction IsNot Nothing Then Declarations.db.Transaction.Dispose()
+        Declarations.db.Transaction = Nothing
+        If connexionOuverteIci Then Declarations.db.Connection.Close()
+    End Sub
+
     Public Sub CompacterBase(Optional visualiserStatut As Boolean = False)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         ' SqlCeEngine works on the file itself, so the context and connector are closed first to

@@ -138,12 +138,11 @@ Namespace BaseRepository
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
             Dim Ajouts As New List(Of EvremexCDCNationalProduction)
-            Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
+            Dim connexionOuverteIci As Boolean = False
             Try
 
-                If Not connexionOuverte Then db.Connection.Open()
-                db.Transaction = db.Connection.BeginTransaction()
-                ' The delete is submitted on its own, so delete and insert are two separate saves.
+                connexionOuverteIci = DebuterTransaction()
+                ' The delete is submitted on its own, before the inserts, in the same transaction.
                 ' SupprimerProductions catches its own errors, so the inserts still run if it
                 ' fails.
                 Call SupprimerProductions(code_evremex_CDC_National)
@@ -171,8 +170,7 @@ Namespace BaseRepository
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
             Finally
-                db.Transaction = Nothing
-                If Not connexionOuverte Then db.Connection.Close()
+                FinirTransaction(connexionOuverteIci)
             End Try
 
         End Sub
@@ -207,11 +205,10 @@ Namespace BaseRepository
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
             Dim Ajouts As New List(Of EvremexCDCNationalNutriment)
-            Dim connexionOuverte As Boolean = (db.Connection.State = System.Data.ConnectionState.Open)
+            Dim connexionOuverteIci As Boolean = False
             Try
 
-                If Not connexionOuverte Then db.Connection.Open()
-                db.Transaction = db.Connection.BeginTransaction()
+                connexionOuverteIci = DebuterTransaction()
                 Call SupprimerNutriments(code_evremex_CDC_National)
 
                 For Each element As EvremexCDCNutrimentCommun In listeNutriments
@@ -237,8 +234,7 @@ Namespace BaseRepository
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
                 Call GestionApplication.EnvoieLog(False, False)
             Finally
-                db.Transaction = Nothing
-                If Not connexionOuverte Then db.Connection.Close()
+                FinirTransaction(connexionOuverteIci)
             End Try
 
         End Sub

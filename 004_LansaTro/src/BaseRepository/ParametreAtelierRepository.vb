@@ -47,15 +47,13 @@ Public Class ParametreAtelierRepository
     ''' </summary>
     Public Shared Sub SauvegarderAteliers(codeParametre As Integer, listeAteliers As List(Of Atelier))
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        Dim connexionDejaOuverte = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionDejaOuverte Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = DebuterTransaction()
 
-            ' Old links are deleted and new ones inserted within a single transaction.
-            db.ParametreAtelier.DeleteAllOnSubmit(From ar In db.ParametreAtelier _
-                                                  Where ar.Code_parametre = codeParametre)
-            db.SubmitChanges()
+            ' Old links are deleted and new ones inserted within a single transaction; nothing is
+            ' inserted when the deletion fails.
+            If Not SupprimerAteliers(codeParametre) Then Exit Sub
 
             For Each atelierCourant In listeAteliers
                 If atelierCourant.Etat.EstSelectionne Then
@@ -71,8 +69,7 @@ Public Class ParametreAtelierRepository
             If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If Not connexionDejaOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
 
     End Sub

@@ -11,11 +11,7 @@ Public Class ParametreTypeEpuisetteRepository
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         Dim connexionOuverteIci As Boolean = False
         Try
-            If db.Connection.State <> System.Data.ConnectionState.Open Then
-                db.Connection.Open()
-                connexionOuverteIci = True
-            End If
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = DebuterTransaction()
             ' Old links are deleted and submitted first, in their own SubmitChanges, so the
             ' selected types are inserted against an empty set and no duplicate links arise.
             ' Both submits share one transaction, so the deletion is undone if the insert fails,
@@ -40,9 +36,7 @@ Public Class ParametreTypeEpuisetteRepository
             If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
         Finally
-            If db.Transaction IsNot Nothing Then db.Transaction.Dispose()
-            db.Transaction = Nothing
-            If connexionOuverteIci Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 

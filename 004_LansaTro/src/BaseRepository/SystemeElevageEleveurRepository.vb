@@ -1,7 +1,6 @@
 Imports System.Linq.Expressions
 Imports LansaTro.ModelMetier
 Imports System.Data.Linq
-Imports System.Data
 
 Namespace BaseRepository
 Public Class SystemeElevageEleveurRepository
@@ -22,9 +21,7 @@ Public Class SystemeElevageEleveurRepository
     Friend Shared Sub SauvegarderListeSE(codeEleveur As Integer, codeUser As Integer, codeRegionUser As Integer,
                                          ByVal listeSE As List(Of SystemeElevage))
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        Dim connexionOuverte As Boolean = db.Connection.State = ConnectionState.Open
-        If Not connexionOuverte Then db.Connection.Open()
-        db.Transaction = db.Connection.BeginTransaction()
+        Dim connexionOuverteIci As Boolean = DebuterTransaction()
         Try
             SupprimerSE(codeEleveur, codeUser, codeRegionUser)
             For Each se As SystemeElevage In listeSE
@@ -48,8 +45,7 @@ Public Class SystemeElevageEleveurRepository
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Throw
         Finally
-            db.Transaction = Nothing
-            If Not connexionOuverte Then db.Connection.Close()
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
