@@ -16,7 +16,7 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
             Me.destinationFileName = "Fichier optimisation - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
         Else
             ' Characters not allowed in a file name, slashes among them, are removed.
-            Me.destinationFileName = "Fichier optimisation - " & String.Concat((produit.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & " - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
+            Me.destinationFileName = "Fichier optimisation - " & NomFichierValide(produit.Nom) & " - " & Date.Now.ToLongDateString & " - " & Date.Now.ToOADate & ".xlsx"
         End If
 
         ExtraireCDCLibra("Fichier optimisation.xlsx", produit, cdcACalculer, Nothing, True, ouverture)

@@ -33,7 +33,7 @@ Public Class ExportProduitOptimisationGalderex
 
         ' Characters not allowed in a file name, slashes among them, are removed from the product
         ' name so the name stays a single file name.
-        Dim fileName As String = rep & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & ".xml"
+        Dim fileName As String = rep & "\" & NomFichierValide(produitCompose.Nom) & ".xml"
 
         ' An existing file is never overwritten. A counter is appended until a free name is found,
         ' e.g. "Mix.xml" taken gives "Mix1.xml", then "Mix2.xml".
@@ -41,7 +41,7 @@ Public Class ExportProduitOptimisationGalderex
             Dim isOk As Boolean = False
             Dim increment As Integer = 1
             While Not isOk
-                fileName = rep & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & increment & ".xml"
+                fileName = rep & "\" & NomFichierValide(produitCompose.Nom) & increment & ".xml"
                 If System.IO.File.Exists(fileName) Then
                     increment = increment + 1
                 Else

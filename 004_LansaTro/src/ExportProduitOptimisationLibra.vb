@@ -27,7 +27,7 @@ Partial Public Class ExportProduitOptimisationLibra
         If Directory.Exists(repFormulation) = False Then Directory.CreateDirectory(repFormulation)
 
         ' Characters not allowed in a file name, slashes among them, are removed from the name.
-        cheminDestination = repFormulation & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & ".txt"
+        cheminDestination = repFormulation & "\" & NomFichierValide(produitCompose.Nom) & ".txt"
 
         ' An existing file is never overwritten: a counter is appended, giving Nom1.txt, then
         ' Nom2.txt, until a free name is found.
@@ -35,7 +35,7 @@ Partial Public Class ExportProduitOptimisationLibra
             Dim newNom As Boolean = False
             Dim i As Integer = 1
             While newNom = False
-                cheminDestination = repFormulation & "\" & String.Concat((produitCompose.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & i & ".txt"
+                cheminDestination = repFormulation & "\" & NomFichierValide(produitCompose.Nom) & i & ".txt"
                 If Not File.Exists(cheminDestination) Then newNom = True
                 i += 1
 

@@ -618,4 +618,11 @@ Module TraitementChaines
         Return simplifie(nomBase) = simplifie(identifiant)
     End Function
 
+    ''' <summary>
+    ''' The name without the characters that a file name may not hold (\ / : * ? and the like).
+    ''' </summary>
+    Public Function NomFichierValide(ByVal nom As String) As String
+        Return String.Concat((nom & "").Split(IO.Path.GetInvalidFileNameChars()))
+    End Function
+
 End Module

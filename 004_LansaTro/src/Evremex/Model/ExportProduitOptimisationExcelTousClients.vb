@@ -33,7 +33,7 @@ Partial Public Class ExportProduitOptimisationExcelTousClients
         Else
             ' Characters not allowed in a file name, slashes among them, are removed from the
             ' product name.
-            destinationFileName = "Fichier minéral - " & String.Concat((produit.Nom & "").Split(IO.Path.GetInvalidFileNameChars())) & " - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
+            destinationFileName = "Fichier minéral - " & NomFichierValide(produit.Nom) & " - " & Date.Now.ToLongDateString & " - " & CStr(Date.Now.ToOADate) & ".xlsx"
         End If
 
         Dim repository = LansaTro.Evremex.Model.EvremexService.RenvoieRepository

@@ -50,7 +50,7 @@ Public Class ExportProduitOptimisationLibra
         Dim rep As String = Declarations.REP_TEMP & "Formulation"
         If Not Directory.Exists(rep) Then Directory.CreateDirectory(rep)
 
-        Dim destinationFileName As String = rep & "\" & String.Concat((produitCompose.Nom & "").Split(Path.GetInvalidFileNameChars())) & ".txt"
+        Dim destinationFileName As String = rep & "\" & NomFichierValide(produitCompose.Nom) & ".txt"
 
         ' Existing files are never overwritten. A counter is appended instead, so if Name.txt and
         ' Name1.txt exist, Name2.txt is used.
@@ -58,7 +58,7 @@ Public Class ExportProduitOptimisationLibra
             Dim bonNomdefichier As Boolean = False
             Dim i As Integer = 1
             While Not bonNomdefichier
-                destinationFileName = rep & "\" & String.Concat((produitCompose.Nom & "").Split(Path.GetInvalidFileNameChars())) & i & ".txt"
+                destinationFileName = rep & "\" & NomFichierValide(produitCompose.Nom) & i & ".txt"
                 If Not File.Exists(destinationFileName) Then
                     bonNomdefichier = True
                 Else
