@@ -275,7 +275,7 @@ Public Class EvremexCDCProduitRegional
     End Property
 
     Public Overrides Function Clone() As Object
-        Dim newMp As EvremexCDCRegionalProduitRegional
+        Dim newMp As EvremexCDCProduitRegional
         ' MemberwiseClone is shallow. Etat is cloned separately so the copy's selection state is
         ' not shared with the original.
         newMp = MemberwiseClone
