@@ -390,7 +390,7 @@ Public Class EvremexCDC
             GestionApplication.EcritLog(ex.Message)
             GestionApplication.EnvoieLog(True, False)
 
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Public Class EvremexCDC
                 ' 100 gives 12 × 1000 / 100 = 120. If no product carries the nutrient, valeur
                 ' stays Nothing, which remains Nothing through this arithmetic, so Valeur is left
                 ' empty rather than 0.
-                valeur = (valeur * 1000) / Me.Posologie
+                If Me.Posologie <> 0 Then valeur = (valeur * 1000) / Me.Posologie Else valeur = Nothing
                 Dim newNp As New NutrimentProduit With {
                     .Code_nutriment = nutriment.Code_nutriment,
                 .Ms = True,
@@ -669,7 +669,7 @@ Public Class EvremexCDC
 
                 For Each produit As EvremexCDCProduitRegional In listeProduitChoisi
                     Dim cppr As New EvremexCDCRegionalProduitRegional() With {
-                        .Code_evremex_CDC_regional = Me.Code_evremex_CDC_regional.Value,
+                        .Code_evremex_CDC_regional = Me.Code_evremex_CDC_regional.GetValueOrDefault(),
                     .Code_produit_regional = produit.Code_produit_regional,
                     .Code_region = produit.Code_region_user,
                     .Libelle = produit.Libelle,
