@@ -468,8 +468,8 @@ Public Class EvremexCDC
             ' Nutrient counts are not compared. Me.ListeNutriments must hold at least as many
             ' items as the source's, and extra items in Me are not checked.
             For index As Integer = 0 To elementSource.ListeNutriments.Count - 1
-                If elementSource.ListeNutriments.Item(index).Mini <> Me.ListeNutriments.Item(index).Mini Then Return False
-                If elementSource.ListeNutriments.Item(index).Maxi <> Me.ListeNutriments.Item(index).Maxi Then Return False
+                If Not IsEquals(elementSource.ListeNutriments.Item(index).Mini, Me.ListeNutriments.Item(index).Mini) Then Return False
+                If Not IsEquals(elementSource.ListeNutriments.Item(index).Maxi, Me.ListeNutriments.Item(index).Maxi) Then Return False
             Next
         End If
 

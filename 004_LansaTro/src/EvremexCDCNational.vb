@@ -23,7 +23,7 @@ Public Class EvremexCDCNational
         Set(ByVal value As Integer)
             If Not IsEquals(_Code_evremex_CDC_national, value) Then
                 _Code_evremex_CDC_national = value
-                OnPropertyChanged("Code_evremex_CDC_national")
+                OnPropertyChanged("Code_evremex_CDC")
             End If
         End Set
     End Property
@@ -119,8 +119,8 @@ Public Class EvremexCDCNational
 
         If Not IsNothing(elementSource.ListeNutriments) AndAlso Not IsNothing(Me.ListeNutriments) Then
             For index = 0 To elementSource.ListeNutriments.Count - 1
-                If elementSource.ListeNutriments(index).Mini <> Me.ListeNutriments(index).Mini Then Return False
-                If elementSource.ListeNutriments(index).Maxi <> Me.ListeNutriments(index).Maxi Then Return False
+                If Not Object.Equals(elementSource.ListeNutriments(index).Mini, Me.ListeNutriments(index).Mini) Then Return False
+                If Not Object.Equals(elementSource.ListeNutriments(index).Maxi, Me.ListeNutriments(index).Maxi) Then Return False
             Next
         End If
 
