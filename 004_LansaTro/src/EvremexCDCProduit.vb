@@ -170,7 +170,7 @@ Partial Public Class EvremexCDCProduit
         Set(ByVal value As String)
             If (Not FunctionsApplication.IsEquals(Me._commentaire, value)) Then
                 Me._commentaire = value
-                OnPropertyChanged("commentaire")
+                OnPropertyChanged("Commentaire")
             End If
         End Set
     End Property
@@ -297,7 +297,7 @@ Partial Public Class EvremexCDCProduit
         Set(value As List(Of NutrimentProduit))
             If Not FunctionsApplication.IsEquals(_ListeNutriments, value) Then
                 _ListeNutriments = value
-                OnPropertyChanged("_ListeNutriments")
+                OnPropertyChanged("ListeNutriments")
             End If
         End Set
     End Property
