@@ -20,7 +20,7 @@ Public Class EvremexCDCRegional
         Set(ByVal value As Integer)
             If Not IsEquals(_Code_evremex_CDC_regional, value) Then
                 _Code_evremex_CDC_regional = value
-                OnPropertyChanged("Code_evremex_CDC_regional")
+                OnPropertyChanged("Code_evremex_CDC")
             End If
         End Set
     End Property
