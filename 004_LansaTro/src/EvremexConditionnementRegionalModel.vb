@@ -88,7 +88,7 @@ Public Class EvremexConditionnementRegionalModel
 
     Friend Function Supprmer(ByVal elementSelectionne As EvremexConditionnementRegional) As Boolean
         EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
-        If IsNothing(_elementSource) Then
+        If IsNothing(elementSelectionne) Then
             Return BaseRepository.EvremexRegionalRepository.SupprimerConditionnement(_elementSource)
         Else
             Return BaseRepository.EvremexRegionalRepository.SupprimerConditionnement(elementSelectionne)
