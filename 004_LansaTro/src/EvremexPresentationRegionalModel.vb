@@ -81,7 +81,7 @@ Public Class EvremexPresentationRegionalModel
 
     Friend Function Supprmer(ByVal elementSelectionne As EvremexPresentationRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        If IsNothing(_elementSource) Then
+        If IsNothing(elementSelectionne) Then
             Return BaseRepository.EvremexRegionalPresentationRepository.SupprimerPresentation(_elementSource)
         Else
             Return BaseRepository.EvremexRegionalPresentationRepository.SupprimerPresentation(elementSelectionne)
