@@ -237,8 +237,8 @@ Public Class EvremexRecetteViewModel
                 db.SubmitChanges()
                 ' silence skips only the confirmation box.
                 If Not silence Then MsgBox(Traduire("Suppression effectuée."))
+                Return True
             End If
-            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
             DiscardInsertsAndDeletes()
