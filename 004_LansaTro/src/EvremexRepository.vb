@@ -237,8 +237,9 @@ Public Class EvremexRepository
                 basedb.SubmitChanges()
             End Using
         Catch ex As Exception
-            ' Failures are only logged; the caller is not told the recipe still exists.
+            ' Failures are logged and then rethrown, so the caller knows the recipe still exists.
             Call Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Throw
         End Try
     End Sub
 
