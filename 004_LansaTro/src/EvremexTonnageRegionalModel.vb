@@ -79,7 +79,7 @@ Public Class EvremexTonnageRegionalModel
 
     Friend Function Supprmer(ByVal elementSelectionne As EvremexTonnageRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        If IsNothing(_elementSource) Then
+        If IsNothing(elementSelectionne) Then
             Return BaseRepository.EvremexRegionalTonnageRepository.SupprimerTonnage(_elementSource)
         Else
             Return BaseRepository.EvremexRegionalTonnageRepository.SupprimerTonnage(elementSelectionne)
