@@ -79,7 +79,7 @@ Public Class EvremexZoneRegionalModel
 
     Friend Function Supprmer(ByVal elementSelectionne As EvremexZoneRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        If IsNothing(_elementSource) Then
+        If IsNothing(elementSelectionne) Then
             Return BaseRepository.EvremexRegionalZoneRepository.SupprimerZone(_elementSource)
         Else
             Return BaseRepository.EvremexRegionalZoneRepository.SupprimerZone(elementSelectionne)
