@@ -44,7 +44,12 @@ Public Class ExcelLog
         ' never meets an existing file.
         fichierTemp = REP_TEMP + "test.xls"
         If FileSystem.Dir(fichierTemp) <> "" Then
-            FileSystem.Kill(fichierTemp)
+            Try
+                FileSystem.Kill(fichierTemp)
+            Catch ex As Exception
+                FunctionsApplication.MsgBox(ex.Message, MsgBoxStyle.OkOnly, Nothing)
+                Exit Sub
+            End Try
         End If
 
         formatExcel = 56
@@ -83,23 +88,27 @@ Public Class ExcelLog
             ws.Cells(1, 7).Value = "Nom_champ"
             ' Each Print step adds its own sheet, and the header row above stays on the workbook's
             ' first sheet.
-            PrintCalculParametres(excelApp)
-            PrintCalculCriteres(excelApp)
-            PrintRation(excelApp)
-            ' The format code is passed only for these two versions; other versions save with
-            ' Excel's default format.
-            If VERSION_EXCEL = "2007" Or VERSION_EXCEL = "2010" Then
-                excelApp.ActiveWorkbook.SaveAs(FileName:=fichierTemp, FILEFORMAT:=formatExcel)
-            Else
-                excelApp.ActiveWorkbook.SaveAs(FileName:=fichierTemp)
-            End If
-            ' The workbook was already saved, so it is closed without saving again.
-            excelApp.ActiveWorkbook.Close(False)
-
-            If Objexcel_Charg = True Then
-                excelApp.QUIT()
-                ReleaseObject(excelApp)
-            End If
+            Try
+                PrintCalculParametres(excelApp)
+                PrintCalculCriteres(excelApp)
+                PrintRation(excelApp)
+                ' The format code is passed only for these two versions; other versions save with
+                ' Excel's default format.
+                If VERSION_EXCEL = "2007" Or VERSION_EXCEL = "2010" Then
+                    excelApp.ActiveWorkbook.SaveAs(FileName:=fichierTemp, FILEFORMAT:=formatExcel)
+                Else
+                    excelApp.ActiveWorkbook.SaveAs(FileName:=fichierTemp)
+                End If
+                ' The workbook was already saved, so it is closed without saving again.
+                excelApp.ActiveWorkbook.Close(False)
+            Finally
+                _printEnCours = False
+                If Objexcel_Charg = True Then
+                    excelApp.DisplayAlerts = False
+                    excelApp.QUIT()
+                    ReleaseObject(excelApp)
+                End If
+            End Try
             ' The saved file is reopened through its file association, in Excel or whatever
             ' application is registered.
             Process.Start(fichierTemp)
