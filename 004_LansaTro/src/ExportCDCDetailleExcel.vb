@@ -224,8 +224,8 @@ Partial Public Class ExportCDCDetailleExcel
 
 
         For rowMP = 0 To cdcACalculer.ListeProduitChoisiLocal.Count - 1
-            feuilleCDC.Cells(rowMP + 2, 1).Value = cdcACalculer.ListeAllProduitsLocal(rowMP).Libelle
-            feuilleCDC.Cells(rowMP + 2, 2).Value = cdcACalculer.ListeAllProduitsLocal(rowMP).Quantite
+            feuilleCDC.Cells(rowMP + 2, 1).Value = cdcACalculer.ListeProduitChoisiLocal(rowMP).Libelle
+            feuilleCDC.Cells(rowMP + 2, 2).Value = cdcACalculer.ListeProduitChoisiLocal(rowMP).Quantite
         Next
 
         ' Cell B9 holds the posologie, with its unit label in C9.
