@@ -88,7 +88,7 @@ Public MustInherit Class ExportProduitOptimisation
                         ' - Sinon c'est un produit ajouté manuellement
                         ' Ajout du produit manuellement à la liste
                         ' Calculer le pourcentage
-                        Dim TotalPourcent As Single = 100 * produitAutre.Quantite
+                        Dim TotalPourcent As Single = 100 * (produitAutre.Quantite / QuantiteTotale)
                         Dim ajout As Produit = produitAutre.ProduitX.Clone
                         ajout.CoeffMB = TotalPourcent
                         listeMP.Add(ajout)
