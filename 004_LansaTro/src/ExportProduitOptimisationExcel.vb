@@ -260,6 +260,9 @@ Public MustInherit Class ExportProduitOptimisationExcel
             ' before generation so the subclass can read them.
             Me.cdcACalculer = cdcACalculer
             Me.model = model
+            ' The inherited fields of the same names are set too, for the base list builder.
+            MyBase.cdcACalculer = cdcACalculer
+            MyBase.model = model
             Dim repExecution As String = Declarations.REP_EXECUTABLE & "/Doc/"
 
             ' Si le répertoire de destination n'existe pas
