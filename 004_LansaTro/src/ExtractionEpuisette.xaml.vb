@@ -241,6 +241,7 @@ Class ExtractionEpuisette
         ' While results are shown, the close button returns to the request form instead of leaving
         ' the page.
         If grdEpuisettes.Visibility = Visibility.Visible Then
+            If grdPatience.Visibility = Visibility.Visible Then Exit Sub
             'Afficher la demande
             grdDemande.IsEnabled = True
             grdEpuisettes.Visibility = Visibility.Collapsed
@@ -262,6 +263,7 @@ Class ExtractionEpuisette
         Dim ligneEcr As String = ""
 
         ' This overwrites the same file in REP_TEMP on every export, written as UTF-16.
+        Try
         Using sw As StreamWriter = New StreamWriter(REP_TEMP & "Extraction.txt", False, System.Text.Encoding.Unicode)
 
             ' The header line follows the grid column order, tab-separated.
@@ -298,6 +300,11 @@ Class ExtractionEpuisette
                 End If
             End If
         End Using
+        Catch ex As Exception
+            Mouse.OverrideCursor = Cursors.Arrow
+            ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            Exit Sub
+        End Try
 
         Mouse.OverrideCursor = Cursors.Arrow
         MsgBox(Traduire("Le fichier a été extrait !", False, False, "") & " (" & REP_TEMP & "Extraction.txt)", MsgBoxStyle.OkOnly, Nothing)
@@ -752,9 +759,8 @@ Class ExtractionEpuisette
             Next
 
             If Not IsNothing(epu.CalculX) Then
-                ' Actions are matched on CODE_TECHNICIEN_BASE and CODE_REGION_BASE, not on the
-                ' check's own user and region.
-                Dim listeActionsEpu = listActionCalculEpuisette.Where(Function(acCal) acCal.Code_epuisette = epu.Code_epuisette And acCal.Code_user = CODE_TECHNICIEN_BASE And acCal.Code_region_user = CODE_REGION_BASE).ToList
+                ' Actions are matched on the check's own user and region.
+                Dim listeActionsEpu = listActionCalculEpuisette.Where(Function(acCal) acCal.Code_epuisette = epu.Code_epuisette And acCal.Code_user = epu.Code_user And acCal.Code_region_user = epu.Code_region_user).ToList
 
                 ' Ids 1–4 match the four ACTION_CALCUL columns created in BtnOKClick. The Boolean
                 ' value is shown in their checkbox columns.
@@ -805,6 +811,10 @@ Class ExtractionEpuisette
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         dgExtract.Visibility = Visibility.Visible
         grdPatience.Visibility = Visibility.Collapsed
+        If Not IsNothing(e.Error) Then
+            ErrorMessage(e.Error, System.Reflection.MethodBase.GetCurrentMethod)
+            Exit Sub
+        End If
 
         'Excel
         ucBandeauButtons.btnExcel.Visibility = Visibility.Visible
