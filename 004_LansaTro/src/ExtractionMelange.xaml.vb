@@ -120,7 +120,7 @@ Public Class ExtractionMelange
                                    Select nutr.NutrimentX).ToList()
 
                         If Not IsNothing(ListeTmp) AndAlso ListeTmp.Count > 0 Then
-                            ListeProduitFiltree.Intersect(ListeTmp)
+                            ListeProduitFiltree = ListeProduitFiltree.Intersect(ListeTmp).ToList()
                         Else
                             ' A selected feed that has no nutrient lines empties the list and ends
                             ' the loop, so the analysis then has no rows.
@@ -284,7 +284,7 @@ Public Class ExtractionMelange
                                 SommePrix += Val(Prix) * Val(.Quantite_MS) / Qms
                             Else
                                 'prix en kg_mb
-                                SommePrix += Val(Prix) * Val(.Quantite_MS) / Qms
+                                SommePrix += Val(Prix) * Val(.Quantite_MB) / Qms
                             End If
                         End If
 
