@@ -216,6 +216,7 @@ Public Class ExtractionMelangeModel
             p.Code_ingestibilite = 3
 
         Catch ex As Exception
+            Throw
         End Try
 
         Return p
@@ -340,6 +341,7 @@ Public Class ExtractionMelangeModel
                 ' including the product just saved.
                 GestionBase.DiscardInsertsAndDeletes()
                 GestionBase.DiscardUpdates()
+                Exit Sub
 
             End Try
 
@@ -369,7 +371,13 @@ Public Class ExtractionMelangeModel
 
         If Not ValiderCreation() Then Exit Sub
 
-        Dim produitMelange As Produit = CreerProduit(False, "")
+        Dim produitMelange As Produit
+        Try
+            produitMelange = CreerProduit(False, "")
+        Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            Exit Sub
+        End Try
         Dim listeCompo As List(Of NutrimentProduit) = CreerListeNutriments(produitMelange)
         ' Each line gets its nutrient attached so that the printout can show it.
         For Each ligne In listeCompo
