@@ -217,7 +217,7 @@ Namespace ExtractionMelangeVue
                     Dim nutrimentsDuProduitCourant As List(Of Nutriment) = (From nutr In Me._listeNutrimentsComplete Where nutr.Code_produit = produit.Code_produit Select nutr.NutrimentX).ToList
                     ' ici, on sélectionne les nutriments qui se trouvent sur le premier produit et sur le produit courant.
                     If Not IsNothing(nutrimentsDuProduitCourant) AndAlso nutrimentsDuProduitCourant.Count > 0 Then
-                        nutrimentsDuPremierProduit.Intersect(nutrimentsDuProduitCourant)
+                        nutrimentsDuPremierProduit = nutrimentsDuPremierProduit.Where(Function(n) nutrimentsDuProduitCourant.Any(Function(c) c.Code_nutriment = n.Code_nutriment)).ToList
                     Else
                         'Si le produit ne contient pas de nutriments, aucun nutriment ne sera analysé!
                         nutrimentsDuPremierProduit = New List(Of Nutriment)
