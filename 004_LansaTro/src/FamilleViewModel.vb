@@ -122,10 +122,11 @@ Public Class FamilleViewModel
                             Select listeEsp).Count
 
                 If nbEspece = 0 Then
-                    ' This call runs its own SubmitChanges, which also sends the family deletes
-                    ' already queued in this loop.
-                    SupprimerTraduction(fam.Code_famille)
+                    ' This call runs its own SubmitChanges; each family delete is sent at once so
+                    ' nothing stays queued when the next call runs.
+                    If Not SupprimerTraduction(fam.Code_famille) Then Return False
                     db.Famille.DeleteOnSubmit(fam)
+                    db.SubmitChanges()
                 Else
                     listeAnomalies = listeAnomalies & fam.Nom & vbCrLf
                 End If
