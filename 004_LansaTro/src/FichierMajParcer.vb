@@ -142,14 +142,13 @@ Public Class FichierMajParcer
                     Return False
                 Else
                     If champ_enreg = "R" Then
-                        ' When code_region_ident is Nothing the comparison gives Nothing, which If
-                        ' treats as False, so this check does not reject it.
-                        If code_region_ident <> CODE_REGION_BASE Then Return False
+                        ' When code_region_ident is Nothing the row is rejected as well.
+                        If Not code_region_ident.HasValue OrElse code_region_ident <> CODE_REGION_BASE Then Return False
                         Dim produit_regional As ProduitRegional = ProduitRegionalRepository.GetElementByCode(Val(code_calcul_ident), -1)
                         If IsNothing(produit_regional) Then Return False
 
                     ElseIf champ_enreg = "N" Then
-                        If code_region_ident <> CODE_PAYS_BASE Then Return False
+                        If Not code_region_ident.HasValue OrElse code_region_ident <> CODE_PAYS_BASE Then Return False
                         Dim produit_bi_national As ProduitNational = (From source In db.ProduitNational Where source.Code_produit_national = code_calcul_ident AndAlso source.Code_pays = CODE_PAYS_BASE Select source).SingleOrDefault
                         If IsNothing(produit_bi_national) Then Return False
                     End If
@@ -206,9 +205,9 @@ Public Class FichierMajParcer
                 Dim ligne As String() = monStreamReader.ReadLine.Split(ControlChars.Tab)
                 Dim ligneRestreinte As New List(Of String)
                 ' Values in columns unknown to the table are dropped by position; extra trailing
-                ' fields are ignored, and a row with fewer fields than the header throws.
+                ' fields are ignored, and a row with fewer fields than the header keeps fewer values.
                 For i = 0 To liste_ligne_entete.Count - 1
-                    If Not liste_champ_non_present.Contains(i) Then
+                    If i < ligne.Length AndAlso Not liste_champ_non_present.Contains(i) Then
                         ligneRestreinte.Add(ligne(i))
                     End If
                 Next
@@ -240,9 +239,9 @@ Public Class FichierMajParcer
 
     Public Function RenvoieTypeCurrentTable(ByVal nomTable As String, ByVal nomChamp As String) As String
         Dim typeChamp As String = ""
-        ' The type is looked up only when NOM_BASE ends in "sdf", in any case; otherwise it stays
-        ' "" and values are treated as neither char nor datetime.
-        If UCase(Right(NOM_BASE, 3)) = "SDF" Then
+        ' The type is looked up when NOM_BASE ends in "sdf", in any case, or when the base is not
+        ' Compact; otherwise it stays "" and values are treated as neither char nor datetime.
+        If UCase(Right(NOM_BASE, 3)) = "SDF" OrElse Not SQLCE Then
             Dim strSql As String = "Select DATA_TYPE as type_name From INFORMATION_SCHEMA.Columns where Table_Name = '" & Replace(nomTable, "'", "''") & "' and Column_name = '" & Replace(nomChamp, "'", "''") & "'"
             Dim allLignes As IList = myBaseConnector.GetAllLignes(strSql)
             For Each ligne In allLignes
@@ -318,9 +317,9 @@ Public Class FichierMajParcer
                         champ_enreg = champ_enreg & "'" & Replace(Date.Parse(valeur).ToString("yyyy-MM-dd HH:mm:ss"), "'", "''") & "'"
                     Else
                         If isNullable = 1 Then
-                            champ_enreg = champ_enreg & "0"
-                        Else
                             champ_enreg = champ_enreg & "NULL"
+                        Else
+                            champ_enreg = champ_enreg & "0"
                         End If
 
                     End If
