@@ -55,6 +55,7 @@ Public Class FlexibleDataGridService
 
         Else
             maColonne = New DataGridTextColumn()
+            maColonne.Binding = colonneDate
             maColonne.Width = 120.0
         End If
         maColonne.Header = nom
