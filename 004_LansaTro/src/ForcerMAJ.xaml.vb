@@ -170,6 +170,7 @@ Partial Public Class ForcerMAJ
                                                                                 optProduitMondial.Click, _
                                                                                 optNational.Click, _
                                                                                 optRegional.Click, _
+                                                                                optTechniciensRegionaux.Click, _
                                                                                 optTechniciens.Click
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
