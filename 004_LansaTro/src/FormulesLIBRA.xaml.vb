@@ -19,6 +19,9 @@ Partial Public Class FormulesLIBRA
 
     Private _selectedItem As TableauLibra
 
+    ' Nutrients whose values are currently on a dry-matter basis.
+    Private _nutrimentsMS As New HashSet(Of Nutriment)
+
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()
@@ -161,7 +164,7 @@ Partial Public Class FormulesLIBRA
                                     'Paramètres nutriments
                                     Dim parametreNutriment As ParametresNutriment = (From nut In listeElementsFormulation _
                                                                              Where nut.Code_formulation = List3(3)
-                                                                             Select nut).OrderBy(Function(nut) nut.Ordre_affichage).SingleOrDefault()
+                                                                             Select nut).OrderBy(Function(nut) nut.Ordre_affichage).FirstOrDefault()
 
 
                                     Dim Nutr As New Nutriment
@@ -357,6 +360,7 @@ Partial Public Class FormulesLIBRA
                     ' Copy is the only effect offered, so a target must leave Effects at Copy
                     ' for the drop to be accepted.
                     Dim dragResult As DragDropEffects = DragDrop.DoDragDrop(itemContainer, item, DragDropEffects.Copy)
+                    Mouse.OverrideCursor = Cursors.Arrow
                     If dragResult = DragDropEffects.Copy AndAlso _targetItem IsNot Nothing Then
                         _selectedItem = CType(item, TableauLibra)
                     End If
@@ -526,7 +530,7 @@ Partial Public Class FormulesLIBRA
                         If Not IsNothing(obj) Then
                             'On divise par la MS
                             For Each nut As Nutriment In source
-                                If nut.Code_nutriment <> 1 Then
+                                If nut.Code_nutriment <> 1 AndAlso _nutrimentsMS.Add(nut) Then
                                     If IsNothing(nut.Valeur) = False Then nut.Valeur = nut.Valeur.Value / obj.Valeur * 100
                                     If IsNothing(nut.ValeurSource) = False Then nut.ValeurSource = nut.ValeurSource.Value / obj.ValeurSource * 100
                                     If IsNothing(nut.ValeurDestination) = False Then nut.ValeurDestination = nut.ValeurDestination.Value / obj.ValeurDestination * 100
@@ -997,13 +1001,13 @@ Partial Public Class FormulesLIBRA
                 'On divise par la MS
                 For Each nut As Nutriment In listeFormules
                     If nut.Code_nutriment <> 1 Then
-                        If chkMS.IsChecked Then
+                        If chkMS.IsChecked = True AndAlso _nutrimentsMS.Add(nut) Then
                             ' A zero dry-matter value leaves the figure unchanged in both
                             ' directions rather than dividing by zero.
                             If IsNothing(nut.Valeur) = False AndAlso Val(obj.Valeur) <> 0 Then nut.Valeur = nut.Valeur.Value / obj.Valeur * 100
                             If IsNothing(nut.ValeurSource) = False AndAlso Val(obj.ValeurSource) <> 0 Then nut.ValeurSource = nut.ValeurSource.Value / obj.ValeurSource * 100
                             If IsNothing(nut.ValeurDestination) = False AndAlso Val(obj.ValeurDestination) <> 0 Then nut.ValeurDestination = nut.ValeurDestination.Value / obj.ValeurDestination * 100
-                        Else
+                        ElseIf chkMS.IsChecked = False AndAlso _nutrimentsMS.Remove(nut) Then
                             If IsNothing(nut.Valeur) = False AndAlso Val(obj.Valeur) <> 0 Then nut.Valeur = nut.Valeur.Value * obj.Valeur / 100
                             If IsNothing(nut.ValeurSource) = False AndAlso Val(obj.ValeurSource) <> 0 Then nut.ValeurSource = nut.ValeurSource.Value * obj.ValeurSource / 100
                             If IsNothing(nut.ValeurDestination) = False AndAlso Val(obj.ValeurDestination) <> 0 Then nut.ValeurDestination = nut.ValeurDestination.Value * obj.ValeurDestination / 100
