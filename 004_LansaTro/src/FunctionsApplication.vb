@@ -437,15 +437,21 @@ Module FunctionsApplication
 
         ' Dir returns a name only when the file exists. The old export is deleted first, and a
         ' file held open elsewhere makes File.Delete throw out of this procedure.
-        If Dir(NomFich) <> "" Then
-            File.Delete(NomFich)
-        End If
+        Try
+            If Dir(NomFich) <> "" Then
+                File.Delete(NomFich)
+            End If
+        Catch
+            Mouse.OverrideCursor = Cursors.Arrow
+            Throw
+        End Try
 
         If ExtractionCritereRequete(quoi, NomFich) Then
             Mouse.OverrideCursor = Cursors.Arrow
             MsgBox(Traduire("Extraction terminée", False, False, "") & " : " & NomFich)
             Exit Sub
         Else
+            Mouse.OverrideCursor = Cursors.Arrow
             MsgBox(Traduire("Impossible de supprimer ou générer le fichier, il doit être occupé", False, False, "") & " : (" & NomFich & ")")
             Exit Sub
         End If
@@ -492,6 +498,7 @@ Module FunctionsApplication
 
         End If
 
+        If Not IsNothing(dest.ItemsSource) Then
         For Each ration As Calcul In dest.ItemsSource
             ' Starred entries in dest match on name alone, and the loop keeps going, so a later
             ' starred match replaces an earlier one. An unstarred entry must match through
@@ -510,6 +517,7 @@ Module FunctionsApplication
             End If
 
         Next
+        End If
 
         If rationTrouve Then
             dest.SelectedItem = prev_Ration
@@ -757,12 +765,12 @@ Module FunctionsApplication
             ratio_ajust = 1
         End If
 
-        ' At ajuste 0 the sectors are 23 outer and 26 orange, and the middle is 190 - 2 * 49 = 92
+        ' At ajuste 0 the sectors are 23 outer and 26 orange, and the middle is 180 - 2 * 49 = 82
         ' wide, centred on 90. The left pink covers 0 to 23, the left orange 23 to 49, the right
         ' orange 131 to 157 and the right pink 157 to 180.
         secteurVert = CInt(23 * ratio_ajust)
         secteurOrange = CInt(26 * ratio_ajust)
-        restant = CInt((190 - 2 * (secteurVert + secteurOrange)) * ratio_ajust)
+        restant = CInt((180 - 2 * (secteurVert + secteurOrange)) * ratio_ajust)
 
         valeurMoyenne = (dv1 + dv2) / 2
 
@@ -1256,7 +1264,7 @@ Module FunctionsApplication
         Dim secteurOrange As Integer
         Dim secteurRose As Integer
         Dim indicteur_global As Single
-        Dim amp As Integer
+        Dim amp As Single
         ' The ratio is computed without a test on ajuste, so a negative ajuste widens the sectors.
         ' For example, -10 gives 200 / 180.
         Dim ratio_ajust As Single = ((180 - 2 * ajuste) / 180)
@@ -1282,9 +1290,7 @@ Module FunctionsApplication
 
         ' A value equal to dv2 takes the green branch, whose end angle is the orange start.
         If valeur >= dv1 And valeur <= dv2 Then
-            ' amp is an Integer, so each span is rounded to a whole number before the slope is
-            ' computed. A span of 2.6 counts as 3. A span of 0.4 counts as 0, which leaves the
-            ' slope at 0 and the needle at the start of the sector.
+            ' A span of 0 leaves the slope at 0 and the needle at the start of the sector.
             amp = dv2 - dv1
             If Not amp = 0 Then
                 indicteur_global = secteurVert / amp
@@ -1300,7 +1306,7 @@ Module FunctionsApplication
 
             Angle = secteurVert + ((valeur - dv2) * indicteur_global) + ajuste
 
-        ElseIf valeur <= dr2 Then
+        ElseIf valeur >= do2 And valeur <= dr2 Then
             amp = dr2 - do2
             If Not amp = 0 Then
                 indicteur_global = secteurRose / amp
@@ -1329,7 +1335,7 @@ Module FunctionsApplication
         Dim secteurVert As Integer
         Dim secteurOrange As Integer
         Dim indicteur_global As Single
-        Dim amp As Integer
+        Dim amp As Single
         Dim ratio_ajust As Single = ((180 - 2 * ajuste) / 180)
         EcritFunctionName(MethodBase.GetCurrentMethod)
 
@@ -1344,8 +1350,8 @@ Module FunctionsApplication
         If Valeur >= do1 And Valeur < dv1 Then
 
             amp = dv1 - do1
-            ' amp is an Integer here too. A span that rounds to 0 leaves Angle at 0 in this
-            ' branch, whereas the later branches fall back to the start of their sector.
+            ' A span of 0 leaves Angle at 0 in this branch, whereas the later branches fall
+            ' back to the start of their sector.
             If Not amp = 0 Then
                 indicteur_global = secteurOrange / amp
                 Angle = ((Valeur - do1) * indicteur_global) + ajuste
@@ -1366,7 +1372,7 @@ Module FunctionsApplication
             End If
             Angle = (secteurOrange + secteurVert) + ((Valeur - dv2) * indicteur_global) + ajuste
 
-        ElseIf Valeur <= dr2 Then
+        ElseIf Valeur >= do2 And Valeur <= dr2 Then
             amp = dr2 - do2
             If Not amp = 0 Then
                 indicteur_global = secteurOrange / amp
@@ -1557,6 +1563,7 @@ Module FunctionsApplication
                 APPUI_AFFICHE = False
             End If
         Catch ex As Exception
+            APPUI_AFFICHE = False
             ErrorMessage(ex, MethodBase.GetCurrentMethod)
             Mouse.OverrideCursor = Cursors.Arrow
             MsgBox(Traduire("Désolé, appui technique non disponible pour le moment !", False, False, ""))
