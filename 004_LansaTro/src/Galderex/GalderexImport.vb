@@ -16,13 +16,24 @@ Public Class GalderexImport
 
         Dim mySerializer As XmlSerializer = New XmlSerializer(GetType(GalderexSchema))
 
+        ' Encoding named in the XML declaration (or its byte order mark), UTF-8 when absent
+        Dim enc As System.Text.Encoding
+        Using fs As New FileStream(input, FileMode.Open, FileAccess.Read)
+            Using probe As New XmlTextReader(fs)
+                probe.DtdProcessing = DtdProcessing.Ignore
+                probe.XmlResolver = Nothing
+                probe.MoveToContent()
+                enc = probe.Encoding
+            End Using
+        End Using
+
         'récupération du fichier
-        Using reader As New StreamReader(input)
+        Using reader As New StreamReader(input, enc, True)
             Dim str As String = reader.ReadToEnd()
             ' Non-breaking spaces (U+00A0) become ordinary spaces before parsing.
             str = str.Replace(ChrW(160), " ")
 
-            Using rd As Stream = GenerateStreamFromString(str)
+            Using rd As TextReader = New StringReader(str)
 
                 ' DTDs are ignored and no external resource is resolved while reading.
                 Dim settings As New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Ignore, .XmlResolver = Nothing}
