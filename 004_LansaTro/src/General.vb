@@ -137,20 +137,21 @@ Module General
         End If
         'récupérer les valeurs
         ' et terminer
-        valueKey = Left(valueKey, (InStr(valueKey, vbNullChar) - 1))
         Select Case lValueType
             ' REG_SZ / REG_EXPAND_SZ string termniée par un nul
             Case 1, 2
                 ' Enlever les caractères nuls de fin superflus
+                valueKey = Left(valueKey, (InStr(valueKey, vbNullChar) - 1))
                 LitValeurRegistre = valueKey
                 ' REG_DWORD valeur double word
             Case 4
                 ' Retourner l'équivalent
                 ' hexadécimal du nombre :
                 LitValeurRegistre = ""
+                valueKey = Left(valueKey, lDataBufferSize)
                 For i = Len(valueKey) To 1 Step -1
                     LitValeurRegistre = LitValeurRegistre _
-                        + Hex(Asc(Mid(valueKey, i, 1)))
+                        + Right("0" & Hex(Asc(Mid(valueKey, i, 1))), 2)
                 Next
                 LitValeurRegistre = Format("&h" + LitValeurRegistre)
                 ' Autres types : chaîne vide
@@ -192,7 +193,7 @@ Module General
         'convertir la valeur dans le format requis pour valeur chaîne
         Dim v1 As String = StrConv(SubKeyValue, VbStrConv.None)
         'Ajout de la valeur de la sous-clé pour une valeur de chaîne
-        lResult = RegSetValueEx(hKey, SubKeyName, 0, 1, SubKeyValue, Encoding.Unicode.GetByteCount(v1))
+        lResult = RegSetValueEx(hKey, SubKeyName, 0, 1, SubKeyValue, Encoding.Default.GetByteCount(v1) + 1)
         If lResult <> 0 Then
             lResult = RegCloseKey(hKey)
             Return False
@@ -341,6 +342,9 @@ Module General
         strings = System.IO.Directory.GetFiles(sourceFolder).ToList
         Using zip As ZipFile = New ZipFile()
             zip.AddFiles(strings, String.Empty)
+            For Each sousDossier As String In System.IO.Directory.GetDirectories(sourceFolder)
+                zip.AddDirectory(sousDossier, Path.GetFileName(sousDossier))
+            Next
             zip.Save(destFile)
         End Using
 
@@ -395,6 +399,7 @@ Module General
                         stZipStream.Close()
                     Catch
                         stZipStream = Nothing
+                        stFile.Close()
                     End Try
                 End Try
 

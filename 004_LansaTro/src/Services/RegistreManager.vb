@@ -127,8 +127,8 @@ Public Class RegistreManager
         End If
 
         ' Keeps the text up to the first null terminator. If none is found, InStr returns 0 and
-        ' Left gets -1, which throws.
-        subKeyValue = Left(subKeyValue, InStr(subKeyValue, Chr(0)) - 1)
+        ' Left gets -1, which throws. A DWORD keeps its dataLength bytes, zero bytes included.
+        If lValueType = REG_DWORD Then subKeyValue = Left(subKeyValue, dataLength) Else subKeyValue = Left(subKeyValue, InStr(subKeyValue, Chr(0)) - 1)
 
 
         Select Case lValueType
@@ -144,7 +144,7 @@ Public Class RegistreManager
                 S = Len(subKeyValue)
 
                 For i = S To 1 Step -1
-                    rVal = rVal & Hex(Asc(Mid(subKeyValue, i, 1)))
+                    rVal = rVal & Right("0" & Hex(Asc(Mid(subKeyValue, i, 1))), 2)
                 Next
                 rVal = Format$("&h" + rVal, "")
             Case Else
@@ -191,7 +191,7 @@ Public Class RegistreManager
 
         KeyValue = StrConv(SubKeyValue, VbStrConv.None)
 
-        ret = RegSetValueEx(handle, SubKeyName, 0, REG_SZ, SubKeyValue, System.Text.Encoding.Unicode.GetByteCount(KeyValue))
+        ret = RegSetValueEx(handle, SubKeyName, 0, REG_SZ, SubKeyValue, System.Text.Encoding.Default.GetByteCount(KeyValue) + 1)
 
         If ret Then
             ret = RegCloseKey(handle)
