@@ -94,8 +94,8 @@ Public Class GenerationFichier
                 desc = ""
                 For i = 0 To ligneTable.FieldCount - 1
 
-                    If desc = "" Then
-                        desc = ligneTable.Item(i)
+                    If i = 0 Then
+                        desc = If(IsDBNull(ligneTable.Item(i)), "", ligneTable.Item(i))
                     Else
                         ' From the second column on, line breaks become ☺ so each row stays on one
                         ' line.
