@@ -33,6 +33,7 @@ Public Class WebDownload : Inherits WebClient
 
     Protected Overrides Function GetWebRequest(ByVal adress As Uri) As System.Net.WebRequest
         Dim Result = MyBase.GetWebRequest(adress)
+        If Me.Timeout > 0 Then Result.Timeout = Me.Timeout
         Return Result
     End Function
 
