@@ -845,9 +845,7 @@ Module GestionApplication
             If Not ADMINISTRATEUR And Not EST_RESPONSABLE_NATION And Not EST_RESPONSABLE_REGION Then
                 MsgBox(Traduire("Vous n'êtes pas responsable client, il est impossible de récupérer un fichier DOSPFlibra, je l'efface"))
                 Kill(REPERTOIRE_BASE & "\DOSPF_LIBRA.TXT")
-            End If
-
-            If MsgBox(Traduire("Un fichier en provenance de la formulation est présent, voulez-vous le traiter ?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            ElseIf MsgBox(Traduire("Un fichier en provenance de la formulation est présent, voulez-vous le traiter ?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim convFormul As New FormulesLIBRA
 
                 convFormul.ShowDialog()
@@ -1037,8 +1035,7 @@ Module GestionApplication
                     If Not File.Exists(REP_APPLI & "/Bases/BaseVide.sdf") Then
                         Try
                             EcritLog("Je copie la base vide")
-                            My.Computer.FileSystem.CopyFile("BaseVide.sdf", REP_APPLI & "/Bases/BaseVide.sdf", True)
-                            File.Copy("BaseVide.sdf", REP_APPLI & "/Bases/BaseVide.sdf", True)
+                            My.Computer.FileSystem.CopyFile(REP_EXECUTABLE & "/BaseVide.sdf", REP_APPLI & "/Bases/BaseVide.sdf", True)
                         Catch ex As Exception
                             EcritLog(ex.Message)
                         End Try
@@ -1347,9 +1344,9 @@ Module GestionApplication
 
                     Next
                 End If
-                ' Any element with a ToolTip property gets its tooltip translated here, whatever
-                ' its type.
-                If HasProperty(ctrl, "ToolTip") Then
+                ' Any other element with a ToolTip property gets its tooltip translated here,
+                ' whatever its type.
+                If HasProperty(ctrl, "ToolTip") And Not (TypeOf (ctrl) Is Button Or TypeOf (ctrl) Is Image Or TypeOf (ctrl) Is Grid) Then
                     If Not IsNothing(ctrl.ToolTip) Then
                         If Not ctrl.Tooltip.ToString = "" Then
                             ctrl.ToolTip = TraitementChaines.Traduire(CStr(ctrl.ToolTip), ParcourirProjet)
