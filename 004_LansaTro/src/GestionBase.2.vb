@@ -157,7 +157,7 @@ Partial Module GestionBase
             End If
         Loop Until CODE_TECHNICIEN_BASE > 0 And CODE_REGION_BASE <> -1 And CODE_PAYS_BASE > 0 Or utilisateurUnique
         ' Unset codes reach this point only when single-user mode ended the loop.
-        If CODE_TECHNICIEN_BASE = 0 Or CODE_REGION_BASE = -1 And CODE_PAYS_BASE = 0 Then
+        If CODE_TECHNICIEN_BASE = 0 Or CODE_REGION_BASE = -1 Or CODE_PAYS_BASE = 0 Then
             If transfertBase Then
                 retour = 2
                 GoTo endsub
