@@ -267,7 +267,7 @@ Partial Module GestionBase
                         ' Overwrites an existing file of the chosen name.
                         System.IO.File.Copy(REPERTOIRE_BASE & "\" & NOM_BASE, repertoireChoisi & "\" & nomChoisi, True)
                     Catch ex As Exception
-
+                        Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod())
                     End Try
                 End If
             End If
@@ -305,7 +305,10 @@ Partial Module GestionBase
                     ' reopened whether or not compression succeeded.
                     CloseBaseCaltalin()
                     Try
-                        CompressFile(REPERTOIRE_BASE & "\" & NOM_BASE, repertoireChoisi & "\" & nomChoisi, "", True)
+                        ' CompressFile logs its own errors and reports them by returning False.
+                        If Not CompressFile(REPERTOIRE_BASE & "\" & NOM_BASE, repertoireChoisi & "\" & nomChoisi, "", True) Then
+                            FunctionsApplication.MsgBox(Traduire("Erreur lors de la compression de la base !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+                        End If
                     Catch ex As Exception
 
                     End Try
