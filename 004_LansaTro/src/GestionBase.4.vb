@@ -190,6 +190,12 @@ Partial Module GestionBase
                             Loop Until lNumUser > 0
                             If lNumUser = 2 Then
                                 MsgBox(Traduire("!", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+                                NOM_BASE = ANCIEN_NOM_BASE
+                                REPERTOIRE_BASE = sREPERTOIRE_BASE
+                                DISQUE_BASE = sDISQUE_BASE
+                                CloseBaseSandifeed()
+                                OpenBaseSandifeed(False)
+                                RenvoieInfoUserBase(True, False)
                                 Exit Sub
                             End If
 
@@ -265,6 +271,20 @@ Partial Module GestionBase
 
                             End If
 
+                        Else
+
+                            NOM_BASE = ANCIEN_NOM_BASE
+                            REPERTOIRE_BASE = sREPERTOIRE_BASE
+                            DISQUE_BASE = sDISQUE_BASE
+
+                            CloseBaseSandifeed()
+                            OpenBaseSandifeed(False)
+                            RenvoieInfoUserBase(True, False)
+
+                            If Not BaseViewModel.SetParamBase() Then
+                                BaseViewModel.AjouterParamBase()
+                            End If
+
                         End If
 
                         ' The transfer source is closed whether or not it was opened.
@@ -312,8 +332,10 @@ Partial Module GestionBase
 
         Catch ex As Exception
 
-            ' A failure here is only reported. The schema is still applied afterwards.
+            ' A failure here is reported, the base is reopened and the schema is not applied.
             MsgBox("Can not open connection ! ", MsgBoxStyle.OkOnly, Nothing)
+            OpenBaseSandifeed(False)
+            Return False
         End Try
 
         ' Applied through the connector made above while the base is closed. OpenBaseSandifeed
