@@ -64,9 +64,6 @@ Partial Module GestionBase
 
 
 					'quand commentaires termines, ferme la boucle interne
-					If fichierSource.EndOfStream = False Then
-						ScriptCreationStr = Trim(fichierSource.ReadLine) 'passe aux commentaires suivants
-					End If
 
 				Else
 					If ScriptCreationStr.Equals("") = False Then
@@ -141,7 +138,7 @@ Partial Module GestionBase
 															'Extrait les destinations REFERENCES
 															Dim lstFldDst As New List(Of String)
 															Dim fldDst As String = Trim(Split(partD, "(")(1))
-															fldDst = Trim(fldSrc).Replace(")", "")
+															fldDst = Trim(fldDst).Replace(")", "")
 															If fldDst.Contains(",") Then
 																For Each val As String In Split(fldDst, ",")
 																	lstFldDst.Add(Trim(val))
