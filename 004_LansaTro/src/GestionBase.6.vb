@@ -111,7 +111,7 @@ Partial Module GestionBase
                                     For i = 2 To NbVars
                                         ' Fields after the table name become the table's
                                         ' queries and are upper-cased.
-                                        .Requete(i - 2) = UCase(Trim(arrayReq(i)))
+                                        .Requete(i - 1) = UCase(Trim(arrayReq(i)))
                                     Next
                                 End If
                             End With
@@ -476,9 +476,9 @@ Partial Module GestionBase
                             If k <> 0 Then
                                 ' k points at the comma before DATE. Left keeps that comma and
                                 ' Mid resumes after the four letters, so "(1,DATE,2)" becomes
-                                ' "(1,n,2)". Going through dd/MM/yyyy drops the time, so n is
+                                ' "(1,n,2)". Date.Today carries no time, so n is
                                 ' a whole number and no decimal separator reaches the SQL.
-                                .Requete(i1) = Left(.Requete(i1), k) & CStr(CDate(Format(Date.Now, "dd/MM/yyyy")).ToOADate) & Mid(.Requete(i1), k + 5)
+                                .Requete(i1) = Left(.Requete(i1), k) & CStr(Date.Today.ToOADate) & Mid(.Requete(i1), k + 5)
                             End If
                             sql = .Requete(i1)
                             ' Queries that mention TRADUCTION are not run on a newly created
@@ -658,7 +658,7 @@ Partial Module GestionBase
                         ' Le champ existe ... on vérifie tout
 
                         ' Si le nouveau champ est un BLOB et qu'il ne l'était pas
-                        If ((InStr(MySchemaTable.Champ(X).TypeDonnee, "TEXT") <> 0) And (ChampsTypeSource(k) <> "varchar" And ChampsTypeSource(k) <> "nvarchar" And ChampsTypeSource(k) <> "char" And ChampsTypeSource(k) <> "nchar")) Or (InStr(MySchemaTable.Champ(X).TypeDonnee, "TEXT") = 0 And (ChampsTypeSource(k) = "varchar" Or ChampsTypeSource(k) = "nvarchar" Or ChampsTypeSource(k) = "char" Or ChampsTypeSource(k) = "nchar")) Then
+                        If ((InStr(MySchemaTable.Champ(X).TypeDonnee, "TEXT") <> 0) And InStr(ChampsTypeSource(k), "TEXT") = 0 And (ChampsTypeSource(k) <> "VARCHAR" And ChampsTypeSource(k) <> "NVARCHAR" And ChampsTypeSource(k) <> "CHAR" And ChampsTypeSource(k) <> "NCHAR")) Or (InStr(MySchemaTable.Champ(X).TypeDonnee, "TEXT") = 0 And InStr(MySchemaTable.Champ(X).TypeDonnee, "char") = 0 And (ChampsTypeSource(k) = "VARCHAR" Or ChampsTypeSource(k) = "NVARCHAR" Or ChampsTypeSource(k) = "CHAR" Or ChampsTypeSource(k) = "NCHAR")) Then
 
                             sql = ChangerChamp(MySchemaTable.NOM_TABLE, MySchemaTable.Champ(X).NomChamp, MySchemaTable.Champ(X).TypeDonnee, MySchemaTable.Champ(X).NotNull, Trim(MySchemaTable.Champ(X).Defaut))
                             EcritLog(sql)
@@ -760,14 +760,14 @@ Partial Module GestionBase
                     ' pairs, with one row per indexed column, so a name can appear several
                     ' times.
                     sql = "SELECT DISTINCT CU.Constraint_name AS PK_Name, C.Column_name as Column_name"
-                    sql = sql & " FROM INFORMATION_SCHEMA.Columns AS C INNER JOIN INFORMATION_SCHEMA.KEY_COLUMN_USAGE AS CU ON C.table_name = CU.table_name"
+                    sql = sql & " FROM INFORMATION_SCHEMA.Columns AS C INNER JOIN INFORMATION_SCHEMA.KEY_COLUMN_USAGE AS CU ON C.table_name = CU.table_name AND C.column_name = CU.column_name"
                     sql = sql & " where C.Table_Name = '" & SchemaTables(i).NOM_TABLE & "'"
 
                     sql = sql & " UNION Select index_name, Column_name From INFORMATION_SCHEMA.Indexes as I"
                     sql = sql & " where I.Table_Name = '" & SchemaTables(i).NOM_TABLE & "'"
                 Else
                     sql = "SELECT i.name as PK_Name,c.name as Column_name FROM sys.indexes as i INNER JOIN sys.objects AS o ON o.object_id = i.object_id"
-                    sql = sql & " JOIN sys.index_columns AS ic ON i.object_id = ic.object_id INNER JOIN sys.columns AS c"
+                    sql = sql & " JOIN sys.index_columns AS ic ON i.object_id = ic.object_id AND i.index_id = ic.index_id INNER JOIN sys.columns AS c"
                     sql = sql & " ON i.object_id = c.object_id AND c.column_id = ic.column_id WHERE o.name = '" & MySchemaTable.NOM_TABLE & "'"
                 End If
                 Dim IndexList As IList
@@ -868,7 +868,7 @@ Partial Module GestionBase
                         With MySchemaTable.Index(iIndex)
                             Dim bEgalite As Boolean = True
                             For y As Integer = 0 To IndexSource.Count - 1
-                                ChampExist = False
+                                ChampExist = (IndexSource(y) <> UCase(.NomIndex))
                                 For X As Integer = 1 To .NbChamps
                                     If UCase(IndexChampSource(y)) = UCase(.Champ(X)) Then
                                         ChampExist = True
@@ -885,7 +885,7 @@ Partial Module GestionBase
                                 For X As Integer = 1 To .NbChamps
                                     ChampExist = False
                                     For y As Integer = 0 To IndexSource.Count - 1
-                                        If UCase(.Champ(X)) = UCase(IndexChampSource(y)) Then
+                                        If IndexSource(y) = UCase(.NomIndex) And UCase(.Champ(X)) = UCase(IndexChampSource(y)) Then
                                             ChampExist = True
                                         End If
                                     Next
@@ -952,7 +952,7 @@ Partial Module GestionBase
                             If k <> 0 Then
                                 ' Same placeholder replacement as for new tables. The result
                                 ' is stored back into the query list.
-                                .Requete(j) = Left(.Requete(j), k) & CStr(CDate(Format(Date.Now, "dd/MM/yyyy")).ToOADate) & Mid(.Requete(j), k + 5)
+                                .Requete(j) = Left(.Requete(j), k) & CStr(Date.Today.ToOADate) & Mid(.Requete(j), k + 5)
                             End If
                             EcritLog(.Requete(j))
                             sql = .Requete(j)
