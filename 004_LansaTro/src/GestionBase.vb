@@ -192,6 +192,8 @@ Partial Module GestionBase
                     FunctionsApplication.MsgBox(message, MsgBoxStyle.OkOnly, Nothing)
                 End If
             Catch ex As SqlCeException
+                Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod())
+                Mouse.OverrideCursor = Cursors.Arrow
             End Try
         End Using
         OpenBaseSandifeed(False)
@@ -219,6 +221,8 @@ Partial Module GestionBase
                 File.Move(cheminBase, Declarations.REPERTOIRE_BASE & "\" & Declarations.NOM_BASE & ".temp")
                 File.Move(cheminTemp, cheminBase)
             Catch ex As SqlCeException
+                Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod())
+                Mouse.OverrideCursor = Cursors.Arrow
             End Try
         End Using
         ' Passing True stops OpenBaseSandifeed from calling RepaireBase again if the repaired file
@@ -227,8 +231,8 @@ Partial Module GestionBase
     End Sub
 
     ''' <summary>
-    ''' Opens the working base context and connector. Returns False only when called with
-    ''' reparationFait True and opening fails.
+    ''' Opens the working base context and connector. Returns False when opening still fails
+    ''' after a repair.
     ''' </summary>
     Public Function OpenBaseSandifeed(Optional reparationFait As Boolean = False) As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
@@ -253,6 +257,7 @@ Partial Module GestionBase
             ' again.
             If Not reparationFait Then
                 RepaireBase()
+                If IsNothing(Declarations.myBaseConnector) Then Return False
             Else
                 FunctionsApplication.MsgBox(TraitementChaines.TradSansBase("Base endommagée") & ex.Message, MsgBoxStyle.OkOnly, Nothing)
                 Return False
@@ -296,6 +301,7 @@ Partial Module GestionBase
             ' One fixed name per base, overwritten on every call: "Gestion.sdf" gives
             ' "GESTION.BAC".
             Dim nomFichier As String = Replace(UCase(Declarations.NOM_BASE), ".SDF", ".BAC")
+            If nomFichier = UCase(Declarations.NOM_BASE) Then nomFichier = nomFichier & ".BAC"
             If File.Exists(Declarations.REPERTOIRE_BASE & "\" & nomFichier) Then File.Delete(Declarations.REPERTOIRE_BASE & "\" & nomFichier)
             ' Directory.Delete without recursion only removes an empty folder. Any failure is
             ' ignored and the zip step still runs.
@@ -324,6 +330,7 @@ Partial Module GestionBase
         Try
             Mouse.OverrideCursor = Cursors.Wait
             Dim nomFichier As String = Replace(UCase(Declarations.NOM_BASE), ".SDF", ".ZIP")
+            If nomFichier = UCase(Declarations.NOM_BASE) Then nomFichier = nomFichier & ".ZIP"
             If File.Exists(Declarations.REPERTOIRE_BASE & "\" & nomFichier) Then File.Delete(Declarations.REPERTOIRE_BASE & "\" & nomFichier)
             If Directory.Exists(Declarations.REPERTOIRE_BASE & "\" & nomFichier) Then
                 Try
@@ -558,12 +565,14 @@ Partial Module GestionBase
                 reponse = RenvoieInfoUserBase(True, False)
             Loop Until reponse > 0
             If reponse = 2 Then
+                Mouse.OverrideCursor = Cursors.Arrow
                 Return False
             End If
             BaseViewModel.ValiderBase()
             ' A base that fails VerifierBase is swapped back for the previous one.
             If Not VerifierBase(False, False) Then
                 ReappliquerBase(ancienRepertoire, ancienDisque)
+                Return False
             Else
                 Declarations.MyMainWindow.ChangerTitle()
                 Mouse.OverrideCursor = Cursors.Arrow
