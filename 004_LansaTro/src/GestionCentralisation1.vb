@@ -89,6 +89,7 @@ Module GestionCentralisation1
                     cen3.Initialiser(False)
                     Try
                         db.Param.InsertOnSubmit(cen3)
+                        db.SubmitChanges()
                     Catch ex As Exception
                         Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod())
                     End Try
