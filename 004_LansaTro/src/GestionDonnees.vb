@@ -516,7 +516,7 @@ Module GestionDonnees
 
 
         Try
-            Dim elt As Integer = db.TypePrix.Where(Function(tp) tp.Nom_court = newAbbr).Select(Function(tp) tp).Count
+            Dim elt As Integer = db.TypePrix.Where(Function(tp) tp.Nom_court = newAbbr).Select(Function(tp) tp.Code_type_prix).FirstOrDefault
             If elt > 0 Then Return elt
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
@@ -861,7 +861,7 @@ Module GestionDonnees
 
             If BDFORMULE.Count = 0 Then
 
-                Dim sr As New System.IO.StreamReader(REP_BUREAU & "/" & "ModeDEmploiAImporter.txt")
+                Using sr As New System.IO.StreamReader(REP_BUREAU & "/" & "ModeDEmploiAImporter.txt")
                 myBaseConnector.LanceRequete("delete from evremex_mode_emploi ")
                 myBaseConnector.LanceRequete("delete from evremex_formule_nutriment ")
 
@@ -951,14 +951,14 @@ Module GestionDonnees
                     Next
                 Loop
 
-                sr.Close()
+                End Using
             End If
         End If
 
         'chargement des tarifs
         If System.IO.File.Exists(REP_BUREAU & "/" & "Tarif Obdabex Ruminants EVREMEX 09 2019 DEVELOP.txt") And DEVELOPPEUR Then
 
-            Dim sr As New System.IO.StreamReader(REP_BUREAU & "/" & "Tarif Obdabex Ruminants EVREMEX 09 2019 .txt")
+            Using sr As New System.IO.StreamReader(REP_BUREAU & "/" & "Tarif Obdabex Ruminants EVREMEX 09 2019 .txt")
             myBaseConnector.LanceRequete("delete from evremex_tarif ")
             myBaseConnector.LanceRequete("delete from evremex_tarif_regional ")
 
@@ -1017,7 +1017,7 @@ Module GestionDonnees
 
             Loop
 
-            sr.Close()
+            End Using
 
         End If
 
