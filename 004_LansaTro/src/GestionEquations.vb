@@ -110,6 +110,7 @@ Module GestionEquations
                     i += 1
                 End If
             End While
+            If parenthese <> 0 Then leRet = False
         End If
 
         If leRet Then
@@ -425,10 +426,10 @@ Module GestionEquations
             'Le nom de variable est forcément suivi d'un espace, d'une parenthese ou d'un opérateur
             pos = 1
 
-            While EstUnOperateur((Mid(chaine, pos, 1))) = 0 And (Mid(chaine, pos, 1)) <> " " And (Mid(chaine, pos, 1)) <> "(" And pos <= LonChaine
+            While EstUnOperateur((Mid(chaine, pos, 1))) = 0 And (Mid(chaine, pos, 1)) <> " " And (Mid(chaine, pos, 1)) <> "(" And (Mid(chaine, pos, 1)) <> ")" And pos <= LonChaine
                 pos = pos + 1
             End While
-            ' The scan stops on an operator, space or "(", so AB+C gives 2.
+            ' The scan stops on an operator, space, "(" or ")", so AB+C gives 2.
             Return pos - 1
         End If
         Return 0
@@ -590,6 +591,8 @@ f3:
                         Return CSng(Math.Tan(Evalue(mg, variables)))
                     Case "EXP"
                         Return CSng(Math.Exp(Evalue(mg, variables)))
+                    Case "ENT"
+                        Return CSng(Math.Floor(Evalue(mg, variables)))
                     Case "LOG"
                         testDiv0 = Evalue(mg, variables)
                         If testDiv0 > 0 Then
