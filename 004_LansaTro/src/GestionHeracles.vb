@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Math
 Imports System.Data.Odbc
+Imports System.Data.OleDb
 Imports System.Windows.Input
 
 Module GestionHeracles
@@ -34,8 +35,8 @@ Module GestionHeracles
         ' below. The data source takes the folder without it.
         Dim heraclesIni As String = Left(CHEMIN_HERACLES, Len(CHEMIN_HERACLES) - 1)
 
-        Dim cnx As New OdbcConnection()
-        Dim cmd As New OdbcCommand()
+        Dim cnx As New OleDbConnection()
+        Dim cmd As New OleDbCommand()
         Dim chaineSql As String
         Dim requete As Object
 
@@ -50,7 +51,7 @@ Module GestionHeracles
 
             'Le select
             chaineSql = "select A00009, D00001 from Com19501.Dbf where A00008 = ?"
-            ' ODBC parameters are positional. The AddWithValue calls must stay in the same order
+            ' OLE DB parameters are positional. The AddWithValue calls must stay in the same order
             ' as the ? placeholders.
             cmd.Parameters.AddWithValue("@client", codeClient)
             chaineSql &= " and D00001 <= ?"
@@ -106,7 +107,7 @@ Module GestionHeracles
                     Dim position_code_produit As Integer = 0
 
                     ' A position of 0 means the field has not been found yet.
-                    While ((position_date_livraison = 0) Or (position_code_produit = 0) Or (position_code_client = 0)) And (i < nb_champs)
+                    While ((position_date_livraison = 0) Or (position_code_produit = 0) Or (position_code_client = 0)) And (i <= nb_champs)
                         If nom_champ(i) = "A00009" Then
                             position_code_produit = i
                         ElseIf (nom_champ(i) = "A00008") Then
@@ -184,7 +185,7 @@ Module GestionHeracles
 
                             ' Records are numbered from 1, and reading starts at the last one.
                             i = nb_produits_hera
-                            While fichier.Read(bytes, taille_entete + (i - 1) * taille_enr + 2 - 1, bytes.Length) > 0
+                            While i >= 1 AndAlso fichier.Seek(taille_entete + (i - 1) * taille_enr, SeekOrigin.Begin) >= 0 AndAlso fichier.Read(bytes, 0, bytes.Length) > 0
                                 'Lecture d'un enregistrement "à l'envers" car ce fichier hera est ordonné "à l'envers" !
                                 Dim code_enr As String = ""
                                 For j As Long = 1 To taille_enr
@@ -221,6 +222,9 @@ Module GestionHeracles
                     End If
                 End If
             End If
+        Finally
+            cmd.Dispose()
+            cnx.Dispose()
         End Try
         Mouse.OverrideCursor = Cursors.Arrow
 
@@ -304,8 +308,7 @@ Module GestionHeracles
                     Using sr = New StreamReader(stream)
                         EcritLog("Fichier ouvert")
                         Dim bufferEntete(32) As Char
-                        sr.ReadBlock(bufferEntete, 0, 32)
-                        bytes = Text.Encoding.ASCII.GetBytes(bufferEntete.ToString)
+                        stream.Read(bytes, 0, 32)
 
                         'Taille de l'entête
                         tailleEntete = bytes(8) + 256 * bytes(9)
@@ -329,8 +332,7 @@ Module GestionHeracles
 
                         For i = 1 To nbChamps
                             sr.BaseStream.Position = 32 * i
-                            sr.ReadBlock(bufferEntete, 32 * i, 32)
-                            bytes = Text.Encoding.ASCII.GetBytes(bufferEntete.ToString)
+                            stream.Read(bytes, 0, 32)
                             j = 1
                             'Bon ben les espaces c'est pas terrible, j'ai changé ça ))
                             While bytes(j - 1) <> 0 And j <= 11
