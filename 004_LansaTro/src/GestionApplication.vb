@@ -1308,7 +1308,7 @@ Module GestionApplication
                 End If
                 If TypeOf (ctrl) Is Button Or TypeOf (ctrl) Is Image Or TypeOf (ctrl) Is Grid Then
                     If Not IsNothing(ctrl.ToolTip) Then
-                        If Not ctrl.Tooltip.ToString = "" Then
+                        If TypeOf ctrl.ToolTip Is String AndAlso Not ctrl.Tooltip.ToString = "" Then
                             ctrl.ToolTip = TraitementChaines.Traduire(CStr(ctrl.ToolTip), ParcourirProjet)
 
                         End If
@@ -1332,7 +1332,9 @@ Module GestionApplication
                 End If
                 If TypeOf (ctrl) Is TabControl Then
                     For i As Integer = 0 To CType(ctrl, TabControl).Items.Count - 1
-                        CType(ctrl, TabControl).Items(i).Header = TraitementChaines.Traduire(CStr(CType(ctrl, TabControl).Items(i).Header), ParcourirProjet)
+                        If TypeOf CType(ctrl, TabControl).Items(i) Is TabItem AndAlso TypeOf CType(ctrl, TabControl).Items(i).Header Is String Then
+                            CType(ctrl, TabControl).Items(i).Header = TraitementChaines.Traduire(CStr(CType(ctrl, TabControl).Items(i).Header), ParcourirProjet)
+                        End If
 
                     Next
                 End If
@@ -1348,7 +1350,7 @@ Module GestionApplication
                 ' whatever its type.
                 If HasProperty(ctrl, "ToolTip") And Not (TypeOf (ctrl) Is Button Or TypeOf (ctrl) Is Image Or TypeOf (ctrl) Is Grid) Then
                     If Not IsNothing(ctrl.ToolTip) Then
-                        If Not ctrl.Tooltip.ToString = "" Then
+                        If TypeOf ctrl.ToolTip Is String AndAlso Not ctrl.Tooltip.ToString = "" Then
                             ctrl.ToolTip = TraitementChaines.Traduire(CStr(ctrl.ToolTip), ParcourirProjet)
 
                         End If

@@ -200,6 +200,8 @@ Public Class GestionTraduction
                             ' the interface is in French, which past the check above needs
                             ' onForce.
                             If traductionOK = "" And myTextFinal <> "" Then
+                                debutCar = ""
+                                finCar = ""
 
                                 If myTextFinal.ToUpper.Contains("XX") OrElse IsNumeric(myTextFinal) Then
                                     result = texteInitial
@@ -257,7 +259,7 @@ Public Class GestionTraduction
                             Case "FRANCAIS"
 
                             Case Else
-                                result = debutCar & result & finCar
+                                If result <> "" Then result = debutCar & result & finCar
                                 ' A text with no letters, such as "123", equals its own lowercase,
                                 ' so its translation is lowercased.
                                 If LCase(texteInitial) = texteInitial Then
@@ -388,11 +390,11 @@ Public Class GestionTraduction
             Next
         End If
 
-        ' Controls of any type get a non-empty tooltip translated, using their CodeSolution
+        ' Controls of any type get a non-empty text tooltip translated, using their CodeSolution
         ' property when they have one.
         If GestionApplication.HasProperty(field, "ToolTip") Then
             If Not IsNothing(field.ToolTip) Then
-                If field.ToolTip.ToString <> "" Then
+                If TypeOf (field.ToolTip) Is String AndAlso field.ToolTip.ToString <> "" Then
                     If GestionApplication.HasProperty(field, "CodeSolution") Then
                         Dim codeSolution As EnumsApplication.CodesApplicationJalvelio = FunctionsApplication.GetPropertyValue(field, "CodeSolution")
                         field.ToolTip = Traduire(field.ToolTip, ParcourirProjet, False, "", codeSolution)
@@ -525,11 +527,11 @@ Public Class GestionTraduction
         For i = 0 To CType(field, TabControl).Items.Count - 1
             If TypeOf (CType(field, TabControl).Items(i)) Is TabItemTraduction Then
                 Dim item = CType(CType(field, TabControl).Items(i), TabItemTraduction)
-                item.Header = Traduire(item.Header, ParcourirProjet, False, "", item.CodeSolution)
-            Else
+                If TypeOf (item.Header) Is String Then item.Header = Traduire(item.Header, ParcourirProjet, False, "", item.CodeSolution)
+            ElseIf TypeOf (CType(field, TabControl).Items(i)) Is TabItem Then
                 Dim item As TabItem
                 item = CType(CType(field, TabControl).Items(i), TabItem)
-                item.Header = Traduire(item.Header, ParcourirProjet, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
+                If TypeOf (item.Header) Is String Then item.Header = Traduire(item.Header, ParcourirProjet, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
             End If
         Next
     End Sub
