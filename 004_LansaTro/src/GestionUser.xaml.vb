@@ -387,8 +387,8 @@ Public Class AlarmPwd
 
     Public Sub New()
 
-        TraduireForm(Me)
         InitializeComponent()
+        TraduireForm(Me)
         ' Shows the disk serial code for the user to pass on when asking for a new password.
         txtCode.Text = RenvoieNoSerieDd()
         If GestionInterfaces.ApplicationJalveLio.Icownic Then
