@@ -47,7 +47,7 @@ Public Class GridChoixProduits
             recherche = txtRecherche.Text.ToUpper
         End If
 
-        If recherche = "" Then
+        If recherche = "" OrElse IsNothing(DgSource.ItemsSource) Then
             Exit Sub
         End If
 
@@ -177,9 +177,9 @@ Public Class GridChoixProduits
         Else
             For Each _aliment As ProduitExtended In liste
                 If Not IsNothing(_aliment.ListeNutriments) Then
+                    Dim vms As Single = 0
                     For Each nutriment In _aliment.ListeNutriments
-                        Dim Valeur As Nullable(Of Single)
-                        Dim vms As Single
+                        Dim Valeur As Nullable(Of Single) = Nothing
                         If Not IsNothing(nutriment.Valeur) Then
                             ' vms is set only in the MS case below and keeps its value between
                             ' iterations, so a nutriment is converted only when MS came earlier in
@@ -245,7 +245,7 @@ Public Class GridChoixProduits
                                 If RationEnCours.CorrectionViewModel.CorrectionsCalcul.SystemeProteique = SystemeProteique.MAEff Then
                                     _aliment.SystemeProteique1 = Valeur
                                 Else
-                                    _aliment.SystemeProteique2 = Valeur
+                                    'rien
                                 End If
                             Case CodesNutriments.Amidon
                                 _aliment.Amidon = Valeur
