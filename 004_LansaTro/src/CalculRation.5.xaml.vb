@@ -21,7 +21,8 @@ Partial Public Class CalculRation
 
     ''' <summary>
     ''' For template-column cells, a key press opens the cell for editing in place of the default
-    ''' behaviour. Economic criteria and read-only products are filtered out first.
+    ''' behaviour. Economic criteria and read-only products are filtered out first. Navigation
+    ''' keys, F2 and Ctrl combinations keep the default behaviour.
     ''' </summary>
     Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles _
     ucProduitRation.DataGridKeyDown,
@@ -32,6 +33,13 @@ Partial Public Class CalculRation
     dgCriteresProductionJB.KeyDown,
     dgCriteresElevage.KeyDown
 
+        Select Case e.Key
+            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+                Return
+        End Select
+        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
+            Return
+        End If
         Dim focusedElement As UIElement = Keyboard.FocusedElement
         If TypeOf focusedElement Is DataGridCell AndAlso TypeOf CType(focusedElement, DataGridCell).Column Is DataGridTemplateColumn Then
             Try

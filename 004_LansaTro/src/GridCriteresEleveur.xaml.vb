@@ -33,10 +33,17 @@ Partial Public Class GridCriteresEleveur
     End Sub
 
     ''' <summary>
-    ''' Any key pressed on a focused template-column cell opens it for editing, so typing starts an
-    ''' edit without F2 or a double click.
+    ''' A key typed on a focused template-column cell opens it for editing, so typing starts an
+    ''' edit without F2 or a double click. Navigation keys, F2 and Ctrl combinations do not.
     ''' </summary>
     Private Sub MyDataGridKeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles dgCriteres.KeyDown
+        Select Case e.Key
+            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+                Exit Sub
+        End Select
+        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
+            Exit Sub
+        End If
         Dim myElement = DirectCast(Keyboard.FocusedElement, System.Windows.UIElement)
         If TypeOf myElement Is DataGridCell Then
             Dim dg As DataGridCell = DirectCast(myElement, DataGridCell)
@@ -54,8 +61,8 @@ Partial Public Class GridCriteresEleveur
     End Sub
 
     ''' <summary>
-    ''' Searches the visual tree depth first without entering a TextBox. Each TextBox reached is
-    ''' emptied and put in ue. If none is found, ue keeps the value passed in.
+    ''' Searches the visual tree depth first without entering a TextBox. The first TextBox reached
+    ''' is emptied and put in ue, and the search stops. If none is found, ue keeps the value passed in.
     ''' </summary>
     Private Sub EnumVisual(ByVal myVisual As Visual, ByRef ue As Visual)
         For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(myVisual) - 1
@@ -66,7 +73,9 @@ Partial Public Class GridCriteresEleveur
                 myTextBox.Text = ""
                 Exit Sub
             Else
+                Dim ueAvant As Visual = ue
                 EnumVisual(childVisual, ue)
+                If ue IsNot ueAvant Then Exit For
             End If
         Next
     End Sub

@@ -1049,9 +1049,17 @@ Namespace Produits.View
 #Region "DataGrid Editing"
         ''' <summary>
         ''' Any key on a template cell starts editing and moves focus to its TextBox. The box's text
-        ''' is cleared so that typing replaces the value.
+        ''' is cleared so that typing replaces the value. Navigation keys, F2 and Ctrl combinations do
+        ''' not.
         ''' </summary>
         Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As Input.KeyEventArgs) Handles dgDetails.KeyDown
+            Select Case e.Key
+                Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+                    Exit Sub
+            End Select
+            If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
+                Exit Sub
+            End If
             Dim focusedElement As UIElement = CType(Keyboard.FocusedElement, UIElement)
             If TypeOf (focusedElement) Is DataGridCell Then
                 If TypeOf (CType(focusedElement, DataGridCell).Column) Is DataGridTemplateColumn Then
