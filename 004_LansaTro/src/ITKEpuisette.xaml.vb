@@ -183,6 +183,9 @@ Partial Public Class ITKEpuisette
         If IsNothing(cboAtelier.SelectedItem) = False Then
             AtelierEnCoursITK = cboAtelier.SelectedItem
             ucBandeauButtons.btnValider.Visibility = Visibility.Visible
+        Else
+            AtelierEnCoursITK = Nothing
+            ucBandeauButtons.btnValider.Visibility = Visibility.Collapsed
         End If
     End Sub
 
