@@ -103,7 +103,7 @@ Partial Module Impression
             Dim myPage19 As ModeleBouton = (From md In db.ModeleBouton _
                                             Where md.Code_modele = myBouton.Code_modele And md.Code_user = CODE_TECHNICIEN_BASE _
                                             And md.Code_region_user = CODE_REGION_BASE _
-                                            And md.Code_bouton = 1 _
+                                            And md.Code_bouton = 19 _
                                             And md.No_page = myBouton.No_page Select md).SingleOrDefault
 
             If Not GestionInterfaces.ApplicationJalveLio.Icownic Then
@@ -196,8 +196,10 @@ Partial Module Impression
                             table.AddCell(New PdfPCell(New Phrase(Format(xx / laPrimipare.Apports.MSTI, "###0.##"), helvetica)))
                         Next
                     Else
-                        ' One blank cell is added when no protein system is set.
-                        table.AddCell("")
+                        ' One blank cell per RenvoieCodeMAT header is added when no protein system is set.
+                        For Each codeMat As CodesNutriments In RationEnCours.CorrectionViewModel.CorrectionsCalcul.RenvoieCodeMAT
+                            table.AddCell("")
+                        Next
                     End If
 
                 End If
