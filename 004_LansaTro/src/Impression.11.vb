@@ -74,7 +74,7 @@ Partial Module Impression
                         ' each side. With LargeurBouton 143, Ech 1 and 5 nutrients: (143 − 10) / 5
                         ' = 26.6.
                         Dim t = (LargeurBouton - (10 * myBouton.Ech)) / listFinalNutrOeligo.Count
-                        ImprimerNutrimentIcownic(myBouton, noPage, listFinalNutrOeligo(i), ((t * i) * myBouton.Ech) + myBouton.Xpos + (5 * myBouton.Ech), t)
+                        ImprimerNutrimentIcownic(myBouton, noPage, listFinalNutrOeligo(i), (t * i) + myBouton.Xpos + (5 * myBouton.Ech), t)
                     Next
                 End If
 
