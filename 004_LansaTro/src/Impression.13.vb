@@ -132,7 +132,7 @@ Partial Module Impression
                                              ConvertX(myBouton.Xpos), _
                                              ConvertY(myBouton.Ypos + Approximation), _
                                              ConvertX(myBouton.Xpos + 84 * myBouton.Ech), _
-                                             ConvertY((myBouton.Ypos) * myBouton.Ech + 8 * myBouton.Ech + Approximation), _
+                                             ConvertY(myBouton.Ypos + 8 * myBouton.Ech + Approximation), _
                                              8, _
                                              PdfContentByte.ALIGN_LEFT)
 
