@@ -82,7 +82,7 @@ Partial Module Impression
                 ' loop below, so all these conditions must match or cells shift into the wrong
                 ' columns.
                 For NoPv As Integer = 1 To 5
-                    If Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas > 0 Then
+                    If Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas > 0 And Not PV = 0 Then
                         colCount = colCount + 1
                     End If
                 Next
@@ -111,7 +111,7 @@ Partial Module Impression
                         table.SetWidths({3, 1, 1, 1})
                     Case 5
                         table = New PdfPTable(5)
-                        table.TotalWidth = iTextSharp.text.Utilities.MillimetersToPoints(144 * myBouton.Ech)
+                        table.TotalWidth = iTextSharp.text.Utilities.MillimetersToPoints(126 * myBouton.Ech)
                         table.SetWidths({3, 1, 1, 1, 1})
                     Case 6
                         table = New PdfPTable(6)
@@ -132,7 +132,7 @@ Partial Module Impression
                     table.AddCell(New PdfPCell(New Phrase(Traduire("Par mélange", False), helveticaBold)))
                 End If
                 For NoPv As Integer = 1 To 5
-                    If Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas > 0 Then
+                    If Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas > 0 And Not PV = 0 Then
                         table.AddCell(New PdfPCell(New Phrase(Valeur_pv_min + (NoPv - 3) * Valeur_pv_pas & Traduire(" kgPV", False), helveticaBold)))
                     End If
                 Next
