@@ -251,19 +251,19 @@ Public MustInherit Class IImpression
         helveticaBold.Size = 8
         Dim cell As PdfPCell = New PdfPCell(New Phrase(Traduire("Composition en kg MB", False, False, ""), helveticaBold))
         cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
         table.AddCell(cell)
 
         cell = New PdfPCell(New Phrase(Traduire("Mélange", False, False, ""), helveticaBold))
         cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_LEFT
-        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+        cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
         table.AddCell(cell)
 
         For Each ligne In _tableauRationnement.ListeLignes
             Dim de As String = ligne.Poids & Traduire("kgPV", False, False, "")
             cell = New PdfPCell(New Phrase(de, helveticaBold))
-            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
-            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+            cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
 
 
@@ -275,16 +275,16 @@ Public MustInherit Class IImpression
 
             cell = New PdfPCell(New Phrase(bilan.Nom, helveticaBold))
             cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
-            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
 
             cell = New PdfPCell(New Phrase(Format(bilan.QuantiteMelange, "#0.#"), helvetica))
             cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
-            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+            cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
             table.AddCell(cell)
 
 
-            For Each el In New Single?() {bilan.Valeur1, bilan.Valeur2, bilan.Valeur3, bilan.Valeur4, bilan.Valeur5}
+            For Each el In New Single?() {bilan.Valeur1, bilan.Valeur2, bilan.Valeur3, bilan.Valeur4, bilan.Valeur5}.Take(nbCols - 2)
                 If Not IsNothing(el) Then
                     Dim chaine = "#0.00"
                     ' Above 500, the format drops trailing decimal zeros.
@@ -294,14 +294,14 @@ Public MustInherit Class IImpression
 
                     cell = New PdfPCell(New Phrase(Format(el, chaine), helvetica))
                     cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
-                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                     table.AddCell(cell)
                 Else
                     ' A missing value still gets a blank cell so the following cells stay in their
                     ' columns.
                     cell = New PdfPCell(New Phrase(" ", helvetica))
                     cell.HorizontalAlignment = iTextSharp.text.Element.ALIGN_RIGHT
-                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_CENTER
+                    cell.VerticalAlignment = iTextSharp.text.Element.ALIGN_MIDDLE
                     table.AddCell(cell)
                 End If
 

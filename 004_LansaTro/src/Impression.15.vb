@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports iTextSharp.text.pdf
 Imports iTextSharp.text
 
@@ -32,25 +33,25 @@ Partial Module Impression
 
             Dim cell As PdfPCell
 
-            cell = New PdfPCell(New Phrase(TraitementChaines.Traduire("Composition en kg MB", False, False, ""), helveticaBold)) With {.HorizontalAlignment = 0, .VerticalAlignment = 1}
+            cell = New PdfPCell(New Phrase(TraitementChaines.Traduire("Composition en kg MB", False, False, ""), helveticaBold)) With {.HorizontalAlignment = 0, .VerticalAlignment = 5}
             .AddCell(cell)
-            cell = New PdfPCell(New Phrase(TraitementChaines.Traduire("Mélange", False, False, ""), helveticaBold)) With {.HorizontalAlignment = 0, .VerticalAlignment = 1}
+            cell = New PdfPCell(New Phrase(TraitementChaines.Traduire("Mélange", False, False, ""), helveticaBold)) With {.HorizontalAlignment = 0, .VerticalAlignment = 5}
             .AddCell(cell)
 
 
             For Each matiere In _tableauRationnement.ListeLignes
                 Dim texte As String
                 texte = matiere.Poids & TraitementChaines.Traduire("kgPV", False, False, "")
-                cell = New PdfPCell(New Phrase(texte, helveticaBold)) With {.HorizontalAlignment = 5, .VerticalAlignment = 1}
+                cell = New PdfPCell(New Phrase(texte, helveticaBold)) With {.HorizontalAlignment = 1, .VerticalAlignment = 5}
                 .AddCell(cell)
 
             Next
             For Each bilan In _bilanRationnement
-                cell = New PdfPCell(New Phrase(bilan.Nom, helveticaBold)) With {.HorizontalAlignment = 2, .VerticalAlignment = 1}
+                cell = New PdfPCell(New Phrase(bilan.Nom, helveticaBold)) With {.HorizontalAlignment = 2, .VerticalAlignment = 5}
                 .AddCell(cell)
-                cell = New PdfPCell(New Phrase(Format(bilan.QuantiteMelange, "#0.#"), helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 1}
+                cell = New PdfPCell(New Phrase(Format(bilan.QuantiteMelange, "#0.#"), helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 5}
                 .AddCell(cell)
-                For Each valeur In New Nullable(Of Single)() {bilan.Valeur1, bilan.Valeur2, bilan.Valeur3, bilan.Valeur4, bilan.Valeur5}
+                For Each valeur In New Nullable(Of Single)() {bilan.Valeur1, bilan.Valeur2, bilan.Valeur3, bilan.Valeur4, bilan.Valeur5}.Take(numberColumns - 2)
                     If Not IsNothing(valeur) Then
                         Dim formatValeur As String = "#0.00"
                         ' Above 500 trailing zeros are dropped, so 612.50 prints "612.5" while
@@ -58,10 +59,10 @@ Partial Module Impression
                         If valeur > 500 Then
                             formatValeur = "#0.##"
                         End If
-                        cell = New PdfPCell(New Phrase(Format(valeur, formatValeur), helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 1}
+                        cell = New PdfPCell(New Phrase(Format(valeur, formatValeur), helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 5}
                         .AddCell(cell)
                     Else
-                        cell = New PdfPCell(New Phrase("", helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 1}
+                        cell = New PdfPCell(New Phrase("", helvetica)) With {.HorizontalAlignment = 2, .VerticalAlignment = 5}
                         .AddCell(cell)
                     End If
 
