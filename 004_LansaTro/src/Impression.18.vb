@@ -53,9 +53,8 @@ Partial Module Impression
         If Not IsNothing(bouApplAdel) Then
             Hauteur = Val(bouApplAdel.Hauteur_pc)
         End If
-        ' Unlike the width lookup, a missing application row gives 0 here, with no fallback to
-        ' BoutonX.
-        If IsNothing(bouApplAdel) Then Return 0
+        ' A missing or empty application height falls back to BoutonX when it is present.
+        If IsNothing(myBouton.BoutonX) Then Return Hauteur
         If Hauteur = 0 Then
             Hauteur = Val(myBouton.BoutonX.Hauteur_pc)
         End If
