@@ -66,6 +66,9 @@ Partial Module Impression
                     End If
                     esPdfOuvert = True
                 Catch ex As Exception
+                    ' Only an existing file that cannot be overwritten moves on to the next name;
+                    ' any other failure, such as a missing folder, goes to the handler below.
+                    If Not File.Exists(If(compteurEssai = 0, REP_TEMP & "file.pdf", REP_TEMP & "file" & compteurEssai & ".pdf")) Then Throw
                     esPdfOuvert = False
                     compteurEssai = compteurEssai + 1
                 End Try

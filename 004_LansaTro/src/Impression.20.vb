@@ -22,8 +22,9 @@ Partial Module Impression
         Dim fichier = REP_TEMP & "file.pdf"
 
         ' Tries file.pdf, then file1.pdf, file2.pdf and so on, until a FileStream can be created.
-        ' Any exception, such as an earlier report still held open by a viewer, moves on to the
-        ' next number.
+        ' A file that exists but cannot be overwritten, such as an earlier report still held open
+        ' by a viewer, moves on to the next number. Any other failure, such as a missing folder,
+        ' is reported and nothing is printed.
         While Not insert_ok
             Try
                 If increment = 0 Then
@@ -37,11 +38,16 @@ Partial Module Impression
                 End If
                 insert_ok = True
             Catch ex As Exception
+                If Not File.Exists(If(increment = 0, REP_TEMP & "file.pdf", REP_TEMP & "file" & increment & ".pdf")) Then
+                    Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+                    Exit Sub
+                End If
                 insert_ok = False
                 increment = increment + 1
             End Try
         End While
         System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
+        Try
         ' A4 rotated, so the page is landscape.
         doc = New Document(PageSize.A4.Rotate())
 
@@ -316,8 +322,11 @@ Partial Module Impression
 
         ' The document must be closed before it is opened, or the file on disk is incomplete.
         doc.Close()
-        ' The wait cursor set earlier is only reset here.
-        System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+        Finally
+            fs.Dispose()
+            ' The wait cursor set earlier is only reset here.
+            System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+        End Try
         Try
 
 

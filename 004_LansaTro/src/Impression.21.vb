@@ -131,8 +131,8 @@ Partial Module Impression
         Dim nFich As Integer = 0
         Dim fs As FileStream = Nothing
         Dim nomFichier As String = REP_TEMP + "file.pdf"
-        ' Each failed open moves on to the next numbered name, so the output goes to file.pdf,
-        ' then file1.pdf, file2.pdf and so on, until a stream opens.
+        ' Each failed open of an existing file moves on to the next numbered name, so the output
+        ' goes to file.pdf, then file1.pdf, file2.pdf and so on, until a stream opens.
         While fichierOK = False
             Try
                 If nFich = 0 Then
@@ -145,6 +145,11 @@ Partial Module Impression
                 fichierOK = True
             Catch ex As Exception
                 'En cas d'erreur c'est qu'un fichier est déjà ouvert
+                ' Any other failure, such as a missing folder, is reported and nothing is printed.
+                If Not File.Exists(If(nFich = 0, REP_TEMP + "file.pdf", REP_TEMP + "file" & nFich & ".pdf")) Then
+                    Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                    Exit Sub
+                End If
                 fichierOK = False
                 nFich = nFich + 1
             End Try

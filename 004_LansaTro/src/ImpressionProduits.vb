@@ -49,6 +49,12 @@ Public Class ImpressionProduits
                 End If
                 ecritureOK = True
             Catch ex As Exception
+                ' Any other failure, such as a missing folder, is reported and nothing is printed.
+                If Not System.IO.File.Exists(If(num = 0, REP_TEMP + "file.pdf", REP_TEMP + "file" + CStr(num) + ".pdf")) Then
+                    Mouse.OverrideCursor = Cursors.Arrow
+                    Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                    Exit Sub
+                End If
                 ecritureOK = False
                 num = num + 1
             End Try
