@@ -24,7 +24,7 @@ Partial Module Impression
         Dim i = 0
         Dim fluxDeSortie As FileStream = Nothing
         Dim REP_OUT_final As String = REP_TEMP & "file.pdf"
-        ' If the file cannot be created (for example because an earlier copy is still open in a
+        ' If an existing file cannot be overwritten (for example because an earlier copy is still open in a
         ' viewer), i is raised and file1.pdf, file2.pdf… are tried in turn. REP_OUT_final keeps
         ' the name that actually opened, because that is the file launched at the end.
         While Not OK = True
@@ -39,6 +39,11 @@ Partial Module Impression
                 OK = True
             Catch ex As Exception
                 OK = False
+                If Not File.Exists(If(i = 0, REP_TEMP & "file.pdf", REP_TEMP & "file" & i & ".pdf")) Then
+                    Mouse.OverrideCursor = Cursors.Arrow
+                    ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                    Exit Sub
+                End If
                 i = i + 1
             End Try
         End While
