@@ -146,7 +146,7 @@ Partial Module Impression
                 If Val(NbJourX) <> 0 Then
                     ' Each product's share of the ration is scaled to the mix weight. For example,
                     ' 10 kg of a 40 kg ration in a 2000 kg mix gives 500.
-                    Dim p1 As New PdfPCell(New Phrase(Format(Val(produit.Quantite_MB) / MBTotalBase * CDbl(NbJourX), ("###0." & decimal_format)), helvetica))
+                    Dim p1 As New PdfPCell(New Phrase(Format(Val(produit.Quantite_MB) / MBTotalBase * Val(NbJourX), ("###0." & decimal_format)), helvetica))
                     p1.HorizontalAlignment = PdfPCell.ALIGN_RIGHT
                     table.AddCell(p1)
                 End If
