@@ -14,13 +14,17 @@ Partial Module Impression
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         Try
             Dim poids As Single = RationEnCours.CriteresViewModel.criteresProduction.PV
+            Dim moisGenissePoids As Single = 0
             If RationEnCours.Code_production = 13 Then
-                Dim moisGenissePoids As Single = AbaqueCroissanceViewModel.RenvoieMoisGenissePoids(RationEnCours.Code_niveau, poids)
+                moisGenissePoids = AbaqueCroissanceViewModel.RenvoieMoisGenissePoids(RationEnCours.Code_niveau, poids)
             End If
 
 
             '*** Variables placées à blanc (écoulement non classique sur page deux ou trois ) ****
             Dim etape As Integer
+            If noPage = 0 Then etape = RationEnCours.ModeleX.Code_etape_page1
+            If noPage = 1 Then etape = RationEnCours.ModeleX.Code_etape_page2
+            If noPage = 2 Then etape = RationEnCours.ModeleX.Code_etape_page3
 
             ' When no calculation step matches, or its code is above 9, the step numbered 4.5 is
             ' used instead.
@@ -39,10 +43,6 @@ Partial Module Impression
             ' 1.5.
             helvetica.Size = 8 * myBouton.Ech
 
-            If noPage = 0 Then etape = RationEnCours.ModeleX.Code_etape_page1
-            If noPage = 1 Then etape = RationEnCours.ModeleX.Code_etape_page2
-            If noPage = 2 Then etape = RationEnCours.ModeleX.Code_etape_page3
-
             Dim nbColonnes As Integer = 1
 
             ' The reference line is printed only for these production codes, and only when the
@@ -60,7 +60,7 @@ Partial Module Impression
                         texte = TraitementChaines.Traduire("Poids vif référence : ", False, False, "") & poidsRef & " kg"
                     Else
                         Dim ageRef As String = (From car In db.CaracteristiqueModeleBouton Where car.Code_bouton = myBouton.Code_bouton And car.Code_modele = myBouton.Code_modele And car.Code_user = CODE_TECHNICIEN_BASE And car.Code_region_user = CODE_REGION_BASE And car.Code_caracteristique = 7 And car.No_page = noPage Select car.Valeur).SingleOrDefault()
-                        If IsNothing(ageRef) Then ageRef = CInt(poids)
+                        If IsNothing(ageRef) Then ageRef = CInt(moisGenissePoids)
                         texte = TraitementChaines.Traduire("Age référence : ", False, False, "") & ageRef & TraitementChaines.Traduire(" mois", False, False, "")
                     End If
                     ' Converts one 8-point line height, scaled by Ech, to millimetres, so the text
