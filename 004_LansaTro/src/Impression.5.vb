@@ -30,7 +30,7 @@ Partial Module Impression
             If IsNothing(etapeMultiCalcul) Then
                 Return
             Else
-                If Not IsNothing(etapeMultiCalcul) AndAlso etapeMultiCalcul.ListeNiveauCI.Count > 0 AndAlso Not IsNothing(etapeMultiCalcul.ListeNiveauCI(1)) Then
+                If Not IsNothing(etapeMultiCalcul) AndAlso etapeMultiCalcul.ListeNiveauCI.Count > 1 AndAlso Not IsNothing(etapeMultiCalcul.ListeNiveauCI(1)) Then
                     ' The product count is capped at three and one is added, e.g. 5 supplement
                     ' products give 4 and none give 1. A count of 1 means nothing to print.
                     nbProduitsMultiCalcul = Math.Min(RationEnCours.CIViewModel.ListeProduitsCI.Count, 3) + 1
@@ -82,7 +82,7 @@ Partial Module Impression
             Dim nbAlimentsGris As Integer = 0
 
             Dim tailleMaxi As Single = 8 * myBouton.Ech
-            If Not IsNothing(etapeMultiCalcul) AndAlso Not IsNothing(etapeMultiCalcul.ListeNiveauCI(1)) Then
+            If Not IsNothing(etapeMultiCalcul) AndAlso etapeMultiCalcul.ListeNiveauCI.Count > 1 AndAlso Not IsNothing(etapeMultiCalcul.ListeNiveauCI(1)) Then
                 For Each produitCalc As ProduitCalcul In etapeMultiCalcul.ListeNiveauCI(1).Donnees.ListeProduitCalcul
                     ' Using >= means that on equal lengths the later name is kept. Only the length
                     ' matters.
