@@ -151,7 +151,7 @@ Partial Module Impression
                     End If
 
                     If Not IsNothing(camembert.angleMinMaxWidth) Then
-                        largeurText = PointsToMillimeters(canvas.GetEffectiveStringWidth(camembert.angleMinMaxWidth, True))
+                        largeurText = PointsToMillimeters(canvas.GetEffectiveStringWidth(camembert.NomMin, True))
 
                         'pour  positionner le texte ; formule de  trigo
                         Dim demiLongeur As Single = (((Math.PI / 2) - Math.Abs((Math.PI / 2) - (Val(camembert.angleMinMaxWidth) * Math.PI / 180))) / Math.PI) * 2
@@ -456,7 +456,7 @@ Partial Module Impression
                         _imgUri = New Uri(REP_APPLI + "/Images/Icownic/new arrow.png", UriKind.Absolute)
                         image = iTextSharp.text.Image.GetInstance(_imgUri)
                         h = RenvoieHauteur(myBouton) * doc.PageSize.Height / 100 * myBouton.Ech
-                        image.ScaleToFit(10 * myBouton.Ech, MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
+                        image.ScaleToFit(MillimetersToPoints(10 * myBouton.Ech), MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
                         image.SetAbsolutePosition(ConvertX(myBouton.Xpos + (71 * myBouton.Ech)), ConvertY(myBouton.Ypos + pos + PointsToMillimeters(image.ScaledHeight)))
                         doc.Add(image)
                     End If

@@ -87,7 +87,7 @@ Public Class ImpressionCarbonometre
                         End If
                         image = Image.GetInstance(New Uri(REP_APPLI & "/Images/Icownic/new arrow.png", UriKind.Absolute))
                         hauteur = RenvoieHauteur(myBouton) * doc.PageSize.Height / 100 * myBouton.Ech
-                        image.ScaleToFit(10 * myBouton.Ech, Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
+                        image.ScaleToFit(Utilities.MillimetersToPoints(10 * myBouton.Ech), Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
                         image.SetAbsolutePosition(ConvertX(myBouton.Xpos + 71 * myBouton.Ech), ConvertY(myBouton.Ypos + ajout + Utilities.PointsToMillimeters(image.ScaledHeight)))
                         doc.Add(image)
                     End If
@@ -420,7 +420,7 @@ Public Class ImpressionCarbonometre
                 Dim y As Double = (100 - impactClimat.CO2MiniVM.PositionPourcentage) * (maxY - minY) / 100 + minY
                 image = Image.GetInstance(New Uri(REP_APPLI & "/Images/Icownic/new arrow.png", UriKind.Absolute))
                 hauteur = RenvoieHauteur(myBouton) * doc.PageSize.Height / 100 * myBouton.Ech
-                image.ScaleToFit(10 * myBouton.Ech, Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
+                image.ScaleToFit(Utilities.MillimetersToPoints(10 * myBouton.Ech), Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
                 image.SetAbsolutePosition(ConvertX(myBouton.Xpos + 71 * myBouton.Ech), ConvertY(myBouton.Ypos + y + Utilities.PointsToMillimeters(image.ScaledHeight)))
                 doc.Add(image)
 
@@ -505,7 +505,7 @@ Public Class ImpressionCarbonometre
                 Dim y As Double = (100 - impactClimat.CO2MiniVM.PositionPourcentage) * (maxY - minY) / 100 + minY
                 image = Image.GetInstance(New Uri(REP_APPLI & "/Images/Icownic/new arrow.png", UriKind.Absolute))
                 hauteur = RenvoieHauteur(myBouton) * doc.PageSize.Height / 100 * myBouton.Ech
-                image.ScaleToFit(10 * myBouton.Ech, Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
+                image.ScaleToFit(Utilities.MillimetersToPoints(10 * myBouton.Ech), Utilities.MillimetersToPoints(10 * myBouton.Ech) * image.Height / image.Width)
                 image.SetAbsolutePosition(ConvertX(myBouton.Xpos + 71 * myBouton.Ech), ConvertY(myBouton.Ypos + y + Utilities.PointsToMillimeters(image.ScaledHeight)))
                 doc.Add(image)
 
