@@ -33,9 +33,9 @@ Partial Module Impression
         Dim fs As FileStream = Nothing
         Dim nom As String = REP_TEMP & "file.pdf"
 
-        ' Tries file.pdf, then file1.pdf, file2.pdf and so on, moving to the next suffix whenever
-        ' creating the stream throws, for example when a viewer still holds the previous report
-        ' open. nom keeps the path that succeeded.
+        ' Tries file.pdf, then file1.pdf, file2.pdf and so on, moving to the next suffix when
+        ' creating the stream over an existing file throws, for example when a viewer still holds
+        ' the previous report open. nom keeps the path that succeeded.
         While Not fini
             Try
                 If j = 0 Then
@@ -47,6 +47,12 @@ Partial Module Impression
                 End If
                 fini = True
             Catch ex As Exception
+                ' Only a file that exists but cannot be overwritten is worth trying the next
+                ' suffix. Any other failure, such as a missing folder, is reported here.
+                If Not File.Exists(If(j = 0, REP_TEMP & "file.pdf", REP_TEMP & "file" & j & ".pdf")) Then
+                    Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
+                    Exit Sub
+                End If
                 fini = False
                 j += 1
             End Try
@@ -230,8 +236,11 @@ Partial Module Impression
 
         Next
 
-        ' When none of the three pages has blocks, nothing is drawn and no file is opened.
+        ' When none of the three pages has blocks, nothing is drawn and the file is not shown.
         If nbPagesVides = 3 Then
+            ' A document with no page cannot be closed (iTextSharp throws), so only the stream is
+            ' closed to release the file.
+            fs.Close()
             Mouse.OverrideCursor = Cursors.Arrow
             MsgBox(Traduire("Le modèle est vide !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
         Else
