@@ -74,6 +74,7 @@ Partial Module Impression
             End If
             If IsNothing(myBouton.IllustrationX.Fichier_illustration) Then
                 Adresse = GetURL()
+                If IsNothing(Adresse) Then Exit Sub
             Else
                 Adresse = New Uri(REP_APPLI & "/Images/Logos/" & myBouton.IllustrationX.Fichier_illustration, UriKind.Absolute)
             End If

@@ -30,6 +30,7 @@ Partial Module Impression
 			Else
                 uri = New System.Uri(REP_APPLI & "/Images/Logos/" & myBouton.IllustrationX.Fichier_illustration, UriKind.Absolute)
 			End If
+			If IsNothing(uri) Then Return
 			Dim logo As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(uri)
 			' ScaleToFit keeps the aspect ratio, so the banner fills the page width. For example,
 			' a 600×100 image on a 595 pt page becomes about 595×99 pt.
@@ -150,23 +151,26 @@ Partial Module Impression
             Dim lib_ville As String = Traduire("à")
 			lib_ville &= " "
             AddTextAligned(PdfContentByte.ALIGN_LEFT, lib_ville, ConvertX(myBouton.Xpos + 3 * myBouton.Ech), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
+            Dim largeur As Single = canvas.GetEffectiveStringWidth(lib_ville, True)
             canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
 			logo = RationEnCours.EleveurX.Code_postal & " " & RationEnCours.EleveurX.Ville & " "
 			' lib_ville holds everything already drawn on this row. Each next piece starts after
-			' its measured width.
-			AddTextAligned(PdfContentByte.ALIGN_LEFT, logo, ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(canvas.GetEffectiveStringWidth(lib_ville, True))), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
+			' the summed width of the earlier pieces, each measured in its own font.
+			AddTextAligned(PdfContentByte.ALIGN_LEFT, logo, ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(largeur)), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
 			lib_ville += logo
+			largeur += canvas.GetEffectiveStringWidth(logo, True)
 			' The glyph is drawn only when this font file exists. Otherwise the phone number
 			' follows the town directly.
 			If IO.File.Exists("c:/windows/fonts/wingding_0.ttf") Then
 				Dim bf_wingding As BaseFont = BaseFont.CreateFont("c:/windows/fonts/wingding_0.ttf", "Cp1252", BaseFont.EMBEDDED)
 				canvas.SetFontAndSize(bf_wingding, 12 * myBouton.Ech)
-				AddTextAligned(PdfContentByte.ALIGN_LEFT, "(", ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(canvas.GetEffectiveStringWidth(lib_ville, True))), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
+				AddTextAligned(PdfContentByte.ALIGN_LEFT, "(", ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(largeur)), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
+				largeur += canvas.GetEffectiveStringWidth("(", True)
 				lib_ville &= "("
 			End If
 			canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
 			' The phone number is printed only when it is not Nothing.
-			If Not IsNothing(RationEnCours.EleveurX.No_telephone) Then AddTextAligned(PdfContentByte.ALIGN_LEFT, RationEnCours.EleveurX.No_telephone, ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(canvas.GetEffectiveStringWidth(lib_ville, True))), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
+			If Not IsNothing(RationEnCours.EleveurX.No_telephone) Then AddTextAligned(PdfContentByte.ALIGN_LEFT, RationEnCours.EleveurX.No_telephone, ConvertX(myBouton.Xpos + 3 * myBouton.Ech + PointsToMillimeters(largeur)), ConvertY(myBouton.Ypos + 17.5 * myBouton.Ech + sizePts), 0)
 		Catch ex As Exception
 			Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
 		End Try
@@ -238,7 +242,7 @@ Partial Module Impression
                 End If
 
                 MotCourant = ""
-                i += 1
+                If InStr(vbCrLf & " ", Mid(myC, i, 1)) > 0 Then i += 1
 			End While
             Dim mot As String = ligneCourante
 			Dim xMot1 As Single = x + 6 * myBouton.Ech
