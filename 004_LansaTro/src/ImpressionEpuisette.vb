@@ -212,6 +212,7 @@ Partial Public Class ImpressionEpuisette
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
 
         Dim listeDates As New List(Of Date)
+        Dim listeDates2 As New List(Of Date)
         Dim listeValeurs1 As New List(Of Single)
         Dim listeValeurs2 As New List(Of Single)
 
@@ -253,15 +254,14 @@ Partial Public Class ImpressionEpuisette
                                           Order By Date_releve)
                     Dim liste2Ordonnes = q2.ToList
 
-                    ' Dates come only from the first query. The second series is plotted against
-                    ' listeDates by position, so both queries must return matching readings in the
-                    ' same order. If the second list is longer, indexing listeDates throws, the
-                    ' Catch logs it, and the rest of the chart is not drawn.
+                    ' Each series keeps the dates of its own readings, so the second series is
+                    ' plotted against listeDates2 and each of its points sits at its own date.
                     For Each item In liste1Ordonnes
                         listeDates.Add(item.Date_releve)
                         listeValeurs1.Add(item.Valeur)
                     Next
                     For Each item In liste2Ordonnes
+                        listeDates2.Add(item.Date_releve)
                         listeValeurs2.Add(item.Valeur)
                     Next
 
@@ -310,6 +310,7 @@ Partial Public Class ImpressionEpuisette
                         listeValeurs1.Add(item.Valeur)
                     Next
                     For Each item In liste2Ordonnes
+                        listeDates2.Add(item.Date_releve)
                         listeValeurs2.Add(item.Valeur)
                     Next
 
@@ -416,7 +417,7 @@ Partial Public Class ImpressionEpuisette
             If listeDates.Count > 0 Then
                 currentDate = listeDates(0)
                 maxDate = listeDates(0)
-                For Each date_item As Date In listeDates
+                For Each date_item As Date In listeDates.Concat(listeDates2)
                     If currentDate > date_item Then
                         currentDate = date_item
                     End If
@@ -476,7 +477,11 @@ Partial Public Class ImpressionEpuisette
                 Dim stringLabel As String
                 If DateAdd("m", 12, currentDate) >= maxDate Then
                     If maxDate.Month < currentDate.Month Then
-                        stringLabel = listeDeMois(i) & " - " & maxDate.Year
+                        If listeDeMois(i) >= currentDate.Month Then
+                            stringLabel = listeDeMois(i) & " - " & currentDate.Year
+                        Else
+                            stringLabel = listeDeMois(i) & " - " & maxDate.Year
+                        End If
                     Else
                         If listeDeMois(i) > maxDate.Month Then
                             stringLabel = listeDeMois(i) & " - " & currentDate.Year
@@ -558,17 +563,17 @@ Partial Public Class ImpressionEpuisette
                         scaleY = GetScaleY(valeurDebut, valeurFin, spacingY, hauteurUtileMillimetre)
                     End If
                     If DateAdd("m", 12, currentDate) >= maxDate Then
-                        canvas.MoveTo(ConvertX(decalageGraphe + (currentDate.Day / 30) * dateSpacing), ConvertY(hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(0) / spacingY) - (valeurDebut / spacingY)) * scaleY))
+                        canvas.MoveTo(ConvertX(decalageGraphe + (DateDiff(DateInterval.Month, currentDate, listeDates2(0))) * dateSpacing + (listeDates2(0).Day / 30) * dateSpacing), ConvertY(hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(0) / spacingY) - (valeurDebut / spacingY)) * scaleY))
                     Else
-                        canvas.MoveTo(ConvertX(decalageGraphe + (currentDate.Month / 12) * dateSpacing), ConvertY(hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(0) / spacingY) - (valeurDebut / spacingY)) * scaleY))
+                        canvas.MoveTo(ConvertX(decalageGraphe + (DateDiff(DateInterval.Year, currentDate, listeDates2(0))) * dateSpacing + (listeDates2(0).Month / 12) * dateSpacing), ConvertY(hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(0) / spacingY) - (valeurDebut / spacingY)) * scaleY))
                     End If
 
                     For i = 0 To listeValeurs2.Count - 1
                         Dim hauteurCourante As Single
                         If DateAdd("m", 12, currentDate) >= maxDate Then
-                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Month, currentDate, listeDates(i))) * dateSpacing + (((listeDates(i).Day / 30) * (dateSpacing)))
+                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Month, currentDate, listeDates2(i))) * dateSpacing + (((listeDates2(i).Day / 30) * (dateSpacing)))
                         Else
-                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Year, currentDate, listeDates(i))) * dateSpacing + (((listeDates(i).Month / 12) * (dateSpacing)))
+                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Year, currentDate, listeDates2(i))) * dateSpacing + (((listeDates2(i).Month / 12) * (dateSpacing)))
                         End If
                         Dim PosY As Single = hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(i) / spacingY) - (valeurDebut / spacingY)) * scaleY
                         canvas.SetLineWidth(0.5)
@@ -615,9 +620,9 @@ Partial Public Class ImpressionEpuisette
                     For i = 0 To listeValeurs2.Count - 1
                         Dim hauteurCourante As Single
                         If DateAdd("m", 12, currentDate) >= maxDate Then
-                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Month, currentDate, listeDates(i))) * dateSpacing + (((listeDates(i).Day / 30) * (dateSpacing)))
+                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Month, currentDate, listeDates2(i))) * dateSpacing + (((listeDates2(i).Day / 30) * (dateSpacing)))
                         Else
-                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Year, currentDate, listeDates(i))) * dateSpacing + (((listeDates(i).Month / 12) * (dateSpacing)))
+                            hauteurCourante = decalageGraphe + (DateDiff(DateInterval.Year, currentDate, listeDates2(i))) * dateSpacing + (((listeDates2(i).Month / 12) * (dateSpacing)))
                         End If
 
                         Dim PosY As Single = hauteurPageMillimetre + hauteurUtileMillimetre - ((listeValeurs2(i) / spacingY) - (valeurDebut / spacingY)) * scaleY
