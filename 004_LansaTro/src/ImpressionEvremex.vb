@@ -319,8 +319,10 @@ Partial Public Class ImpressionEvremex
                 intervalle(0) = 1
                 intervalle(1) = 7
             Case Else
-                ReDim Preserve intervalle(0)
-                intervalle(0) = 4
+                ReDim Preserve intervalle(nbTitres - 1)
+                For i As Integer = 0 To nbTitres - 1
+                    intervalle(i) = 1 + 6 * i
+                Next i
         End Select
 
         For no = 0 To titres.Count - 1

@@ -912,7 +912,10 @@ Namespace Evremex.Model
                 Case 2
                     deltaY = {1, 7}
                 Case Else
-                    deltaY = {4}
+                    ReDim deltaY(nbLigne - 1)
+                    For i = 0 To nbLigne - 1
+                        deltaY(i) = 1 + 6 * i
+                    Next
             End Select
 
             For i = 0 To lignes.Count - 1
@@ -1091,7 +1094,7 @@ Namespace Evremex.Model
                     End If
 
                     Mot = ""
-                    NbMots = NbMots + 1 'Mot Suivant 
+                    If InStr(vbCrLf + " ", Mid(stringLigne, NbMots, 1)) > 0 Then NbMots = NbMots + 1 'Mot Suivant 
                 End While
                 xLignePos = xPos + 6
                 ' The last partial line prints only if it still falls inside the 18 height.
