@@ -493,7 +493,7 @@ Partial Public Class ImpressionEvremex
                     ligne = ""
                 End If
                 indicateur = ""
-                no = no + 1
+                If InStr(Chr(10) & Chr(13) & " ", Mid(ligneTemp, no, 1)) > 0 Then no = no + 1
             Loop
             xPosInter = xPos + 6
             ' The last pending line is printed only while it still falls inside the box.

@@ -265,9 +265,9 @@ Public Class ImpressionITK
                     If noPage = 0 Then
                         ImprimerTableITK(_itkEnCours.ListeTableaux(0), 15, 200, 73, 150, 0, 0)
                     Else
-                        ' The side-by-side tables share the larger item count so their rows get
-                        ' the same height; with 5 and 7 items, both use 7.
-                        lineCount = System.Math.Max(_itkEnCours.ListeTableaux(1).Items.Count, _itkEnCours.ListeTableaux(2).Items.Count)
+                        ' The side-by-side tables share the larger item count plus the header row
+                        ' so their rows get the same height; with 5 and 7 items, both use 8.
+                        lineCount = System.Math.Max(_itkEnCours.ListeTableaux(1).Items.Count, _itkEnCours.ListeTableaux(2).Items.Count) + 1
                         ImprimerTableITK(_itkEnCours.ListeTableaux(1), 15, 100, 73, 150, lineCount, 0)
                         ImprimerTableITK(_itkEnCours.ListeTableaux(2), 110, 195, 73, 150, lineCount, 0)
                     End If
@@ -599,7 +599,7 @@ Public Class ImpressionITK
                     ligne = ""
                 End If
                 mot = ""
-                charcount += 1
+                If InStr(vbCrLf & " ", Mid(cmt, charcount, 1)) > 0 Then charcount += 1
             End While
             x = xPos + 6
             lineCount += 1

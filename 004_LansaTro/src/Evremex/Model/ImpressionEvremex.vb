@@ -547,7 +547,7 @@ Partial Public Class ImpressionEvremex
                     ligneComplete = ""
                 End If
                 mot = ""
-                pos += 1
+                If InStr(vbCrLf & " ", Mid(texte, pos, 1)) > 0 Then pos += 1
             End While
             xPosTexte = xPos + 6
             ' The last partial line is drawn only if it still fits inside the block.
