@@ -63,7 +63,7 @@ Public Class ImpressionListeEleveur
         Dim TableauDesColonnesDeBase() As String = New String() {"№", "Nom", "Prénom", "Intitulé", "CP", "Ville", "Téléphone"}
 
         For Each titreColonneDeBase In TableauDesColonnesDeBase
-            cellule = New PdfPCell(New Phrase(Traduire(titreColonneDeBase), helveticaBold))
+            cellule = New PdfPCell(New Phrase(Traduire(titreColonneDeBase), New Font(helveticaBold)))
             cellule.HorizontalAlignment = 0
             cellule.VerticalAlignment = 5
             ' The border flags add up as top=1, bottom=2, left=4, right=8. 5 draws top and left;
