@@ -84,8 +84,8 @@ Public Class IndicateurCO2
             End If
         Next
         ' Percent of dry matter from type-2 products. Example: P1 10, DM 20 gives 42.5. An empty
-        ' ration gives 0/0, which yields NaN in Single.
-        DMDF = P1 * 0.85 / DM * 100
+        ' ration gives 0.
+        If DM = 0 Then DMDF = 0 Else DMDF = P1 * 0.85 / DM * 100
 
         MOI = DM
 
