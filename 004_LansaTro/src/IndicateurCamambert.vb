@@ -177,6 +177,7 @@ Public Class IndicateurCamambert
         _mgrc = dtoIndicateurs.nutrimentsEnCours.MGR
         _mgp = dtoIndicateurs.nutrimentsEnCours.MGP
         _agir = dtoIndicateurs.nutrimentsEnCours.AGIR
+        _agirc = dtoIndicateurs.nutrimentsEnCours.AGIR
         _agip = dtoIndicateurs.nutrimentsEnCours.AGIP
 
         Dim leLysine As Single = dtoIndicateurs.nutrimentsEnCours.Lysdi
