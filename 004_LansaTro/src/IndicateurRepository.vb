@@ -64,8 +64,9 @@ Public Class IndicateurRepository
             appIndicateur.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application
             appIndicateur.Code_indicateur = indicateur.Code_indicateur
             appIndicateur.Statut = 1
-            ' The link row is only queued here; it reaches the database on the next SubmitChanges.
+            ' The link row is submitted right away so the new indicator is visible to the list and lookup queries.
             db.IndicateurApplicationJalvelio.InsertOnSubmit(appIndicateur)
+            db.SubmitChanges()
             Return True
         Catch e As Exception
             ErrorMessage(e, System.Reflection.MethodBase.GetCurrentMethod())
