@@ -185,9 +185,9 @@ Partial Public Class IndicateursComparaison
                 If Not inP.EstActive = False Then elem2upd.Add(inP)
             Next
 
-            ' This removes every row of the indicator, whatever its Code_race, before the ticked
-            ' rows are inserted.
-            db.IndicateurProductionComparaison.DeleteAllOnSubmit(db.IndicateurProductionComparaison.Where(Function(inPr) inPr.Code_indicateur = Me.IndicateurEnCours.Code_indicateur))
+            ' This removes the Code_race 0 rows of the indicator, the ones shown in the grid,
+            ' before the ticked rows are inserted.
+            db.IndicateurProductionComparaison.DeleteAllOnSubmit(db.IndicateurProductionComparaison.Where(Function(inPr) inPr.Code_indicateur = Me.IndicateurEnCours.Code_indicateur And inPr.Code_race = 0))
             ' The deletes are submitted on their own before the inserts, so ticked rows are
             ' written as new rows rather than matched to the rows being removed.
             db.SubmitChanges()
@@ -210,6 +210,7 @@ Partial Public Class IndicateursComparaison
             ' sent with a later SubmitChanges.
             GestionBase.DiscardInsertsAndDeletes()
             ''REJET....
+            Throw
         End Try
 
 
@@ -224,9 +225,9 @@ Partial Public Class IndicateursComparaison
                 If Not inP.EstActive = False Then elem2upd.Add(inP)
             Next
 
-            ' This removes every row of the production, whatever its Code_race, before the ticked
-            ' rows are inserted.
-            db.IndicateurProductionComparaison.DeleteAllOnSubmit(db.IndicateurProductionComparaison.Where(Function(inPr) inPr.Code_production = Me.ProductionEnCours.Code_production))
+            ' This removes the Code_race 0 rows of the production, the ones shown in the grid,
+            ' before the ticked rows are inserted.
+            db.IndicateurProductionComparaison.DeleteAllOnSubmit(db.IndicateurProductionComparaison.Where(Function(inPr) inPr.Code_production = Me.ProductionEnCours.Code_production And inPr.Code_race = 0))
             db.SubmitChanges()
 
             For Each newTri In elem2upd
@@ -242,6 +243,7 @@ Partial Public Class IndicateursComparaison
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             '' ''REJET....
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
 
 
@@ -252,9 +254,13 @@ Partial Public Class IndicateursComparaison
 
         ' In MODIFICATION the other tab is disabled, so the selected tab always matches the grid
         ' that was loaded.
-        If Me.tabProduction.IsSelected Then SauvegarderProductions() Else SauvegarderIndicateurs()
+        Try
+            If Me.tabProduction.IsSelected Then SauvegarderProductions() Else SauvegarderIndicateurs()
+        Catch ex As Exception
+            Return False
+        End Try
         Me.ucBandeauButtons.CacherBtnEnregistrer()
-        ' Returns True whatever the save outcome; the save methods log their errors themselves.
+        ' Returns False when the save failed; the save methods log their errors themselves.
         Return True
     End Function
 
@@ -304,7 +310,7 @@ Partial Public Class IndicateursComparaison
     Private Sub BtnEnregistrerClick(sender As Object, e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnEnregistrerClick
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
-        Me.EnregistrerModifications()
+        If Not Me.EnregistrerModifications() Then Return
         Me.EcranEnCours = Declarations.EtatEcran.CONSULTATION_FICHE
         Me.AfficherEcran(Me.EcranEnCours)
     End Sub
