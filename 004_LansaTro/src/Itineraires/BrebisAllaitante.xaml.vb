@@ -107,11 +107,10 @@ Partial Public Class BrebisAllaitante
             ViewModel.CloneITK(newITK)
         End If
 
-        ChargerLabelAvertissement()
-
         ' Any type code other than the dairy one gets the suckling step codes and ration codes
         ' below.
         EstBrebisLaitieres = ViewModel.ITKEnCours.Code_type_itk = CODE_TYPE_ITK_BL
+        ChargerLabelAvertissement()
         ChangerTheme()
         ' The step codes must be set before the Eolia lists and efficacy blocks are loaded, since
         ' every load receives them.
@@ -260,12 +259,13 @@ Partial Public Class BrebisAllaitante
 
     ''' <summary>
     ''' Restores the saved transition rows only when the saved products match the products of the
-    ''' selected ration exactly. A ration must be selected. Returns False when the product sets
+    ''' selected ration exactly. Returns False when no ration is selected or when the product sets
     ''' differ, and the caller then stays on the parametrage screen with the rows built from the
     ''' ration's quantities. When both lists are empty it returns True without touching the rows.
     ''' </summary>
     Private Function ChargerTransitionsITK() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        If IsNothing(cbRationLactationDebut.SelectedItem) Then Return False
         Dim code_calcul As Integer = cbRationLactationDebut.SelectedItem.code_calcul
 
         Dim listeTransitionITKInBase As List(Of TransitionITK) = (From tranITK In db.TransitionITK
@@ -366,6 +366,9 @@ Partial Public Class BrebisAllaitante
             controleRationLactation = Nothing
         End If
 
+        ' The baseline is read from the rows on screen, so pressing Next without editing them
+        ' leaves the transitions equal to it.
+        listeTransitionITK = (From element In stpITKBrebis.Children.Cast(Of Object) Select DirectCast(element, ITKBrebisLaitiere)).Select(Function(element) element.GetItem).ToList
         FunctionsApplication.RemplirListeContorle(Of TransitionITK)(listeTransitionITK, controleTransition)
     End Sub
 
@@ -514,7 +517,7 @@ Partial Public Class BrebisAllaitante
 
         Dim estEgalTransitionITK = EstControleEgal(Of TransitionITK)(listeTransitionITK, controleTransition)
         If Not estEgalTransitionITK Then
-            Return False
+            Return True
         End If
 
         Dim estEgalDgPreparation As Boolean = EstControleEgal(Of TableauRation)(dgPreparation.ItemsSource, controlePreparationMB)
@@ -733,7 +736,7 @@ Partial Public Class BrebisAllaitante
             End If
             'FIN CHARGE : charger produit eolia
 
-            If Not IsNothing(controleTransition) AndAlso Not IsNothing(dgLactationBL.ItemsSource) AndAlso Not IsNothing(dgLactationBA.ItemsSource) Then
+            If Not IsNothing(controleTransition) AndAlso Not IsNothing(dgPreparation.ItemsSource) AndAlso Not IsNothing(If(EstBrebisLaitieres, dgLactationBL.ItemsSource, dgLactationBA.ItemsSource)) Then
                 If Not EstControleEgal(Of TransitionITK)(listeTransitionITK, controleTransition) Then
                     RemplirTableauLactationBL()
                 End If
@@ -770,7 +773,7 @@ Partial Public Class BrebisAllaitante
                     ' Yes only opens the name dialog; the save itself runs later from
                     ' UCSasieNomValider.
                     BtnSauvegarderClick(sender, New RoutedEventArgs)
-                    Return True
+                    Return False
                 End If
                 ' Cancel
                 If rep = 2 Then
