@@ -696,8 +696,8 @@ Namespace Itineraires
                     nouvelleLigne.Code_produit = produit.Code_produit
 
                     If Not IsNothing(listeItems) Then
-                        ' When the grid already has a list, the row is appended to that same list.
-                        listeProduits = CType(listeItems, List(Of TableauRation))
+                        ' When the grid already has a list, the row is appended to a copy of that list.
+                        listeProduits = CType(listeItems, List(Of TableauRation)).ToList()
                     End If
                     listeProduits.Add(nouvelleLigne)
                     dgPreparation.ItemsSource = listeProduits
@@ -711,7 +711,7 @@ Namespace Itineraires
                     nouvelleLigne.Code_produit = produit.Code_produit
 
                     If Not IsNothing(listeItems) Then
-                        listeProduits = CType(listeItems, List(Of TableauRation))
+                        listeProduits = CType(listeItems, List(Of TableauRation)).ToList()
                     End If
                     listeProduits.Add(nouvelleLigne)
                     dgMBauPic.ItemsSource = listeProduits
@@ -723,7 +723,7 @@ Namespace Itineraires
 
                     Dim nouvelleLigne As New TableauRation With {.Code_produit = produit.Code_produit}
                     If Not IsNothing(listeItems) Then
-                        listeProduits = CType(listeItems, List(Of TableauRation))
+                        listeProduits = CType(listeItems, List(Of TableauRation)).ToList()
                     End If
                     listeProduits.Add(nouvelleLigne)
                     dgLactation.ItemsSource = listeProduits
@@ -1065,6 +1065,9 @@ Namespace Itineraires
                 ' transitions differ from it. Otherwise rows edited by hand on the results screen
                 ' are kept.
                 If Not IsNothing(controleTransition) Then
+                    listeTransitionITK = (From element In stpITKChevre.Children.Cast(Of Object)
+                                              Select CType(element, ITKChevreLaitiere)).
+                                             Select(Function(element) element.GetItem()).ToList
                     If Not EstControleEgal(listeTransitionITK, controleTransition) Then
                         RemplirTableauPreparation()
                     End If
@@ -1157,7 +1160,7 @@ Namespace Itineraires
         End Sub
 
         ''' <summary>
-        ''' Returns False only when the user picks Cancel; the caller then cancels the close. True
+        ''' Returns False when the user picks Cancel or Yes; the caller then cancels the close. True
         ''' lets the close go on.
         ''' </summary>
         Private Function BtnAbandonneClick(sender As Object, e As RoutedEventArgs) As Boolean Handles ucBandeauButtons.BtnFermerClick
@@ -1171,7 +1174,7 @@ Namespace Itineraires
                         ' Yes only shows the name dialog. Saving happens when that dialog is
                         ' validated.
                         BtnSauvegarderClick(sender, New RoutedEventArgs)
-                        Return True
+                        Return False
                     ElseIf reponse = MsgBoxResult.Cancel Then
                         Return False
                     End If
@@ -1341,6 +1344,10 @@ Namespace Itineraires
             ChargerLabelAvertissement()
 
             controleRation = CType(cbRationLactationDebut.SelectedItem, Calcul)
+            If IsNothing(controleRation) Then
+                stpITKChevre.Children.Clear()
+                Exit Sub
+            End If
 
             ' The query runs only when ToList below is called.
             Dim requeteTransition = (From quanCal

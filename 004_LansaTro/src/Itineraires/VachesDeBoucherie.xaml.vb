@@ -436,14 +436,14 @@ Partial Public Class VachesDeBoucherie
 
     Public Sub AjouterProduit(ByVal noTableau As Integer, ByVal produitAjout As Produit)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        ' When a list is bound, the row is added to that list itself. Otherwise it goes into a new
-        ' list.
+        ' When a list is bound, the row is added to a copy of that list, so the grid sees a new
+        ' source and shows it. Otherwise it goes into a new list.
         Dim aRemplir = Me.dgEngraissement.ItemsSource
         Dim toolbox As New List(Of TableauRation)
         Dim ligneAjout = New TableauRation
         ligneAjout.Code_produit = produitAjout.Code_produit
         If Not IsNothing(aRemplir) Then
-            toolbox = aRemplir
+            toolbox = CType(aRemplir, List(Of TableauRation)).ToList()
         End If
         toolbox.Add(ligneAjout)
 
