@@ -193,6 +193,8 @@ Partial Public Class GenisseDElevage
                 Me.ChargeCommentaires()
                 'charger les tableaux
                 ChargeTableaux()
+                PasChanged1 = False
+                PasChanged2 = False
                 'charger nom eleveur
                 ChargeNomEleveur()
                 RemplirControleResultats()
@@ -415,6 +417,8 @@ Partial Public Class GenisseDElevage
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' Stage 1 reference ages are 6 to 12 months. Stage 2 offers 13 to 36, while its table
         ' columns stay within 13..24.
+        Me.cbAgeDeReferance1.Items.Clear()
+        Me.cbAgeDeReferance2.Items.Clear()
         For i As Integer = 6 To 12
             Me.cbAgeDeReferance1.Items.Add(i)
         Next
@@ -431,6 +435,8 @@ Partial Public Class GenisseDElevage
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' Only steps of 1 and 2 months are offered. They are stored as Single to match
         ' Pas_progression_1 and Pas_progression_2.
+        Me.cbPasDeProgression1.Items.Clear()
+        Me.cbPasDeProgression2.Items.Clear()
         For i As Single = 1 To 2 Step 1
             Me.cbPasDeProgression1.Items.Add(i)
             Me.cbPasDeProgression2.Items.Add(i)
@@ -842,7 +848,10 @@ Partial Public Class GenisseDElevage
             Dim listeRationVelage As New List(Of Calcul)
             listeRationVelage.Add(cbRationVelageDebut.SelectedItem)
             listeRationVelage.Add(cbRationVelageFin.SelectedItem)
-            If Not EstControleEgal(listeRationVelage, listeRationVelage) Then
+            Dim controleRationVelage As New List(Of Calcul)
+            controleRationVelage.Add(controleRationVelageDeb)
+            controleRationVelage.Add(controleRationVelageFin)
+            If Not EstControleEgal(listeRationVelage, controleRationVelage) Then
                 modif = True
             ElseIf Not EstControleEgal(Of ProduitEolia)(lvEolia6Mois.ItemsSource, controleParam6MoisEolia) Then
                 modif = True
@@ -1174,12 +1183,12 @@ Partial Public Class GenisseDElevage
             If ModificationApportee() Then
                 'Voulez-vous enregistrer les changements effectués ?
                 Dim nbi As Integer = FunctionsApplication.MsgBox(Traduire("Voulez-vous enregistrer les changements effectués ? ", False, False, ""), MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Nothing)
-                ' 6 and 2 are the MsgBoxResult values for Yes and Cancel. Cancel returns False,
-                ' and GEClosing then cancels the window close. No falls through and closes without
-                ' saving.
+                ' 6 and 2 are the MsgBoxResult values for Yes and Cancel. Yes opens the name panel
+                ' and Cancel does nothing; both return False, and GEClosing then cancels the window
+                ' close. No falls through and closes without saving.
                 If nbi = 6 Then
                     BtnSauvegarderClick(sender, New System.Windows.RoutedEventArgs())
-                    Return True
+                    Return False
                 ElseIf nbi = 2 Then
                     Return False
                 End If
@@ -1621,7 +1630,7 @@ Partial Public Class GenisseDElevage
     Private Sub GEClosing(sender As Object, e As CancelEventArgs) Handles win.Closing
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         ' The window's Closing event runs the same check as the Close button. The close is
-        ' cancelled only when the user chooses Cancel.
+        ' cancelled when the user chooses Yes or Cancel.
         If Not AbandonnerRoadBook Then
             If Not BtnAbandonneClick(Me, New System.Windows.RoutedEventArgs()) Then
                 e.Cancel = True

@@ -1184,13 +1184,13 @@ Partial Public Class VacheLaitiere
 
             If ModificationApportee() Then
 
-                ' No falls through and closes without saving. Cancel returns False, which
-                ' VLClosing turns into e.Cancel.
+                ' No falls through and closes without saving. Yes opens the name panel; Yes and
+                ' Cancel return False, which VLClosing turns into e.Cancel.
                 Dim reponse As Integer = MsgBox(Traduire("Voulez-vous enregistrer les changements effectués ? ", False, False, ""), vbQuestion + vbYesNoCancel, Nothing)
 
                 If reponse = vbYes Then
                     BtnSauvegarderClick(sender, New RoutedEventArgs)
-                    Return True
+                    Return False
                 ElseIf reponse = vbCancel Then
                     Return False
                 End If
