@@ -674,7 +674,7 @@ Partial Public Class VachesDeBoucherie
 
     ''' <summary>
     ''' Returns True when the page may close and False when the user cancels. Yes opens the save
-    ''' dialog and returns True, while No falls through without saving.
+    ''' dialog and returns False so the page stays open, while No falls through without saving.
     ''' </summary>
     Private Function BtnAbandonneClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnFermerClick
         Dim returnMsgBox As Integer
@@ -689,7 +689,7 @@ Partial Public Class VachesDeBoucherie
                 Select Case returnMsgBox
                     Case MsgBoxResult.Yes
                         Me.BtnSauvegarderClick(sender, New System.Windows.RoutedEventArgs)
-                        Return True
+                        Return False
                     Case MsgBoxResult.Cancel
                         Return False
                 End Select
@@ -780,7 +780,7 @@ Partial Public Class VachesDeBoucherie
         Dim toolbox As List(Of TableauRation)
         Dim rationTempo As TableauRation
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        If e.Key = Key.Delete Then
+        If e.Key = Key.Delete AndAlso dgEngraissement.Items.Count > 0 Then
             ' Row 0 holds the ration quantities saved by AjouterCalculITK, so Delete never removes
             ' it. Any other selected row is dropped, and the others are copied into a new list.
             If Not FunctionsApplication.IsEquals(dgEngraissement.SelectedItem, dgEngraissement.Items.Item(0)) Then
