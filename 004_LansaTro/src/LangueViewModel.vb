@@ -109,7 +109,7 @@ Public Class LangueViewModel
 
                 ' SupprimerTraduction runs its own SubmitChanges, so each entry's translations are
                 ' committed before the entries are deleted by the final SubmitChanges.
-                SupprimerTraduction(langue.Code_langue)
+                If Not SupprimerTraduction(langue.Code_langue) Then Return False
 
                 db.Langue.DeleteOnSubmit(langue)
             Next
