@@ -18,6 +18,10 @@ Partial Class FormulesLIBRA
     ''' Formula row being dragged, read by the Drop handler.
     ''' </summary>
     Private _selectedItem As TableauLibra
+    ''' <summary>
+    ''' Position where the left button went down on a formula row, or Nothing.
+    ''' </summary>
+    Private _pointDepartGlisser As Point? = Nothing
     Private _nomFichier As String
 
     ''' <summary>
@@ -252,13 +256,25 @@ Partial Class FormulesLIBRA
     ''' <param name="sender">grille des formules</param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
+    Private Sub DgFormulesPreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles dgFormules.PreviewMouseLeftButtonDown
+        If FindVisualParent(Of DataGridRow)(TryCast(e.OriginalSource, UIElement)) Is Nothing Then
+            _pointDepartGlisser = Nothing
+        Else
+            _pointDepartGlisser = e.GetPosition(dgFormules)
+        End If
+    End Sub
+
     Private Sub DgFormulesMouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles dgFormules.MouseMove
-        ' A drag starts on any move with the left button down. There is no minimum distance, so a
-        ' small move while clicking begins a drag.
-        If e.LeftButton = Input.MouseButtonState.Pressed Then
+        ' A drag starts only when the left button went down on a formula row and the mouse has
+        ' moved beyond the system minimum drag distance.
+        If e.LeftButton = Input.MouseButtonState.Pressed AndAlso _pointDepartGlisser.HasValue Then
             'Only once the mouse button is down and has moved do you begin a drag.
 
             Dim currentPosition As Point = e.GetPosition(dgFormules)
+            If Math.Abs(currentPosition.X - _pointDepartGlisser.Value.X) < SystemParameters.MinimumHorizontalDragDistance AndAlso Math.Abs(currentPosition.Y - _pointDepartGlisser.Value.Y) < SystemParameters.MinimumVerticalDragDistance Then
+                Exit Sub
+            End If
+            _pointDepartGlisser = Nothing
             Dim selectedRow As Object = dgFormules.SelectedItem
             _selectedItem = CType(selectedRow, TableauLibra)
             If Not (selectedRow Is Nothing) Then
@@ -268,6 +284,7 @@ Partial Class FormulesLIBRA
                     Dim dragData As Object = selectedRow
                     ' DoDragDrop blocks until the drop completes or is cancelled.
                     Dim finalDropEffect As DragDropEffects = DragDrop.DoDragDrop(selectedItem, dragData, DragDropEffects.Copy)
+                    Input.Mouse.OverrideCursor = Nothing
                     If finalDropEffect = DragDropEffects.Copy Then
                         If Not _targetItem Is Nothing Then
                             'A Move has been initiated
@@ -314,7 +331,7 @@ Partial Class FormulesLIBRA
     ''' <remarks></remarks>
     Private Sub DragSourceGiveFeedback(ByVal sender As Object, ByVal e As System.Windows.GiveFeedbackEventArgs) Handles dgFormules.GiveFeedback
         ' With a Copy effect the default cursors are turned off and the hand cursor is forced. The
-        ' Drop handler resets it to the arrow when the drop lands on a row.
+        ' override is cleared once DoDragDrop returns.
         e.UseDefaultCursors = Not (e.Effects = DragDropEffects.Copy)
         Input.Mouse.OverrideCursor = Input.Cursors.Hand
     End Sub
@@ -457,6 +474,11 @@ Partial Class FormulesLIBRA
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
         Try
+            If chkMS.IsChecked = True Then
+                For Each ancien In e.RemovedItems
+                    If TypeOf ancien Is TableauLibra Then RetablirValeursBrutes(CType(ancien, TableauLibra))
+                Next
+            End If
             RefreshingDataGrid()
 
             If Not IsNothing(dgFormules.SelectedItem) Then
@@ -547,6 +569,29 @@ Partial Class FormulesLIBRA
     End Sub
 
     ''' <summary>
+    ''' Remet les valeurs d'une formule quittée sur leur base d'origine (inverse de la conversion MS)
+    ''' </summary>
+    ''' <param name="formule">Formule quittée</param>
+    ''' <remarks></remarks>
+    Private Shared Sub RetablirValeursBrutes(ByVal formule As TableauLibra)
+        Dim MS As Object = (From nut In formule.ListeNutriments Where nut.Code_nutriment = 1).SingleOrDefault
+        If IsNothing(MS) Then Exit Sub
+        For Each rowNutriment As Nutriment In formule.ListeNutriments
+            If rowNutriment.Code_nutriment <> 1 Then
+                If Not IsNothing(rowNutriment.Valeur) AndAlso Val(MS.Valeur) <> 0 Then
+                    rowNutriment.Valeur = (rowNutriment.Valeur * MS.Valeur) / 100
+                End If
+                If Not IsNothing(rowNutriment.ValeurSource) AndAlso Val(MS.ValeurSource) <> 0 Then
+                    rowNutriment.ValeurSource = (rowNutriment.ValeurSource * MS.ValeurSource) / 100
+                End If
+                If Not IsNothing(rowNutriment.ValeurDestination) AndAlso Val(MS.ValeurDestination) <> 0 Then
+                    rowNutriment.ValeurDestination = (rowNutriment.ValeurDestination * MS.ValeurDestination) / 100
+                End If
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Procedure rafraichissant les datagrids
     ''' </summary>
     ''' <remarks></remarks>
@@ -575,7 +620,7 @@ Partial Class FormulesLIBRA
                             collectionView.CancelEdit()
                             collectionView.CancelNew()
                         Catch ex1 As Exception
-                            Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                            Logger.ErrorWithoutMessage(ex1, System.Reflection.MethodBase.GetCurrentMethod)
                         End Try
                     End Try
                 End If
