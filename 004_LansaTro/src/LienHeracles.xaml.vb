@@ -250,6 +250,7 @@ Public Class LienHeracles
             'Charge la table des contacts
             NumC = TailleEnteteC
             NbIC = 0
+            listeEleveursContacts.Clear()
 
             For NumL = 1 To NbRecC
 
@@ -261,7 +262,7 @@ Public Class LienHeracles
                     Ligne = Ligne + Chr(BytesC(NumC))
                 Next
 
-                If Ligne <> "" Then
+                If Ligne <> "" AndAlso Not (Chr(BytesC(NumC - TailleEnregC)) = "*") Then
 
                     'On incrémente le compteur des enregistrements importés
                     NbIC = NbIC + 1
@@ -360,8 +361,8 @@ Public Class LienHeracles
                     Dim row = CType(dgHeracles.ItemContainerGenerator.ContainerFromItem(z), DataGridRow)
 
                     If Not (row Is Nothing) Then
-                        ' DoDragDrop blocks until the drop ends, so _selectedItem must be set
-                        ' before it for the drop handler to read.
+                        ' DoDragDrop blocks until the drop ends. The drop handler takes the
+                        ' dragged record from the drag data.
                         Dim MyRes As DragDropEffects = DragDrop.DoDragDrop(CType(row, DependencyObject), z, DragDropEffects.Move)
                         If (MyRes = DragDropEffects.Move) AndAlso Not (_targetItem Is Nothing) Then
                             _selectedItem = CType(z, TableauHeracles)
@@ -397,7 +398,10 @@ Public Class LienHeracles
 
         Dim row = FindVisualParent(Of DataGridRow)(TryCast(e.OriginalSource, UIElement))
 
-        If row IsNot Nothing Then
+        Dim dragged = TryCast(e.Data.GetData(GetType(TableauHeracles)), TableauHeracles)
+
+        If row IsNot Nothing AndAlso dragged IsNot Nothing Then
+            _selectedItem = dragged
             ' The target is the farmer bound to the row under the drop point, not the grid's
             ' selected item.
             _targetItem = CType(row.DataContext, Eleveur)
