@@ -104,12 +104,12 @@ Public Class ListeCriteresEleveurModel
                     Critere.Valeur_max = CritereReference.Valeur_max
                 End If
 
-                ' For any base country other than 1, each national row takes the criterion's
+                ' For any base country other than 1, the criterion takes the national row's
                 ' reference value, after the workshop reference has been applied.
                 If CODE_PAYS_BASE <> 1 Then
                     For Each critereNational In ListeCriteresNational
                         If critereNational.Code_critere = Critere.Code_critere Then
-                            critereNational.Valeur_ref = Critere.Valeur_ref
+                            Critere.Valeur_ref = critereNational.Valeur_ref
                         End If
                     Next
                 End If
