@@ -182,9 +182,9 @@ Public Class ListeProduitsEleveur
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         If Not (IsNothing(lvProduitsEleveur.SelectedItems)) Then
-            ' At step 11 the move is refused once three products are chosen; other steps have no
-            ' limit.
-            If (CodeEtape <> 11) Or (lvProduitsChoisis.Items.Count < 3) Then
+            ' At step 11 the move is refused when it would take the chosen products beyond three;
+            ' other steps have no limit.
+            If (CodeEtape <> 11) Or (lvProduitsChoisis.Items.Count < 3 AndAlso lvProduitsChoisis.Items.Count + lvProduitsEleveur.SelectedItems.Count <= 3) Then
                 Dim listProduitsChoisis As List(Of Produit) = lvProduitsChoisis.ItemsSource.Cast(Of Produit)
                 listProduitsChoisis.AddRange(lvProduitsEleveur.SelectedItems.Cast(Of Produit))
 
