@@ -241,6 +241,7 @@ Public Class ListeProduitsJalvelio
 
         Dim listeProduitsActuels As List(Of Integer)
 
+        Dispatcher.Invoke(New Action(Sub()
         If lvProduitsChoisis.Visibility = Windows.Visibility.Visible Then
             listeProduitsActuels = (From produit As ProduitExtended In lvProduitsChoisis.ItemsSource Select produit.Produit.Code_produit).ToList
 
@@ -262,6 +263,7 @@ Public Class ListeProduitsJalvelio
             ' source tabs.
             listeProduitsActuels = listeProduitsActuelsRation.Intersect(listeProduitsActuelsDac).ToList
         End If
+                                     End Sub))
 
         ' A fresh view model each run; the completion handler reads whichever instance the last
         ' run left.
@@ -274,6 +276,12 @@ Public Class ListeProduitsJalvelio
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         LayoutRoot.Visibility = Windows.Visibility.Visible
+
+        If e.Error IsNot Nothing Then
+            Logger.ErrorMessage(e.Error, System.Reflection.MethodBase.GetCurrentMethod())
+            System.Windows.Input.Mouse.OverrideCursor = Nothing
+            Exit Sub
+        End If
 
         ' At step 11 the forage tab is hidden and its grid is not refreshed; the feeds tab is
         ' selected instead.
@@ -291,7 +299,7 @@ Public Class ListeProduitsJalvelio
 
         ' Ends the wait cursor and hidden layout set in ChargerListeProduits; both stay that way
         ' until the worker completes.
-        System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+        System.Windows.Input.Mouse.OverrideCursor = Nothing
 
     End Sub
 
@@ -790,7 +798,7 @@ Public Class ListeProduitsJalvelio
     ''' <summary>
     ''' Adds through BtnRightClick, which reads the grid of the selected tab rather than the sender.
     ''' </summary>
-    Private Sub LvProduitsEleveurMouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles grdFourages.DGMouseDoubleClick, grdAliments.DGMouseDoubleClick, grdMineraux.MouseDoubleClick
+    Private Sub LvProduitsEleveurMouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles grdFourages.DGMouseDoubleClick, grdAliments.DGMouseDoubleClick, grdMineraux.DGMouseDoubleClick
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         'on ajoute l'élement
