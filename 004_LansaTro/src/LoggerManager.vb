@@ -52,6 +52,9 @@ Public Class LoggerManager
                 logFile.SetLength(0)
                 retry = True
             Catch ex As Exception
+                If TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is DirectoryNotFoundException Then
+                    Return
+                End If
                 retry = False
                 iterator += 1
             End Try
