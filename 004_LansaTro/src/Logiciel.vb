@@ -44,7 +44,7 @@ Public Class Logiciel
             Return Me._Statut
         End Get
         Set(ByVal value As Global.System.Nullable(Of Byte))
-            Me._Statut = value
+            If Not Global.System.Nullable.Equals(Me._Statut, value) Then Me._Statut = value : Me.OnPropertyChanged("Statut")
         End Set
     End Property
     Private _Statut As Global.System.Nullable(Of Byte)
