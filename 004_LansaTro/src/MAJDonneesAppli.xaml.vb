@@ -80,7 +80,7 @@ Partial Public Class MAJDonneesAppli
                 FunctionsApplication.MsgBox(TraitementChaines.Traduire("Le site FTP n'est pas accessible, impossible de continuer !"))
                 Exit Sub
             Else
-                Mouse.OverrideCursor = Cursors.Arrow
+                Mouse.OverrideCursor = Cursors.Wait
                 ' Both buttons stay disabled during the checks and uploads, and every path after
                 ' this point re-enables them.
                 ucBandeauButtons.btnValider.IsEnabled = False
@@ -89,6 +89,7 @@ Partial Public Class MAJDonneesAppli
                 ' Every package's access is checked before the first upload starts.
                 For Each envoieMAJ As IEnvoieMAJDonnees In listeEnvoieMAJ
                     If Not envoieMAJ.ControleAccessibilite Then
+                        Mouse.OverrideCursor = Cursors.Arrow
                         lblMessage.Visibility = Windows.Visibility.Collapsed
                         ucBandeauButtons.btnValider.IsEnabled = True
                         ucBandeauButtons.btnFermer.IsEnabled = True
