@@ -50,11 +50,12 @@ Public Class MajLogger
             ' The writer is closed first so its buffered text is in the file before it is copied.
             _fichierLog.Close()
             Try
-                ' If the copy fails, the error is ignored and whatever consultation file already
-                ' exists is opened.
+                ' If the copy fails, the error is logged and the closed log file itself is opened.
                 System.IO.File.Copy(_nomFichier, _nomConsultation, True)
             Catch ex As Exception
-
+                EcritLog(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & ":" & System.Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.ToString)
+                System.Diagnostics.Process.Start(_nomFichier)
+                Exit Sub
             End Try
 
             System.Diagnostics.Process.Start(_nomConsultation)
