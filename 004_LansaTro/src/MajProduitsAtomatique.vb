@@ -320,9 +320,9 @@ Public Class MajProduitsAtomatique
             Catch ex As Exception
                 Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             End Try
-            ' Clearing this flag here makes MajProduitsMondiaux, called afterwards by
-            ' LancerMajProduit, skip its check whenever a regional list was processed.
-            produitsMondiauxAVerifier = False
+            ' The global check runs here and clears the flag, so MajProduitsMondiaux, called
+            ' afterwards by LancerMajProduit, skips it whenever a regional list was processed.
+            MajProduitsMondiaux()
 
         End If
         GestionBase.OpenBaseCaltalin(False)
@@ -553,7 +553,7 @@ Public Class MajProduitsAtomatique
             End Try
 
             newProduit2 = (From source In db.Produit
-            Where source.Nom = item.Nom AndAlso source.Code_user = CODE_TECHNICIEN_BASE AndAlso source.Code_region_user = CODE_REGION_BASE).FirstOrDefault
+            Where source.Code_produit = codeProduit AndAlso source.Code_user = CODE_TECHNICIEN_BASE AndAlso source.Code_region_user = CODE_REGION_BASE).FirstOrDefault
             cr = Traduire("Produit") & " " & newProduit2.Nom & " " & Traduire("créé depuis produit") & " "
             cr &= Traduire("client") & " : " & newProduit2.Nom
             _logger.Log(cr)
