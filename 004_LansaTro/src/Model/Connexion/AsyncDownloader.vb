@@ -16,6 +16,8 @@ Public Class AsyncDownloader
     Private fileName As String
     'destination du fichier
     Private destination As String
+    'Chemin du fichier sur le serveur
+    Private serverPath As String
 
 #End Region
 
@@ -60,6 +62,7 @@ Public Class AsyncDownloader
 
         Me.fileName = fileName
         Me.destination = destination
+        Me.serverPath = serverPath
 
         Try
             Dim serverApp = New Entities.Application.ServerApplication(type)
@@ -70,6 +73,7 @@ Public Class AsyncDownloader
             If fileSize = 0 Then
                 EcritLog("Erreur de téléchargement")
                 RaiseEvent DownloadError()
+                Exit Sub
             End If
 
             Dim webClient = New WebClient
@@ -97,7 +101,7 @@ Public Class AsyncDownloader
             EcritLog(ex.ToString)
             Try
 
-                LansaTro.Connexion.LectureFichierInternet(uri & serverPath, destinationName, destination, False)
+                LansaTro.Connexion.LectureFichierInternet(uri & serverPath, fileName, destination, False)
             Catch ex2 As Exception
                 EcritLog((ex2.Message))
             End Try
@@ -126,7 +130,7 @@ Public Class AsyncDownloader
         If Not CheckDownload(e.UserState) Then
             EcritLog("Erreur de téléchargement")
             Try
-                LansaTro.Connexion.LectureFichierInternet(uri & FileManager.GetServerPath(), FileManager.GetServerArchiveFileName(ApplicationType.Caltalin), FileManager.GetRepTemp(), False)
+                LansaTro.Connexion.LectureFichierInternet(uri & Me.serverPath, Me.fileName, Me.destination, False)
                 If Not CheckDownload(e.UserState) Then
                     RaiseEvent DownloadError()
                     Exit Sub
