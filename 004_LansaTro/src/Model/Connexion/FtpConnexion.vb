@@ -18,6 +18,8 @@ Public Class FtpConnexion
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            webClient.Dispose()
         End Try
 
     End Function
@@ -73,6 +75,7 @@ Public Class FtpConnexion
         Dim response As System.Net.FtpWebResponse = request.GetResponse()
 
         Dim fileSize = response.ContentLength
+        response.Close()
 
         Return fileSize
     End Function
