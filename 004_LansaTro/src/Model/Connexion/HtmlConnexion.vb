@@ -4,8 +4,9 @@ Public Class HtmlConnexion
 
     Public Function DownloadFile(source As String, destination As String) As Boolean Implements IConnexion.DownloadFile
         Try
-            Dim client = New System.Net.WebClient
-            client.DownloadFile(source, destination)
+            Using client = New System.Net.WebClient
+                client.DownloadFile(source, destination)
+            End Using
             Return True
         Catch ex As Exception
             Return False
