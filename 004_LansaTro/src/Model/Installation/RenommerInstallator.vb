@@ -49,8 +49,12 @@ Namespace Model.Installation
                             e.Extract(rootFolder, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                         Next
                     End Using
-                Catch
+                Catch exExtraction As Exception
+                    EcritLog(exExtraction.Message)
+                    Return
                 End Try
+            Else
+                Return
             End If
 
             Dim appDirPath = FileManager.GetInstallPath(ApplicationType.Renommer)
