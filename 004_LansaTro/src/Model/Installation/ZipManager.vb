@@ -24,9 +24,10 @@ Public Class ZipManager
             progressbar = progress
             form = newForm
             RaiseEvent StatutChanged(MessagesManager.GetMessage(Message.installation))
-            ' Progress is measured against the archive file's size on disk, so this value is the
-            ' denominator of the percentage in ProgressChanged.
-            zipSize = New System.IO.FileInfo(zipFilename).Length()
+            ' Progress is measured against the total uncompressed size of the entries, summed
+            ' below once the archive is opened; it is the denominator of the percentage in ProgressChanged.
+            zipSize = 0
+            bytesTransfered = 0
             progressbar.Value = 0.0
             progressbar.Maximum = 100.0
 
@@ -63,6 +64,7 @@ Public Class ZipManager
                             If Not IsEntryInsideFolder(extractDir, entry.FileName) Then
                                 Throw New InvalidDataException("Entrée d'archive hors du dossier d'extraction : " & entry.FileName)
                             End If
+                            zipSize = zipSize + entry.UncompressedSize
                         Next
                         For Each entry In zip
                             ' Existing files are replaced without prompting.
