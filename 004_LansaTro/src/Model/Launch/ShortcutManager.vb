@@ -112,7 +112,8 @@ Public Class ShortcutManager
             Dim shortcutName As String = "Sandifeed" & strTestAppendix
 
             Dim lnkPath As String = shortcutPath & "\" & shortcutName & ".lnk"
-            Dim target As String = GetLnkTarget(lnkPath)
+            Dim target As String = ""
+            If File.Exists(lnkPath) Then target = GetLnkTarget(lnkPath)
 
             'Si ce n'est pas le bon chemin, on supprime
             If Not target.Contains("SandifeedLanceur.exe") Then
