@@ -1,7 +1,7 @@
 Imports System.Reflection
 ''' <summary>
-''' Shared helpers over db.ModeleProduction; every query and insert is scoped to
-''' CODE_TECHNICIEN_BASE and CODE_REGION_BASE.
+''' Shared helpers over db.ModeleProduction; queries and inserts are scoped to
+''' CODE_TECHNICIEN_BASE and CODE_REGION_BASE unless a user and region code are passed.
 ''' </summary>
 Public Class ModeleProductionRepository
 
@@ -17,9 +17,10 @@ Public Class ModeleProductionRepository
                 codeRegionUser = Declarations.CODE_REGION_BASE
             End If
             Return (From prod In db.ModeleProduction
-                                Where prod.Code_modele = codeModele And prod.Code_user = Declarations.CODE_TECHNICIEN_BASE And prod.Code_region_user = Declarations.CODE_REGION_BASE
+                                Where prod.Code_modele = codeModele And prod.Code_user = codeUser And prod.Code_region_user = codeRegionUser
                                 Select prod.Code_production).ToList
         Catch ex As Exception
+            Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
             ' Any failure returns Nothing, not an empty list, so callers must test for Nothing.
             Return Nothing
         End Try
@@ -100,7 +101,7 @@ Public Class ModeleProductionRepository
                 codeRegionUser = Declarations.CODE_REGION_BASE
             End If
             db.ModeleProduction.DeleteAllOnSubmit(From ar In db.ModeleProduction
-                                              Where ar.Code_modele = codeModele And ar.Code_user = Declarations.CODE_TECHNICIEN_BASE And ar.Code_region_user = Declarations.CODE_REGION_BASE)
+                                              Where ar.Code_modele = codeModele And ar.Code_user = codeUser And ar.Code_region_user = codeRegionUser)
             db.SubmitChanges()
 
         Catch ex As Exception
