@@ -204,7 +204,7 @@ Partial Public Class ModelesImpression
         ' activeBouton is read once so the whole move works on the same button.
         Dim m As Windows.Point = Mouse.GetPosition(ActualCanvas)
         If Not IsNothing(UcButton) Then
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed OrElse LockedCorner = Corner.Rien Then
                 If LockedCorner <> Corner.Rien Then
                     ' A button that cannot be scaled ignores a corner drag entirely; it is neither
                     ' resized nor moved.
@@ -296,7 +296,9 @@ Partial Public Class ModelesImpression
                     UcButton.MontreEchelle()
                 Else 'lockedcorner
                     If Not e.LeftButton = Windows.Input.MouseButtonState.Pressed Then 'Modification du curseur en fonction de sa position
-                        If UcButton.Equals(activeBouton) Then
+                        ' Only while the pointer is over the button; BoutonMouseLeave clears the
+                        ' override when it leaves.
+                        If UcButton.IsMouseOver Then
                             Dim right As Single = Canvas.GetRight(UcButton)
                             Dim left As Single = Canvas.GetLeft(UcButton)
                             Dim top As Single = Canvas.GetTop(UcButton)
@@ -423,7 +425,7 @@ Partial Public Class ModelesImpression
     Private Sub Canvas1MouseUp(sender As Object, e As MouseButtonEventArgs) Handles Canvas1.MouseUp, Canvas2.MouseUp, Canvas3.MouseUp
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
         ' Only the cursor is reset here; activeBouton and LockedCorner keep their values.
-        Mouse.OverrideCursor = Cursors.Arrow ' Fin de la manipulation : on libère la souris
+        Mouse.OverrideCursor = Nothing ' Fin de la manipulation : on libère la souris
     End Sub
 
     Private Sub Canvas1MouseWheel(sender As Object, e As MouseWheelEventArgs) Handles Canvas1.MouseWheel, Canvas2.MouseWheel, Canvas3.MouseWheel
