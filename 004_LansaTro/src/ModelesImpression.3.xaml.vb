@@ -118,13 +118,13 @@ Partial Public Class ModelesImpression
             End If
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
-            Liste = Nothing
+            Liste = New List(Of Object)
         End Try
 
         For Each objet In Liste
             Dim bzz As Object = objet
             Dim monBoutonVue As New UcBouton
-            Dim bouton As BoutonApplicationJalvelio = New BoutonApplicationJalvelio
+            Dim bouton As BoutonApplicationJalvelio = Nothing
 
             Try
                 Dim codeBoutonTemp As Integer = bzz.Code_bouton
