@@ -262,18 +262,17 @@ Partial Public Class ModelesImpression
                 Case Location.REGIONAL
                     For Each ModeleRegional As ModeleRegional In lvModeles.SelectedItems
                         ModeleEnCours.CopyFrom(ModeleRegional)
-                        ' Here the results of both removals are ignored and the template is queued
-                        ' for deletion either way.
-                        SupprimerProductions()
-                        SupprimerBoutons()
-                        db.ModeleRegional.DeleteOnSubmit(ModeleRegional)
+                        ' The template is queued for deletion only when both removals succeed.
+                        If SupprimerProductions() AndAlso SupprimerBoutons() Then
+                            db.ModeleRegional.DeleteOnSubmit(ModeleRegional)
+                        End If
                     Next
                 Case Location.NATIONAL
                     For Each ModeleNational As ModeleNational In lvModeles.SelectedItems
                         ModeleEnCours.CopyFrom(ModeleNational)
-                        SupprimerProductions()
-                        SupprimerBoutons()
-                        db.ModeleNational.DeleteOnSubmit(ModeleNational)
+                        If SupprimerProductions() AndAlso SupprimerBoutons() Then
+                            db.ModeleNational.DeleteOnSubmit(ModeleNational)
+                        End If
                     Next
             End Select
             If msgObsoletes <> "" Then
