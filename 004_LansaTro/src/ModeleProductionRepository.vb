@@ -124,13 +124,15 @@ Public Class ModeleProductionRepository
                 End If
             Next
 
-            ' One submit covers every insert; on failure all of them are discarded together.
+            ' One submit covers every insert; on failure all of them are discarded together and the
+            ' error goes on to the caller, whose transaction then keeps the old links.
             db.SubmitChanges()
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod)
 
             GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
 
     End Sub

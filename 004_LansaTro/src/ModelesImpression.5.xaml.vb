@@ -35,22 +35,25 @@ Partial Public Class ModelesImpression
         End Try
     End Function
     ''' <summary>
-    ''' Rewrites the template's production links. Old rows are deleted and committed first, then
-    ''' only the selected productions are inserted.
+    ''' Rewrites the template's production links. Old rows are deleted first, then only the
+    ''' selected productions are inserted, both within one transaction.
     ''' </summary>
     Private Sub SauvegarderProductions()
         Call Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
         Try
+            If Not connexionOuverte Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
             Select Case EcranModeleEnCours
                 Case Declarations.Location.ELEVEUR
                     Call ModeleProductionRepository.SupprimerByCodeModele(DirectCast(ModeleEnCours, Modele).Code_modele, DirectCast(ModeleEnCours, Modele).Code_user, DirectCast(ModeleEnCours, Modele).Code_region_user)
                 Case Declarations.Location.REGIONAL
-                    db.ModeleRegionalProduction.DeleteAllOnSubmit(From np As ModeleRegionalProduction In db.ModeleRegionalProduction Where np.Code_modele_regional = DirectCast(ModeleEnCours, ModeleRegional).Code_modele_regional And np.Code_region = DirectCast(ModeleEnCours, ModeleRegional).Code_region)
+                    db.ModeleRegionalProduction.DeleteAllOnSubmit(From np As ModeleRegionalProduction In db.ModeleRegionalProduction Where np.Code_modele_regional = DirectCast(ModeleEnCours, ModeleRegional).Code_modele_regional And np.Code_region = CODE_REGION_BASE)
                 Case Declarations.Location.NATIONAL
-                    db.ModeleNationalProduction.DeleteAllOnSubmit(From np As ModeleNationalProduction In db.ModeleNationalProduction Where np.Code_modele_national = DirectCast(ModeleEnCours, ModeleNational).Code_modele_national And np.Code_pays = DirectCast(ModeleEnCours, ModeleNational).Code_pays)
+                    db.ModeleNationalProduction.DeleteAllOnSubmit(From np As ModeleNationalProduction In db.ModeleNationalProduction Where np.Code_modele_national = DirectCast(ModeleEnCours, ModeleNational).Code_modele_national And np.Code_pays = CODE_PAYS_BASE)
             End Select
-            ' Deletions are committed here on their own, before any new row is queued. The inserts
-            ' below go in a separate SubmitChanges.
+            ' Deletions are submitted here on their own, before any new row is queued. The inserts
+            ' below go in a separate SubmitChanges, in the same transaction.
             db.SubmitChanges()
 
             Select Case EcranModeleEnCours
@@ -64,8 +67,6 @@ Partial Public Class ModelesImpression
                             Dim ProductionARegional As New ModeleRegionalProduction
                             ProductionARegional.Code_modele_regional = CInt(ModeleEnCours.Code_modele_regional)
                             ProductionARegional.Code_production = Production.Code_production
-                            ' New rows take CODE_REGION_BASE, while the delete above matches on
-                            ' the template's own Code_region.
                             ProductionARegional.Code_region = CODE_REGION_BASE
                             ProductionARegional.Statut = 1
                             db.ModeleRegionalProduction.InsertOnSubmit(ProductionARegional)
@@ -84,8 +85,14 @@ Partial Public Class ModelesImpression
                     Next
             End Select
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Call Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
+            Call GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
     End Sub
 #End Region
