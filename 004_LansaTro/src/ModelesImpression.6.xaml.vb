@@ -318,9 +318,9 @@ Partial Public Class ModelesImpression
 
     Private Sub MiseAJoursImageFond()
         If chkImageFond.IsChecked Then
-            imageFond1.Visibility = Visibility.Collapsed
-            imageFond2.Visibility = Visibility.Collapsed
-            imageFond3.Visibility = Visibility.Collapsed
+            imageFond1.Visibility = Visibility.Visible
+            imageFond2.Visibility = Visibility.Visible
+            imageFond3.Visibility = Visibility.Visible
         Else
             imageFond1.Visibility = Visibility.Collapsed
             imageFond2.Visibility = Visibility.Collapsed
