@@ -22,8 +22,8 @@ Partial Public Class ModelesImpression
                                         Optional ByVal typeModeleCopie As Location = Location.ELEVEUR, Optional ByVal creation As Boolean = False, Optional ByVal page As Integer? = Nothing)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
-        ' When no page is given, the current noPage is used. Only the saved-template queries
-        ' filter on it. The copy queries below ignore the page.
+        ' When no page is given, the current noPage is used. The saved-template queries and
+        ' the copy queries filter on it.
         If IsNothing(page) Then
             page = noPage
         End If
@@ -117,18 +117,18 @@ Partial Public Class ModelesImpression
                 ' copied.
                 Select Case typeModeleCopie
                     Case Location.ELEVEUR
-                        ' No No_page filter here. Rows from every page of the copied template are
+                        ' Only rows from the requested page of the copied template are
                         ' candidates.
                         ListeCaracteristiqueModele = (From car In db.CaracteristiqueModeleBouton
-                                                      Where (car.Code_bouton = codeBouton) And (car.Code_modele = CType(modeleCopie, Modele).Code_modele) And (car.Code_illustration = codeIllustration) And (car.Code_user = CODE_TECHNICIEN_BASE) And (car.Code_region_user = CODE_REGION_BASE)
+                                                      Where (car.Code_bouton = codeBouton) And (car.Code_modele = CType(modeleCopie, Modele).Code_modele) And (car.Code_illustration = codeIllustration) And (car.Code_user = CODE_TECHNICIEN_BASE) And (car.Code_region_user = CODE_REGION_BASE) And (car.No_page = page)
                                                       Select car).ToList
                     Case Location.REGIONAL
                         ListeCaracteristiqueModele = (From car In db.CaracteristiqueModeleRegionalBouton
-                                                      Where (car.Code_bouton = codeBouton) And (car.Code_illustration = codeIllustration) And (car.Code_modele_regional = CType(modeleCopie, ModeleRegional).Code_modele_regional) And (car.Code_region = CODE_REGION_BASE)
+                                                      Where (car.Code_bouton = codeBouton) And (car.Code_illustration = codeIllustration) And (car.Code_modele_regional = CType(modeleCopie, ModeleRegional).Code_modele_regional) And (car.Code_region = CODE_REGION_BASE) And (car.No_page = page)
                                                       Select car).ToList
                     Case Location.NATIONAL
                         ListeCaracteristiqueModele = (From car In db.CaracteristiqueModeleNationalBouton
-                                                      Where (car.Code_bouton = codeBouton) And (car.Code_illustration = codeIllustration) And (car.Code_modele_national = CType(modeleCopie, ModeleNational).Code_modele_national) And (car.Code_pays = CODE_PAYS_BASE)
+                                                      Where (car.Code_bouton = codeBouton) And (car.Code_illustration = codeIllustration) And (car.Code_modele_national = CType(modeleCopie, ModeleNational).Code_modele_national) And (car.Code_pays = CODE_PAYS_BASE) And (car.No_page = page)
                                                       Select car).ToList
                     Case Else
                         ListeCaracteristiqueModele = Nothing
@@ -193,8 +193,8 @@ Partial Public Class ModelesImpression
                 ' One lookup per characteristic. This gives Nothing if the code is absent from
                 ' Caracteristique.
                 car.CaracteristiqueX = (From car2 In db.Caracteristique Where car2.Code_caracteristique = codeCaracteristique Select car2).SingleOrDefault
-                ' The page comes from the current canvas Tag, not from the page argument.
-                car.No_page = ActualCanvas.Tag
+                ' The page comes from the page argument.
+                car.No_page = page
 
                 ' Defaults apply only when no saved or copied row exists at all for this button.
                 ' If some rows exist, characteristics without a match keep the value of a new
