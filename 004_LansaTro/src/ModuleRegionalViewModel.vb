@@ -229,6 +229,7 @@ Public Class ModuleRegionalViewModel
 
         ' A module with no regional row is off for everyone, even if a technician row exists.
         If IsNothing(element) Then Return False
+        If element.Inactif = True Then Return False
 
         ' The regional date is compared by day only. A date of today counts as reached, whatever
         ' its time. The technician date below is compared with the full current time instead.
