@@ -54,7 +54,7 @@ Public Class MonnaieViewModel
             Dim monnaie As New Monnaie
             monnaie.Nom = "EURO"
             monnaie.Symbole = "€"
-            monnaie.Code_ISO = "EURO"
+            monnaie.Code_ISO = "EUR"
             monnaie.SetCodeMonnaie()
 
             db.Monnaie.InsertOnSubmit(monnaie)
@@ -131,7 +131,7 @@ Public Class MonnaieViewModel
 
                 ' Each call commits its own SubmitChanges, so translations are gone before the
                 ' currencies are deleted.
-                SupprimerTraduction(monnaie.Code_monnaie)
+                If Not SupprimerTraduction(monnaie.Code_monnaie) Then Return False
 
                 db.Monnaie.DeleteOnSubmit(monnaie)
             Next
