@@ -84,7 +84,11 @@ Namespace My
                     ' T is registered before the constructor runs so that a nested read from
                     ' inside that constructor is caught above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
