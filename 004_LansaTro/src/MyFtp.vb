@@ -39,11 +39,11 @@ Public Class MyFtp
             Using session As New Session
                 ' Connect
                 EcritLog("   Ouverture de session...")
-                session.Open(sessionOptions)
                 If test Then
                     session.Timeout = New TimeSpan(0, 0, 3)
 
                 End If
+                session.Open(sessionOptions)
                 EcritLog("   Session ouverte.")
 
                 ' Set up file transfer Options
