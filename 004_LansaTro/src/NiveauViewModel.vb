@@ -1,3 +1,5 @@
+Imports System.Data
+
 Public Class NiveauViewModel
     Implements IViewModel
 
@@ -116,6 +118,11 @@ Public Class NiveauViewModel
             'verifier si aucun calcul ne travaille avec le Niveau ==> supprimer 
             Dim nb As Integer
             Dim message As String = ""
+            If test Then
+                For Each n As Niveau In listeNiveaux
+                    If CalculRepository.GetListeCalculsByNiveau(n.Code_niveau).Count > 0 Then Return False
+                Next
+            End If
             For Each n As Niveau In listeNiveaux
                 _niveauEnCours = New Niveau()
                 ' SupprimerProductions reads _niveauEnCours.Code_niveau, so each level is copied
@@ -241,7 +248,10 @@ Public Class NiveauViewModel
 
     Public Sub SauvegarderProductions()
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+        Dim ouvrir As Boolean = (db.Connection.State <> ConnectionState.Open)
         Try
+            If ouvrir Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
             ' Assignments are replaced wholesale. The deletes are submitted before the inserts so
             ' the new rows do not clash with the old ones.
             db.NiveauProduction.DeleteAllOnSubmit(From crit In db.NiveauProduction Where crit.Code_niveau = _niveauEnCours.Code_niveau)
@@ -252,10 +262,16 @@ Public Class NiveauViewModel
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
+        Finally
+            db.Transaction = Nothing
+            If ouvrir Then db.Connection.Close()
         End Try
     End Sub
     Public Sub SupprimerProductions()
