@@ -79,8 +79,8 @@ Public Class NumericTextBox
 
         End If
 
-        ' Before any text has been accepted there is nothing to restore, so invalid text stays.
-        If Not allowedText AndAlso Not _beforeChangementsText = "" Then
+        ' Invalid text is replaced by the last accepted text, which may be empty.
+        If Not allowedText Then
 
             ' Setting Text below re-raises TextChanged; while _handleText is set, a nested pass
             ' keeps the caret saved here.
