@@ -37,11 +37,11 @@ Public Class NutrimentCategorieModel
         ChargerListeNutrimentsCategorie()
 
         If IsNothing(ListeCategories) Then Exit Sub
-        If IsNothing(ListeNutriementsCategorie) Then Exit Sub
-
         For Each cat As Categorie In ListeCategories
             cat.ListeNutriementsCategorie = New List(Of Integer)
         Next
+
+        If IsNothing(ListeNutriementsCategorie) Then Exit Sub
 
         For Each nc As NutrimentCategorie In ListeNutriementsCategorie
             For Each cat As Categorie In ListeCategories
