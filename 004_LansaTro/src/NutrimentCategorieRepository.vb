@@ -88,10 +88,14 @@ Public Class NutrimentCategorieRepository
     Public Shared Sub SauvegarderCategories(ByVal codeNutriment As Integer, ByVal listeCategories As List(Of Categorie))
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
         Try
-            ' The links are replaced as a whole. Existing links are deleted and committed by their
-            ' own SubmitChanges before the new inserts are queued.
-            SupprimerCategories(codeNutriment)
+            If Not connexionOuverte Then db.Connection.Open()
+            db.Transaction = db.Connection.BeginTransaction()
+            ' The links are replaced as a whole. Existing links are deleted and the new ones
+            ' inserted inside one transaction, committed only when both steps succeed.
+            db.NutrimentCategorie.DeleteAllOnSubmit(Declarations.db.NutrimentCategorie.Where(Function(crit) crit.Code_nutriment = codeNutriment))
+            db.SubmitChanges()
 
             For Each elt As Categorie In listeCategories
                 ' Only categories whose Etat is selected get a link. An empty or fully unselected
@@ -102,11 +106,16 @@ Public Class NutrimentCategorieRepository
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
 
         Catch ex As Exception
             ' Errors are logged, not rethrown, so callers cannot tell that the save failed.
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            db.Transaction = Nothing
+            If Not connexionOuverte Then db.Connection.Close()
         End Try
 
     End Sub
