@@ -43,8 +43,13 @@ Public Class NutrimentModel
             _nutrimentSource.CopyFrom(_nutrimentEnCours)
             'BD
             If NutrimentRepository.AjouterElement(_nutrimentSource) Then
-                SauvegarderListes()
-                Return True
+                Try
+                    SauvegarderListes()
+                    Return True
+                Catch ex As Exception
+                    Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+                    DiscardUpdates()
+                End Try
             End If
 
         End If
@@ -333,6 +338,7 @@ Public Class NutrimentModel
         Catch ex As Exception
             EcritLog(System.Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name & ":" & System.Reflection.MethodInfo.GetCurrentMethod.Name & ": " & ex.Message)
             EnvoieLog(True, False)
+            Throw
         End Try
 
     End Sub
