@@ -270,7 +270,7 @@ Public Class Nutriment
 
     Public Property ListeUnites As List(Of UniteMesure)
 
-    Public Property ParametreNutriment As NutrimentApplicationJALVELIO
+    Public Property ParametreNutriment As ParametresNutriment
 
     Private _Code_application_jalvelio As Integer
 

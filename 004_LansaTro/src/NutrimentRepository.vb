@@ -159,7 +159,7 @@ Public Class NutrimentRepository
                                 Select source).ToList
             End If
             'on remplace les objet NutrimentX par les objets ParametresNutriment
-            For Each appNut As NutrimentApplicationJALVELIO In listeAppNutriment
+            For Each appNut As Object In listeAppNutriment
                 ' Attaches the settings row found to its nutrient, so callers read the formulation
                 ' settings through the returned Nutriment.
                 appNut.NutrimentX.ParametreNutriment = appNut
