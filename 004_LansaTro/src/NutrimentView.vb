@@ -186,7 +186,7 @@ Inherits BaseModeleParametrage
 
     Public Sub AfficherListeNutriment()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        ListeElements = RegionModel.GetListeElements(AfficheObsolete)
+        ListeElements = NutrimentModel.GetListeElements(AfficheObsolete)
     End Sub
 
     Public Sub OuvrirNutriment(nutriment As Nutriment)
