@@ -136,12 +136,12 @@ Public Class NutrimentViewModel
                         listeImpossible = listeImpossible & nutr.Nom & Chr(13)
                         ' In test mode the first blocked nutriment stops the loop. Nothing
                         ' converts to False in a Boolean function.
-                        If test Then Return Nothing
+                        If test Then DiscardInsertsAndDeletes() : Return Nothing
                     End If
                 Else
                     ' ajout du nom du nutriment à la listeImpossible
                     listeNational = listeNational & nutr.Nom & Chr(13)
-                    If test Then Return Nothing
+                    If test Then DiscardInsertsAndDeletes() : Return Nothing
                 End If
 
             Next
