@@ -107,6 +107,7 @@ Partial Public Class ObjetsImprimables
             lvBouton.ItemsSource = listeGlbBtn
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Me.EcranEnCours = EtatEcran.CONSULTATION_FICHE
         End Try
 
     End Sub
@@ -140,6 +141,7 @@ Partial Public Class ObjetsImprimables
             lvProduction.ItemsSource = listeGlbProd.ToList
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Me.EcranEnCours = EtatEcran.CONSULTATION_FICHE
         End Try
     End Sub
 
