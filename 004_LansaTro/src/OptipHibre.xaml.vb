@@ -159,6 +159,9 @@ Partial Public Class OptipHibre
             Dim varMessageBoxResult As Integer = MessageBox.Show(Traduire("Voulez-vous enregistrer les modifications apportées  ?", False, False, ""), NOM_APPLI_AFFICHAGE, MessageBoxButton.YesNoCancel)
             If varMessageBoxResult = MessageBoxResult.Yes Then
                 EnregistrerModifications()
+                ' The page must be the direct content of a Window, or this conversion fails.
+                Dim fenetre As Window = Me.Parent
+                fenetre.Close()
             ElseIf varMessageBoxResult = MessageBoxResult.Cancel Then
                 Exit Sub
             Else
