@@ -170,8 +170,9 @@ Public Class PageParametrage
         ' Mise à jour de la liste
         ChargerListeElement()
 
-        ' Pour remplacer les informations par du vide dans la page
+        ' Pour rafraîchir les informations liées dans la page
         Me.DataContext = Nothing
+        Me.DataContext = View
     End Sub
 
     ''' <summary>
@@ -278,12 +279,13 @@ Public Class PageParametrage
     Private Sub NavigationServiceNavigating(sender As Object, e As System.Windows.Navigation.NavigatingCancelEventArgs) Handles navigation.Navigating
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
 
+        ' Setting a WithEvents field to Nothing detaches its handlers, so this close logic
+        ' runs only on the first Navigating event.
+        Dim navigationCourante As NavigationService = navigation
+        navigation = Nothing
         If BtnFermerClick(Me,New Windows.RoutedEventArgs) = False Then
             e.Cancel = True
-        Else
-            ' Setting a WithEvents field to Nothing detaches its handlers, so this close logic
-            ' runs only on the first Navigating event.
-            navigation = Nothing
+            navigation = navigationCourante
         End If
     End Sub
 
