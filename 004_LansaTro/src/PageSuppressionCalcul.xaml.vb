@@ -149,6 +149,10 @@ Public Class PageSuppressionCalcul
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         _view.DesactiverPb()
 
+        If (Not IsNothing(e.Error)) Then
+            FunctionsApplication.MsgBox(e.Error.Message, MsgBoxStyle.OkOnly, Nothing)
+        End If
+
         worker = Nothing
 
         ' The locked-items overlay opens only if at least one item was left in place.
