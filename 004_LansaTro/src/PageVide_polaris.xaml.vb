@@ -109,7 +109,7 @@ Partial Public Class PageVideIcownic
                             AfficherSousMenu()
                             RaiseEvent BtnProduitVideClick()
                         Else
-                            If ((menuView.EcranParametrageModele.ListeMenus.Count - 2) Or Not PUBLICATION_CDC_ALIMENT.Disponible) Then
+                            If ((indexMenu = menuView.EcranParametrageModele.ListeMenus.Count - 2) Or Not PUBLICATION_CDC_ALIMENT.Disponible) Then
                                 CacherSousMenu()
                                 RaiseEvent BtnTransfertProduitClick()
                             Else
