@@ -714,9 +714,9 @@ Partial Public Class ParamAppli2020
 
     Private Sub ValiderUserProprietaire()
         EcritFunctionName(Reflection.MethodInfo.GetCurrentMethod())
-        ' Both Proprietaire and Utilisateur must be non-null. They are compared by NomPrenom, not
-        ' by code, so two people with the same name hide the button.
-        If view.Proprietaire.NomPrenom <> view.Utilisateur.NomPrenom Then
+        ' With no user the button is hidden, and with no owner it is shown. They are compared by
+        ' NomPrenom, not by code, so two people with the same name hide the button.
+        If Not IsNothing(view.Utilisateur) AndAlso (IsNothing(view.Proprietaire) OrElse view.Proprietaire.NomPrenom <> view.Utilisateur.NomPrenom) Then
             btnAttribuer.Visibility = Windows.Visibility.Visible
         Else
             btnAttribuer.Visibility = Windows.Visibility.Collapsed
