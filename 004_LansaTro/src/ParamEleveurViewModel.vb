@@ -19,8 +19,8 @@ Public Class ParamEleveurViewModel
     Private _model As New EleveurModel
 
     ''' <summary>
-    ''' AfficherEcran sets ActionUtilisateur only. ListeView and the button update read
-    ''' EcranEnCours, which only OpenExploitation, OpenAtelier and OpenRation change.
+    ''' AfficherEcran sets ActionUtilisateur and EcranEnCours. ListeView and the button update read
+    ''' EcranEnCours, which AfficherEcran, OpenExploitation, OpenAtelier and OpenRation change.
     ''' </summary>
     Dim ActionUtilisateur As EtatEcran
     Dim EcranEnCours As EtatEcran
@@ -169,8 +169,8 @@ Public Class ParamEleveurViewModel
     Friend Sub OpenEleveur()
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
-        ' Shows the list screen, not a single farmer's sheet.
-        Me.AfficherEcran(EtatEcran.CONSULTATION_LISTE)
+        ' Shows a single farmer's sheet.
+        Me.AfficherEcran(EtatEcran.CONSULTATION_FICHE)
 
     End Sub
 
@@ -210,6 +210,9 @@ Public Class ParamEleveurViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         ActionUtilisateur = newEcran
+        EcranEnCours = newEcran
+        OnPropertyChanged("ListeView")
+        OnPropertyChanged("ElementView")
 
         Select Case ActionUtilisateur
             Case EtatEcran.CONSULTATION_LISTE
