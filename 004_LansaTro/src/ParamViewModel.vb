@@ -20,7 +20,7 @@ Public Class ParamViewModel
                 If IsNothing(paramPays) Then
                     Dim param As New ParamPays
                     param.Code_pays = CODE_PAYS_BASE
-                    param.Date_maj_pays_txt = DateTime.Parse("15/08/2011")
+                    param.Date_maj_pays_txt = New DateTime(2011, 8, 15)
 
                     db.ParamPays.InsertOnSubmit(param)
                     db.SubmitChanges()
@@ -68,6 +68,7 @@ Public Class ParamViewModel
 
         Dim paramPays = GetParamPays
 
+        If paramPays Is Nothing Then Return Nothing
         Return paramPays.Date_maj_pays_txt
 
     End Function
@@ -76,6 +77,7 @@ Public Class ParamViewModel
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Dim paramRegion = GetParamRegion(codeRegion)
 
+        If paramRegion Is Nothing Then Return Nothing
         Return paramRegion.Date_maj_region_txt
     End Function
 
@@ -116,7 +118,7 @@ Public Class ParamViewModel
                 If IsNothing(paramRegion) Then
                     Dim param As New ParamRegion
                     param.Code_region = codeRegion
-                    param.Date_maj_region_txt = DateTime.Parse("15/08/2011")
+                    param.Date_maj_region_txt = New DateTime(2011, 8, 15)
 
                     db.ParamRegion.InsertOnSubmit(param)
                     db.SubmitChanges()
