@@ -58,6 +58,9 @@ Partial Public Class Param_Abaque
             dgAbaque.ItemsSource = ViewModel.AbaqueEnCours
             dgAbaque.UpdateLayout()
         Catch ex As Exception
+            dgAbaque.ItemsSource = Nothing
+            Call ucBandeauButtons.CacherBtnEnregistrer()
+            modificationApporte = False
             Call Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
         End Try
 
