@@ -143,11 +143,12 @@ Partial Public Class Param_Archivage_Automatique
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             ' Runs only when saving fails; the error has already been shown.
             DiscardInsertsAndDeletes()
+            Return False
         End Try
         ' Reloads both lists from RegionModel, so ModificationApportee starts from no difference.
         ChargerListeElement()
-        ' Returns True even when SubmitChanges threw, so BtnEnregistrerClick still closes the
-        ' page; only a failed duration check keeps it open.
+        ' Returns False when SubmitChanges threw or a duration check failed, which keeps the
+        ' page open.
         Return True
     End Function
 #End Region
@@ -272,8 +273,8 @@ Partial Public Class Param_Archivage_Automatique
 
     Private Sub ClickChkProduit(ByVal sender As Object, ByVal e As RoutedEventArgs)
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        ' Unlike the cell-change handler, the flag stays set after this call, so the next "all"
-        ' event is skipped once.
+        ' As in the cell-change handler, the flag is cleared at the end, so only an "all"
+        ' event raised during this call is skipped.
         MAJLocal = True
         VerifierCheckBoxes()
         If ModificationApportee() Then
@@ -281,6 +282,7 @@ Partial Public Class Param_Archivage_Automatique
         Else
             ucBandeauButtons.CacherBtnEnregistrer()
         End If
+        MAJLocal = False
     End Sub
     Private Sub ClickChkRation(ByVal sender As Object, ByVal e As RoutedEventArgs)
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
@@ -291,6 +293,7 @@ Partial Public Class Param_Archivage_Automatique
         Else
             ucBandeauButtons.CacherBtnEnregistrer()
         End If
+        MAJLocal = False
     End Sub
 #End Region
 
