@@ -39,7 +39,6 @@ Public Class Param_Atelier
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
         End Try
-        Me.lvAtelier.ItemsSource = AtelierViewModel.GetListeElements
     End Sub
 
     Private Sub ActiverSaisie(boolaction As Boolean)
@@ -162,6 +161,7 @@ Public Class Param_Atelier
                             ' A failed save returns False, so the user stays on the form and any
                             ' pending navigation is cancelled.
                             If Not EnregistrerModifications() Then Return False
+                            AfficherEcran(EtatEcran.CONSULTATION_LISTE)
                         Case MessageBoxResult.Cancel
                             Return False
                         Case Else
