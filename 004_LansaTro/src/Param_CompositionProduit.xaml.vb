@@ -237,6 +237,7 @@ Public Class Param_CompositionProduit
                 ' on the shared db does not send them again.
                 GestionBase.DiscardUpdates()
                 GestionBase.DiscardInsertsAndDeletes()
+                Return False
             End Try
         Else
             MsgBox(Traduire("Le taux global n'est pas de 100 %", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
@@ -341,10 +342,23 @@ Public Class Param_CompositionProduit
 
         ' Chargement des composants associés au produit sélectionné
         If Not IsNothing(Me.cboProduits.SelectedItem) Then
-            ' ProduitEnCours becomes the selected product. After reloading, both the grid and
-            ' ComposantsSource hold that product's rows.
-            Me.ProduitEnCours = Me.cboProduits.SelectedItem
-            Me.ChargerComposants()
+            ' The grid receives copies of the selected product's rows, attached to ProduitEnCours.
+            ' ComposantsSource keeps the rows loaded for ProduitEnCours.
+            Dim produitSelectionne = Me.cboProduits.SelectedItem
+            Me.ComposantsEnCours = New List(Of CompositionProduitRegional)
+            For Each composant In (From prod In db.CompositionProduitRegional Where prod.Code_produit_regional_compose = CType(produitSelectionne, ProduitRegional).Code_produit_regional Select prod).ToList()
+                Dim nouveauComposant = New CompositionProduitRegional
+                nouveauComposant.CopyFrom(composant)
+                nouveauComposant.Code_produit_regional_compose = CType(Me.ProduitEnCours, ProduitRegional).Code_produit_regional
+                Me.ComposantsEnCours.Add(nouveauComposant)
+            Next
+            Me.dgComposition.ItemsSource = Me.ComposantsEnCours
+            CalculerTauxGlobal()
+            If ModificationApportee() Then
+                ucBandeauButtons.AfficherBtnEnregistrer()
+            Else
+                ucBandeauButtons.CacherBtnEnregistrer()
+            End If
         End If
 
     End Sub
