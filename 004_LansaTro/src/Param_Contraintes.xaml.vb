@@ -148,6 +148,8 @@ Partial Public Class Param_Contraintes
 
         If Not IsNothing(cboAtelier.SelectedItem) Then
             grdChoix.Visibility = Windows.Visibility.Visible
+            grdChoix.IsEnabled = True
+            grdContraintes.Visibility = Windows.Visibility.Collapsed
             ' OK stays hidden until both a production and a breed are selected again for this
             ' workshop.
             btnOK.Visibility = Windows.Visibility.Collapsed
