@@ -288,6 +288,7 @@ Public Class Param_Critere_Production
         windowVide.Owner = Declarations.MyMainWindow
         windowVide.Content = pageUnite
         windowVide.ShowDialog()
+        windowVide.Content = Nothing
     End Sub
 
     Private Sub LvCritereMouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles lvCritere.MouseDoubleClick

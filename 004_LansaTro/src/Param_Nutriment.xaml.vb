@@ -654,6 +654,7 @@ Partial Public Class Param_Nutriment : Inherits Page
         w.Owner = MyMainWindow
         w.Content = pageUnite
         w.ShowDialog()
+        w.Content = Nothing
 
     End Sub
 
