@@ -119,8 +119,16 @@ Public Class Param_Criteres_Valeurs
     End Sub
 
     Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles dgValeurs.KeyDown
-		' On a template column, any key starts editing and empties the cell's first TextBox, so
-		' typing replaces the value instead of appending to it.
+		' On a template column, a typed key starts editing and empties the cell's first TextBox, so
+		' typing replaces the value instead of appending to it. Navigation keys, F2 and Ctrl
+		' combinations do not.
+		Select Case e.Key
+			Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+				Exit Sub
+		End Select
+		If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
+			Exit Sub
+		End If
 		Dim MyDataGridCell As UIElement = Keyboard.FocusedElement
 
 		If TypeOf MyDataGridCell Is DataGridCell Then
@@ -149,7 +157,9 @@ Public Class Param_Criteres_Valeurs
 				con.Text = ""
 				Exit For
 			Else
+				Dim ueAvant As Visual = ue
 				EnumVisual(lVis, ue)
+				If ue IsNot ueAvant Then Exit For
 			End If
 		Next
 	End Sub
@@ -157,8 +167,8 @@ Public Class Param_Criteres_Valeurs
 	Private Sub MyDataGridKeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles dgValeurs.KeyUp
 		Dim MyDataGridCell As UIElement = Keyboard.FocusedElement
 
-		' F2 gets the same begin-edit-and-clear behaviour as KeyDown. KeyDown does not filter
-		' keys, so F2 reaches this after KeyDown has already run.
+		' F2 gets the same begin-edit-and-clear behaviour as KeyDown. KeyDown lets F2 through, so
+		' it is handled here alone.
 		If e.Key = Key.F2 Then
 
 
@@ -510,7 +520,7 @@ Public Class Param_Criteres_Valeurs
                          Select crit
 
 
-            qry.SingleOrDefault.Valeur_ref = ucSaisieEnvironnement.resultat
+            qry.SingleOrDefault.Valeur_ref = ucSaisiePotentiel.resultat
 
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
