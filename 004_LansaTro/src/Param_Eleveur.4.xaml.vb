@@ -29,7 +29,10 @@ Partial Public Class Param_Eleveur
         Select Case ActionUtilisateur
             Case EtatEcran.CONSULTATION_LISTE
                 ' With nothing selected the screen stays on the list and no state changes.
-                If IsNothing(lvEleveur.SelectedItem) Then Exit Sub
+                If IsNothing(lvEleveur.SelectedItem) Then
+                    System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+                    Exit Sub
+                End If
                 Me.txtbTitre.Text = "Modification Eleveur"
                 ActionUtilisateur = EtatEcran.MODIFICATION
 
@@ -289,18 +292,18 @@ Partial Public Class Param_Eleveur
                 End If
 
             Case EtatEcran.ECRAN_ATELIER
-                If tabRations.Equals(Me.tabcrtlAtelier.SelectedItem) Then
+                If tabRations.Equals(Me.tabcrtlAtelier.SelectedItem) AndAlso Not IsNothing(ucListeCalculsAtelier.SelectedItem) Then
                     message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & ucListeCalculsAtelier.SelectedItem.Nom
                 End If
-                If tabITK.Equals(Me.tabcrtlAtelier.SelectedItem) Then
+                If tabITK.Equals(Me.tabcrtlAtelier.SelectedItem) AndAlso Not IsNothing(lvITK.SelectedItem) Then
                     message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & lvITK.SelectedItem.Nom
                 End If
-                If tabEpuisettes.Equals(Me.tabcrtlAtelier.SelectedItem) Then
+                If tabEpuisettes.Equals(Me.tabcrtlAtelier.SelectedItem) AndAlso Not IsNothing(lvEpuisettes.SelectedItem) Then
                     ' Samplings are identified by their reading date, shown in the current
                     ' culture's short date format.
                     message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & CType(lvEpuisettes.SelectedItem, Epuisette).Date_releve.Value.ToShortDateString
                 End If
-                If tabEvremex.Equals(Me.tabcrtlAtelier.SelectedItem) Then
+                If tabEvremex.Equals(Me.tabcrtlAtelier.SelectedItem) AndAlso Not IsNothing(lvEvremex.SelectedItem) Then
                     message = Traduire("Voulez-vous supprimer l'élément sélectionné ?") & vbCrLf & vbCrLf & lvEvremex.SelectedItem.Nom
                 End If
 
