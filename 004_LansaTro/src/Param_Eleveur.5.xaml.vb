@@ -136,11 +136,10 @@ Partial Public Class Param_Eleveur
                         Return False
                     Else
                         If pageParentITK Then
-                            ' After navigating back to ParentPage, execution still goes on to the
-                            ' save prompt below. Any other sender returns True without being
+                            ' The close button goes back to ParentPage once the save prompt below
+                            ' is answered. Any other sender returns True without being
                             ' asked.
                             If sender.Equals(ucBandeauButtons.btnFermer) Then
-                                NavigationService.Navigate(ParentPage)
                             Else
                                 Return True
                             End If
@@ -152,6 +151,9 @@ Partial Public Class Param_Eleveur
                             ElseIf msg = MsgBoxResult.Cancel Then
                                 Return False
                             End If
+                        End If
+                        If pageParentITK Then
+                            NavigationService.Navigate(ParentPage)
                         End If
 
                         lblNomAtelier.Visibility = Windows.Visibility.Hidden
