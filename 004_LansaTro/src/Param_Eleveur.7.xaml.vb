@@ -108,6 +108,7 @@ Partial Public Class Param_Eleveur
             ' The save button shows only while the profile differs from its saved state.
             If ModificationApportee() Then ucBandeauButtons.AfficherBtnEnregistrer() Else ucBandeauButtons.CacherBtnEnregistrer()
         Else
+            mRaceAtelier.Etat.EstSelectionne = Not mRaceAtelier.Etat.EstSelectionne
             MsgBox(TraitementChaines.Traduire("Vous ne pouvez pas décocher les races pour l'éleveur 'COMMUN'"))
         End If
 
