@@ -201,10 +201,10 @@ Partial Public Class Param_Eleveur
     Private Sub AfficherEcran(ByVal newEcran As EtatEcran)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
-        ' Must be set before the refresh at the end, which reads EcranEnCours to choose the
+        ' Must be set before the refresh at the end, which reads ActionUtilisateur to choose the
         ' buttons.
-        EcranEnCours = newEcran
-        Select Case EcranEnCours
+        ActionUtilisateur = newEcran
+        Select Case ActionUtilisateur
             Case EtatEcran.CONSULTATION_LISTE
                 txtbTitre.Text = TraitementChaines.Traduire("Liste éleveurs", False, False, "")
                 grdListe.Visibility = Windows.Visibility.Visible
@@ -536,8 +536,15 @@ Partial Public Class Param_Eleveur
     ''' Permet la validation dans le dataGrid par appui sur Virgule.
     ''' </summary>
     Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles dgCriteresTechniques.KeyDown, dgCriteresEconomiques.KeyDown, dgCriteresElevage.KeyDown
-        ' Runs for every key pressed; the key itself is not tested here. It acts only when focus
-        ' sits on a cell of a template column.
+        ' Navigation keys, F2 and Ctrl combinations keep the default behaviour. Other keys act
+        ' only when focus sits on a cell of a template column.
+        Select Case e.Key
+            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+                Exit Sub
+        End Select
+        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
+            Exit Sub
+        End If
         Dim fe As UIElement = Keyboard.FocusedElement
 
         If TypeOf fe Is DataGridCell AndAlso TypeOf CType(fe, DataGridCell).Column Is DataGridTemplateColumn Then
