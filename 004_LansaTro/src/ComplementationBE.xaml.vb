@@ -223,7 +223,9 @@ Public Class ComplementationBE
                 dawintexte.Text = ""
                 Exit For
             Else
+                Dim ueAvant As Visual = ue
                 EnumVisual(childVisual, ue)
+                If ue IsNot ueAvant Then Exit For
             End If
 
         Next i

@@ -32,11 +32,13 @@ Partial Public Class Param_Eleveur
                 Dim tstTxt As TextBox = mChildVisual
                 ue = tstTxt
                 tstTxt.Text = ""
-                ' This stops only the loop at the current depth. Outer levels keep scanning their
-                ' remaining children.
+                ' This stops the loop at the current depth. Outer levels stop as well once ue has
+                ' changed.
                 Exit For
             Else
+                Dim ueAvant As Visual = ue
                 EnumVisual(mChildVisual, ue)
+                If ue IsNot ueAvant Then Exit For
             End If
         Next i
 

@@ -1074,8 +1074,8 @@ Namespace Produits.View
 
         ''' <summary>
         ''' This walks the visual tree depth-first and stores a TextBox in ue, clearing its text.
-        ''' Exit Sub leaves only the current level, so the search carries on in the parent loops. If
-        ''' no TextBox exists, ue is left unchanged.
+        ''' The search stops at the first TextBox found, at every level. If no TextBox exists, ue is
+        ''' left unchanged.
         ''' </summary>
         Private Sub EnumVisual(ByVal myVisual As UIElement, ByRef ue As UIElement)
             If Not IsNothing(myVisual) Then
@@ -1088,7 +1088,9 @@ Namespace Produits.View
                         tb.Text = ""
                         Exit Sub
                     End If
+                    Dim ueAvant As UIElement = ue
                     EnumVisual(childVisual, ue)
+                    If ue IsNot ueAvant Then Exit Sub
                 Next
             End If
         End Sub
