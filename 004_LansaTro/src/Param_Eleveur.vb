@@ -227,7 +227,7 @@ Partial Public Class Param_Eleveur
         vlWindow.Content = ajoutEvremex
         ajoutEvremex.Init(newRecette, Me)
         vlWindow.ShowDialog()
-        ChargerListeCalculs(grdAtelier.Visibility = Windows.Visibility.Visible)
+        ChargerListeEvremex()
     End Sub
     Private Sub ModifierRation(newCalcul As Calcul, conserverNutriments As Boolean)
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
