@@ -20,6 +20,7 @@ Class Param_Eolia_ITK
     Private EoliaITKSource As List(Of ProduitEolia)
 
     Private ListeProduitsEoliaParDefaut As List(Of ProduitEolia)
+    Private SauvegardeReussie As Boolean
 #End Region
 
 
@@ -220,12 +221,15 @@ Class Param_Eolia_ITK
 
         Call SauvegarderProduitsITK()
 
+        If Not SauvegardeReussie Then
+            Return False
+        End If
 
         Call ucBandeauButtons.CacherBtnEnregistrer()
 
 
-        ' Save errors are caught and reported inside SauvegarderProduitsITK, so this always
-        ' returns True and callers go on to close.
+        ' Save errors are caught and reported inside SauvegarderProduitsITK; this returns False
+        ' when the save failed, so callers stay on the editor.
         Return True
 
     End Function
@@ -234,6 +238,7 @@ Class Param_Eolia_ITK
 
         Call EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
+        SauvegardeReussie = False
         Try
             Dim listeProduitsEolia As New List(Of ProduitEoliaEtapeITK)
             ' Iterates every product shown in the grid, not only the loaded ones. The EstAdapte
@@ -252,18 +257,26 @@ Class Param_Eolia_ITK
                 End If
             Next
 
-            ' The stored links for this step, region and country are deleted and committed before
-            ' any insert is queued. Saving therefore replaces the whole set, and a product left
-            ' unchecked is simply not recreated.
-            db.ProduitEoliaEtapeITK.DeleteAllOnSubmit(From pe As ProduitEoliaEtapeITK In db.ProduitEoliaEtapeITK Where pe.Code_etape_itk = CType(cboEtape.SelectedItem, EtapeITK).Code_etape_ITK And pe.Code_region = CType(cboRegion.SelectedItem, Region).Code_region And pe.Code_pays = CType(cboPays.SelectedItem, Pays).Code_pays)
-            db.SubmitChanges()
+            ' The stored links for this step, region and country are deleted and submitted before
+            ' any insert is queued, within one transaction. Saving therefore replaces the whole set,
+            ' and a product left unchecked is simply not recreated.
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
+            Try
+                db.ProduitEoliaEtapeITK.DeleteAllOnSubmit(From pe As ProduitEoliaEtapeITK In db.ProduitEoliaEtapeITK Where pe.Code_etape_itk = CType(cboEtape.SelectedItem, EtapeITK).Code_etape_ITK And pe.Code_region = CType(cboRegion.SelectedItem, Region).Code_region And pe.Code_pays = CType(cboPays.SelectedItem, Pays).Code_pays)
+                db.SubmitChanges()
 
-            For Each prodetITK In listeProduitsEolia
-                prodetITK.Statut = 1
-                db.ProduitEoliaEtapeITK.InsertOnSubmit(prodetITK)
-            Next
+                For Each prodetITK In listeProduitsEolia
+                    prodetITK.Statut = 1
+                    db.ProduitEoliaEtapeITK.InsertOnSubmit(prodetITK)
+                Next
 
-            db.SubmitChanges()
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                FinirTransaction(connexionOuverteIci)
+            End Try
+
+            SauvegardeReussie = True
 
         Catch ex As Exception
             Call ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
@@ -321,7 +334,7 @@ Class Param_Eolia_ITK
                     Exit Sub
                 Else
 
-                    Call ucBandeauButtons.AfficherBtnEnregistrer()
+                    Call ucBandeauButtons.CacherBtnEnregistrer()
 
                     Me.DataContext = Nothing
                 End If
@@ -356,13 +369,14 @@ Class Param_Eolia_ITK
 
         Call ucBandeauButtons.AfficherBtnEnregistrer()
         ' The checkbox binding is OneWay, so the click has to copy IsChecked back to the item
-        ' itself. The selected row is taken to be the clicked one.
-        CType(Me.dgProduitsEolia.SelectedItem, ProduitEolia).EstAdapte = CType(sender, CheckBox).IsChecked.Value
+        ' itself. The row is taken from the clicked checkbox's data context.
+        Dim produit As ProduitEolia = CType(CType(sender, CheckBox).DataContext, ProduitEolia)
+        produit.EstAdapte = CType(sender, CheckBox).IsChecked.Value
 
-        If Not CType(Me.dgProduitsEolia.SelectedItem, ProduitEolia).EstAdapte Then
+        If Not produit.EstAdapte Then
             ' Keeps the default list limited to adapted products, so unchecking Adapté frees a
             ' slot under the four-product limit.
-            ListeProduitsEoliaParDefaut.Remove(Me.dgProduitsEolia.SelectedItem)
+            ListeProduitsEoliaParDefaut.Remove(produit)
         End If
         Call Me.dgProduitsEolia.Items.Refresh()
 
@@ -374,6 +388,7 @@ Class Param_Eolia_ITK
         Call EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         Call ucBandeauButtons.AfficherBtnEnregistrer()
+        Dim produit As ProduitEolia = CType(CType(sender, CheckBox).DataContext, ProduitEolia)
 
         ' GetValueOrDefault treats an indeterminate checkbox as unchecked.
         If CType(sender, CheckBox).IsChecked.GetValueOrDefault Then
@@ -385,14 +400,14 @@ Class Param_Eolia_ITK
                 System.Windows.MessageBox.Show(Traduire("Vous ne pouvez choisir que 4 produits", False, False, ""), NOM_APPLI_AFFICHAGE)
             Else
 
-                ListeProduitsEoliaParDefaut.Add(Me.dgProduitsEolia.SelectedItem)
+                ListeProduitsEoliaParDefaut.Add(produit)
             End If
         Else
-            ListeProduitsEoliaParDefaut.Remove(Me.dgProduitsEolia.SelectedItem)
+            ListeProduitsEoliaParDefaut.Remove(produit)
         End If
         ' Runs after the checkbox may have been reset at the four-product limit, so a rejected
         ' click stores False on the item.
-        CType(Me.dgProduitsEolia.SelectedItem, ProduitEolia).EstParDefaut = CType(sender, CheckBox).IsChecked.Value
+        produit.EstParDefaut = CType(sender, CheckBox).IsChecked.Value
 
         Call Me.dgProduitsEolia.Items.Refresh()
     End Sub
