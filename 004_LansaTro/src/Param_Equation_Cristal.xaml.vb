@@ -20,6 +20,7 @@ Partial Public Class Param_Equation_Cristal
     Private ProductionEnCours As Production
     Private EquationEnCours As List(Of EquationBesoinOligo)
     Private EquationSource As List(Of EquationBesoinOligo)
+    Private SauvegardeReussie As Boolean
     ' ****************************************************************************************************************
 
 
@@ -77,6 +78,9 @@ Partial Public Class Param_Equation_Cristal
         EcritFunctionName(MethodBase.GetCurrentMethod)
 
         SauvegarderValeurs()
+        If Not SauvegardeReussie Then
+            Return False
+        End If
 
         ucBandeauButtons.CacherBtnEnregistrer()
 
@@ -104,6 +108,7 @@ Partial Public Class Param_Equation_Cristal
 
     Private Sub SauvegarderValeurs()
         EcritFunctionName(MethodBase.GetCurrentMethod)
+        SauvegardeReussie = False
 
         Try
             Dim itm As EquationBesoinOligo
@@ -116,21 +121,28 @@ Partial Public Class Param_Equation_Cristal
                 End If
             Next
 
-            ' Every stored equation of the current production is deleted and committed before the
-            ' kept rows are inserted, so rows removed or emptied in the grid do not survive a
-            ' save. ProductionEnCours must be set before this runs.
-            db.EquationBesoinOligo.DeleteAllOnSubmit(From eq In db.EquationBesoinOligo Where eq.Code_production = ProductionEnCours.Code_production)
-            db.SubmitChanges()
+            ' Every stored equation of the current production is deleted and submitted before the
+            ' kept rows are inserted, inside one transaction, so rows removed or emptied in the grid
+            ' do not survive a save and a failed insert rolls the deletes back. ProductionEnCours
+            ' must be set before this runs.
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
+            Try
+                db.EquationBesoinOligo.DeleteAllOnSubmit(From eq In db.EquationBesoinOligo Where eq.Code_production = ProductionEnCours.Code_production)
+                db.SubmitChanges()
 
-            For Each eq As EquationBesoinOligo In listeSauve
+                For Each eq As EquationBesoinOligo In listeSauve
 
-                ' Every saved row is stored with status 1.
-                eq.Statut = 1
+                    ' Every saved row is stored with status 1.
+                    eq.Statut = 1
 
-                db.EquationBesoinOligo.InsertOnSubmit(eq)
-            Next
+                    db.EquationBesoinOligo.InsertOnSubmit(eq)
+                Next
 
-            db.SubmitChanges()
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                FinirTransaction(connexionOuverteIci)
+            End Try
 
 
             ' Copying the edited values into the snapshot makes ModificationApportee report no
@@ -138,6 +150,7 @@ Partial Public Class Param_Equation_Cristal
             For i As Integer = 0 To EquationEnCours.Count - 1
                 EquationSource(i).CopyFrom(EquationEnCours(i))
             Next
+            SauvegardeReussie = True
 
         Catch ex As Exception
             ErrorMessage(ex, MethodBase.GetCurrentMethod)

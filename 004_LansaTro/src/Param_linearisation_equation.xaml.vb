@@ -9,6 +9,7 @@ Public Class Param_linearisation_equation
 
     Private EquationEnCours As List(Of EquationLinearisationCI)
     Private EquationSource As List(Of EquationLinearisationCI)
+    Private SauvegardeReussie As Boolean
 
 #End Region
 
@@ -73,6 +74,7 @@ Public Class Param_linearisation_equation
     Private Function EnregistrerModifications() As Boolean
 
         SauvegarderValeurs()
+        If Not SauvegardeReussie Then Return False
         ucBandeauButtons.CacherBtnEnregistrer()
 
         Return True
@@ -80,6 +82,7 @@ Public Class Param_linearisation_equation
     End Function
 
     Private Sub SauvegarderValeurs()
+        SauvegardeReussie = False
         Try
             Dim valeurASauvegarder = New List(Of EquationLinearisationCI)
             For Each eq As EquationLinearisationCI In dgValeurs.ItemsSource
@@ -88,15 +91,22 @@ Public Class Param_linearisation_equation
                 End If
             Next
             ' Every stored row is deleted and only the non-empty equations are inserted again, so
-            ' an equation emptied in the grid leaves no row for its category.
-            Dim a = From eq In db.EquationLinearisationCI Select eq
-            db.EquationLinearisationCI.DeleteAllOnSubmit(a)
-            db.SubmitChanges()
-            For Each eq In valeurASauvegarder
-                eq.Statut = 1
-                db.EquationLinearisationCI.InsertOnSubmit(eq)
-            Next
-            db.SubmitChanges()
+            ' an equation emptied in the grid leaves no row for its category. Both run inside one
+            ' transaction, so a failed insert rolls the deletes back.
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
+            Try
+                Dim a = From eq In db.EquationLinearisationCI Select eq
+                db.EquationLinearisationCI.DeleteAllOnSubmit(a)
+                db.SubmitChanges()
+                For Each eq In valeurASauvegarder
+                    eq.Statut = 1
+                    db.EquationLinearisationCI.InsertOnSubmit(eq)
+                Next
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                FinirTransaction(connexionOuverteIci)
+            End Try
 
             'Fusion de EquationEnCours et EquationSource pour que EquationSource soit bien à jour
             For x = 0 To EquationEnCours.Count - 1
@@ -104,6 +114,7 @@ Public Class Param_linearisation_equation
                 ' next edit.
                 EquationSource(x).CopyFrom(EquationEnCours(x))
             Next
+            SauvegardeReussie = True
         Catch ex As Exception
             ' On failure the copy back to EquationSource is skipped, so the edits still count as
             ' unsaved.

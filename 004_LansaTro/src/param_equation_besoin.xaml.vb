@@ -17,6 +17,7 @@ Partial Public Class Param_equation_besoin
     Private PhaseEnCours As Phase
     Private EquationEnCours As List(Of EquationBesoinMineral)
     Private EquationSource As List(Of EquationBesoinMineral)
+    Private SauvegardeReussie As Boolean
 
 #End Region
 
@@ -110,12 +111,14 @@ Partial Public Class Param_equation_besoin
     Private Function EnregistrerModifications() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         SauvegarderValeurs()
+        If Not SauvegardeReussie Then Return False
         Me.ucBandeauButtons.CacherBtnEnregistrer()
         Return True
     End Function
 
     Private Sub SauvegarderValeurs()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        SauvegardeReussie = False
         Try
             Dim EQBesEnCours As List(Of EquationBesoinMineral) = New List(Of EquationBesoinMineral)
             Dim [lib] As EquationBesoinMineral
@@ -126,22 +129,29 @@ Partial Public Class Param_equation_besoin
                     EQBesEnCours.Add([lib])
                 End If
             Next
-            ' Every stored equation for this production, option and phase is deleted and committed
-            ' before the inserts. The kept rows reuse the same keys, so the deletes must reach the
-            ' database first.
-            db.EquationBesoinMineral.DeleteAllOnSubmit(From eq In db.EquationBesoinMineral Where eq.Code_production = ProductionEnCours.Code_production And eq.Code_option_calcul_mineral = OptionCalculEnCours.Code_option_calcul_mineral And eq.Code_phase = PhaseEnCours.Code_phase)
-            db.SubmitChanges()
-            For Each EQbES As EquationBesoinMineral In EQBesEnCours
-                EQbES.Statut = 1
-                db.EquationBesoinMineral.InsertOnSubmit(EQbES)
-            Next EQbES
-            db.SubmitChanges()
+            ' Every stored equation for this production, option and phase is deleted and submitted
+            ' before the inserts, inside one transaction. The kept rows reuse the same keys, so the
+            ' deletes must reach the database first; a failed insert rolls them back.
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
+            Try
+                db.EquationBesoinMineral.DeleteAllOnSubmit(From eq In db.EquationBesoinMineral Where eq.Code_production = ProductionEnCours.Code_production And eq.Code_option_calcul_mineral = OptionCalculEnCours.Code_option_calcul_mineral And eq.Code_phase = PhaseEnCours.Code_phase)
+                db.SubmitChanges()
+                For Each EQbES As EquationBesoinMineral In EQBesEnCours
+                    EQbES.Statut = 1
+                    db.EquationBesoinMineral.InsertOnSubmit(EQbES)
+                Next EQbES
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                FinirTransaction(connexionOuverteIci)
+            End Try
             Dim i As Integer
             ' This runs only after both submits succeed, so it makes the edited values the new
             ' baseline. If saving fails, the page keeps reporting unsaved changes.
             For i = 0 To Me.EquationEnCours.Count - 1
                 Me.EquationSource(i).CopyFrom(Me.EquationEnCours(i))
             Next i
+            SauvegardeReussie = True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             DiscardInsertsAndDeletes()
