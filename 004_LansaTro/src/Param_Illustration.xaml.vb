@@ -216,10 +216,10 @@ Public Class Param_Illustration
                     strMessage = Traduire("Impossible de supprimer illustrations : ") & vbNewLine & nbBouton & Message_nbBouton & vbNewLine & Traduire("un bouton au moins en fait partie !")
                 End If
                 If Message_nbIndicateur <> "" Then
-                    strMessage = Traduire("Impossible de supprimer illustrations : ") & vbNewLine & nbBouton & Message_nbIndicateur & vbNewLine & Traduire("un indicateur au moins en fait partie !")
+                    strMessage = strMessage & Traduire("Impossible de supprimer illustrations : ") & vbNewLine & Message_nbIndicateur & vbNewLine & Traduire("un indicateur au moins en fait partie !") & vbNewLine
                 End If
                 If Message_nbLogo <> "" Then
-                    strMessage = Traduire("Impossible de supprimer illustrations : ") & vbNewLine & nbBouton & Message_nbLogo & vbNewLine & Traduire("un logo au moins en fait partie !")
+                    strMessage = strMessage & Traduire("Impossible de supprimer illustrations : ") & vbNewLine & Message_nbLogo & vbNewLine & Traduire("un logo au moins en fait partie !")
                 End If
                 MsgBox(strMessage)
             End If
