@@ -65,29 +65,38 @@ Public Class IndicateurProductionRepository
     End Function
 
     ''' <summary>
-    ''' Replaces the indicator's rows with the active rows of the list, each under codeIndicateur.
+    ''' Replaces the indicator's rows with the active rows of the list, each under codeIndicateur,
+    ''' inside one transaction. Returns False when the save failed, the stored rows then kept.
     ''' </summary>
-    Public Shared Sub SauvegarderProduction(liste As IList, codeIndicateur As Integer)
+    Public Shared Function SauvegarderProduction(liste As IList, codeIndicateur As Integer) As Boolean
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod())
         Try
-            db.IndicateurProduction.DeleteAllOnSubmit(From ip As IndicateurProduction In db.IndicateurProduction
-                                                      Where ip.Code_indicateur = codeIndicateur)
-            db.SubmitChanges()
-            For Each ligne As IndicateurProduction In liste
-                If ligne.EstActive Then
-                    Dim nouvelle As New IndicateurProduction
-                    nouvelle.CopyFrom(ligne)
-                    nouvelle.Code_indicateur = codeIndicateur
-                    nouvelle.Statut = 1
-                    db.IndicateurProduction.InsertOnSubmit(nouvelle)
-                End If
-            Next
-            db.SubmitChanges()
+            Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
+            Try
+                db.IndicateurProduction.DeleteAllOnSubmit(From ip As IndicateurProduction In db.IndicateurProduction
+                                                          Where ip.Code_indicateur = codeIndicateur)
+                db.SubmitChanges()
+                For Each ligne As IndicateurProduction In liste
+                    If ligne.EstActive Then
+                        Dim nouvelle As New IndicateurProduction
+                        nouvelle.CopyFrom(ligne)
+                        nouvelle.Code_indicateur = codeIndicateur
+                        nouvelle.Statut = 1
+                        db.IndicateurProduction.InsertOnSubmit(nouvelle)
+                    End If
+                Next
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                GestionBase.FinirTransaction(connexionOuverteIci)
+            End Try
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod())
             GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+        Return True
+    End Function
 
 End Class

@@ -83,8 +83,7 @@ Partial Public Class Param_Indicateur
             IndicateurSource.CopyFrom(IndicateurEnCours)
             Try
                 If IndicateurRepository.AjouterElement(IndicateurSource) Then
-                    SauvegarderProduction()
-                    Return True
+                    Return SauvegarderProduction()
                 End If
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
@@ -135,8 +134,7 @@ Partial Public Class Param_Indicateur
                     IndicateurSource.CopyFrom(IndicateurEnCours)
                     db.SubmitChanges()
                 End If
-                SauvegarderProduction()
-                Return True
+                Return SauvegarderProduction()
             End If
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
@@ -157,8 +155,8 @@ Partial Public Class Param_Indicateur
             ' one.
             For Each ind As Indicateur In lvIndicateurs.SelectedItems
                 IndicateurEnCours.CopyFrom(ind)
-                If IndicateurProductionRepository.IsIndicateurAtelierUtilise(IndicateurEnCours.Code_indicateur) Then
-                    If IndicateurProductionRepository.IsIndicateurAtelierUtilise(IndicateurEnCours.Code_indicateur) Then
+                If Not IndicateurProductionRepository.IsIndicateurAtelierUtilise(IndicateurEnCours.Code_indicateur) Then
+                    If Not IndicateurProductionRepository.GetListeElements().Any(Function(p) p.Code_indicateur = IndicateurEnCours.Code_indicateur) Then
                         IndicateurRepository.SupprimerElement(ind)
                     Else
                         ProductionUtilise &= ind.Nom & vbNewLine
@@ -233,12 +231,13 @@ Partial Public Class Param_Indicateur
     ''' <summary>
     ''' sauvegarde la liste de valeur prod selectionnée
     ''' </summary>
-    Private Sub SauvegarderProduction()
+    Private Function SauvegarderProduction() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             ' The grid's ItemsSource (ProdValeursEnCours) is passed whole, inactive rows included,
-            ' with the indicator code as it stands after SetCodeIndicateur.
-            IndicateurProductionRepository.SauvegarderProduction(dgProduction.ItemsSource, IndicateurEnCours.Code_indicateur)
+            ' with the indicator code as it stands after SetCodeIndicateur. A failed save is
+            ' reported by the repository and returns False.
+            If Not IndicateurProductionRepository.SauvegarderProduction(dgProduction.ItemsSource, IndicateurEnCours.Code_indicateur) Then Return False
             ' Copies saved values back into the source rows so ModificationApportee reports no
             ' change after a save. Needs both lists to have the same length and order.
             For i = 0 To ProdValeursEnCours.Count - 1
@@ -249,8 +248,10 @@ Partial Public Class Param_Indicateur
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+        Return True
+    End Function
 
 #End Region
 
@@ -446,9 +447,9 @@ Partial Public Class Param_Indicateur
         Else : ucBandeauButtons.CacherBtnEnregistrer()
         End If
         If bool Then
-            dgProduction.DataContext.Etat.EstActive = True
+            CType(CType(sender, FrameworkElement).DataContext, IndicateurProduction).EstActive = True
         Else
-            dgProduction.DataContext.Etat.EstActive = False
+            CType(CType(sender, FrameworkElement).DataContext, IndicateurProduction).EstActive = False
         End If
     End Sub
     ''' <summary>
@@ -725,13 +726,13 @@ Partial Public Class Param_Indicateur
                 dgProduction.Columns(8).Visibility = Windows.Visibility.Collapsed
                 dgProduction.Columns(9).Visibility = Windows.Visibility.Collapsed
             Case 1
-                dgProduction.Columns(7).Visibility = Windows.Visibility.Collapsed
+                dgProduction.Columns(7).Visibility = Windows.Visibility.Visible
                 dgProduction.Columns(8).Visibility = Windows.Visibility.Collapsed
-                dgProduction.Columns(9).Visibility = Windows.Visibility.Visible
+                dgProduction.Columns(9).Visibility = Windows.Visibility.Collapsed
             Case 2
-                dgProduction.Columns(7).Visibility = Windows.Visibility.Collapsed
+                dgProduction.Columns(7).Visibility = Windows.Visibility.Visible
                 dgProduction.Columns(8).Visibility = Windows.Visibility.Visible
-                dgProduction.Columns(9).Visibility = Windows.Visibility.Visible
+                dgProduction.Columns(9).Visibility = Windows.Visibility.Collapsed
             Case 3
                 dgProduction.Columns(7).Visibility = Windows.Visibility.Visible
                 dgProduction.Columns(8).Visibility = Windows.Visibility.Visible
