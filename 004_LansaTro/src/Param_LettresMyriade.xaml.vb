@@ -28,6 +28,11 @@ Partial Public Class Param_LettresMyriade
     ''' </summary>
     ''' <remarks></remarks>
     Private LettresSource As List(Of LettreCarte)
+    ''' <summary>
+    ''' indique si le dernier enregistrement a réussi
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private SauvegardeReussie As Boolean
 
 
     ''' <summary>
@@ -153,11 +158,12 @@ Partial Public Class Param_LettresMyriade
 
         'sauvegarde
         SauvegarderLettres()
+        If Not SauvegardeReussie Then
+            Return False
+        End If
 
-        'ok dans tous les cas
         ucBandeauButtons.CacherBtnEnregistrer()
-        ' This returns True even when SauvegarderLettres hit an error, so callers always go on to
-        ' close.
+        ' This returns False when SauvegarderLettres hit an error, so callers do not close.
         Return True
     End Function
 
@@ -169,6 +175,7 @@ Partial Public Class Param_LettresMyriade
     Private Sub SauvegarderLettres()
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
+        SauvegardeReussie = False
 
         Try
 
@@ -178,27 +185,34 @@ Partial Public Class Param_LettresMyriade
                                        Select lc2 = CType(lc, LettreCarte)
                                        Where ((lc2.Code_categorie <> 0) AndAlso (lc2.Nom <> "")
                                     )).ToList
-            'suppression de toutes les lettres du datagrid en base
-            db.LettreCarte.DeleteAllOnSubmit(db.LettreCarte)
-            ' The delete is submitted on its own, before any insert, so every stored letter is
-            ' gone before the kept rows are written back.
-            db.SubmitChanges()
+            ' The delete is submitted on its own, before any insert, inside one transaction, so a
+            ' failed insert rolls the deletion of the stored letters back.
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
+            Try
+                'suppression de toutes les lettres du datagrid en base
+                db.LettreCarte.DeleteAllOnSubmit(db.LettreCarte)
+                db.SubmitChanges()
 
 
-            For Each l As LettreCarte In listeLettresExistantes
-                l.Statut = 1
-                'ajout en base
-                db.LettreCarte.InsertOnSubmit(l)
-            Next
+                For Each l As LettreCarte In listeLettresExistantes
+                    l.Statut = 1
+                    'ajout en base
+                    db.LettreCarte.InsertOnSubmit(l)
+                Next
 
-            'validation
-            db.SubmitChanges()
+                'validation
+                db.SubmitChanges()
+                db.Transaction.Commit()
+            Finally
+                FinirTransaction(connexionOuverteIci)
+            End Try
+            SauvegardeReussie = True
 
         Catch ex As Exception
 
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
-            ' Pending inserts and deletes are discarded and the error is only logged. The caller
-            ' is not told that the save failed.
+            ' Pending inserts and deletes are discarded and the error is logged. The caller
+            ' sees SauvegardeReussie left False.
             Call GestionBase.DiscardInsertsAndDeletes()
             Exit Sub
         End Try
@@ -233,7 +247,6 @@ Partial Public Class Param_LettresMyriade
             Else
                 ucBandeauButtons.CacherBtnEnregistrer()
                 Me.DataContext = Nothing
-                Return True
 
             End If
         End If
