@@ -58,6 +58,9 @@ Public Class Param_Ordre_Affichage
             Me.DataContext = ListeCategoriesEnCours
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            ListeCategoriesSource = New List(Of Categorie)
+            ListeCategoriesEnCours = New List(Of Categorie)
+            Me.lvCategories.ItemsSource = ListeCategoriesEnCours
         End Try
     End Sub
 
@@ -123,7 +126,10 @@ Public Class Param_Ordre_Affichage
             'Proposer d'enregistrer les modifications
             Retour = MessageBox.Show(TraitementChaines.Traduire("Voulez-vous enregistrer les modifications apportées  ?", False, False, ""), Declarations.NOM_APPLI_AFFICHAGE, MessageBoxButton.YesNoCancel)
             If Retour = Windows.MessageBoxResult.Yes Then
-                EnregistrerModifications()
+                If EnregistrerModifications() Then
+                    'Revenir sur la page d'accueil
+                    Me.NavigationService.Navigate(Declarations.GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
+                End If
             ElseIf Retour = Windows.MessageBoxResult.Cancel Then
                 Exit Sub
             Else
