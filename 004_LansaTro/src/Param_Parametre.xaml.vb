@@ -217,7 +217,6 @@ Class Param_Parametre
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         AfficherEcran(Declarations.EtatEcran.CONSULTATION_FICHE)
-        ActiverSaisie(False)
         MiseAJourAffichageBoutonAction()
         ' The returned parameter becomes the binding source for the form. The workshop, net-type
         ' and type controls are filled only after it is set.
@@ -225,6 +224,7 @@ Class Param_Parametre
         ChargerListeAteliers()
         ChargerListeTypeEpuisettes()
         ChargerTypeParametre()
+        ActiverSaisie(False)
 
         lblasterisqueNom.Visibility = Windows.Visibility.Collapsed
         lblasterisqueUnite.Visibility = Windows.Visibility.Collapsed
@@ -516,6 +516,7 @@ Class Param_Parametre
         win.Owner = MyMainWindow
         win.Content = pageUnite
         win.ShowDialog()
+        win.Content = Nothing
     End Sub
 
     Private Sub LvParametreMouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles lvParametre.MouseDoubleClick
