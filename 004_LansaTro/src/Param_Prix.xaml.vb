@@ -84,6 +84,9 @@ Public Class Param_Prix
         Try
             ' One column per price type is appended after the fixed Produit column, in TypesPrix
             ' order, with the short name as header.
+            While dgPrix.Columns.Count > 1
+                dgPrix.Columns.RemoveAt(dgPrix.Columns.Count - 1)
+            End While
             For Each tp As TypePrix In TypesPrix
                 Dim nouvelleColonne As New DataGridTextColumn
                 nouvelleColonne.Binding = New System.Windows.Data.Binding("Binding ProduitX.Nom")
@@ -105,9 +108,9 @@ Public Class Param_Prix
                                                 Where prix.Code_produit = prodeleveur.Code_produit And prix.Code_user = prodeleveur.Code_user
                                                 Select prix Order By prix.Date_prix Descending).ToList
                 ' A product with no price gets no row in TableTarifsEleveur.
-                If TarifsProduitSansTriDate.Count > 0 Then
-                    TableTarifsEleveur.Add(TarifsProduitSansTriDate(0))
-                End If
+                For Each groupe In TarifsProduitSansTriDate.GroupBy(Function(p) p.Code_type_prix)
+                    TableTarifsEleveur.Add(groupe.First)
+                Next
 
             Next
 
