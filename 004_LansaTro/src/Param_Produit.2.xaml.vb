@@ -539,7 +539,9 @@ Partial Public Class Param_Produit
                                     result = MessageBox.Show(TraitementChaines.Traduire("Voulez-vous ne valider ces valeurs que pour le calcul en cours (OUI)") & TraitementChaines.Traduire(" ou définitivement (NON) ?"), Declarations.NOM_APPLI_AFFICHAGE, MessageBoxButton.YesNoCancel)
                                     If result = MessageBoxResult.Yes Then
                                         SauvegardeProduitCalcul = True
-                                        EnregistrerModifications(True)
+                                        If Not EnregistrerModifications(True) Then
+                                            Return False
+                                        End If
                                     ElseIf result = MessageBoxResult.No Then
                                         SauvegardeProduitCalcul = False
                                         If Not SauvegarderProduitRation() Then
@@ -589,17 +591,17 @@ Partial Public Class Param_Produit
                             Dim codeIngestibilite As Integer
                             ' The ingestibility defaults to the library product's. It is replaced
                             ' by the ration product's when one was loaded and changed.
-                            If Not IsNothing(produitRation.ProduitCalculInfoX.IngestibiliteX) Then
+                            If Not IsNothing(produitRation) AndAlso Not IsNothing(produitRation.ProduitCalculInfoX.IngestibiliteX) Then
                                 codeIngestibilite = produitRation.ProduitCalculInfoX.IngestibiliteX.Code_ingestibilite
                             Else
                                 codeIngestibilite = ViewModel.ProduitEnCours.Code_ingestibilite
                             End If
 
                             ' The ration list takes its prices from the library product when the
-                            ' save was permanent. When the save was for the calculation only, it
-                            ' takes prices from produitRation and the name from
+                            ' save was permanent or no ration product was loaded. When the save was for
+                            ' the calculation only, it takes prices from produitRation and the name from
                             ' produitRationSource.
-                            If Not SauvegardeProduitCalcul Then
+                            If Not SauvegardeProduitCalcul OrElse IsNothing(produitRation) Then
                                 rationEnCours.RafraichitListeProduits(CType(ViewModel, ProduitViewModel).ProduitEnCours.Code_produit, codeIngestibilite,
                                                                        ViewModel.ProduitEnCours.Prix_ms, ViewModel.ProduitEnCours.prix_kg, ViewModel.ProduitEnCours.Nom)
                             Else
