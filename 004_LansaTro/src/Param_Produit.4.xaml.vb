@@ -289,8 +289,10 @@ Partial Public Class Param_Produit
         If Not IsNothing(produitRation) Then
             ' In a ration context the choice goes to the ration product and its code is kept in
             ' step; otherwise it goes to the product being edited.
-            produitRation.ProduitCalculInfoX.IngestibiliteX = CType(cboIngestibilite.SelectedItem, Ingestibilite)
-            produitRation.ProduitCalculInfoX.Code_ingestibilite = produitRation.ProduitCalculInfoX.IngestibiliteX.Code_ingestibilite
+            If Not IsNothing(cboIngestibilite.SelectedItem) Then
+                produitRation.ProduitCalculInfoX.IngestibiliteX = CType(cboIngestibilite.SelectedItem, Ingestibilite)
+                produitRation.ProduitCalculInfoX.Code_ingestibilite = produitRation.ProduitCalculInfoX.IngestibiliteX.Code_ingestibilite
+            End If
         Else
 
             ' Nothing is written while the combo has no list or no selection.
