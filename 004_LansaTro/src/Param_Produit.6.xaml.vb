@@ -116,9 +116,9 @@ Partial Public Class Param_Produit
         wvAffichageProduits.Owner = MyMainWindow
         wvAffichageProduits.Content = paramCompositionProduit
         wvAffichageProduits.ShowInTaskbar = True
-        ' Show does not wait, so the total below is read as soon as the window is open. The window
-        ' stays open whatever the result.
-        wvAffichageProduits.Show()
+        ' ShowDialog waits, so the total below is read once the window is closed. The result
+        ' does not reopen it.
+        wvAffichageProduits.ShowDialog()
 
         ' The composition must total exactly 100 for nutrients to be deduced.
         If paramCompositionProduit.txtTauxGlobal.Text = 100 Then
