@@ -501,7 +501,7 @@ Public Class Param_Produit_Eolia
 
             ' Appends one name per line to the prompt. For example, with products A and B the text
             ' ends with "A" & vbCrLf & "B" & vbCrLf.
-            Message = lvProduitEolia.SelectedItems.Cast(Of Production)().Aggregate(Message, Function(ByVal current As String, ByVal item As Production) current & item.Nom & vbCrLf)
+            Message = lvProduitEolia.SelectedItems.Cast(Of ProduitEolia)().Aggregate(Message, Function(ByVal current As String, ByVal item As ProduitEolia) current & item.Nom & vbCrLf)
 
         End If
 
