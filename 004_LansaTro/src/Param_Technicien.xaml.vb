@@ -459,6 +459,9 @@ Public Class Param_Technicien
                     Return True
 
                 Else
+                    If TypeOf (ParentPage) Is ParamApplication Or TypeOf (ParentPage) Is ParamAppli2020 Then
+                        ParentPage.ChargerListeTechnicien()
+                    End If
 
                     Dim win As Window = Me.Parent
                     win.Close()
