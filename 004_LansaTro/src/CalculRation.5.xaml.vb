@@ -33,13 +33,7 @@ Partial Public Class CalculRation
     dgCriteresProductionJB.KeyDown,
     dgCriteresElevage.KeyDown
 
-        Select Case e.Key
-            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-                Return
-        End Select
-        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-            Return
-        End If
+        If EstToucheSansSaisie(e) Then Return
         Dim focusedElement As UIElement = Keyboard.FocusedElement
         If TypeOf focusedElement Is DataGridCell AndAlso TypeOf CType(focusedElement, DataGridCell).Column Is DataGridTemplateColumn Then
             Try

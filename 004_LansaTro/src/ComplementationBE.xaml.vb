@@ -237,13 +237,7 @@ Public Class ComplementationBE
     ''' replaces the old value. Navigation keys, F2 and Ctrl combinations do not.
     ''' </summary>
     Private Sub MyDataGridKeyDown(sender As Object, e As KeyEventArgs) Handles dgComposition2019.KeyDown
-        Select Case e.Key
-            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-                Exit Sub
-        End Select
-        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-            Exit Sub
-        End If
+        If EstToucheSansSaisie(e) Then Exit Sub
         Dim currentElement As UIElement = CType(Keyboard.FocusedElement, UIElement)
         If TypeOf currentElement Is DataGridCell Then
             If TypeOf CType(currentElement, DataGridCell).Column Is DataGridTemplateColumn Then

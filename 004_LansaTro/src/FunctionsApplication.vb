@@ -1941,4 +1941,17 @@ Module FunctionsApplication
         Return True
     End Function
 
+    ''' <summary>
+    ''' True for the keys that move through a grid or open a cell without typing (arrows, Tab, F2,
+    ''' Ctrl and Ctrl combinations): the grids' KeyDown handlers let them through without starting
+    ''' an edit that empties the cell.
+    ''' </summary>
+    Function EstToucheSansSaisie(ByVal e As KeyEventArgs) As Boolean
+        Select Case e.Key
+            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
+                Return True
+        End Select
+        Return (Keyboard.Modifiers And ModifierKeys.Control) <> 0
+    End Function
+
 End Module

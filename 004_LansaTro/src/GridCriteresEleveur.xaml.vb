@@ -37,13 +37,7 @@ Partial Public Class GridCriteresEleveur
     ''' edit without F2 or a double click. Navigation keys, F2 and Ctrl combinations do not.
     ''' </summary>
     Private Sub MyDataGridKeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles dgCriteres.KeyDown
-        Select Case e.Key
-            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-                Exit Sub
-        End Select
-        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-            Exit Sub
-        End If
+        If EstToucheSansSaisie(e) Then Exit Sub
         Dim myElement = DirectCast(Keyboard.FocusedElement, System.Windows.UIElement)
         If TypeOf myElement Is DataGridCell Then
             Dim dg As DataGridCell = DirectCast(myElement, DataGridCell)

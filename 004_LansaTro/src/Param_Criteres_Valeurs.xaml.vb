@@ -122,13 +122,7 @@ Public Class Param_Criteres_Valeurs
 		' On a template column, a typed key starts editing and empties the cell's first TextBox, so
 		' typing replaces the value instead of appending to it. Navigation keys, F2 and Ctrl
 		' combinations do not.
-		Select Case e.Key
-			Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-				Exit Sub
-		End Select
-		If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-			Exit Sub
-		End If
+		If EstToucheSansSaisie(e) Then Exit Sub
 		Dim MyDataGridCell As UIElement = Keyboard.FocusedElement
 
 		If TypeOf MyDataGridCell Is DataGridCell Then

@@ -538,13 +538,7 @@ Partial Public Class Param_Eleveur
     Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles dgCriteresTechniques.KeyDown, dgCriteresEconomiques.KeyDown, dgCriteresElevage.KeyDown
         ' Navigation keys, F2 and Ctrl combinations keep the default behaviour. Other keys act
         ' only when focus sits on a cell of a template column.
-        Select Case e.Key
-            Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-                Exit Sub
-        End Select
-        If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-            Exit Sub
-        End If
+        If EstToucheSansSaisie(e) Then Exit Sub
         Dim fe As UIElement = Keyboard.FocusedElement
 
         If TypeOf fe Is DataGridCell AndAlso TypeOf CType(fe, DataGridCell).Column Is DataGridTemplateColumn Then

@@ -1053,13 +1053,7 @@ Namespace Produits.View
         ''' not.
         ''' </summary>
         Private Sub MyDataGridKeyDown(ByVal sender As Object, ByVal e As Input.KeyEventArgs) Handles dgDetails.KeyDown
-            Select Case e.Key
-                Case Key.Left, Key.Right, Key.Up, Key.Down, Key.Tab, Key.F2, Key.LeftCtrl, Key.RightCtrl
-                    Exit Sub
-            End Select
-            If (Keyboard.Modifiers And ModifierKeys.Control) <> 0 Then
-                Exit Sub
-            End If
+            If EstToucheSansSaisie(e) Then Exit Sub
             Dim focusedElement As UIElement = CType(Keyboard.FocusedElement, UIElement)
             If TypeOf (focusedElement) Is DataGridCell Then
                 If TypeOf (CType(focusedElement, DataGridCell).Column) Is DataGridTemplateColumn Then
