@@ -40,10 +40,9 @@ Partial Public Class ModelesImpression
     ''' </summary>
     Private Sub SauvegarderProductions()
         Call Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
-        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionOuverte Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             Select Case EcranModeleEnCours
                 Case Declarations.Location.ELEVEUR
                     Call ModeleProductionRepository.SupprimerByCodeModele(DirectCast(ModeleEnCours, Modele).Code_modele, DirectCast(ModeleEnCours, Modele).Code_user, DirectCast(ModeleEnCours, Modele).Code_region_user)
@@ -91,8 +90,7 @@ Partial Public Class ModelesImpression
             If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             Call GestionBase.DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If Not connexionOuverte Then db.Connection.Close()
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 #End Region

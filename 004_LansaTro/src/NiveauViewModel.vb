@@ -248,10 +248,9 @@ Public Class NiveauViewModel
 
     Public Sub SauvegarderProductions()
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
-        Dim ouvrir As Boolean = (db.Connection.State <> ConnectionState.Open)
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If ouvrir Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             ' Assignments are replaced wholesale. The deletes are submitted before the inserts so
             ' the new rows do not clash with the old ones.
             db.NiveauProduction.DeleteAllOnSubmit(From crit In db.NiveauProduction Where crit.Code_niveau = _niveauEnCours.Code_niveau)
@@ -270,8 +269,7 @@ Public Class NiveauViewModel
             GestionBase.DiscardInsertsAndDeletes()
             Throw
         Finally
-            db.Transaction = Nothing
-            If ouvrir Then db.Connection.Close()
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
     Public Sub SupprimerProductions()

@@ -88,10 +88,9 @@ Public Class NutrimentCategorieRepository
     Public Shared Sub SauvegarderCategories(ByVal codeNutriment As Integer, ByVal listeCategories As List(Of Categorie))
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
-        Dim connexionOuverte As Boolean = db.Connection.State = System.Data.ConnectionState.Open
+        Dim connexionOuverteIci As Boolean = False
         Try
-            If Not connexionOuverte Then db.Connection.Open()
-            db.Transaction = db.Connection.BeginTransaction()
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             ' The links are replaced as a whole. Existing links are deleted and the new ones
             ' inserted inside one transaction, committed only when both steps succeed.
             db.NutrimentCategorie.DeleteAllOnSubmit(Declarations.db.NutrimentCategorie.Where(Function(crit) crit.Code_nutriment = codeNutriment))
@@ -114,8 +113,7 @@ Public Class NutrimentCategorieRepository
             If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
         Finally
-            db.Transaction = Nothing
-            If Not connexionOuverte Then db.Connection.Close()
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
 
     End Sub
