@@ -20,7 +20,6 @@ Class Param_Eolia_ITK
     Private EoliaITKSource As List(Of ProduitEolia)
 
     Private ListeProduitsEoliaParDefaut As List(Of ProduitEolia)
-    Private SauvegardeReussie As Boolean
 #End Region
 
 
@@ -219,11 +218,7 @@ Class Param_Eolia_ITK
         Call EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
 
-        Call SauvegarderProduitsITK()
-
-        If Not SauvegardeReussie Then
-            Return False
-        End If
+        If Not SauvegarderProduitsITK() Then Return False
 
         Call ucBandeauButtons.CacherBtnEnregistrer()
 
@@ -234,11 +229,10 @@ Class Param_Eolia_ITK
 
     End Function
 
-    Private Sub SauvegarderProduitsITK()
+    Private Function SauvegarderProduitsITK() As Boolean
 
         Call EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
-        SauvegardeReussie = False
         Try
             Dim listeProduitsEolia As New List(Of ProduitEoliaEtapeITK)
             ' Iterates every product shown in the grid, not only the loaded ones. The EstAdapte
@@ -276,15 +270,16 @@ Class Param_Eolia_ITK
                 FinirTransaction(connexionOuverteIci)
             End Try
 
-            SauvegardeReussie = True
+            Return True
 
         Catch ex As Exception
             Call ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
 
             Call DiscardInsertsAndDeletes()
+            Return False
         End Try
 
-    End Sub
+    End Function
 
 #End Region
 

@@ -20,7 +20,6 @@ Partial Public Class Param_Equation_Cristal
     Private ProductionEnCours As Production
     Private EquationEnCours As List(Of EquationBesoinOligo)
     Private EquationSource As List(Of EquationBesoinOligo)
-    Private SauvegardeReussie As Boolean
     ' ****************************************************************************************************************
 
 
@@ -77,10 +76,7 @@ Partial Public Class Param_Equation_Cristal
     Private Function EnregistrerModifications() As Boolean
         EcritFunctionName(MethodBase.GetCurrentMethod)
 
-        SauvegarderValeurs()
-        If Not SauvegardeReussie Then
-            Return False
-        End If
+        If Not SauvegarderValeurs() Then Return False
 
         ucBandeauButtons.CacherBtnEnregistrer()
 
@@ -106,9 +102,8 @@ Partial Public Class Param_Equation_Cristal
 
     End Function
 
-    Private Sub SauvegarderValeurs()
+    Private Function SauvegarderValeurs() As Boolean
         EcritFunctionName(MethodBase.GetCurrentMethod)
-        SauvegardeReussie = False
 
         Try
             Dim itm As EquationBesoinOligo
@@ -150,15 +145,16 @@ Partial Public Class Param_Equation_Cristal
             For i As Integer = 0 To EquationEnCours.Count - 1
                 EquationSource(i).CopyFrom(EquationEnCours(i))
             Next
-            SauvegardeReussie = True
+            Return True
 
         Catch ex As Exception
             ErrorMessage(ex, MethodBase.GetCurrentMethod)
             ' On failure the pending inserts and deletes are dropped, so they are not resubmitted
             ' by a later SubmitChanges on the same context.
             DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
     ' ****************************************************************************************************************
 
     ' ****************************************************************************************************************

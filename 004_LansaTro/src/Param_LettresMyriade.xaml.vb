@@ -28,11 +28,6 @@ Partial Public Class Param_LettresMyriade
     ''' </summary>
     ''' <remarks></remarks>
     Private LettresSource As List(Of LettreCarte)
-    ''' <summary>
-    ''' indique si le dernier enregistrement a réussi
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private SauvegardeReussie As Boolean
 
 
     ''' <summary>
@@ -157,10 +152,7 @@ Partial Public Class Param_LettresMyriade
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         'sauvegarde
-        SauvegarderLettres()
-        If Not SauvegardeReussie Then
-            Return False
-        End If
+        If Not SauvegarderLettres() Then Return False
 
         ucBandeauButtons.CacherBtnEnregistrer()
         ' This returns False when SauvegarderLettres hit an error, so callers do not close.
@@ -172,10 +164,9 @@ Partial Public Class Param_LettresMyriade
     ''' enregistre les modifications dans la base
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub SauvegarderLettres()
+    Private Function SauvegarderLettres() As Boolean
 
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
-        SauvegardeReussie = False
 
         Try
 
@@ -206,17 +197,17 @@ Partial Public Class Param_LettresMyriade
             Finally
                 FinirTransaction(connexionOuverteIci)
             End Try
-            SauvegardeReussie = True
+            Return True
 
         Catch ex As Exception
 
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
-            ' Pending inserts and deletes are discarded and the error is logged. The caller
-            ' sees SauvegardeReussie left False.
+            ' Pending inserts and deletes are discarded and the error is logged. False is
+            ' returned.
             Call GestionBase.DiscardInsertsAndDeletes()
-            Exit Sub
+            Return False
         End Try
-    End Sub
+    End Function
 
 
     Private Sub BtnEnregistrerClick(sender As Object, e As RoutedEventArgs) Handles ucBandeauButtons.BtnEnregistrerClick

@@ -9,7 +9,6 @@ Public Class Param_linearisation_equation
 
     Private EquationEnCours As List(Of EquationLinearisationCI)
     Private EquationSource As List(Of EquationLinearisationCI)
-    Private SauvegardeReussie As Boolean
 
 #End Region
 
@@ -73,16 +72,14 @@ Public Class Param_linearisation_equation
 
     Private Function EnregistrerModifications() As Boolean
 
-        SauvegarderValeurs()
-        If Not SauvegardeReussie Then Return False
+        If Not SauvegarderValeurs() Then Return False
         ucBandeauButtons.CacherBtnEnregistrer()
 
         Return True
 
     End Function
 
-    Private Sub SauvegarderValeurs()
-        SauvegardeReussie = False
+    Private Function SauvegarderValeurs() As Boolean
         Try
             Dim valeurASauvegarder = New List(Of EquationLinearisationCI)
             For Each eq As EquationLinearisationCI In dgValeurs.ItemsSource
@@ -114,15 +111,16 @@ Public Class Param_linearisation_equation
                 ' next edit.
                 EquationSource(x).CopyFrom(EquationEnCours(x))
             Next
-            SauvegardeReussie = True
+            Return True
         Catch ex As Exception
             ' On failure the copy back to EquationSource is skipped, so the edits still count as
             ' unsaved.
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+            Return False
         End Try
 
-    End Sub
+    End Function
 
     Private Function ModificationApportee() As Boolean
 

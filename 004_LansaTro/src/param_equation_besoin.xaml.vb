@@ -17,7 +17,6 @@ Partial Public Class Param_equation_besoin
     Private PhaseEnCours As Phase
     Private EquationEnCours As List(Of EquationBesoinMineral)
     Private EquationSource As List(Of EquationBesoinMineral)
-    Private SauvegardeReussie As Boolean
 
 #End Region
 
@@ -110,15 +109,13 @@ Partial Public Class Param_equation_besoin
 
     Private Function EnregistrerModifications() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        SauvegarderValeurs()
-        If Not SauvegardeReussie Then Return False
+        If Not SauvegarderValeurs() Then Return False
         Me.ucBandeauButtons.CacherBtnEnregistrer()
         Return True
     End Function
 
-    Private Sub SauvegarderValeurs()
+    Private Function SauvegarderValeurs() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
-        SauvegardeReussie = False
         Try
             Dim EQBesEnCours As List(Of EquationBesoinMineral) = New List(Of EquationBesoinMineral)
             Dim [lib] As EquationBesoinMineral
@@ -151,13 +148,13 @@ Partial Public Class Param_equation_besoin
             For i = 0 To Me.EquationEnCours.Count - 1
                 Me.EquationSource(i).CopyFrom(Me.EquationEnCours(i))
             Next i
-            SauvegardeReussie = True
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             DiscardInsertsAndDeletes()
-
+            Return False
         End Try
-    End Sub
+    End Function
 
     Private Function ModificationApportee() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
