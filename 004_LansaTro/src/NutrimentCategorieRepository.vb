@@ -92,9 +92,9 @@ Public Class NutrimentCategorieRepository
         Try
             connexionOuverteIci = GestionBase.DebuterTransaction()
             ' The links are replaced as a whole. Existing links are deleted and the new ones
-            ' inserted inside one transaction, committed only when both steps succeed.
-            db.NutrimentCategorie.DeleteAllOnSubmit(Declarations.db.NutrimentCategorie.Where(Function(crit) crit.Code_nutriment = codeNutriment))
-            db.SubmitChanges()
+            ' inserted inside one transaction, committed only when both steps succeed; nothing is
+            ' inserted when the deletion fails.
+            If Not SupprimerCategories(codeNutriment) Then Exit Sub
 
             For Each elt As Categorie In listeCategories
                 ' Only categories whose Etat is selected get a link. An empty or fully unselected
@@ -118,18 +118,19 @@ Public Class NutrimentCategorieRepository
 
     End Sub
 
-    Public Shared Sub SupprimerCategories(ByVal codeNutriment As Integer)
+    Public Shared Function SupprimerCategories(ByVal codeNutriment As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         Try
             db.NutrimentCategorie.DeleteAllOnSubmit(Declarations.db.NutrimentCategorie.Where(Function(crit) crit.Code_nutriment = codeNutriment))
 
             db.SubmitChanges()
-
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Shared Function GetListeCodesElementsByCategories(ByVal listeCodesCategories As List(Of Integer)) As List(Of Integer)
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
