@@ -235,27 +235,29 @@ Partial Module GestionBase
 
                         ' NOM_BASE and REPERTOIRE_BASE still name the selected file at this point,
                         ' so it is opened as the transfer source before the globals are restored.
-                        If OpenBaseSandifeedTransfert(NOM_BASE, REPERTOIRE_BASE) Then
+                        Dim transfertOuvert As Boolean = OpenBaseSandifeedTransfert(NOM_BASE, REPERTOIRE_BASE)
 
-                            NOM_BASE = ANCIEN_NOM_BASE
+                        NOM_BASE = ANCIEN_NOM_BASE
 
-                            REPERTOIRE_BASE = sREPERTOIRE_BASE
-                            DISQUE_BASE = sDISQUE_BASE
+                        REPERTOIRE_BASE = sREPERTOIRE_BASE
+                        DISQUE_BASE = sDISQUE_BASE
 
-                            CloseBaseSandifeed()
+                        CloseBaseSandifeed()
 
-                            ' The current base is opened again alongside the transfer source.
-                            OpenBaseSandifeed(False)
-                            RenvoieInfoUserBase(True, False)
+                        ' The current base is opened again, beside the transfer source if it opened.
+                        OpenBaseSandifeed(False)
+                        RenvoieInfoUserBase(True, False)
 
-                            Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
+                        Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
 
-                            If Not BaseViewModel.SetParamBase() Then
+                        If Not BaseViewModel.SetParamBase() Then
 
-                                BaseViewModel.AjouterParamBase()
-                            End If
+                            BaseViewModel.AjouterParamBase()
+                        End If
 
-                            Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+                        Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+
+                        If transfertOuvert Then
 
                             ' A different application code or region blocks the transfer window.
                             If codeAppliBase <> GestionInterfaces.ApplicationJalveLio.Code_application Or lCodeRegion <> CodeRegionCourant Then
@@ -269,20 +271,6 @@ Partial Module GestionBase
                                 window.Owner = MyMainWindow
                                 window.ShowDialog()
 
-                            End If
-
-                        Else
-
-                            NOM_BASE = ANCIEN_NOM_BASE
-                            REPERTOIRE_BASE = sREPERTOIRE_BASE
-                            DISQUE_BASE = sDISQUE_BASE
-
-                            CloseBaseSandifeed()
-                            OpenBaseSandifeed(False)
-                            RenvoieInfoUserBase(True, False)
-
-                            If Not BaseViewModel.SetParamBase() Then
-                                BaseViewModel.AjouterParamBase()
                             End If
 
                         End If
