@@ -97,6 +97,7 @@ Public Class Param_Type_Prix
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                 'Repositionne la db dans l'état avant les opérations non sauvegardées '
                 GestionBase.DiscardInsertsAndDeletes()
+                TypePrixSource = New TypePrix()
             End Try
         End If
         Return False
