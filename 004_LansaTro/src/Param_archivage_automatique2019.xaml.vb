@@ -215,6 +215,7 @@ Partial Public Class Param_Archivage_Automatique2019
         Catch ex As Exception
             ErrorMessage(ex, MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
+            Return False
         End Try
 
 
