@@ -181,6 +181,7 @@ Partial Public Class Param_monnaies
           End Select
         Else
           If Not IsNothing(ParentPage) Then
+            ParentPage.ChargerListeMonnaie()
             'Fermer la fenêtre sans demander confirmation
             Dim fermerSansConfirmation As Boolean = True
             Dim atelierWindow As Window = DirectCast(Me.Parent, Window)
