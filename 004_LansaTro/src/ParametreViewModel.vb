@@ -11,6 +11,7 @@ Public Class ParametreViewModel
 
     Dim _parametreEnCours As Parametre
     Dim _parametreSource As Parametre
+    Dim _erreurSauvegardeValeurs As Boolean
     Public ReadOnly Property ParametreEnCours() As Parametre
         Get
             Return _parametreEnCours
@@ -71,7 +72,7 @@ Public Class ParametreViewModel
             _parametreSource.CopyFrom(_parametreEnCours)
             If ParametreRepository.AjouterElement(_parametreSource) Then
                 SauvegarderListes()
-                Return True
+                Return Not _erreurSauvegardeValeurs
             End If
         End If
         Return False
@@ -87,7 +88,7 @@ Public Class ParametreViewModel
             ' Takes no argument; the edits were copied into _parametreSource just above.
             If ParametreRepository.ModifierElement() Then
                 SauvegarderListes()
-                Return True
+                Return Not _erreurSauvegardeValeurs
             End If
         End If
         Return False
@@ -99,6 +100,7 @@ Public Class ParametreViewModel
     ''' </summary>
     Private Sub SauvegarderListes()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        _erreurSauvegardeValeurs = False
         ParametreAtelierRepository.SauvegarderAteliers(_parametreEnCours.Code_parametre, _parametreEnCours.ListeAteliers)
         ParametreTypeEpuisetteRepository.SauvegarderTypeEpuisettes(_parametreEnCours.Code_parametre, _parametreEnCours.ListeTypeEpuisettes)
         If _parametreEnCours.Type_parametre = "L" Then
@@ -240,13 +242,15 @@ Public Class ParametreViewModel
 
     ''' <summary>
     ''' Deletes the stored values that are missing from the new list, submits, then inserts the new
-    ''' ones that are not stored, and submits again. If the insert pass fails, the deletes from the
-    ''' first submit remain in the database.
+    ''' ones that are not stored, and submits again. Both submits run in one transaction, so a failed
+    ''' insert pass also undoes the deletes.
     ''' </summary>
     Private Sub SauvegarderValeursParametre()
         'PermeT d'enregsitrer les valeurs du parametre
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             Dim listeValeursATraiter As New List(Of ParametreListe)
             Dim listeValeursATraiterEnCours As List(Of ParametreListe)
             Dim noElement As Integer = 1
@@ -278,10 +282,14 @@ Public Class ParametreViewModel
                 End If
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
-
+            _erreurSauvegardeValeurs = True
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
