@@ -7,7 +7,7 @@ Public Class ParametresApplicationRepository
     ''' Sauvegarde les paramètres de l'application en cours
     ''' </summary>
     ''' <param name="parametresApplication">paramètres en cours</param>
-    Friend Sub SauvegarderDonneesEnCours(parametresApplication As ParametresApplication.Base.ParamApplication)
+    Friend Function SauvegarderDonneesEnCours(parametresApplication As ParametresApplication.Base.ParamApplication) As Boolean
 
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
@@ -34,10 +34,12 @@ Public Class ParametresApplicationRepository
         Catch ex As Exception
 
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            Return False
 
         End Try
 
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' création des paramètres par défaut pour le technicien représentation INI

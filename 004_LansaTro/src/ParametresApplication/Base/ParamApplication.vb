@@ -84,10 +84,10 @@ Public Class ParamApplication
         End Get
     End Property
 
-    Friend Sub SauvegarderChangement()
+    Friend Function SauvegarderChangement() As Boolean
         Dim donneesEncours As ParametresApplicationRepository = New ParametresApplicationRepository
-        donneesEncours.SauvegarderDonneesEnCours(Me)
-    End Sub
+        Return donneesEncours.SauvegarderDonneesEnCours(Me)
+    End Function
 
     Friend Sub ChargerParametresUser()
 
