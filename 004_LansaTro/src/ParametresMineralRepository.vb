@@ -162,18 +162,25 @@ Public Class ParametresMineralRepository
 
     Friend Shared Sub SauvegarderObjectifsProduit(listeObjectifs As List(Of ObjectifMineral), codeProduit As Integer, codeUser As Integer, codeRegionUser As Integer)
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        Dim nouveauxLiens As New List(Of ProduitObjectifMineral)
+        Dim connexionOuverteIci As Boolean = False
         Try
-            ' The delete commits through its own SubmitChanges before any insert is queued, and
+            ' The delete submits before any insert is queued, inside the same transaction, and
             ' its Boolean result is not checked, so the inserts go ahead even if it returned
-            ' False. If the submit below fails, the error is logged and the product keeps no goals
-            ' at this level.
+            ' False. If the submit below fails, the transaction is rolled back and the old goals
+            ' stay.
+            connexionOuverteIci = DebuterTransaction()
             SupprimerObjectifsProduit(codeProduit, codeUser, codeRegionUser)
-            ' Passing Nothing clears the product's goals, because the old rows are already gone
-            ' and nothing is inserted. An empty list has the same effect.
-            If IsNothing(listeObjectifs) Then Exit Sub
-            ' Each entry becomes its own row with Statut 1. The list is not de-duplicated, so a
-            ' goal listed twice is queued for insert twice.
+            ' Passing Nothing clears the product's goals, because the old rows are deleted and
+            ' nothing is inserted. An empty list has the same effect.
+            If IsNothing(listeObjectifs) Then
+                db.Transaction.Commit()
+                Exit Sub
+            End If
+            ' Each entry becomes its own row with Statut 1. A goal listed twice is queued for
+            ' insert only once.
             For Each objectifMineral In listeObjectifs
+                If nouveauxLiens.Exists(Function(x) x.Code_objectif_mineral = objectifMineral.Code_objectif_mineral) Then Continue For
                 Dim produitObjectifMineral As New ProduitObjectifMineral
                 produitObjectifMineral.Code_objectif_mineral = objectifMineral.Code_objectif_mineral
                 produitObjectifMineral.Code_produit = codeProduit
@@ -181,21 +188,34 @@ Public Class ParametresMineralRepository
                 produitObjectifMineral.Code_user = codeUser
                 produitObjectifMineral.Statut = CByte(1)
                 db.ProduitObjectifMineral.InsertOnSubmit(produitObjectifMineral)
+                nouveauxLiens.Add(produitObjectifMineral)
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
+            For Each produitObjectifMineral In nouveauxLiens
+                db.ProduitObjectifMineral.DeleteOnSubmit(produitObjectifMineral)
+            Next
+        Finally
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
     Friend Shared Sub SauvegarderTypesFourragesProduit(listeTypesFourrages As List(Of TypeFourrage), codeProduit As Integer, codeUser As Integer, codeRegionUser As Integer)
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
+        Dim connexionOuverteIci As Boolean = False
         Try
-            ' Same order as for goals: the delete is committed first and its result is ignored. A
-            ' failed insert submit leaves the product with no forage types at this level.
+            ' Same order as for goals: the delete is submitted first, in the same transaction, and
+            ' its result is ignored. A failed insert submit rolls back and keeps the old types.
+            connexionOuverteIci = DebuterTransaction()
             SupprimerTypesFourrageProduit(codeProduit, codeUser, codeRegionUser)
             ' Nothing or an empty list leaves the product with no forage types, since the old rows
-            ' are already deleted.
-            If IsNothing(listeTypesFourrages) Then Exit Sub
+            ' are deleted.
+            If IsNothing(listeTypesFourrages) Then
+                db.Transaction.Commit()
+                Exit Sub
+            End If
             For Each typeFourrage In listeTypesFourrages
                 Dim produitTypeFourrage As New ProduitTypeFourrage
                 produitTypeFourrage.Code_type_fourrage = typeFourrage.Code_type_fourrage
@@ -206,8 +226,13 @@ Public Class ParametresMineralRepository
                 db.ProduitTypeFourrage.InsertOnSubmit(produitTypeFourrage)
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
+            DiscardInsertsAndDeletes()
+        Finally
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
