@@ -112,6 +112,7 @@ Partial Public Class Patch52
                 ' still returns True.
                 Try
                     If (ligne("count") > 1) Then
+                        i += 1
                         EcritLog(CStr(i))
                         Dim codeProduitUnique As Integer = 0
                         If Not IsDBNull(ligne("nom")) Then
