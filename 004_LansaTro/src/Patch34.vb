@@ -79,7 +79,7 @@ Public Class Patch34
                 End If
                 ' Runs in both branches. Quotes are doubled for the SQL literal, e.g. d'orge
                 ' becomes 'd''orge'.
-                myBaseConnector.LanceRequete("UPDATE PRODUIT set Regional = 1, statut = 2 where Nom = '" & Replace(pReg.Nom, "'", "''") & "' and Code_user = " & CODE_TECHNICIEN_BASE & " and Code_region = " & CODE_REGION_BASE)
+                myBaseConnector.LanceRequete("UPDATE PRODUIT set Regional = 1, statut = 2 where Nom = '" & Replace(pReg.Nom, "'", "''") & "' and Code_user = " & CODE_TECHNICIEN_BASE & " and Code_region_user = " & CODE_REGION_BASE)
                 i += 1
                 ' Progress counts products done, out of the total from GetWorkerMaximum.
                 worker.ReportProgress(i, pReg.Nom)
