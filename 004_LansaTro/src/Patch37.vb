@@ -25,6 +25,7 @@ Public Class Patch37
             Dim lstProdud As List(Of Produit) = (From source In db.Produit
                                                  Join source1 In db.Produit
                                                      On source.Nom Equals String.Concat(source1.Nom, "1")
+                                                 Order By source.Code_produit, source.Code_user, source.Code_region_user, source1.Code_produit, source1.Code_user, source1.Code_region_user
                                                  Select source).ToList()
 
             ' Same join, selecting the other side: item i here is the unsuffixed partner of item i
@@ -32,6 +33,7 @@ Public Class Patch37
             Dim lstProdud_ver2 As List(Of Produit) = (From source In db.Produit
                                                  Join source1 In db.Produit
                                                      On source.Nom Equals String.Concat(source1.Nom, "1")
+                                                 Order By source.Code_produit, source.Code_user, source.Code_region_user, source1.Code_produit, source1.Code_user, source1.Code_region_user
                                                  Select source1).ToList()
             ' Nothing in this block runs unless more than 30 pairs are found.
             If (lstProdud.Count > 30) Then
