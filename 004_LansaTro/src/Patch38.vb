@@ -22,21 +22,24 @@ Public Class Patch38
             ' 2017 up to, but not including, 1 July 2017.
             Dim sql As String = "Select Code_produit, Code_user, Code_region_user, Nom " & _
                                 " from PRODUIT where Obsolete <> 0 and Date_archivage >= '2017/06/01' and Date_archivage < '2017/07/01'"
+            Dim toutRecupere As Boolean = True
             If sql <> "" Then
                 Dim lignes As IList = myBaseConnector.GetAllLignes(sql)
                 For Each l In lignes
 
-                    ' A failure on one product is swallowed and the loop moves on; the step still
-                    ' returns True.
+                    ' A failure on one product is logged and the loop moves on; the step then
+                    ' returns False.
                     Try
                         ProduitViewModel.DesarchiverProduitSQL(l("Nom"), Val(l("Code_produit")), Val(l("Code_user")), Val(l("Code_region_user")))
-                    Catch
+                    Catch exProduit As Exception
+                        Logger.ErrorMessage(exProduit, GetCurrentMethod())
+                        toutRecupere = False
                     End Try
                 Next
             End If
 
 
-            Return True
+            Return toutRecupere
         Catch ex As Exception
             Logger.ErrorMessage(ex, GetCurrentMethod())
             Return False
