@@ -30,6 +30,7 @@ Public Class Patch39
                         sql = "Update CALCUL set Archive = 0, Date_archivage = Null where Code_calcul = " & l(0)
                         myBaseConnector.LanceRequete(sql)
                     Catch
+                        Throw
                     End Try
                 Next
             End If
