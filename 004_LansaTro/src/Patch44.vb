@@ -62,7 +62,7 @@ Public Class Patch44
                         SQLins = SQLins & maLigne.Item("Code_etape_calcul") & ","
                         SQLins = SQLins & maLigne.Item("Niveau")
                         ' The merged row takes the group maximum and status 1.
-                        SQLins = SQLins & "," & robot & "," & maLigne.Item("valeurMax") & ",1)"
+                        SQLins = SQLins & "," & robot & "," & Convert.ToString(maLigne.Item("valeurMax"), Globalization.CultureInfo.InvariantCulture) & ",1)"
                         myBaseConnector.LanceRequete(SQLins)
                     End If
                 Catch ex As Exception
@@ -97,7 +97,7 @@ Public Class Patch44
                         SQLins = SQLins & "," & maLigne.Item("CODE_NUTRIMENT") & ","
                         SQLins = SQLins & maLigne.Item("Code_etape_calcul") & ","
                         SQLins = SQLins & maLigne.Item("Niveau")
-                        SQLins = SQLins & "," & robot & "," & maLigne.Item("valeurMax") & ",1)"
+                        SQLins = SQLins & "," & robot & "," & Convert.ToString(maLigne.Item("valeurMax"), Globalization.CultureInfo.InvariantCulture) & ",1)"
                         myBaseConnector.LanceRequete(SQLins)
                     End If
                 Catch ex As Exception
