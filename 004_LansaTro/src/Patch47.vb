@@ -36,18 +36,17 @@ Partial Public Class Patch47
                         Dim code_entite_orig As Integer = ligne("Code_entite_orig")
 
                         'ON SELECTIONNE LES PRODUITS CONCERNES (MEME STRUCTURE test DATA)
-                        sql = "Select Code_produit from PRODUIT where Code_user = " & code_user & " and Code_region_user = " & code_region_user
+                        sql = "Select Code_produit, Nom from PRODUIT where Code_user = " & code_user & " and Code_region_user = " & code_region_user
                         sql &= " and Code_produit_orig = " & code_produit_orig & " and Code_entite_orig = " & code_entite_orig
                         sql &= " and Regional = 1 and Origine = 'R'"
 
-                        ' This selection does not filter on Nom, so it returns every product
-                        ' sharing the user, region and origin codes. It has at least as many rows
-                        ' as the group count.
+                        ' This selection does not filter on Nom, so only the rows whose Nom equals
+                        ' the group's are kept: the list holds only the products of this group.
                         Dim lignesProd As IList = myBaseConnector.GetAllLignes(sql)
                         Dim bAuduProd As Boolean = False
                         Dim lstProduit As New List(Of Integer)
                         For Each ligneProd In lignesProd
-                            lstProduit.Add(ligneProd("Code_produit"))
+                            If Equals(ligneProd("Nom"), ligne("Nom")) Then lstProduit.Add(ligneProd("Code_produit"))
                         Next
 
                         ' After the ascending sort, item 0 is the kept code. For example, codes
@@ -96,22 +95,26 @@ Partial Public Class Patch47
                             ' rows above are deleted.
                             Dim tabValTable() As String = {"NUTRIMENT_PRODUIT_CALCUL", "PRODUIT_CALCUL", "QUANTITE_PRODUIT_ITK",
                                                            "TRANSITION_ITK", "PRODUIT_EXPLOITATION", "QUANTITE_CALCUL"}
+                            Dim bEchecMaj As Boolean = False
                             For Each sTable As String In tabValTable
                                 sql = "UPDATE " & sTable & " set Code_produit = " & code_produit_conserve
                                 sql &= " where Code_produit = " & lstProduit.Item(i) & " and Code_user = " & code_user
                                 sql &= " and Code_region_user = " & code_region_user
 
                                 ' A failure on one table is logged and the loop goes on with the
-                                ' other tables. The product is still marked for deletion.
+                                ' other tables. The product is then not marked for deletion.
                                 Try
                                     myBaseConnector.LanceRequete(sql)
                                 Catch ex As Exception
                                     Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod())
+                                    bEchecMaj = True
                                 End Try
                             Next
 
                             'On supprime le produit obsolete 
-                            ProduitViewModel.MarqueProduitASupprimer(lstProduit.Item(i), code_user, code_region_user)
+                            If Not bEchecMaj Then
+                                ProduitViewModel.MarqueProduitASupprimer(lstProduit.Item(i), code_user, code_region_user)
+                            End If
 
                         Next
 
