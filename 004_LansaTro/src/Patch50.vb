@@ -66,7 +66,7 @@ Public Class Patch50
                         If IsDBNull(ligne("prix_kg")) Then
                             sql &= "null,"
                         Else
-                            sql &= ligne("prix_kg") & ","
+                            sql &= Convert.ToString(ligne("prix_kg"), Globalization.CultureInfo.InvariantCulture) & ","
                         End If
                         ' prix_ms is written as a 1/0 flag, and null stays null.
                         If IsDBNull(ligne("prix_ms")) Then
@@ -80,7 +80,7 @@ Public Class Patch50
                         End If
                         ' Apostrophes are doubled to keep the literal valid. For example, Ble
                         ' d'hiver becomes 'Ble d''hiver'.
-                        sql &= "'" & Replace(ligne("nom"), "'", "''") & "'," & Statut.VALIDE & ")"
+                        sql &= "'" & Replace(Convert.ToString(ligne("nom")), "'", "''") & "'," & Statut.VALIDE & ")"
 
                         myBaseConnector.LanceRequete(sql)
                     End If
