@@ -48,6 +48,8 @@ Public Class Patch63
                 End If
             Next
 
+            db.SubmitChanges()
+
             lstCalcul = Nothing
 
             Return True
