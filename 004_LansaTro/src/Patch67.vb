@@ -18,11 +18,13 @@ Public Class Patch67
     Public Overrides Function AppliquerPatch() As Boolean
         Try
             ' Copies regional names onto every specification record.
+            Dim toutCopie As Boolean = True
             Using db As New Baseminenix
                 Dim listeCdc = (From source In db.EvremexCDC).ToList
                 For Each cpd In listeCdc
-                    ' Each record has its own Try block, so a failing record is logged and
-                    ' skipped while the others go on, and the patch still returns True.
+                    ' Each record has its own Try block, so a failing record is logged, its changes
+                    ' are undone and it is skipped while the others go on; the patch then returns
+                    ' False.
                     Try
                         ' The CDC name is only overwritten when a linked regional record
                         ' exists.
@@ -42,12 +44,14 @@ Public Class Patch67
 
                     Catch ex As Exception
                         EcritLog(ex.Message)
+                        db.Refresh(System.Data.Linq.RefreshMode.OverwriteCurrentValues, cpd)
+                        toutCopie = False
 
                     End Try
                 Next
             End Using
 
-            Return True
+            Return toutCopie
 
 
         Catch ex As Exception
