@@ -23,8 +23,9 @@ Public Class Patch81
                 Dim listeFormules As List(Of Formule) = repository.FormuleRepository.ChargerListeFormules()
                 ' Foreign keys are dropped so rewritten formula codes do not break constraints
                 ' between tables during the updates. If an update throws, AjouterForeignKeys is
-                ' not reached and the patch returns False.
+                ' still called and the patch returns False.
                 GestionBase.SupprimerForeignKeys("", False)
+                Try
 
                 listeFormules = repository.FormuleRepository.ChargerListeFormules()
                 For Each formuleCourante As Formule In listeFormules
@@ -39,7 +40,9 @@ Public Class Patch81
                         Declarations.myBaseConnector.LanceRequete("update PRODUIT set code_evremex_formule = " & formuleCourante.CodeFormule & " where code_evremex_formule = " & formuleCourante.CodeFormuleAvant)
                     End If
                 Next
+                Finally
                 GestionBase.AjouterForeignKeys("")
+                End Try
             End If
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod())
