@@ -18,9 +18,9 @@ Public Class Patch82
                 'Suppression de ModeleProduction surnumeraire
                 Dim listecodemodproduc = (From listeCar In bdd.ModeleProduction Where listeCar.Code_user = CODE_TECHNICIEN_BASE And listeCar.Code_region_user = CODE_REGION_BASE Select listeCar.Code_modele).Distinct()
                 Dim listecodemod = (From listeCar In bdd.Modele Where listeCar.Code_user = CODE_TECHNICIEN_BASE And listeCar.Code_region_user = CODE_REGION_BASE Select listeCar.Code_modele).Distinct()
-                ' Cleanup runs only when the counts of distinct model codes for the base
-                ' technician and region differ.
-                If listecodemodproduc.Count <> listecodemod.Count Then
+                ' Cleanup runs only when some distinct model codes for the base
+                ' technician and region in ModeleProduction have no match in Modele.
+                If listecodemodproduc.Except(listecodemod).Any() Then
                     ' Rows are surplus when their Code_modele has no Modele row for the same
                     ' technician and region.
                     Dim listeModSurnumero = (From cor In bdd.ModeleProduction Where Not listecodemod.ToList.Contains(cor.Code_modele) And cor.Code_user = CODE_TECHNICIEN_BASE And cor.Code_region_user = CODE_REGION_BASE).ToList
