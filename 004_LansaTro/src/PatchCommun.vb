@@ -207,7 +207,7 @@ Public MustInherit Class PatchCommun
 
         For Each myLigne In myBaseConnector.GetAllLignes(request)
             Dim resultatAddition As Double = Val(myLigne("q1")) + Val(myLigne("q2"))
-            Dim requeteUpdate As String = "update produit_calcul set quantite_mb = " + resultatAddition.ToString
+            Dim requeteUpdate As String = "update produit_calcul set quantite_mb = " + resultatAddition.ToString(System.Globalization.CultureInfo.InvariantCulture)
             requeteUpdate = requeteUpdate + ", statut = " + CByte(2).ToString
             requeteUpdate = requeteUpdate + (" where code_calcul = " & myLigne("code_calcul"))
             requeteUpdate = requeteUpdate + " and code_produit = " + codeProduitASauvegarder.ToString
@@ -253,8 +253,8 @@ Public MustInherit Class PatchCommun
         For Each myLigne In myBaseConnector.GetAllLignes(request)
             Dim resultatAdditionMB As Double = Val(myLigne("q1")) + Val(myLigne("q2"))
             Dim resultatAdditionMS As Double = Val(myLigne("qms1")) + Val(myLigne("qms2"))
-            Dim requeteUpdate As String = "update quantite_calcul set quantite_mb = " + resultatAdditionMB.ToString
-            requeteUpdate = requeteUpdate + " , quantite_ms = " + resultatAdditionMS.ToString
+            Dim requeteUpdate As String = "update quantite_calcul set quantite_mb = " + resultatAdditionMB.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            requeteUpdate = requeteUpdate + " , quantite_ms = " + resultatAdditionMS.ToString(System.Globalization.CultureInfo.InvariantCulture)
             requeteUpdate = requeteUpdate + ", statut = " + CByte(2).ToString
             requeteUpdate = requeteUpdate + (" where code_calcul = " & myLigne("code_calcul"))
             requeteUpdate = requeteUpdate + " and code_produit = " + codeProduitASauvegarder.ToString
