@@ -113,6 +113,7 @@ Public Class Patch26
                             ' every table and restored afterwards, so rows pointing at the old
                             ' code can move to 0 without a constraint failing partway.
                             SupprimerForeignKeys("", False)
+                            Try
                             ' Tables are taken in their Ordre value, and only those with a
                             ' CODE_ELEVEUR column are updated.
                             Dim listeTables As List(Of TableDefinition) = (From source In db.TableDefinition Order By source.Ordre Select source).ToList
@@ -122,7 +123,9 @@ Public Class Patch26
                                     myBaseConnector.LanceRequete(requete)
                                 End If
                             Next
-                            AjouterForeignKeys("")
+                            Finally
+                                AjouterForeignKeys("")
+                            End Try
                             ret = True
                         Else
                             ' Breeder 0 already exists under another name. With exactly one
@@ -144,8 +147,8 @@ Public Class Patch26
             Return ret
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
-            ' Unlike the other steps, an exception here still returns True.
-            Return True
+            ' As in the other steps, an exception here returns False.
+            Return False
         End Try
     End Function
 End Class
