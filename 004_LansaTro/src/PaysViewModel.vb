@@ -155,7 +155,9 @@ Public Class PaysViewModel
             For Each oElementPays As Pays In listePays
                 _paysEnCours = New Pays
                 _paysEnCours.CopyFrom(oElementPays)
-                SupprimerTraduction(_paysEnCours.Code_pays)
+                If Not SupprimerTraduction(_paysEnCours.Code_pays) Then
+                    Return False
+                End If
                 db.Pays.DeleteOnSubmit(oElementPays)
             Next
             db.SubmitChanges()
