@@ -92,8 +92,8 @@ Public Class PeriodeEngraissementViewModel
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
 
-        ' MemberwiseClone leaves Donnees shared between the original and the copy; only the five
-        ' lists are replaced.
+        ' MemberwiseClone is followed by replacing the five lists and Donnees, whose chosen period
+        ' points into the copy's own list.
         Dim source As PeriodeEngraissementViewModel = DirectCast(Me.MemberwiseClone(), PeriodeEngraissementViewModel)
 
         source.ListeCriteresConduite = CloneListe(Of CalculCritereEconomique)(Me.ListeCriteresConduite)
@@ -101,6 +101,16 @@ Public Class PeriodeEngraissementViewModel
         source.ListeCriteresProduction = CloneListe(Of CalculCritere)(Me.ListeCriteresProduction)
         source.ListeCriteresProductionComplete = CloneListe(Of CalculCritere)(Me.ListeCriteresProductionComplete)
         source.ListePeriodesEngraissement = CloneListe(Of PeriodeEngraissement)(Me.ListePeriodesEngraissement)
+
+        If Not IsNothing(Me.Donnees) Then
+            source.Donnees = DirectCast(Me.Donnees.Clone(), PeriodeEngraissementDonnees)
+            If Not IsNothing(Me.ListePeriodesEngraissement) AndAlso Not IsNothing(source.ListePeriodesEngraissement) Then
+                Dim index As Integer = Me.ListePeriodesEngraissement.IndexOf(Me.Donnees.PeriodeChoisi)
+                If index >= 0 AndAlso index < source.ListePeriodesEngraissement.Count Then
+                    source.Donnees.PeriodeChoisi = source.ListePeriodesEngraissement(index)
+                End If
+            End If
+        End If
 
         Return source
 
