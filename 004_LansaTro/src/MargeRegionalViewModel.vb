@@ -38,6 +38,7 @@ Public Class MargeRegionalViewModel
             OnPropertyChanged("EcranEnCours")
             OnPropertyChanged("AffichageListe")
             OnPropertyChanged("AffichageFiche")
+            OnPropertyChanged("Entete")
         End Set
     End Property
 

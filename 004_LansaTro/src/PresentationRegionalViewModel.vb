@@ -24,6 +24,7 @@ Public Class PresentationRegionalViewModel
             OnPropertyChanged("EcranEnCours")
             OnPropertyChanged("AffichageListe")
             OnPropertyChanged("AffichageFiche")
+            OnPropertyChanged("Entete")
         End Set
     End Property
 
@@ -161,7 +162,7 @@ Public Class PresentationRegionalViewModel
         End Get
     End Property
     ''' <summary>
-    ''' EcranEnCours does not notify this property, so the view reads it only when it binds.
+    ''' EcranEnCours notifies this property, so the header follows the screen state.
     ''' </summary>
     Public ReadOnly Property Entete() As String
         Get
