@@ -446,7 +446,7 @@ Public Class Production
             Return False
         ElseIf obj.Dispersion <> Dispersion Then
             Return False
-        ElseIf obj.Calcul_ration <> Calcul_ration Then
+        ElseIf Not IsEquals(obj.Calcul_ration, Calcul_ration) Then
             Return False
         ElseIf obj.Production_contrainte <> Production_contrainte Then
             Return False
