@@ -48,6 +48,7 @@ Public Class ProductionEleveurRepository
             Dim listeProductionEleveur = resultQuery.OrderBy(Function(x) x.ProductionX.NomTraduction).ToList
             Return listeProductionEleveur
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return New List(Of ProductionEleveur)
         End Try
 
@@ -65,6 +66,7 @@ Public Class ProductionEleveurRepository
             Return True
 
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             Return False
         End Try
 
@@ -92,7 +94,10 @@ Public Class ProductionEleveurRepository
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                 GestionBase.DiscardInsertsAndDeletes()
+                Throw
             End Try
+        Else
+            Throw New System.InvalidOperationException("La suppression des productions de l'éleveur a échoué.")
         End If
 
     End Sub
