@@ -85,7 +85,7 @@ Partial Public Class ProductionPermise
 
         ' A value equal to the base ration's PL is left as typed, with no recalculation and no
         ' event.
-        If Val(txtPL.Text) = Me.rationEnCours.CriteresViewModel.criteresProduction.PLRationDeBase Then
+        If Not IsNothing(Me.rationEnCours) AndAlso Not IsNothing(Me.rationEnCours.CriteresViewModel) AndAlso Not IsNothing(Me.rationEnCours.CriteresViewModel.criteresProduction) AndAlso Val(txtPL.Text) = Me.rationEnCours.CriteresViewModel.criteresProduction.PLRationDeBase Then
 
             ' récup de la veleur par defaut du pl de base et ignorer les modif
 
@@ -161,7 +161,7 @@ Partial Public Class ProductionPermise
         ' Only these production codes write into the ration's criterion 21, or criterion 2 when 21
         ' is absent. Any other code writes to a new CalculCritere not attached to the ration.
         ' SingleOrDefault throws if a code matches more than once.
-        If rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 OrElse rationEnCours.Code_production = 51 Then 'Diet - Refactoring éviter d'utiliser les resources a cause du lenteur 
+        If Not IsNothing(rationEnCours) AndAlso (rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 OrElse rationEnCours.Code_production = 51) Then 'Diet - Refactoring éviter d'utiliser les resources a cause du lenteur 
             Dim calculCriterePL = (From crec In rationEnCours.CriteresViewModel.ListeCalculCritere Where crec.Code_critere = 21 Select crec).SingleOrDefault
             If IsNothing(calculCriterePL) Then
                 calculCriterePL = (From crec In rationEnCours.CriteresViewModel.ListeCalculCritere Where crec.Code_critere = 2 Select crec).SingleOrDefault
