@@ -101,6 +101,11 @@ Public Class ProductionPermiseIcownic
             End If
         Next
 
+        If Nouveau <> txtPL.Text Then
+            txtPL.Text = Nouveau
+            txtPL.[Select](Math.Max(0, CurseurBis - Curseur), 0)
+        End If
+
         PLrationEnCours = RenvoieValeurCritere()
 
         '*******************************************************************************
@@ -177,6 +182,8 @@ Public Class ProductionPermiseIcownic
     Private Sub RecalculPL()
 
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+
+        If IsNothing(rationEnCours) Then Exit Sub
 
         Dim calcCri As CalculCritere = RenvoieCritere()
 
