@@ -156,6 +156,7 @@ Public Class ProductionPermiseView
             If rationEnCours.EtapeEnCours.Donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.LaitUFL < 0.1 Then
                 Affiche = Visibility.Collapsed
             Else
+                Affiche = Visibility.Visible
                 TextLaitUFL = TraitementChaines.Traduire("UFL : ") & Format(rationEnCours.EtapeEnCours.Donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.LaitUFL, "##0.#")
                 TextLaitPDIN = TraitementChaines.Traduire("PDIN : ") & Format(rationEnCours.EtapeEnCours.Donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.LaitPDIN, "##0.#")
                 TextLaitPDIE = TraitementChaines.Traduire("PDIE : ") & Format(rationEnCours.EtapeEnCours.Donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.LaitPDIE, "##0.#")
