@@ -187,8 +187,8 @@ Public Class ProductionViewModel
 
                 SauvegarderCriteres()
 
-                ' SauvegarderBoutons catches its own exceptions, so a button failure does not
-                ' change the result returned here.
+                ' SauvegarderBoutons passes its exceptions on, so a button failure leads to the
+                ' catch and a False result.
                 SauvegarderBoutons()
 
                 Return True
@@ -269,6 +269,7 @@ Public Class ProductionViewModel
             Logger.ErrorMessage( _
                 ex, _
                 System.Reflection.MethodInfo.GetCurrentMethod())
+            GestionBase.DiscardUpdates()
             GestionBase.DiscardInsertsAndDeletes()
             Return False
         End Try
@@ -505,7 +506,9 @@ Public Class ProductionViewModel
 
         Logger.EcritFunctionName( _
               System.Reflection.MethodInfo.GetCurrentMethod())
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             db.BoutonProduction.DeleteAllOnSubmit(From btn In db.BoutonProduction
                Where btn.Code_production = _productionEnCours.Code_production _
                    AndAlso btn.Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application)
@@ -518,12 +521,17 @@ Public Class ProductionViewModel
                 db.BoutonProduction.InsertOnSubmit(New BoutonProduction With {.Code_production = _productionEnCours.Code_production, .Code_bouton = element.Code_bouton, .Code_application_jalvelio = GestionInterfaces.ApplicationJalveLio.Code_application, .Statut = 1})
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
 
             Logger.ErrorMessage( _
                 ex, _
                 System.Reflection.MethodInfo.GetCurrentMethod())
+            If db.Transaction IsNot Nothing Then db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
