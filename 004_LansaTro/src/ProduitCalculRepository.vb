@@ -115,6 +115,7 @@ Public Class ProduitCalculRepository
 			' added again by the caller.
 			Me.listeElementsASauvegarder = Nothing
             Me.listeElementsNbJoursASauvegarder = Nothing
+            Throw
         End Try
 	End Sub
 
@@ -144,17 +145,19 @@ Public Class ProduitCalculRepository
                         info.Code_calcul = codeCalcul
                     End If
                 Next
-				' A failed save is logged and not rethrown, so the caller gets no sign of it.
+				' A failed save is logged and rethrown to the caller.
 				Try
 					maBase.SubmitChanges()
 				Catch ex As Exception
 					Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
 
 					GestionBase.DiscardInsertsAndDeletes()
+					Throw
 				End Try
 			End Using
 		Catch ex As Exception
 			Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+			Throw
 		End Try
 	End Sub
 
@@ -189,10 +192,12 @@ Public Class ProduitCalculRepository
 					Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
 
 					GestionBase.DiscardInsertsAndDeletes()
+					Throw
 				End Try
 			End Using
 		Catch ex As Exception
 			Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+			Throw
 		End Try
 	End Sub
 
