@@ -9,8 +9,8 @@ Public MustInherit Class ProduitCommunModel
     Public MustOverride Function ModificationsApportee() As Boolean
 
     ''' <summary>
-    ''' Any error from SauvegarderNutriments is logged and a log is sent. Nothing is rethrown or
-    ''' returned, so the caller cannot tell whether the save worked.
+    ''' Any error from SauvegarderNutriments is logged and a log is sent, then rethrown so the
+    ''' caller knows the save failed.
     ''' </summary>
     Friend Sub EnregistrerListes()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
@@ -19,6 +19,7 @@ Public MustInherit Class ProduitCommunModel
         Catch ex As Exception
             Call Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionApplication.EnvoieLog(False, False)
+            Throw
         End Try
     End Sub
     '''<summary>Enregistrement des données</summary>
