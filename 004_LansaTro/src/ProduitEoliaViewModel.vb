@@ -116,8 +116,7 @@ Public Class ProduitEoliaViewModel
                 End If
                 ' Runs after the product insert has been submitted. Its region rows are written in
                 ' later SubmitChanges calls.
-                SauvegarderPays(True)
-                Return True
+                Return SauvegarderPays(True)
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                 GestionBase.DiscardInsertsAndDeletes()
@@ -132,7 +131,9 @@ Public Class ProduitEoliaViewModel
             ' This must run before CopyFrom, while _produitEoliaSource still holds the region tree
             ' loaded by GetListeRegions, because the diff compares the two trees. It submits its
             ' own changes, so region edits stay saved even if the later SubmitChanges fails.
-            SauvegarderPays(False)
+            If Not SauvegarderPays(False) Then
+                Return False
+            End If
             _produitEoliaEnCours.Statut = 2
             _produitEoliaSource.CopyFrom(_produitEoliaEnCours)
             Try
@@ -219,6 +220,13 @@ Public Class ProduitEoliaViewModel
             Dim count As Integer
             Dim produitEoliaInseree As String = ""
             Dim produitEoliaEtape As String = ""
+            If test Then
+                For Each produitTest As ProduitEolia In listeProduitsEolia
+                    If (From listeAtel In db.ProduitEoliaITK Where listeAtel.Code_produit_eolia = produitTest.Code_produit_eolia).Count() > 0 OrElse (From listeCrit In db.ProduitEoliaEtapeITK Where listeCrit.Code_produit_eolia = produitTest.Code_produit_eolia).Count() > 0 Then
+                        Return False
+                    End If
+                Next
+            End If
             For Each produitInsere As ProduitEolia In listeProduitsEolia
                 _produitEoliaEnCours = New ProduitEolia
                 _produitEoliaEnCours.CopyFrom(produitInsere)
@@ -229,19 +237,21 @@ Public Class ProduitEoliaViewModel
                         ' The translations and region rows of a free product are deleted and
                         ' submitted first. The product delete itself goes out with the
                         ' SubmitChanges after the loop.
-                        SupprimerTraduction(_produitEoliaEnCours.Code_produit_eolia)
+                        If Not SupprimerTraduction(_produitEoliaEnCours.Code_produit_eolia) Then
+                            Return False
+                        End If
                         db.ProduitEoliaRegion.DeleteAllOnSubmit(From source In db.ProduitEoliaRegion Where source.Code_produit_eolia = _produitEoliaEnCours.Code_produit_eolia)
                         db.SubmitChanges()
                         db.ProduitEolia.DeleteOnSubmit(produitInsere)
                     Else
-                        _produitEoliaEnCours.Desactive = True
+                        produitInsere.Desactive = True
                         produitEoliaEtape = produitEoliaEtape & produitInsere.Nom & vbCrLf
                         If test Then
                             Return False
                         End If
                     End If
                 Else
-                    _produitEoliaEnCours.Desactive = True
+                    produitInsere.Desactive = True
                     produitEoliaInseree = produitEoliaInseree & produitInsere.Nom & vbCrLf
                     If test Then
                         Return False
