@@ -63,13 +63,13 @@ Partial Public Class ProduitEquilibre
             If Not IsNothing(produitCumEnCours.Quantite_MS) Then
                 ' Setting the text runs ChangerMS through TextChanged. That writes the value back
                 ' and raises QuantiteChanged only if it differs.
-                txtQuantiteMS.Text = produitCumEnCours.Quantite_MS
+                txtQuantiteMS.Text = Convert.ToString(produitCumEnCours.Quantite_MS, System.Globalization.CultureInfo.InvariantCulture)
             Else
                 txtQuantiteMS.Text = ""
             End If
 
             If Not IsNothing(produitCumEnCours.Quantite_MB) Then
-                txtQuantiteMB.Text = produitCumEnCours.Quantite_MB.Value
+                txtQuantiteMB.Text = Convert.ToString(produitCumEnCours.Quantite_MB.Value, System.Globalization.CultureInfo.InvariantCulture)
             Else
                 txtQuantiteMB.Text = ""
             End If
@@ -219,12 +219,12 @@ Partial Public Class ProduitEquilibre
             End If
         Next
 
-        ' Text ending in "." is left as typed, so a decimal can still be entered. Reformatting
+        ' Text ending in "." or ".0" is left as typed, so a decimal can still be entered. Reformatting
         ' "12." with "0.##" would drop the point.
-        If Right(txtQuantiteMS.Text, 1) <> "." And txtQuantiteMS.Text <> "" Then
+        If Right(txtQuantiteMS.Text, 1) <> "." And Not txtQuantiteMS.Text.EndsWith(".0") And txtQuantiteMS.Text <> "" Then
             ' Rounds to at most two decimals, e.g. 3.456 shows as 3.46. Val keeps only the leading
             ' number of the filtered text.
-            txtQuantiteMS.Text = Format(Val(NewString), "0.##")
+            txtQuantiteMS.Text = Val(NewString).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture)
             ' Keeps the caret start from going negative when the caret was at position 0.
             If Selectionne - Removed < 0 Then Removed = Selectionne
             txtQuantiteMS.Select(Selectionne - Removed, 0)
@@ -236,7 +236,7 @@ Partial Public Class ProduitEquilibre
         If Not IsNothing(Me.DataContext) Then
             ' Text that is not numeric, such as "1.2.3", is not stored. An empty box stores
             ' Nothing.
-            If IsNumeric(txtQuantiteMS.Text) OrElse txtQuantiteMS.Text = "" Then
+            If Double.TryParse(txtQuantiteMS.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) OrElse txtQuantiteMS.Text = "" Then
                 If txtQuantiteMS.Text <> "" Then
                     ' QuantiteChanged is raised only when the new value differs from the stored
                     ' one. Retyping 5 over 5 raises nothing.
@@ -261,7 +261,7 @@ Partial Public Class ProduitEquilibre
 
                 If txtQuantiteMS.Text <> "" Then
                     ' The other quantity is redisplayed from the bound object, not computed here.
-                    txtQuantiteMB.Text = Format(Val(Me.DataContext.Quantite_MB), "0.##")
+                    txtQuantiteMB.Text = Val(Me.DataContext.Quantite_MB).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     txtQuantiteMB.Text = Nothing
                 End If
@@ -309,7 +309,7 @@ Partial Public Class ProduitEquilibre
 
         If Right(txtQuantiteMB.Text, 1) <> "." And txtQuantiteMB.Text <> "" Then
             ' Unlike the MS box, "0.0#" always shows one decimal, so 12 displays as 12.0.
-            txtQuantiteMB.Text = Format(Val(NewString), "0.0#")
+            txtQuantiteMB.Text = Val(NewString).ToString("0.0#", System.Globalization.CultureInfo.InvariantCulture)
             If Selectionne - Removed < 0 Then Removed = Selectionne
             txtQuantiteMB.Select(Selectionne - Removed, 0)
             txtQuantiteMB.UpdateLayout()
@@ -318,7 +318,7 @@ Partial Public Class ProduitEquilibre
         txtQuantiteMB.Select(Selectionne - Removed, 0)
 
         If Not IsNothing(Me.DataContext) Then
-            If IsNumeric(txtQuantiteMB.Text) OrElse txtQuantiteMB.Text = "" Then
+            If Double.TryParse(txtQuantiteMB.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) OrElse txtQuantiteMB.Text = "" Then
                 If txtQuantiteMB.Text <> "" Then
                     If Me.DataContext.Quantite_MB = Val(txtQuantiteMB.Text) Then
                         Changement = False
@@ -335,7 +335,7 @@ Partial Public Class ProduitEquilibre
                     produitEnCours.Quantite_MS = Me.DataContext.Quantite_MS
                 End If
                 If txtQuantiteMB.Text <> "" Then
-                    txtQuantiteMS.Text = Format(Val(Me.DataContext.Quantite_MS), "0.##")
+                    txtQuantiteMS.Text = Val(Me.DataContext.Quantite_MS).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     txtQuantiteMS.Text = Nothing
                 End If
