@@ -218,18 +218,18 @@ Public Class ProduitMondialViewModel
                         ' The product row is queued only if both child deletions succeeded.
                         ' Nutrient deletions are already committed inside SupprimerNutriments.
                         db.ProduitMondial.DeleteOnSubmit(prodM)
+                        ' National products are detached only when the product itself was queued for
+                        ' deletion.
+                        Dim codeProduitM As Integer = prodM.Code_produit_mondial
+                        'Modif automatique des produits nationaux ayant provenus des produits mondiaux 
+                        Dim listeProdsNationaux As List(Of ProduitNational) = (From source In db.ProduitNational Where source.Origine = "M" _
+                                                                                   And source.Code_produit_orig = codeProduitM Select source).ToList
+                        For Each prod As ProduitNational In listeProdsNationaux
+                            prod.Code_produit_orig = Nothing
+                            prod.Origine = "N"
+                        Next
                     End If
                 End If
-                ' National products are detached whether or not the product itself was queued for
-                ' deletion.
-                Dim codeProduitM As Integer = prodM.Code_produit_mondial
-                'Modif automatique des produits nationaux ayant provenus des produits mondiaux 
-                Dim listeProdsNationaux As List(Of ProduitNational) = (From source In db.ProduitNational Where source.Origine = "M" _
-                                                                           And source.Code_produit_orig = codeProduitM Select source).ToList
-                For Each prod As ProduitNational In listeProdsNationaux
-                    prod.Code_produit_orig = Nothing
-                    prod.Origine = "N"
-                Next
             Next
             ' One submit sends every queued product deletion and every detached national product
             ' together.
@@ -302,9 +302,9 @@ Public Class ProduitMondialViewModel
                 If Not IsNothing(nut_pm) Then
                     Dim nut_mond = New NutrimentProduitMondial
                     nut_mond.CopyFrom(nut_pm)
-                    ' The list holds the entities returned by the query, so edits change objects
-                    ' tracked by the context.
-                    _nutrimentsEnCours.Add(nut_pm)
+                    ' The list holds copies of the entities returned by the query, so edits do not
+                    ' change objects tracked by the context.
+                    _nutrimentsEnCours.Add(nut_mond)
                 Else
                     ' Nutrients with no stored row get an empty entry, so every displayed nutrient
                     ' appears.
@@ -650,7 +650,7 @@ Public Class ProduitMondialViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
         Try
             ' Chargement de la liste des produits mondiaux
-            Dim listeProduitsMond As List(Of ProduitMondial) = BaseRepository.ProduitMondialRepository.GetListeElements(False, False)
+            Dim listeProduitsMond As List(Of ProduitMondial) = BaseRepository.ProduitMondialRepository.GetListeElements(False, toutesLesMarques)
             For Each produit As ProduitMondial In listeProduitsMond
                 ' Every product starts with colour 1 here. EstTransfere is true only when its code
                 ' appears in listeProduitsTransferes.
