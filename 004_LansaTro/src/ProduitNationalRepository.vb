@@ -254,6 +254,8 @@ Public Class ProduitNationalRepository
                   ' deletion fails.
                   db.ProduitNational.DeleteOnSubmit(produit)
 
+               Else
+                  Exit Sub
                End If
 
             End If
