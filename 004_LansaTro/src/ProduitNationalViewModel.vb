@@ -265,16 +265,20 @@ Public Class ProduitNationalViewModel
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
         Try
+            Dim toutSupprime As Boolean = True
             For Each produitNational As ProduitNational In listeProduits
                 ' The delete helpers read their keys from _produitNationalEnCours, so it must hold
                 ' the current product. Afterwards it holds the last product of the list.
                 _produitNationalEnCours = New ProduitNational()
                 _produitNationalEnCours.CopyFrom(produitNational)
 
-                ' The product is queued for deletion only when both deletes succeed; the unlinking
-                ' below runs either way.
+                ' The product is queued for deletion only when both deletes succeed; otherwise it
+                ' is skipped and its copies keep their link.
                 If SupprimerNutriments() AndAlso SupprimerParametresMineraux() Then
                     db.ProduitNational.DeleteOnSubmit(produitNational)
+                Else
+                    toutSupprime = False
+                    Continue For
                 End If
 
                 ' A copy points at its national product through Origine "N", Code_produit_orig and
@@ -297,11 +301,11 @@ Public Class ProduitNationalViewModel
             Next
 
             db.SubmitChanges()
-            If Not test Then
+            If Not test AndAlso toutSupprime Then
                 MsgBox(Traduire("Suppression effectuée !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
             End If
 
-            Return True
+            Return toutSupprime
 
         Catch ex As Exception
             ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
@@ -398,7 +402,7 @@ Public Class ProduitNationalViewModel
                     If Not (IsNothing(nutrimentProduit)) Then
                         Dim nutrimentProduitNational As New NutrimentProduitNational
                         nutrimentProduitNational.CopyFrom(nutrimentProduit)
-                        _nutrimentsEnCours.Add(nutrimentProduit)
+                        _nutrimentsEnCours.Add(nutrimentProduitNational)
                     Else
                         AjouteNutriment(nutriment)
                     End If
@@ -555,8 +559,8 @@ Public Class ProduitNationalViewModel
 
             For Each nutrimentProduit As NutrimentProduitNational In listeModifie
                 If Not IsNothing(nutrimentProduit.Valeur) Then
-                    ' Fresh instances are inserted because the rows in _nutrimentsEnCours can be
-                    ' the very entities loaded from this table and deleted just above.
+                    ' Fresh instances are inserted so the rows in _nutrimentsEnCours stay
+                    ' detached from the data context.
                     Dim nutrimentProduitNational As New NutrimentProduitNational
                     nutrimentProduitNational.Code_pays = Declarations.CODE_PAYS_BASE
                     nutrimentProduit.Statut = 1
@@ -591,7 +595,7 @@ Public Class ProduitNationalViewModel
     Private Function SupprimerNutriments() As Boolean
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         Try
-            db.NutrimentProduitNational.DeleteAllOnSubmit((From ar In db.NutrimentProduitNational Where ar.Code_produit_national = _produitNationalEnCours.Code_produit_national))
+            db.NutrimentProduitNational.DeleteAllOnSubmit((From ar In db.NutrimentProduitNational Where ar.Code_produit_national = _produitNationalEnCours.Code_produit_national And ar.Code_pays = _produitNationalEnCours.Code_pays))
             db.SubmitChanges()
             Return True
         Catch ex As Exception
@@ -1111,7 +1115,9 @@ Public Class ProduitNationalViewModel
             ParametresMineralRepository.SauvegarderTypesFourragesProduitNational(Me._produitNationalEnCours.ListeTypesFourrages, Me._produitNationalEnCours.Code_produit_national, Me._produitNationalEnCours.Code_pays)
 
             If Not IsNothing(_produitNationalEnCours.ListeTypesFourrages) Then
-                _produitNationalSource.ListeTypesFourrages.Clear()
+                If Not IsNothing(_produitNationalSource.ListeTypesFourrages) Then
+                    _produitNationalSource.ListeTypesFourrages.Clear()
+                End If
 
                 _produitNationalSource.ListeTypesFourrages = New List(Of TypeFourrage)
                 For Each typeFourrage As TypeFourrage In _produitNationalEnCours.ListeTypesFourrages
@@ -1121,7 +1127,9 @@ Public Class ProduitNationalViewModel
             End If
 
             If Not IsNothing(_produitNationalEnCours.ListeObjectifs) Then
-                _produitNationalSource.ListeObjectifs.Clear()
+                If Not IsNothing(_produitNationalSource.ListeObjectifs) Then
+                    _produitNationalSource.ListeObjectifs.Clear()
+                End If
 
                 _produitNationalSource.ListeObjectifs = New List(Of ObjectifMineral)
                 For Each Objectif As ObjectifMineral In _produitNationalEnCours.ListeObjectifs
