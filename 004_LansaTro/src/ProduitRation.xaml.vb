@@ -442,7 +442,7 @@ Partial Public Class ProduitRation
 
         ' Empty, unparsable or negative input is rejected. Zero is accepted and sets every
         ' quantity to zero.
-        If Not (Single.TryParse(txtPourcentageRation.Text, pourcentage) AndAlso txtPourcentageRation.Text <> "") OrElse pourcentage < 0 Then
+        If Not (Single.TryParse(txtPourcentageRation.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, pourcentage) AndAlso txtPourcentageRation.Text <> "") OrElse pourcentage < 0 Then
             MsgBox(Traduire("Saisissez un pourcentage positif"))
             Exit Sub
         End If
@@ -453,7 +453,7 @@ Partial Public Class ProduitRation
         ' starts.
         System.Windows.Forms.Application.DoEvents()
 
-        multiPourcentage = Single.Parse(txtPourcentageRation.Text)
+        multiPourcentage = Single.Parse(txtPourcentageRation.Text, System.Globalization.CultureInfo.InvariantCulture)
 
         ' ToList takes a copy of the rows before any quantity is changed. Each row scales MS when
         ' it has one, otherwise MB, never both (at 80, an MS of 25 becomes 20).
@@ -494,11 +494,11 @@ Partial Public Class ProduitRation
             End If
         Next
 
-        ' Text ending in '.' is left alone, so typing "12." is not reformatted to "12" before the
-        ' decimals are entered. Otherwise "0.##" keeps at most two decimals ("12.345" becomes
-        ' "12.35"), and Val stops at a second '.'.
-        If Microsoft.VisualBasic.Right(txtPourcentageRation.Text, 1) <> "." And txtPourcentageRation.Text <> "" Then
-            txtPourcentageRation.Text = Format(Val(caracSaisis), "0.##")
+        ' Text ending in '.', or in a '0' after the '.', is left alone, so typing "12." or "12.0" is
+        ' not reformatted to "12" before the decimals are entered. Otherwise "0.##" keeps at most
+        ' two decimals ("12.345" becomes "12.35"), and Val stops at a second '.'.
+        If Microsoft.VisualBasic.Right(txtPourcentageRation.Text, 1) <> "." And Not (txtPourcentageRation.Text.Contains(".") And Microsoft.VisualBasic.Right(txtPourcentageRation.Text, 1) = "0") And txtPourcentageRation.Text <> "" Then
+            txtPourcentageRation.Text = Val(caracSaisis).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture)
             ' The caret is put back where it was, one place left if a character was removed.
             txtPourcentageRation.Select(selPos - decalage, 0)
             txtPourcentageRation.UpdateLayout()
