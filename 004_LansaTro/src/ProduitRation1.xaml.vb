@@ -31,8 +31,8 @@ Partial Public Class ProduitRation1
     Dim etape4 As Boolean = True
 
     Private Sub MettreAJourAffichage()
-        If Not IsNothing(RationEnCours) Then
-            ' This needs a non-null ItemsSource whenever a ration is set.
+        If Not IsNothing(RationEnCours) AndAlso Not IsNothing(dgRation.ItemsSource) Then
+            ' Rows are updated only when the grid has an ItemsSource.
             For Each ligneRation As ProduitCalcul In dgRation.ItemsSource
                 If Not IsNothing(ligneRation) Then
                     ligneRation.IsEtape4 = etape4
@@ -528,7 +528,7 @@ Partial Public Class ProduitRation1
         Dim valDouble As Single
         ' Any value of 0 or more is accepted. 0 sets every entered quantity to 0, and 150 raises
         ' them by half.
-        If Not Single.TryParse(txtPourcentageRation.Text, valDouble) OrElse txtPourcentageRation.Text = "" OrElse valDouble < 0 Then
+        If Not Single.TryParse(txtPourcentageRation.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, valDouble) OrElse txtPourcentageRation.Text = "" OrElse valDouble < 0 Then
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("Saisissez un pourcentage positif", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
             Exit Sub
         End If
@@ -540,7 +540,7 @@ Partial Public Class ProduitRation1
         System.Windows.Forms.Application.DoEvents()
 
         ' Parsing cannot fail here: the same text just passed TryParse.
-        Dim Pourcentage As Single = Single.Parse(txtPourcentageRation.Text)
+        Dim Pourcentage As Single = Single.Parse(txtPourcentageRation.Text, System.Globalization.CultureInfo.InvariantCulture)
 
         ' Iterating a copied list keeps property changes made while scaling from touching the
         ' enumeration.
@@ -580,10 +580,10 @@ Partial Public Class ProduitRation1
                 decpospoint = 1
             End If
         Next
-        ' Text ending in "." is left alone so a decimal part can still be typed. Otherwise the
-        ' value is reformatted to at most two decimals.
-        If Right(txtPourcentageRation.Text, 1) <> "." And txtPourcentageRation.Text <> "" Then
-            txtPourcentageRation.Text = Format(Val(bug), "0.##")
+        ' Text ending in "." or in a "0" after the "." is left alone so a decimal part can still be
+        ' typed. Otherwise the value is reformatted to at most two decimals.
+        If Right(txtPourcentageRation.Text, 1) <> "." And Not (txtPourcentageRation.Text.Contains(".") And Right(txtPourcentageRation.Text, 1) = "0") And txtPourcentageRation.Text <> "" Then
+            txtPourcentageRation.Text = Val(bug).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture)
             txtPourcentageRation.Select(pospoint - decpospoint, 0)
             txtPourcentageRation.UpdateLayout()
         End If
