@@ -170,6 +170,7 @@ Public Class ProduitRegionalViewModel
     Public Overrides Function SupprimerProduit(listeProduits As System.Collections.IList, Optional test As Boolean = False) As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         Try
+            Dim toutSupprime As Boolean = True
             For Each produit As ProduitRegional In listeProduits
                 ' _produitRegionalEnCours is replaced for each product because the Supprimer*
                 ' helpers read their keys from it; after the loop it holds the last product of the
@@ -177,7 +178,12 @@ Public Class ProduitRegionalViewModel
                 _produitRegionalEnCours = New ProduitRegional
                 _produitRegionalEnCours.CopyFrom(produit)
                 'suppression des composés
-                If SupprimerCompositionProduit() AndAlso SupprimerTypePrix() AndAlso SupprimerNutriments() AndAlso SupprimerParametresMineraux() Then db.ProduitRegional.DeleteOnSubmit(produit)
+                If SupprimerCompositionProduit() AndAlso SupprimerTypePrix() AndAlso SupprimerNutriments() AndAlso SupprimerParametresMineraux() Then
+                    db.ProduitRegional.DeleteOnSubmit(produit)
+                Else
+                    toutSupprime = False
+                    Continue For
+                End If
                 Dim prodOrig = produit.Code_produit_regional
                 Dim entOrig = produit.Code_region
                 ' Calculation products that were transferred from this regional product are
@@ -194,8 +200,8 @@ Public Class ProduitRegionalViewModel
             ' products.
             db.SubmitChanges()
             ' test suppresses the confirmation box.
-            If Not test Then MsgBox(TraitementChaines.Traduire("Suppression effectuée !"))
-            Return True
+            If Not test AndAlso toutSupprime Then MsgBox(TraitementChaines.Traduire("Suppression effectuée !"))
+            Return toutSupprime
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
             DiscardInsertsAndDeletes()
@@ -843,9 +849,9 @@ Public Class ProduitRegionalViewModel
             ElseIf TypeOf destination Is ProduitNational Then
                 Dim produitDestination = CType(destination, ProduitNational)
                 Dim estTransfert = False
-                ' For a national destination, the transfer test matches the product code only, and
+                ' For a national destination, the transfer test matches the product code and region, and
                 ' a manager other than world ("M") selects the first branch.
-                If produitDestination.Code_produit_orig = produitSource.Code_produit_regional Then estTransfert = True
+                If produitDestination.Code_produit_orig = produitSource.Code_produit_regional AndAlso produitDestination.Code_entite_orig = produitSource.Code_region Then estTransfert = True
                 'recherche de l'existence des nutriments du produit source dans le produit destination
                 For Each nutrimentSource In produitSource.ListeNutrimentsTransfert
                     nutrimentSource.CouleurValeur = 1 ' [R0001] initialisation à rouge de la couleur de valeur de chaque nutriment du produit source
