@@ -124,7 +124,7 @@ Public Class ProduitRepository
                 ' A Code_eleveur of 0 marks a product shared by every farmer, so it is listed for
                 ' any _codeEleveur. An empty codesCategories returns no products. An empty
                 ' listeCodesChoisi or listeCodesACacher excludes nothing.
-                Return db.Produit.Where(Function(pr) pr.Code_user = CODE_TECHNICIEN_BASE And pr.Code_region_user = CODE_REGION_BASE AndAlso Not listeCodesChoisi.Contains(pr.Code_produit) AndAlso Not listeCodesACacher.Contains(pr.Code_produit) AndAlso (pr.Statut <> 3 OrElse pr.Mineral_carte = toutesLesMarques) AndAlso (pr.Code_eleveur = _codeEleveur Or pr.Code_eleveur = 0 Or toutEleveurs) AndAlso (pr.Code_marque = CODE_MARQUE_DEFAUT Or pr.Code_marque = 0 Or toutesLesMarques) AndAlso codesCategories.Contains(pr.Code_categorie) AndAlso pr.Obsolete = False).Select(Function(pr) pr).OrderBy(Function(pr) pr.Nom).ToList()
+                Return db.Produit.Where(Function(pr) pr.Code_user = CODE_TECHNICIEN_BASE And pr.Code_region_user = CODE_REGION_BASE AndAlso Not listeCodesChoisi.Contains(pr.Code_produit) AndAlso Not listeCodesACacher.Contains(pr.Code_produit) AndAlso (pr.Statut <> 3 OrElse pr.Mineral_carte = False) AndAlso (pr.Code_eleveur = _codeEleveur Or pr.Code_eleveur = 0 Or toutEleveurs) AndAlso (pr.Code_marque = CODE_MARQUE_DEFAUT Or pr.Code_marque = 0 Or toutesLesMarques) AndAlso codesCategories.Contains(pr.Code_categorie) AndAlso pr.Obsolete = False).Select(Function(pr) pr).OrderBy(Function(pr) pr.Nom).ToList()
 
             End Using
 
@@ -210,6 +210,7 @@ Public Class ProduitRepository
 
 
         Catch ex As Exception
+            GestionBase.DiscardInsertsAndDeletes()
             EcritLog(ex.Message)
             EnvoieLog(True, False)
         End Try
