@@ -65,7 +65,9 @@ Namespace Produits.Model
 #Region "ICloneable"
         '
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            Return MemberwiseClone()
+            Dim copie As New NomProduit(_nomBase)
+            copie._nomRation = _nomRation
+            Return copie
         End Function
 #End Region
 
