@@ -182,9 +182,9 @@ Namespace Produits.Model
         '
         Public ReadOnly Property GereParTxt As String
             Get
-                ' Built from _location, not _gerePar. Any location other than MONDIAL, NATIONAL or
+                ' Built from _gerePar. Any location other than MONDIAL, NATIONAL or
                 ' REGIONAL, ELEVEUR included, gives "T".
-                Select Case _location
+                Select Case _gerePar
                     Case EnumsApplication.Location.MONDIAL
                         Return "M"
                     Case EnumsApplication.Location.NATIONAL
