@@ -682,7 +682,7 @@ Public Class ProduitMetier
 		For Each nutrimnet In ListeNutriments
 			If nutrimnet.Code = 1 Then
 				If IsNothing(nutrimnet.Valeur) Then
-					Return Reponse.ErreurNomPasUnique
+					Return Reponse.ErreurMSNull
 				End If
 
 				' The dry-matter value (nutrient code 1) must lie in the range from just above 0
