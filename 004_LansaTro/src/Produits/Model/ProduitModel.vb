@@ -96,7 +96,7 @@ Public Class ProduitModel
 
     Friend Function IsMineralALaCarte() As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        Dim isMAC As Boolean = True
+        Dim isMAC As Boolean = False
         If Not GestionInterfaces.ApplicationJalveLio.Icownic Then
 
             isMAC = True
