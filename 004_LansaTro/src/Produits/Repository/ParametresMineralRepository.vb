@@ -10,8 +10,9 @@ Namespace Produits.Repository
     ''' objectives and forage types to products at four levels: world (product code only), national
     ''' (product and country), regional (product and region) and per user (product, user and the
     ''' user's region). Nearly every member goes through the shared db context, so they all share
-    ''' one change tracker. A SubmitChanges that throws leaves its pending inserts and deletes in
-    ''' that tracker, and the next SubmitChanges from any method here sends them again.
+    ''' one change tracker. Unless the method discards them, a SubmitChanges that throws leaves its
+    ''' pending inserts and deletes in that tracker, and the next SubmitChanges from any method here
+    ''' sends them again.
     ''' </summary>
     Public Class ParametresMineralRepository
 
@@ -277,11 +278,12 @@ Namespace Produits.Repository
           (ByVal listeObjectifs As List(Of ObjectifMineral), ByVal codeProduit As Integer, _
            ByVal codeUser As Integer, ByVal codeRegionUser As Integer)
             EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
             Try
-                ' The old links are removed and committed by their own SubmitChanges before any
-                ' insert, and the Boolean result is ignored. If the delete fails, the inserts
-                ' still run. If the later SubmitChanges fails, the old links are already gone and
-                ' the error is only logged, so a save is not all-or-nothing.
+                ' The old links are removed by their own SubmitChanges before any insert, inside
+                ' the same transaction, and the Boolean result is ignored. If the delete fails, the
+                ' inserts still run. If the later SubmitChanges fails, the transaction is rolled
+                ' back so the old links stay, and the error is only logged.
                 SupprimerObjectifsProduit(codeProduit, codeUser, codeRegionUser)
                 ' Nothing means no objectives: the links are still deleted and nothing is
                 ' inserted. An empty list ends the same way, with a SubmitChanges that has nothing
@@ -305,8 +307,13 @@ Namespace Produits.Repository
                     Next
                     db.SubmitChanges()
                 End If
+                db.Transaction.Commit()
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+                db.Transaction.Rollback()
+                DiscardInsertsAndDeletes()
+            Finally
+                FinirTransaction(connexionOuverteIci)
             End Try
         End Sub
 
@@ -314,6 +321,7 @@ Namespace Produits.Repository
          (ByVal listeTypesFourrages As List(Of TypeFourrage), ByVal codeProduit As Integer, _
           ByVal codeUser As Integer, ByVal codeRegionUser As Integer)
             EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
+            Dim connexionOuverteIci As Boolean = DebuterTransaction()
             Try
                 SupprimerTypesFourrageProduit(codeProduit, codeUser, codeRegionUser)
                 ' Nothing means no forage types: the old links are still deleted and nothing is
@@ -332,8 +340,13 @@ Namespace Produits.Repository
                     Next
                     db.SubmitChanges()
                 End If
+                db.Transaction.Commit()
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+                db.Transaction.Rollback()
+                DiscardInsertsAndDeletes()
+            Finally
+                FinirTransaction(connexionOuverteIci)
             End Try
         End Sub
 
@@ -505,6 +518,7 @@ Namespace Produits.Repository
                 Return True
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+                DiscardInsertsAndDeletes()
                 Return False
             End Try
         End Function
