@@ -83,7 +83,7 @@ Public Class ProduitMondialRepository
         If Not IsNothing(dbContext) Then
             ' The id always uses the base technician, region and country codes, whatever the row
             ' holds.
-            Dim idProduit As New Id(dbContext.Code_produit_mondial, CODE_TECHNICIEN_BASE, CODE_REGION_BASE, CODE_PAYS_BASE, EnumsApplication.Location.REGIONAL)
+            Dim idProduit As New Id(dbContext.Code_produit_mondial, CODE_TECHNICIEN_BASE, CODE_REGION_BASE, CODE_PAYS_BASE, EnumsApplication.Location.MONDIAL)
             ' Only the name and the obsolete flag come from the row; the other flags are always
             ' False.
             Return New ProduitSnapshot(idProduit, dbContext.Nom, False, dbContext.Obsolete, False, Nothing)
