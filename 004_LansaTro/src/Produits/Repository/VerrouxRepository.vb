@@ -129,7 +129,7 @@ Namespace Produits.Repository
                     .Nom = dbContext.Nom _
                     , .DateCreation = dbContext.Date_creation _
                     , .NomEleveur = dbContext.EleveurX.Nom _
-                    , .DateUtilisation = dbContext.Date_derniere_utilisation.Value
+                    , .DateUtilisation = dbContext.Date_derniere_utilisation.GetValueOrDefault()
                 }
             End If
             Return Nothing
