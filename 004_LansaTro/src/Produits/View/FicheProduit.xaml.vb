@@ -54,8 +54,8 @@ Partial Public Class FicheProduit
     Private Sub ViewModelFermer() Handles _viewModel.Fermer
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
-        ' Guard flag, never reset: this page handles Fermer at most once, so a repeated request
-        ' cannot navigate or close twice.
+        ' Guard flag, reset when the navigation is refused: a repeated request cannot navigate
+        ' or close twice.
         If _fermetureEnCours = False Then
             _fermetureEnCours = True
         Else
@@ -98,6 +98,7 @@ Partial Public Class FicheProduit
 
         If canBeClosed = False Then
             e.Cancel = True
+            _fermetureEnCours = False
         Else
             ' Setting the WithEvents field to Nothing unhooks this handler, so the approved
             ' navigation and any later ones are not asked again.
