@@ -62,8 +62,8 @@ Partial Public Class FicheProduit
             Exit Sub
         End If
 
-        ' A Parent that is neither Nothing nor a Window makes DirectCast throw.
-        Dim sousWindow = DirectCast(Me.Parent, Window)
+        ' A Parent that is not a Window (a Frame, for instance) gives Nothing.
+        Dim sousWindow = TryCast(Me.Parent, Window)
 
         If IsNothing(sousWindow) = True Then
             If IsNothing(Me._navigation) = False Then

@@ -78,7 +78,7 @@ Namespace Produits.View
 
                 Dim produitFicheVM = _viewModel.ModifierProduit()
                 produitFiche.DataContext = produitFicheVM
-                navigation.Navigate(produitFiche)
+                AfficherFiche(produitFiche)
             End If
         End Sub
 
@@ -88,7 +88,19 @@ Namespace Produits.View
 
             Dim produitFicheVM = _viewModel.AjouterProduit()
             produitFiche.DataContext = produitFicheVM
-            navigation.Navigate(produitFiche)
+            AfficherFiche(produitFiche)
+        End Sub
+
+        ''' <summary>
+        ''' Without a navigation host, the product form opens in a modal window owned by the main window.
+        ''' </summary>
+        Private Sub AfficherFiche(produitFiche As FicheProduit)
+            If Not IsNothing(navigation) Then
+                navigation.Navigate(produitFiche)
+            Else
+                Dim win = New WindowVide() With {.Owner = Declarations.MyMainWindow, .Content = produitFiche}
+                win.ShowDialog()
+            End If
         End Sub
 
         Private Sub ViewModelAfficherListeCalled(euro As Boolean) Handles _viewModel.AfficherListeCalled
@@ -145,7 +157,7 @@ Namespace Produits.View
             EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
             ' A page placed directly in a window closes that window. Otherwise it goes to the
             ' empty page when a navigation host exists.
-            Dim win = CType(Parent, Window)
+            Dim win = TryCast(Parent, Window)
             If IsNothing(win) Then
                 If Not IsNothing(navigation) Then
                     navigation.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
