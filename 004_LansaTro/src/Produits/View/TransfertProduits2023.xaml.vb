@@ -36,6 +36,7 @@ Namespace Produits.View
         Dim plusieursProduits As Boolean = False
         Dim questionPosee As Boolean = False
         Dim appliquerTousProduits As Boolean = False
+        Dim reponseAssociation As Boolean = False
 
         Dim transfertManager As New TransfertDirector()
 
@@ -413,8 +414,8 @@ Namespace Produits.View
                 End Select
 
                 For Each produitDestinataire In listeProduitsDestination
-                    ' A MONDIAL source sets the entity code to Nothing, so it takes this branch.
-                    If IsNothing(codeEntiteCorrespondante) Then
+                    ' A MONDIAL source sets the entity code to Nothing, so it takes the other branch.
+                    If Not IsNothing(codeEntiteCorrespondante) Then
                         If produitDestinataire.Code_produit_orig = codeProduitCorrespondant And produitDestinataire.Code_entite_orig = Val(codeEntiteCorrespondante) Then
 
                             'Produit destinataire trouvé
@@ -424,7 +425,7 @@ Namespace Produits.View
                             trouveProduit = True
                         End If
                     Else
-                        ' The other levels match on the destination's origin code alone. Every
+                        ' A MONDIAL source matches on the destination's origin code alone. Every
                         ' matching destination is transferred, not only the first.
                         If produitDestinataire.Code_produit_orig = codeProduitCorrespondant Then
 
@@ -450,7 +451,7 @@ Namespace Produits.View
                     Dim produitDejaAssocie = listeProduitsDestination.Cast(Of Object).Where(Function(sourceDestination) sourceDestination.Nom = produitOrigine.Nom).Select(Function(sourceDestination) sourceDestination).SingleOrDefault
                     If Not IsNothing(produitDejaAssocie) Then
                         ' Each product is asked about until the user answers yes to "apply to
-                        ' all". After that yes, later products are associated without asking. A no
+                        ' all". After that yes, later products get the first answer without asking. A no
                         ' keeps the question coming product by product. Both flags are reset in
                         ' WorkerRunWorkerCompleted.
                         If Not questionPosee Or (questionPosee And Not appliquerTousProduits) Then
@@ -461,6 +462,7 @@ Namespace Produits.View
                                 Else
                                     appliquerTousProduits = False
                                 End If
+                                reponseAssociation = associerProduits
                                 questionPosee = True
                             End If
                             If associerProduits Then
@@ -468,7 +470,7 @@ Namespace Produits.View
                                 trouveProduit = True
                             End If
                         Else
-                            If appliquerTousProduits Then
+                            If appliquerTousProduits AndAlso reponseAssociation Then
                                 If NOUVEAU_TRANSFERT Then TransfertDirector.InitBuilder(produitOrigine, modeleVue.OptionChoisi.Destination, _logger).SetDestination(produitDejaAssocie).SetMajPrix(majPrix).LancerTransfert()
                                 trouveProduit = True
                             End If
@@ -509,7 +511,10 @@ Namespace Produits.View
             grdPatience.Visibility = Windows.Visibility.Collapsed
 
             If Not cancel Then
-                If Not IsNothing(listeProduitsATransferer) AndAlso listeProduitsATransferer.Count > 0 Then
+                If Not IsNothing(e.Error) Then
+                    Logger.ErrorWithoutMessage(e.Error, System.Reflection.MethodBase.GetCurrentMethod())
+                    MsgBox(e.Error.Message)
+                ElseIf Not IsNothing(listeProduitsATransferer) AndAlso listeProduitsATransferer.Count > 0 Then
                     MsgBox(GestionTraduction.Traduire("Transfert effectué"))
                 End If
                 plusieursProduits = False
@@ -517,7 +522,7 @@ Namespace Produits.View
                 questionPosee = False
                 appliquerTousProduits = False
 
-                modeleVue.AddObjetsTransfere(listeProduitsATransferer)
+                If IsNothing(e.Error) Then modeleVue.AddObjetsTransfere(listeProduitsATransferer)
                 GestionBase.OpenBaseSandifeed(False)
                 modeleVue.MettreAJourTableaux()
 
@@ -611,6 +616,7 @@ Namespace Produits.View
                                 If DragDrop.DoDragDrop(CType(data, DependencyObject), selectedItem, DragDropEffects.Copy) = DragDropEffects.Copy AndAlso Not _targetItem Is Nothing Then
                                     _selectedItem = selectedItem
                                 End If
+                                Mouse.OverrideCursor = Nothing
                             End If
                         End If
 
@@ -705,7 +711,7 @@ Namespace Produits.View
         Private Sub DragSourceGiveFeedback(sender As Object, e As GiveFeedbackEventArgs) Handles dgSource.GiveFeedback
             'Apply a different cursor while dragging.
             e.UseDefaultCursors = Not (e.Effects = DragDropEffects.Copy)
-            ' The hand cursor stays until DgProduitsDrop sets the arrow back.
+            ' The hand cursor stays until the drag ends in DgFormulesMouseMove.
             Mouse.OverrideCursor = Cursors.Hand
         End Sub
 
@@ -741,13 +747,15 @@ Namespace Produits.View
 
                     If traitable Then
 
-                        ' The origin codes are the source's own key and its region or country. For
-                        ' any other source level they stay 0.
+                        ' The origin codes are the source's own key and its region or country. A
+                        ' world source has no entity code, which stays 0.
                         Select Case modeleVue.OptionChoisi.Source
                             Case EnumsApplication.Location.REGIONAL
                                 m_Code_produit_orig = _selectedItem.Code_produit_regional : m_Code_entite_orig = _selectedItem.Code_region
                             Case EnumsApplication.Location.NATIONAL
                                 m_Code_produit_orig = _selectedItem.Code_produit_national : m_Code_entite_orig = _selectedItem.Code_pays
+                            Case EnumsApplication.Location.MONDIAL
+                                m_Code_produit_orig = _selectedItem.Code_produit_mondial
                         End Select
 
                         _targetItem.Code_produit_orig = m_Code_produit_orig
