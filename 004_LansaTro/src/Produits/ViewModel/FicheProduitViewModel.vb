@@ -62,12 +62,12 @@ Namespace Produits.ViewModel
             _paramPageParent = paramPageParent
             _verrouxViewModel = New VerrouxProduitsVM
             _messenger = messenger
-            Dim etatTechnicien As Boolean = False
-            If IsNothing(_produit.Origine) And _origineRequise Then etatTechnicien = True
-            _proprietesTechnicienViewModel = New ProprietesTechnicienViewModel(_produit.TechniciensProprietes, _location, _etat, etatTechnicien, _produitController.ParamDB)
             ' This sets _origineRequise among other things. OrigineADemander below reads that
             ' flag, so this call has to come before it.
             ChargerListeElements()
+            Dim etatTechnicien As Boolean = False
+            If IsNothing(_produit.Origine) And _origineRequise Then etatTechnicien = True
+            _proprietesTechnicienViewModel = New ProprietesTechnicienViewModel(_produit.TechniciensProprietes, _location, _etat, etatTechnicien, _produitController.ParamDB)
             _boutonsViewModel.MiseAJourAffichageBouton(EnumsApplication.EtatEcran.MODIFICATION, _snapshot, _location, _etat)
             If OrigineADemander() Then
                 _copieProduitExistantViewModel = New CopieProduitExistantViewModel()
@@ -700,6 +700,15 @@ Namespace Produits.ViewModel
             ' CategorieChanged handlers from the old product to the new one.
             _produit = produit
             _produit.NettoyerCodeProduit()
+            _paramMineralViewModel = New ParamMineralViewModel(_produit.MineralProprietes, _produit.DatesProduit, Me.CodeCategorie, _produitController)
+            _proprietesRationViewModel = New ProprietesRationViewModel(_produit.ProprietesRation, _etat, _location)
+            _nomProduitViewModel = New NomProduitViewModel(_produit.ProduitPropriete.Nom)
+            Dim etatTechnicien As Boolean = IsNothing(_produit.Origine) And _origineRequise
+            Me.ProprietesTechnicienViewModel = New ProprietesTechnicienViewModel(_produit.TechniciensProprietes, _location, _etat, etatTechnicien, _produitController.ParamDB)
+            Me.OnPropertyChanged("ParamMineralViewModel")
+            Me.OnPropertyChanged("ProprietesRationViewModel")
+            Me.OnPropertyChanged("NomProduitViewModel")
+            Me.RafraichitCatégorie()
             Me.ValiderModifications()
             Me.Rafraichit()
         End Sub
@@ -782,7 +791,12 @@ Namespace Produits.ViewModel
                 Dim retourActionEnregistrement As MessageBoxResult = MessageBox.Show(Traduire("Voulez-vous enregistrer les modifications apportées  ?"), NOM_APPLI_AFFICHAGE, MessageBoxButton.YesNoCancel)
                 Select Case retourActionEnregistrement
                     Case MessageBoxResult.Yes
-                        Return EnregistreProduit()
+                        Dim enregistre As Boolean = EnregistreProduit()
+                        If enregistre Then
+                            Me.SauvegarderEtatInitial()
+                            Me.ValiderModifications()
+                        End If
+                        Return enregistre
                     Case MessageBoxResult.No
                         Return True
                     Case MessageBoxResult.Cancel
