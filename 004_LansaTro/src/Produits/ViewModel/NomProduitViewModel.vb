@@ -30,6 +30,7 @@ Public Class NomProduitViewModel
         Set(ByVal value As String)
             _nomProduit.NomRation = value.ToUpperInvariant()
             OnPropertyChanged(Reflection.MethodBase.GetCurrentMethod())
+            OnPropertyChanged(GetType(NomProduitViewModel).GetProperty("AfficheNomRation").GetGetMethod())
             RaiseEvent ProduitChanged()
         End Set
     End Property
