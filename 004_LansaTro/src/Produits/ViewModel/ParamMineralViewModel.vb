@@ -69,6 +69,8 @@ Public Class ParamMineralViewModel
         End Get
         Set(ByVal value As String)
             _mineral.CodeProduitEmpilement = value
+            OnPropertyChanged(System.Reflection.MethodBase.GetCurrentMethod())
+            RaiseEvent ProduitChanged()
         End Set
     End Property
 
