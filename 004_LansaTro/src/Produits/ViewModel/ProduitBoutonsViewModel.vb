@@ -134,7 +134,7 @@ Public Class ProduitBoutonsViewModel
                 MettreAJourBoutonsProduit(produit, visualisation)
                 ' The reverse of the list-screen rule: à-la-carte minerals in global scope get a
                 ' new-price button only while Icownic is on.
-                If location = EnumsApplication.Location.MONDIAL AndAlso (produit.Mineral_carte And Declarations.GestionInterfaces.ApplicationJalveLio.Icownic) Then
+                If location = EnumsApplication.Location.MONDIAL AndAlso Not IsNothing(produit) AndAlso (produit.Mineral_carte And Declarations.GestionInterfaces.ApplicationJalveLio.Icownic) Then
 
                     AfficheBtnNouveauPrix = Windows.Visibility.Visible
 
