@@ -181,7 +181,7 @@ Public Class ProprietesTechnicienViewModel
             ChargerListeEleveurs()
             Me.CodeEleveur = CodeEleveur
         Catch ex As Exception
-
+            Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
         End Try
     End Sub
 
