@@ -21,6 +21,8 @@ Public Class Publisher
         If FunctionsApplication.MsgBox(TraitementChaines.Traduire("Est-ce que vous voulez publier la mise a jour de ") + appName + TraitementChaines.Traduire(" version ") + version, vbYesNo) = vbYes Then
             ' supprimer aussi ce fichier si alpha
             GenererFichierVersion(version)
+        Else
+            Return False
         End If
         'generer le fichier zip 
         Dim nomArchive As String = CreerArchive(pathApplication)
@@ -71,7 +73,7 @@ Public Class Publisher
                 For Each dir As String In directoryNames
                     Dim strSousDir As String = Right(dir, dir.Length - appPath.Length)
                     If LCase(strSousDir) <> "app.publish" Then
-                        zipper.AddDirectory(strSousDir, strSousDir)
+                        zipper.AddDirectory(dir, strSousDir)
                     End If
                 Next
                 zipper.AddDirectory("RenommerApplication") ' sert à mettre le nom du dossier à crer
@@ -83,7 +85,7 @@ Public Class Publisher
                 directoryPath = System.IO.Directory.GetParent(appPath).FullName
                 directoryPath = System.IO.Directory.GetParent(appPath).FullName + "/RenommerApplicationSandifeed/bin/debug"
 
-                For Each filename As String In System.IO.Directory.GetFiles(appPath)
+                For Each filename As String In System.IO.Directory.GetFiles(directoryPath)
                     zipper.AddFile(filename, "RenommerApplication")
                 Next
 
@@ -92,6 +94,7 @@ Public Class Publisher
 
             Return strNameFic
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             Return ""
         End Try
     End Function
@@ -125,6 +128,7 @@ Public Class Publisher
                     End If
                 End If
             Catch ex As Exception
+                Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return False
             End Try
         End If
