@@ -145,10 +145,14 @@ Public Class RaceAtelierRepository
 
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
+        Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
         Try
-            ' The delete is submitted on its own, before any insert is queued. SupprimerRaces
-            ' catches its own errors, so the inserts go ahead even if the delete failed.
-            SupprimerRaces(codeAtelier)
+            ' The delete is submitted on its own before the inserts, in the same transaction, so a
+            ' failed save keeps the old links.
+            db.RaceAtelier.DeleteAllOnSubmit( _
+                From race In db.RaceAtelier _
+                Where race.Code_atelier = codeAtelier Select race)
+            db.SubmitChanges()
 
             ' An empty list leaves the unit with no links. Each item gives one new link, with no
             ' check for repeats.
@@ -160,10 +164,14 @@ Public Class RaceAtelierRepository
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
 
     End Sub
@@ -194,10 +202,14 @@ Public Class RaceAtelierRepository
 
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
+        Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
         Try
-            ' The delete is submitted on its own, before any insert is queued. SupprimerAteliers
-            ' catches its own errors, so the inserts go ahead even if the delete failed.
-            SupprimerAteliers(codeRace)
+            ' The delete is submitted on its own before the inserts, in the same transaction, so a
+            ' failed save keeps the old links.
+            db.RaceAtelier.DeleteAllOnSubmit( _
+            From crit In db.RaceAtelier _
+            Where crit.Code_race = codeRace Select crit)
+            db.SubmitChanges()
 
             ' An empty list leaves the race with no links. Each item gives one new link, with no
             ' check for repeats.
@@ -209,10 +221,14 @@ Public Class RaceAtelierRepository
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            db.Transaction.Rollback()
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
 
     End Sub
