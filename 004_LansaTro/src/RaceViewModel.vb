@@ -119,6 +119,9 @@ Public Class RaceViewModel
         Dim traduction As String = ""
         Dim traduction2 As String = ""
 
+        ' One transaction for the whole list: FinirTransaction rolls back whatever was not
+        ' committed, so an early return or an error leaves every breed and its links as they were.
+        Dim connexionOuverteIci As Boolean = DebuterTransaction()
         Try
             ' The in-use checks, SupprimerAteliers and SupprimerTraduction all read _raceEnCours,
             ' so it is replaced with a copy of each breed before those calls.
@@ -140,6 +143,7 @@ Public Class RaceViewModel
                         ' In test mode the first breed still in use ends the call with False
                         ' before the final submit.
                         If test Then
+                            DiscardInsertsAndDeletes()
                             Return False
                         End If
                     End If
@@ -149,6 +153,7 @@ Public Class RaceViewModel
                     ' not deleted.
                     traduction2 &= r.Nom & vbCrLf
                     If test Then
+                        DiscardInsertsAndDeletes()
                         Return False
                     End If
                 End If
@@ -156,6 +161,7 @@ Public Class RaceViewModel
             Next
 
             db.SubmitChanges()
+            db.Transaction.Commit()
             If Not (test) Then
                 If traduction <> "" Or traduction2 <> "" Then
                     Dim message As String = ""
@@ -183,6 +189,8 @@ Public Class RaceViewModel
             ErrorMessage(ex, MethodInfo.GetCurrentMethod())
             DiscardInsertsAndDeletes()
             Return False
+        Finally
+            FinirTransaction(connexionOuverteIci)
         End Try
     End Function
 
