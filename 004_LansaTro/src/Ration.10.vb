@@ -18,6 +18,10 @@ Partial Public Class Ration
 
         Logger.EcritFunctionName(MethodInfo.GetCurrentMethod)
 
+        If IsNothing(donneesEnCours) Then
+            donneesEnCours = EtapeEnCours.Donnees
+        End If
+
         Dim mat = donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(nutr As NutrimentCalcul) nutr.Code_nutriment = 1).Select(Function(nutr As NutrimentCalcul) nutr).SingleOrDefault
         Dim mpr = donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(nutr As NutrimentCalcul) nutr.Code_nutriment = 73).Select(Function(nutr As NutrimentCalcul) nutr).SingleOrDefault
         Dim mpi = donneesEnCours.ListeNutrimentsEtapeEnCours.Where(Function(nutr As NutrimentCalcul) nutr.Code_nutriment = 81).Select(Function(nutr As NutrimentCalcul) nutr).SingleOrDefault
@@ -88,8 +92,8 @@ Partial Public Class Ration
         Next
 
         'Ajoute les nutriments MPC
-        mpi.Valeur = mpcMatConc / msTotale
-        pconc.Valeur = mpcMatFourr / msTotale
+        mpi.Valeur = If(msTotale <> 0, mpcMatConc / msTotale, 0.0F)
+        pconc.Valeur = If(msTotale <> 0, mpcMatFourr / msTotale, 0.0F)
 
         'Ajoute les nutriments MPC totaux
         If Not IsNothing(mpcTotalConc) Then
@@ -159,8 +163,8 @@ Partial Public Class Ration
                         Else
                             beta = -2
                         End If
-                        mpc1 = (MAT * (CR + beta * (3.362 + 0.479 * MSTI / PV * 100) - 0.007 * pconc - 4.618) / 100)
-                        mpc2 = MAT * (100 - (CR + beta * (3.362 + 0.479 * MSTI / PV * 100) - 0.007 * pconc - 4.618)) / 100
+                        mpc1 = MAT * (CR + beta * (3.362 + 0.479 * MSTI / PV * 100 - 0.007 * pconc - 4.618)) / 100
+                        mpc2 = MAT * (100 - (CR + beta * (3.362 + 0.479 * MSTI / PV * 100 - 0.007 * pconc - 4.618))) / 100
                     Else
                         mpc1 = (MAT * (CR - 1.5 * (3.054 + 0.614 * MSTI / PV * 100 - 4.98)) / 100)
                         mpc2 = MAT * (100 - (CR - 1.5 * (3.054 + 0.614 * MSTI / PV * 100 - 4.98))) / 100
