@@ -235,8 +235,8 @@ Partial Public Class Ration
                                 ' The calcium warning appears only when phosphorus is also short
                                 ' by the graph colour. The mineral variant depends on a category 8
                                 ' product being in the ration.
-                                If pbes_est_pas_atteint Then
-                                    If ration_mineral AndAlso Not silence Then
+                                If pbes_est_pas_atteint AndAlso Not silence Then
+                                    If ration_mineral Then
                                         GestionMessages.AfficheAvertissementPCaAvecMineral()
                                     Else
                                         GestionMessages.AfficheAvertissementPCaSansMineral()
@@ -332,12 +332,12 @@ Partial Public Class Ration
 
                     Dim test2 As Boolean = False
                     If Not IsNothing(E_NC) Then
-                        If E_NC.Valeur > tox_max Then
+                        If E_NC.Valeur > e_max Then
                             test2 = True
                         End If
                     End If
                     If Not IsNothing(TOX_NC) Then
-                        If TOX_NC.Valeur > e_max Then
+                        If TOX_NC.Valeur > tox_max Then
                             test2 = True
                         End If
                     End If
