@@ -76,11 +76,11 @@ Partial Public Class Ration
 
         'Compte du nombre de produits sans quantité
         NbProduitSansQuantite = 0
-        ' Only cumulated entries tagged with step 7 and with no dry-matter quantity are counted.
+        ' Only cumulated entries tagged with step 8 and with no dry-matter quantity are counted.
         ' Zero means nothing to solve, and one and two go to the matching branch. Three or more
         ' solve nothing but still reach the intake adjustment and the step restore.
         For Each ProduitCumuleEtape7 As ProduitCalcul In EtapeEnCours.Donnees.ListeProduitCumulee
-            If ProduitCumuleEtape7.Code_etape_calcul = 7 Then
+            If ProduitCumuleEtape7.Code_etape_calcul = 8 Then
                 If IsNothing(ProduitCumuleEtape7.Quantite_MS) = True Then
                     NbProduitSansQuantite = NbProduitSansQuantite + 1
                 End If
@@ -177,9 +177,9 @@ Partial Public Class Ration
                                 ' 0.90 for UFL and 0.96 for PDIE gives 0.96.
                                 If BesoinPDIE / ApportPDIE > RapportProportionnalite Then
                                     RapportProportionnalite = BesoinPDIE / ApportPDIE
-                                    'Applique le plus petit ratio aux quantités de tous les produits
-                                    QMS = ProduitAssocie.Quantite_MS * RapportProportionnalite
                                 End If
+                                'Applique le plus petit ratio aux quantités de tous les produits
+                                QMS = ProduitAssocie.Quantite_MS * RapportProportionnalite
                             End If
 
                             'Applique la quantité au produit associé
@@ -213,12 +213,12 @@ Partial Public Class Ration
                 Dim QuantiteMS1 As Single = 0
                 Dim QuantiteMS2 As Single = 0
 
-                ' The two products solved are the first two entries of the step's product list; no
-                ' search is made for the unvalued ones. A list with fewer than two entries throws
-                ' ArgumentOutOfRangeException.
-                Dim ProduitsPrincipaux(1) As ProduitCalcul
-                ProduitsPrincipaux(0) = EtapeEnCours.Donnees.ListeProduitCalcul(0)
-                ProduitsPrincipaux(1) = EtapeEnCours.Donnees.ListeProduitCalcul(1)
+                ' The two products solved are the step-8 cumulated entries that have no
+                ' dry-matter quantity, the same ones that were counted above.
+                Dim ProduitsPrincipaux() As ProduitCalcul = (From prod In EtapeEnCours.Donnees.ListeProduitCumulee _
+                                                             Where prod.Code_etape_calcul = 8 _
+                                                             AndAlso IsNothing(prod.Quantite_MS) _
+                                                             Select prod).ToArray
 
                 'Récupération des apports et besoins de l'animal
                 Dim BesoinUFL As Single
@@ -283,11 +283,10 @@ Partial Public Class Ration
                                 If BesoinPDIE / ApportPDIE > RapportProportionnalite Then
                                     RapportProportionnalite = BesoinPDIE / ApportPDIE
 
-                                    'Applique le plus petit ratio aux quantités de tous les produits
-                                    QuantiteMS1 = PremierProduitAssocie.Quantite_MS * RapportProportionnalite
-                                    QuantiteMS2 = DeuxiemeProduitAssocie.Quantite_MS * RapportProportionnalite
-
                                 End If
+                                'Applique le plus petit ratio aux quantités de tous les produits
+                                QuantiteMS1 = PremierProduitAssocie.Quantite_MS * RapportProportionnalite
+                                QuantiteMS2 = DeuxiemeProduitAssocie.Quantite_MS * RapportProportionnalite
                             End If
 
                             'Applique la quantité au produit associé
