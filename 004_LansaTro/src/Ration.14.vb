@@ -300,10 +300,10 @@ Partial Public Class Ration
         'Et on complette avec du MS
         'Si les deux produits sont possibles, la fonction principale choisit parmi ces deux cas, le plus economique
         If qte1 = 0 And qte2 = 0 Then
-            ' Same one-product fallback as when covering, with needs and supplies passed in
-            ' covering order.
-            If Not CouvrirAvecUnProduit(qte1, bes1, bes2, app1, app2, coeffBes1Prod1, coeffBes2Prod1) Then
-                If Not CouvrirAvecUnProduit(qte2, bes1, bes2, app1, app2, coeffBes1Prod2, coeffBes2Prod2) Then
+            ' Same one-product fallback as when covering, with needs and supplies swapped so that
+            ' the surpluses are reduced.
+            If Not CouvrirAvecUnProduit(qte1, app1, app2, bes1, bes2, coeffBes1Prod1, coeffBes2Prod1) Then
+                If Not CouvrirAvecUnProduit(qte2, app1, app2, bes1, bes2, coeffBes1Prod2, coeffBes2Prod2) Then
                     Return False
                 Else
                     Return True
