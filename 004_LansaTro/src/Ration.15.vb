@@ -180,7 +180,7 @@ Partial Public Class Ration
                     Dim etapePhase2 = (From et As EtapeCalcul In Me.ListeEtapesCalcul
                          Where et.Code_etape_calcul = etape.Code_etape_calcul).SingleOrDefault()
 
-                    etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase = New IndicateursEconomiques()
+                    If Not IsNothing(etapePhase2) Then etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase = New IndicateursEconomiques()
 
                     If Not IsNothing(etapePhase2) AndAlso Not IsNothing(etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase) AndAlso
                         Not IsNothing(etape.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques) Then
@@ -206,7 +206,7 @@ Partial Public Class Ration
                     Dim etapePhase2 = (From et As EtapeCalcul In Me.ListeEtapesCalcul
                          Where et.Code_etape_calcul = etape.Code_etape_calcul).SingleOrDefault()
 
-                    etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase = New IndicateursEconomiques()
+                    If Not IsNothing(etapePhase2) Then etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase = New IndicateursEconomiques()
 
                     If Not IsNothing(etapePhase2) AndAlso Not IsNothing(etapePhase2.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiquesPremierePhase) AndAlso
                         Not IsNothing(etape.Donnees.IndicateursEconomiquesDonneesViewModel.ListeIndicateursEconomiques) Then
