@@ -196,6 +196,8 @@ Partial Public Class Ration
                 End If
             End If
         Catch ex As Exception
+            CdcEnCours = Nothing
+            Logger.ErrorWithoutMessage(ex, MethodInfo.GetCurrentMethod())
         End Try
     End Sub
 End Class
