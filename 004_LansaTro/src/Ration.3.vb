@@ -69,6 +69,12 @@ Partial Public Class Ration
                                                                             Declarations.CODE_REGION_BASE, prodCalculX.Code_etape_calcul)
                     ListeProduitCalculInfo.Add(prodCalculX.ProduitCalculInfoX)
                 End If
+            Else
+                i = ListeProduitCalculInfo.FindIndex(Function(p) p.Code_produit = prodCalculX.Code_produit)
+                If i < 0 Then
+                    ListeProduitCalculInfo.Add(prodCalculX.ProduitCalculInfoX)
+                    i = ListeProduitCalculInfo.Count - 1
+                End If
             End If
             ' ListeEtapes collects every stage the product appears in, each stage once. For
             ' example, a product used in stages 12 and 15 ends with {12, 15}.
