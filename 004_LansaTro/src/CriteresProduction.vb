@@ -259,12 +259,12 @@ Public Class CriteresProduction
         ' A stored litter weight of 0 is treated the same as no match.
         If resultat = 0 Then
             Try
-                ' Max and Min throw on an empty sequence when PV or nbAgneaux lies outside the
-                ' table range.
-                Dim poidsInf As Single = (From pp In cpPoidsPortee Where pp.Poids <= PV Select pp.Poids).Max
-                Dim poidsSup As Single = (From pp In cpPoidsPortee Where pp.Poids >= PV Select pp.Poids).Min
-                Dim nbInf As Single = (From pp In cpPoidsPortee Where pp.Nb_agneaux <= nbAgneaux Select pp.Nb_agneaux).Max
-                Dim nbSup As Single = (From pp In cpPoidsPortee Where pp.Nb_agneaux >= nbAgneaux Select pp.Nb_agneaux).Min
+                ' If PV or nbAgneaux lies outside the table, the nearest edge of the table is used.
+                ' With an empty table, Min or Max throws and the value stays 0.
+                Dim poidsInf As Single = (From pp In cpPoidsPortee Where pp.Poids <= PV Select pp.Poids).DefaultIfEmpty(cpPoidsPortee.Min(Function(pp) pp.Poids)).Max
+                Dim poidsSup As Single = (From pp In cpPoidsPortee Where pp.Poids >= PV Select pp.Poids).DefaultIfEmpty(cpPoidsPortee.Max(Function(pp) pp.Poids)).Min
+                Dim nbInf As Single = (From pp In cpPoidsPortee Where pp.Nb_agneaux <= nbAgneaux Select pp.Nb_agneaux).DefaultIfEmpty(cpPoidsPortee.Min(Function(pp) pp.Nb_agneaux)).Max
+                Dim nbSup As Single = (From pp In cpPoidsPortee Where pp.Nb_agneaux >= nbAgneaux Select pp.Nb_agneaux).DefaultIfEmpty(cpPoidsPortee.Max(Function(pp) pp.Nb_agneaux)).Min
                 ' y values are read at poidsSup and x values at poidsInf. The 1 values are at
                 ' nbInf and the 2 values at nbSup.
                 Dim y1 As Single = (From pp In cpPoidsPortee Where pp.Poids = poidsSup And pp.Nb_agneaux = nbInf Select pp.Poids_portee).SingleOrDefault
@@ -279,7 +279,7 @@ Public Class CriteresProduction
                 ' PpX2 7.5 and nbAgneaux - nbInf = 0.25, the result is 5.5 + 2 / 0.5 * 0.25 = 6.5.
                 resultat = PpX1 + (PpX2 - PpX1) / 0.5 * (nbAgneaux - nbInf)
             Catch
-                'si la valeur est hors des bornes du tableau : on laisse la valeur à 0
+                'si le tableau est vide : on laisse la valeur à 0
             End Try
         End If
         RenvoiePoidsPortee = resultat

@@ -134,24 +134,24 @@ Partial Public Class Ration
         ' A missing exact row and a stored litter weight of 0 both lead to interpolation.
         If poidsPorteeDefaut = 0 Then
 
-            ' If PV or nbAgneaux lies outside the table, Max or Min runs on an empty sequence and
-            ' throws. The empty Catch then returns 0.
+            ' If PV or nbAgneaux lies outside the table, the nearest edge of the table is used.
+            ' With an empty table, Min or Max throws and the empty Catch then returns 0.
             Try
                 Dim poidsMIN As Single = (From pp In listPoidsPortee
                                           Where pp.Poids <= PV
-                                          Select pp.Poids).Max
+                                          Select pp.Poids).DefaultIfEmpty(listPoidsPortee.Min(Function(pp) pp.Poids)).Max
 
 
                 Dim poidsMAX As Single = (From pp In listPoidsPortee
                                           Where pp.Poids >= PV
-                                          Select pp.Poids).Min
+                                          Select pp.Poids).DefaultIfEmpty(listPoidsPortee.Max(Function(pp) pp.Poids)).Min
 
                 Dim nbMIN As Single = (From pp In listPoidsPortee
                                        Where pp.Nb_agneaux <= nbAgneaux
-                                       Select pp.Nb_agneaux).Max
+                                       Select pp.Nb_agneaux).DefaultIfEmpty(listPoidsPortee.Min(Function(pp) pp.Nb_agneaux)).Max
                 Dim nbMAX As Single = (From pp In listPoidsPortee
                                        Where pp.Nb_agneaux >= nbAgneaux
-                                       Select pp.Nb_agneaux).Min
+                                       Select pp.Nb_agneaux).DefaultIfEmpty(listPoidsPortee.Max(Function(pp) pp.Nb_agneaux)).Min
 
                 Dim nb6Kg As Single = (From pp In listPoidsPortee
                                        Where pp.Poids = poidsMAX And pp.Nb_agneaux = nbMIN
