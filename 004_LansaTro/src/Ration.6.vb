@@ -58,6 +58,7 @@ Partial Public Class Ration
             Dim qNut As List(Of NutrimentProduitCalcul) = Nothing
             Dim ArchiveTemp As Boolean = False
             Dim mstrouve As Boolean = False
+            valeurMS = 0
 
             Dim qDetailArch As New List(Of NutrimentProduit)
 
@@ -67,7 +68,7 @@ Partial Public Class Ration
                 End If
             Next
 
-            If Not IsNothing(qNutrimentsCalcul) AndAlso qNutrimentsCalcul.Count > 1 Then
+            If Not IsNothing(qNutrimentsCalcul) AndAlso qNutrimentsCalcul.Count > 0 Then
                 'VERSION SANS RECOPIE
                 qNut = (From nut In qNutrimentsCalcul Where nut.Code_produit = Code_produit_En_Cours Select nut).ToList
                 If qNut.Count = 0 Then
