@@ -112,7 +112,7 @@ Partial Public Class Ration
                     ' correct. Without a category list, it is only marked not correct. Category 8
                     ' products never flag anything.
                     If Not Trouve Then
-                        If PROD.ProduitX.Code_categorie <> 8 Then
+                        If IsNothing(PROD.ProduitX) OrElse PROD.ProduitX.Code_categorie <> 8 Then
                             If Not IsNothing(ListeCodeNutriments) Then
                                 If ListeCodeNutriments.Contains(Codenutr) Then
                                     ListeNutrimentsApportes.Add(Nutr)
