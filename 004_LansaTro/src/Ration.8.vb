@@ -55,7 +55,7 @@ Partial Public Class Ration
             ' number come from the first occurrence.
             If etape.Numero = 4.5 OrElse etape.Numero = 5.5 OrElse etape.Numero = 6 Then
                 For Each produit In etape.Donnees.ListeProduitCalcul
-                    If Val(produit.Quantite_MS) Or Val(produit.Quantite_MB) > 0 Then
+                    If Val(produit.Quantite_MS) > 0 OrElse Val(produit.Quantite_MB) > 0 Then
                         If Not listeCodeProduitEtape.Contains(produit.Code_produit) Then
                             Dim quantiteCalc As QuantiteCalcul = New QuantiteCalcul With {.Code_calcul = Code_calcul,
                                                                                            .Code_produit = produit.Code_produit,
