@@ -390,7 +390,7 @@ Partial Public Class Ration
         ''corrections sur le besoin MSTI
         If Not quantite_MSFI = 0 Then
             For Each produitCalcul As ProduitCalcul In donneesEnCours.ListeProduitCumulee
-                If (produitCalcul.ProduitX.EstUnTypeMSFI()) Then ' s'il s'agit d'un mf
+                If (Not IsNothing(produitCalcul.ProduitX) AndAlso produitCalcul.ProduitX.EstUnTypeMSFI()) Then ' s'il s'agit d'un mf
                     If (Not (IsNothing(produitCalcul.ProduitCalculInfoX.IngestibiliteX))) Then
                         ingesti = produitCalcul.ProduitCalculInfoX.IngestibiliteX.Valeur
                     Else
