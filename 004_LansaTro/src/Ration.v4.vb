@@ -856,7 +856,7 @@ Partial Public Class Ration
         End If
 
         If Not IsNothing(rationCible.CdcEnCours) Then
-            CdcEnCours.Enregistrer(rationCible)
+            rationCible.CdcEnCours.Enregistrer(rationCible)
         End If
 
         If dejaBackUp Then
