@@ -469,7 +469,7 @@ Partial Public Class Ration
 
         ' From the second element this returns False, so going back never selects the first
         ' element of the list.
-        If (index - 1) = 0 Then Return False
+        If (index - 1) <= 0 Then Return False
 
         previousElement = ListeEtapesCalcul.ElementAt(index - 1)
         EtapeEnCours = previousElement
@@ -523,7 +523,7 @@ Partial Public Class Ration
         Next
         ' Mirrors SetEtapePrecedent without changing EtapeEnCours: Nothing is returned where
         ' SetEtapePrecedent would return False.
-        If (index - 1) = 0 Then Return Nothing
+        If (index - 1) <= 0 Then Return Nothing
 
         previousElement = ListeEtapesCalcul.ElementAt(index - 1)
 
