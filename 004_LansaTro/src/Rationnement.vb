@@ -75,6 +75,7 @@ Public Class RationnementViewModel
                     ' This level was not stored, so every known concentrate gets a new entry for
                     ' it.
                     If Not trouve Then
+                        If IsNothing(element.Donnees) Then element.Donnees = New DonneesCalcul
                         For Each codeProduit As Integer In listeConcentres
                             Dim prodCalcul As ProduitCalcul = CreerProduitCalcul(codeProduit, element.Code_niveau_CI)
                             prodCalcul.RafraichitQuantiteMSMB()
@@ -85,6 +86,7 @@ Public Class RationnementViewModel
                     ' No stored levels: the data is rebuilt from the cumulated products whose
                     ' Niveau matches this level.
                     element.Donnees = New DonneesCalcul
+                    If Not IsNothing(etapeBesoin.Donnees) AndAlso Not IsNothing(etapeBesoin.Donnees.ListeProduitCumulee) Then
                     For Each prodConcentre As ProduitCalcul In etapeBesoin.Donnees.ListeProduitCumulee
                         Dim prodConcentreX = prodConcentre
                         If prodConcentre.Niveau = element.Code_niveau_CI Then
@@ -103,10 +105,11 @@ Public Class RationnementViewModel
                             trouve = True
                         End If
                     Next
+                    End If
                     ' No product belongs to this level, so an entry is created for each
                     ' concentrate. The same instance is also appended to the requirement step's
                     ' own lists.
-                    If Not trouve And etapeBesoin.Donnees.ListeProduitCumulee.Count > 0 Then
+                    If Not trouve AndAlso Not IsNothing(etapeBesoin.Donnees) AndAlso Not IsNothing(etapeBesoin.Donnees.ListeProduitCumulee) AndAlso etapeBesoin.Donnees.ListeProduitCumulee.Count > 0 Then
 
                         For Each codeProduit As Integer In listeConcentres
                             Dim prodCalcul As ProduitCalcul = CreerProduitCalcul(codeProduit, element.Code_niveau_CI)
@@ -125,6 +128,7 @@ Public Class RationnementViewModel
             etapeBesoin.ListeNiveauCI = New List(Of NiveauCI)
             etapeBesoin.ListeNiveauCI.AddRange(listeElements)
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
         End Try
 
     End Sub
