@@ -63,7 +63,7 @@ Partial Public Class Rationnement
             MsgBox(Traduire("Veuillez choisir un poids de référence !"))
         ElseIf ((Val(txtPas.Text) < 5) Or (Val(txtPas.Text) > 100)) Then
             MsgBox(Traduire("Le pas doit être compris entre 5 et 100 !"))
-        ElseIf ((Val(txtQuantiteMelange.Text) = 0) Or Val(txtQuantiteMelange.Text) > 5000) Then
+        ElseIf ((Val(txtQuantiteMelange.Text) <= 0) Or Val(txtQuantiteMelange.Text) > 5000) Then
             MsgBox(Traduire("La quantité par mélange doit être comprise entre 1 et 5000 !"))
         Else
             If PUBLICATION_CDC_NOV_2018 = True Then
@@ -99,6 +99,9 @@ Partial Public Class Rationnement
         ' J'ai besoin de cette liste pour le graphique : on pourrait l'éliminer si je trouve un meilleur design
 
         listeTitres = New List(Of String)
+
+        Poids_min = Val(txtPoids.Text)
+        pas = Val(txtPas.Text)
 
         For i = 1 To 5
             POIDS_RATIONNEMENT = Poids_min + (i - 3) * pas
@@ -366,7 +369,7 @@ Partial Public Class Rationnement
 
     Private Sub BtnImprimerListeClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnImprimerClick
         ' QteColonnes and listeTitres hold the values from the last OK click.
-        ImprimerRationnement(dgComposition.ItemsSource, Val(txtPoids.Text), QteColonnes, listeTitres)
+        ImprimerRationnement(If(PUBLICATION_CDC_NOV_2018, CType(dgComposition2019.ItemsSource, BilanRationnementCollection).ToList(), dgComposition.ItemsSource), Val(txtPoids.Text), QteColonnes, listeTitres)
     End Sub
 
     Private Sub BtnGraphiqueClick(sender As Object, e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnModeleImpressionClick
