@@ -70,7 +70,7 @@ Partial Public Class Rationnement2019
         ' and such a quantity is rejected as 0.
         If Val(txtPas.Text) < 5 Or Val(txtPas.Text) > 100 Then
             MsgBox(Traduire("Le pas doit être compris entre 5 et 100 !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
-        ElseIf Val(txtQuantiteMelange.Text) = 0 Or Val(txtQuantiteMelange.Text) > 5000 Then
+        ElseIf Val(txtQuantiteMelange.Text) < 1 Or Val(txtQuantiteMelange.Text) > 5000 Then
             MsgBox(Traduire("La quantité par mélange doit être comprise entre 1 et 5000 !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
         Else
             'Initialisation du 1er mélange basée sur le 1er niveau de CI tabulé
