@@ -59,12 +59,12 @@ Namespace Rations.Impression.Model
         Friend helveticaBold As iTextSharp.text.Font = New iTextSharp.text.Font(bf_helv_bold, 10, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
 
         Private bf_helv_italic_str As String = Declarations.REP_APPLI & "/Ressources/Fonts/Helvetica-Oblique.ttf"
-        Friend bf_helv_italic As BaseFont = BaseFont.CreateFont(bf_helv_str, BaseFont.IDENTITY_H, BaseFont.EMBEDDED)
+        Friend bf_helv_italic As BaseFont = BaseFont.CreateFont(bf_helv_italic_str, BaseFont.IDENTITY_H, BaseFont.EMBEDDED)
         Friend helveticaItalic As iTextSharp.text.Font = New iTextSharp.text.Font(bf_helv_italic, 10, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
 
         Private bf_helv_bold_italic_str As String = Declarations.REP_APPLI & "/Ressources/Fonts/Helvetica-Bold Oblique.ttf"
         Friend bf_helv_bold_italic As BaseFont = BaseFont.CreateFont(bf_helv_bold_italic_str, BaseFont.IDENTITY_H, BaseFont.EMBEDDED)
-        Friend helveticaBoldItalic As iTextSharp.text.Font = New iTextSharp.text.Font(bf_helv_bold, 10, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
+        Friend helveticaBoldItalic As iTextSharp.text.Font = New iTextSharp.text.Font(bf_helv_bold_italic, 10, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
 
 #Region "Methodes de base"
         ''' <summary>
