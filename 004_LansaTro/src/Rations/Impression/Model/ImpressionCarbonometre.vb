@@ -371,6 +371,7 @@ Public Class ImpressionCarbonometre
                 index += 1
             Next
         Catch ex As Exception
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
         End Try
     End Sub
 
