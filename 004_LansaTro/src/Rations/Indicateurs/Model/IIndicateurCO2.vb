@@ -38,11 +38,12 @@ Namespace Rations.Indicateurs.Model
         Private phase2 As IndicateurCO2BEPhase2
 
         ''' <summary>
-        ''' The first argument is stored as the second-phase data, not in _DtoCO2. Both DTO fields
+        ''' The first argument is stored in _DtoCO2 and as the second-phase data. Both DTO fields
         ''' must be set before the phase calculators are built, because phase2 reads
         ''' DtoDeuxiemePhase.
         ''' </summary>
         Public Sub New(ByVal DtoCO2 As dtoIndicateurs, ByVal dtoPremierePhase As dtoIndicateurs)
+            Me._DtoCO2 = DtoCO2
             Me._DtoPremierePhase = dtoPremierePhase
             Me._DtoDeuxiemePhase = DtoCO2
 
