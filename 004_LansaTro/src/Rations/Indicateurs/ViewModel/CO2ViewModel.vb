@@ -260,7 +260,7 @@ Public Class CO2MiniViewModel : Inherits MyBaseViewModel
             Case 3 'Boeuf  
                 Return GestionTraduction.Traduire("kg eq CO2/kg de viande vive produite")
             Case Else
-                Return True
+                Return ""
         End Select
 
     End Function
