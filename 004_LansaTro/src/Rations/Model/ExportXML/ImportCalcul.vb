@@ -263,12 +263,13 @@ Namespace Rations.Model.ExportXML
                     element.Code_user = idCalcul.CodeUser
                     element.Code_region_user = idCalcul.CodeRegion
                     element.Statut = 1
-                    ' The loop does not stop at the first match, so a later entry whose source
-                    ' equals the code just written is applied too: with 5→12 then 12→30, a product
-                    ' coded 5 ends as 30. Codes with no matching entry keep their source value.
+                    ' The loop stops at the first match, so a code is translated only once: with
+                    ' 5→12 then 12→30, a product coded 5 ends as 12. Codes with no matching entry
+                    ' keep their source value.
                     For Each correspondence As ImportCorrespondence In produitCorrespondanse
                         If correspondence.CodeSource = element.Code_produit Then
                             element.Code_produit = correspondence.CodeDestination
+                            Exit For
                         End If
                     Next
                 Next
@@ -290,6 +291,7 @@ Namespace Rations.Model.ExportXML
                     For Each correspondence As ImportCorrespondence In produitCorrespondanse
                         If correspondence.CodeSource = element.Code_produit Then
                             element.Code_produit = correspondence.CodeDestination
+                            Exit For
                         End If
                     Next
                 Next
@@ -311,6 +313,7 @@ Namespace Rations.Model.ExportXML
                     For Each correspondence As ImportCorrespondence In produitCorrespondanse
                         If correspondence.CodeSource = element.Code_produit Then
                             element.Code_produit = correspondence.CodeDestination
+                            Exit For
                         End If
                     Next
                 Next
