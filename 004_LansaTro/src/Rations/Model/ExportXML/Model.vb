@@ -250,8 +250,8 @@ Namespace Rations.Model.ExportXML
         End Function
 
         ''' <summary>
-        ''' Only Code_produit, Code_eleveur, Code_calcul and Statut are rewritten. Code_user and
-        ''' Code_region_user keep the values from the file, and the child rows copy them from this
+        ''' Code_produit, Code_eleveur, Code_calcul and Statut are rewritten. Code_user and
+        ''' Code_region_user take the farmer's user and region, and the child rows copy them from this
         ''' object.
         ''' </summary>
         Friend Overridable Function RenvoieObjetProduit(ByVal produit As Produits.Database.Produit, ByVal idEleveur As IdUser) As Produits.Database.Produit
@@ -260,6 +260,8 @@ Namespace Rations.Model.ExportXML
                 Dim idProduit As Integer = GestionDonnees.NewCode("PRODUIT")
                 Dim Id As New IdUser(idProduit, idEleveur.CodeUser, idEleveur.CodeRegion)
                 produit.Code_produit = idProduit
+                produit.Code_user = idEleveur.CodeUser
+                produit.Code_region_user = idEleveur.CodeRegion
                 produit.Code_eleveur = Nothing
                 produit.Code_calcul = Nothing
                 produit.Statut = 1
