@@ -196,8 +196,8 @@ Public Class ParametrageComplementation
         Next
 
         ' Sélection pour le premier passage
-        If _min < _productionPermise AndAlso _max > _productionPermise Then
-            ' When the saved minimum is below the permitted production and the maximum is above
+        If _min <= _productionPermise AndAlso _max > _productionPermise Then
+            ' When the saved minimum is at or below the permitted production and the maximum is above
             ' it, the first level above the production is taken.
             _min = _listeMin.FirstOrDefault.Valeur
         End If
