@@ -609,8 +609,8 @@ Namespace Rations.Repository
                 ' each pass makes one database query.
                 Do While Not stop_
                     ' The loop ends on the first Nothing from the lookup. GetCalculByNom also
-                    ' returns Nothing when its query throws, including when more than one calcul
-                    ' already has that name, so such a candidate is accepted as free.
+                    ' returns Nothing when its query throws, so such a candidate is accepted as
+                    ' free.
                     If IsNothing(GetCalculByNom(retour, idUser)) Then
                         stop_ = True
                     Else
@@ -642,13 +642,13 @@ Namespace Rations.Repository
             Dim retour As Rations.Database.Calcul
             Try
                 Using context As New Rations.Database.RationsDbContext
-                    ' SingleOrDefault gives Nothing when no row matches and throws when several
-                    ' do. The throw is logged below and Nothing is returned, the same result as
+                    ' FirstOrDefault gives Nothing when no row matches and one of them when several
+                    ' do. A throw is logged below and Nothing is returned, the same result as
                     ' for a free name.
                     retour = (From source
                         In context.Calcul
                                   Where source.Nom = nom And source.Code_user = id.CodeUser And source.Code_region_user = id.CodeRegion
-                                  Select source).SingleOrDefault
+                                  Select source).FirstOrDefault
                     Return retour
                 End Using
             Catch ex As Exception
