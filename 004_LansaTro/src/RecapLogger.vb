@@ -21,7 +21,7 @@ Public Class RecapLogger
     ''' <summary>
     ''' Rebuilds RECAP.xls on the desktop from the template, fills it from the ration, saves and
     ''' closes it, then opens the saved file with its associated application. Any failure after the
-    ''' copy is caught here: the workbook is closed unsaved, and no message is shown.
+    ''' copy is caught here: the workbook is closed unsaved, and the error message is shown.
     ''' </summary>
     Public Sub LogRation(ByVal ration As Ration)
         EcritFunctionName(MethodBase.GetCurrentMethod)
@@ -117,6 +117,7 @@ Public Class RecapLogger
             Catch ex0 As Exception
 
             End Try
+            Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
         End Try
     End Sub
     ''' <summary>
@@ -286,7 +287,7 @@ Public Class RecapLogger
             ' Index then moves on by 3, code 35 takes one extra row for forage types only, and
             ' codes 137, 81 and 82 follow. The first forage block therefore ends at row 16 and the
             ' first other block at row 33, just before the next block starts.
-            If produitEC.ProduitX.EstUnTypeMineral = False Then
+            If produitEC.ProduitX.EstUnTypeMineral = False AndAlso index > 0 Then
                 'Recherche des nutriments EB
                 Dim nourrir = (From n In rationEnCours.ListeNutrimentsEnCours Where n.Code_nutriment = 1 And n.Code_produit = produitEC.Code_produit Select n).FirstOrDefault
 
