@@ -73,14 +73,15 @@ Public Class RecuperationBase
             Directory.CreateDirectory(repertoireDownload)
         End If
         Dim Url As String = Connexion.ControleURLAccessibleLecture()
+        e.Result = (Url <> "")
         ' With no reachable URL no file is read, but the completion handler still runs.
         If Url <> "" Then
             Dim compteur As Integer = 0
             For Each fic As String In result
                 compteur = compteur + 1
-                worker.ReportProgress(compteur, TraitementChaines.Traduire("Récupération ", False, False, "") & fic)
+                worker.ReportProgress(compteur - 1, TraitementChaines.Traduire("Récupération ", False, False, "") & fic)
                 Connexion.LectureFichier("/clients/" & viewModel.SousDossier & "/", fic, repertoireDownload, False)
-                worker.ReportProgress(compteur + 1, TraitementChaines.Traduire("Récupération ", False, False, "") & fic)
+                worker.ReportProgress(compteur, TraitementChaines.Traduire("Récupération ", False, False, "") & fic)
             Next
         End If
 
@@ -103,9 +104,17 @@ Public Class RecuperationBase
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         grdChargement.Visibility = Windows.Visibility.Collapsed
-        FunctionsApplication.MsgBox(TraitementChaines.Traduire("La récupération est réussie !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
-        ' Opens the download folder in the shell.
-        Process.Start(repertoireDownload)
+        If e.Error IsNot Nothing OrElse Not CBool(e.Result) Then
+            Dim message As String = TraitementChaines.Traduire("La récupération a échoué !", False, False, "")
+            If e.Error IsNot Nothing Then
+                message = message & " " & e.Error.Message
+            End If
+            FunctionsApplication.MsgBox(message, MsgBoxStyle.Critical, Nothing)
+        Else
+            FunctionsApplication.MsgBox(TraitementChaines.Traduire("La récupération est réussie !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+            ' Opens the download folder in the shell.
+            Process.Start(repertoireDownload)
+        End If
 
     End Sub
 
