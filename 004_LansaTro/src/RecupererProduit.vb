@@ -98,17 +98,20 @@ Public Class RecupererProduit
            pars.ParceFichier() _
            ) Then
 
-            ' Only an exception here fails the import, because the return values of
-            ' ParceFichier are not checked. PRODUIT.TXT has already been parsed by then. On a
+            ' An exception, or a False result for the nutrient file, fails the import. The two
+            ' other files hold only a header for a product without such rows, and ParceFichier
+            ' returns False for them then, so their result is not checked.
+            ' PRODUIT.TXT has already been parsed by then. On a
             ' retry, NewCode is called again.
             Try
                 Dim pars2 = New FichierMajParcer(destination & "NUTRIMENT_PRODUIT.TXT", codeProduit)
-                pars2.ParceFichier()
+                If Not pars2.ParceFichier() Then Return False
                 pars2 = New FichierMajParcer(destination & "PRODUIT_OBJECTIF_MINERAL.TXT", codeProduit)
                 pars2.ParceFichier()
                 pars2 = New FichierMajParcer(destination & "PRODUIT_TYPE_FOURRAGE.TXT", codeProduit)
                 pars2.ParceFichier()
             Catch ex As Exception
+                ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
                 Return False
             End Try
             Return True
