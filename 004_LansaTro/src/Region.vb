@@ -416,7 +416,7 @@ Public Class Region
         ' In Visual Basic, a Nothing string compares equal to "" here, so those two values count
         ' as equal.
         If obj.Code_gescom <> Code_gescom Then Return False
-        If obj.Obsolete <> Obsolete Then Return False
+        If Not Nullable.Equals(obj.Obsolete, Obsolete) Then Return False
         If obj.Code_technicien_responsable <> Code_technicien_responsable Then Return False
         ' The method returns False, meaning "different", as soon as any check fails, so the cheap
         ' scalar checks run first.
