@@ -291,7 +291,7 @@ Public Class RegionModel
                     ' through the default below.
                     Dim parentSelected = False
                     For Each child In [module].Children
-                        If child.Etat.EstSelectionne Then
+                        If child.Etat.EstSelectionne AndAlso Not parentSelected Then
                             parentSelected = True
                         Else
                             If parentSelected Then
@@ -354,9 +354,8 @@ Public Class RegionModel
                             Dim found = False
                             For Each item In listeActionsUtilise
                                 If element.Code_action_calcul = item.Code_action_calcul _
-                                    And production.Code_production = item.Code_production _
-                                    And Not item.Inactif.GetValueOrDefault() Then
-                                    element.Etat.EstSelectionne = True
+                                    And production.Code_production = item.Code_production Then
+                                    element.Etat.EstSelectionne = Not item.Inactif.GetValueOrDefault()
                                     found = True
                                     Exit For
                                 End If
@@ -448,8 +447,8 @@ Public Class RegionModel
                         TraductionRepository.EnregistreDonneeTraduite(_regionEnCours.Code_region, _regionEnCours.Nom, "REGION", "")
                     End If
                     SauvegarderListes()
+                    Return True
                 End If
-                Return True
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())                    'Impossible de mettre à jour !
                 GestionBase.DiscardUpdates()
@@ -467,6 +466,14 @@ Public Class RegionModel
         Dim listTechniciensDansRegion = ""
 
         Try
+            If test Then
+                For Each regionTest As Region In listeRegions
+                    If (From listeTech As RegionTechnicien In db.RegionTechnicien Where listeTech.Code_region = regionTest.Code_region).Count > 0 _
+                        OrElse EleveurViewModel.IsRegionUtilise(regionTest.Code_region) Then
+                        Return False
+                    End If
+                Next
+            End If
             ' Vérification pour les régions associées à des techniciens
             For Each regionTest As Region In listeRegions
                 _regionEnCours = New Region
