@@ -137,6 +137,7 @@ Public Class RegionRepository
             db.SubmitChanges()
             Return True
         Catch ex As Exception
+            If db.GetChangeSet().Inserts.Contains(regionSource) Then db.Region.DeleteOnSubmit(regionSource)
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
             Return False
         End Try
@@ -160,11 +161,16 @@ Public Class RegionRepository
 
     Friend Shared Sub SauvegarderListePays(codeRegion As Integer, listePays As List(Of Pays))
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             ' The old links are removed first so that the list replaces them instead of adding
-            ' duplicate rows. That deletion is committed by its own SubmitChanges before any
-            ' insert is queued.
+            ' duplicate rows. That deletion is sent by its own SubmitChanges before any insert is
+            ' queued, inside the same transaction as the inserts.
             SupprimerPays(codeRegion)
+            If db.GetChangeSet().Deletes.OfType(Of PaysRegion)().Any() Then
+                Throw New InvalidOperationException("Les liens pays de la région n'ont pas été supprimés.")
+            End If
             For Each dataXPays As Pays In listePays
                 ' Only countries that are both visible and selected get a link. Unselected
                 ' countries are simply not stored, unlike presentations, workshops and actions,
@@ -176,8 +182,12 @@ Public Class RegionRepository
                 End If
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
@@ -199,7 +209,9 @@ Public Class RegionRepository
 
     Friend Shared Sub SauvegarderListePresentations(codeRegion As Integer, listePresentations As List(Of Presentation))
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             SupprimerPresentations(codeRegion)
             For Each data As Presentation In listePresentations
                 ' Every presentation in the list gets a row. A hidden or unselected one is saved
@@ -218,8 +230,12 @@ Public Class RegionRepository
                 End If
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
@@ -237,7 +253,9 @@ Public Class RegionRepository
 
     Friend Shared Sub SauvegarderListeAteliers(codeRegion As Integer, listeAteliers As List(Of Atelier))
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             SupprimerAteliers(codeRegion)
             For Each data As Atelier In listeAteliers
                 ' Every workshop in the list gets a row. It is active only when it is both visible
@@ -256,8 +274,12 @@ Public Class RegionRepository
 
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
@@ -275,7 +297,9 @@ Public Class RegionRepository
 
     Friend Shared Sub SauvegarderListeActionsCalcul(codeRegion As Integer, listeProductions As List(Of Production))
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
+        Dim connexionOuverteIci As Boolean = False
         Try
+            connexionOuverteIci = GestionBase.DebuterTransaction()
             SupprimerActionsCalcul(codeRegion)
             For Each dataXProduction As Production In listeProductions
                 For Each dataXActionCalcul As ActionCalcul In dataXProduction.ListeActionsCalcul
@@ -300,8 +324,12 @@ Public Class RegionRepository
                 Next
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod)
+            GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
     End Sub
 
