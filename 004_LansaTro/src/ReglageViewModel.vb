@@ -152,8 +152,8 @@ Public Class LigneApportsBesoinsView
         ' The ratio uses values rounded to the shown precision, so the bar matches the printed
         ' numbers. With supply 180, need 200 and virgule 0, WidthApp = 175 * 180 / 200 = 157.5 and
         ' WidthPourcentage = 0.9. The ratio is not capped, so supply above need gives a bar wider
-        ' than the maximum. A zero need gives a full bar at 100 %.
-        If Val(valBes) <> 0 Then
+        ' than the maximum. A need that rounds to zero gives a full bar at 100 %.
+        If Math.Round(valBes, virgule) <> 0 Then
             WidthApp = (widthMaxBarres * Val(Math.Round(valApp, virgule)) / Val(Math.Round(valBes, virgule)))
             WidthPourcentage = Val(Math.Round(valApp, virgule)) / Val(Math.Round(valBes, virgule))
         Else
@@ -265,6 +265,7 @@ Public Class NDFindigView
             ' The leading 0 puts the arrow at the very top when the value reaches the top of the
             ' scale.
             Dim listeLongueur = {0, tailleZone1, tailleZone2, tailleZone3, tailleZone4, tailleZone5}.ToList
+            TopArrow = listeLongueur.Sum()
             Dim baseMin = maxAffichage
             Dim indZone = 0
             Dim baseMinPlusZones = 0.0F
@@ -274,7 +275,7 @@ Public Class NDFindigView
             ' Thresholds run from the top down. The first one at or below the value picks the
             ' zone, and the value is placed proportionally inside it. With a top of 45, Max 40,
             ' Max2 35 and a value of 38, PoucentageZone is 0.4 and TopArrow = 39 + 13 * 0.4 =
-            ' 44.2. A value below Min matches nothing and leaves TopArrow unchanged.
+            ' 44.2. A value below Min matches nothing and leaves the arrow at the bottom of the scale.
             For Each classeMax In classeNdfInd
                 If ValeurNDFindig >= classeMax Then
                     If classeMax = baseMin Then
@@ -292,6 +293,9 @@ Public Class NDFindigView
             Next
             Console.WriteLine(TopArrow)
         Catch ex As Exception
+            Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+            AfficheNDFindig = Visibility.Collapsed
+            Return False
         End Try
 
         Valeur = ValeurNDFindig
