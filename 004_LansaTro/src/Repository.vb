@@ -256,7 +256,7 @@ Public Class Repository
         value = info.GetValue(source, Nothing)
 
         If Not IsNothing(value) Then
-            requete = CStr(value) & ","
+            requete = value.Value.ToString(System.Globalization.CultureInfo.InvariantCulture) & ","
         Else
             requete = "null" & ","
         End If
