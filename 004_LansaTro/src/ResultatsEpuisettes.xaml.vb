@@ -332,6 +332,8 @@ Public Class ResultatsEpuisettes
 
         EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
+        If Not (IsDate(txtDateDebut.Text) And IsDate(txtDateFin.Text)) Then Exit Sub
+
         ' The printed period is narrowed to the first and last recordings that carry any of the
         ' six charted parameters. For example, a range of 01/01 to 31/12 with recordings on 15/03
         ' and 20/09 prints 15/03 to 20/09.
@@ -358,8 +360,8 @@ Public Class ResultatsEpuisettes
             Next
         Else
             ' This runs when no recording falls in the range. The text is converted implicitly, so
-            ' both fields must hold valid dates. Unlike the OK button, nothing checks them first,
-            ' and the query above already converts them with CDate.
+            ' both fields must hold valid dates. As with the OK button, they are checked at the
+            ' start of this handler.
             dd = txtDateDebut.Text
             df = txtDateFin.Text
         End If
