@@ -20,8 +20,9 @@ Public Class RoadBookRepository
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             ' The context is shared, so the failed deletes are dropped here, or the next
-            ' SubmitChanges would retry them. The caller is not told.
+            ' SubmitChanges would retry them. The exception is then passed on to the caller.
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
 
     End Sub
@@ -44,6 +45,7 @@ Public Class RoadBookRepository
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
+            Throw
         End Try
 
     End Sub
