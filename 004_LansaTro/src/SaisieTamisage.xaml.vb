@@ -50,13 +50,14 @@ Public Class SaisieTamisage
     Public Sub BtnValiderClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ucBandeauButtons.BtnValiderClick
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
-        Dim tam1 As Single = Single.Parse(txtTamisage1.Text)
-        Dim tam2 As Single = Single.Parse(txtTamisage2.Text)
-        Dim tam3 As Single = Single.Parse(txtTamisage3.Text)
-        Dim tam4 As Single = Single.Parse(txtTamisage4.Text)
-        ' All four fields must parse, since Single.Parse throws on empty or non-numeric text. The
+        Dim tam1 As Single
+        Dim tam2 As Single
+        Dim tam3 As Single
+        Dim tam4 As Single
+        Dim tousNumeriques As Boolean = Single.TryParse(txtTamisage1.Text, tam1) And Single.TryParse(txtTamisage2.Text, tam2) And Single.TryParse(txtTamisage3.Text, tam3) And Single.TryParse(txtTamisage4.Text, tam4)
+        ' All four fields must parse; an empty or non-numeric field shows the message. The
         ' tolerance lets 25.005 + 25 + 25 + 25 = 100.005 pass, while 100.02 is refused.
-        If (Math.Abs(tam1 + tam2 + tam3 + tam4 - 100) > 0.01) Then
+        If (Not tousNumeriques OrElse Math.Abs(tam1 + tam2 + tam3 + tam4 - 100) > 0.01) Then
             Dim texteErreur As String = Traduire("Attention, ", False, False, "") + lblTamisage1.Text + " + " + lblTamisage2.Text + " + "
             texteErreur += lblTamisage3.Text + " + " + lblTamisage4.Text + Traduire(" doit être égal à 100", False, False, "")
 
