@@ -17,7 +17,7 @@ Public Class SauvegardeProduitsCalcul
 
     ''' <summary>
     ''' Each block stages its rows and then submits them. A failed submit is logged,
-    ''' GestionBase.DiscardInsertsAndDeletes is called and the next block still runs. The method
+    ''' GestionBase.DiscardInsertsAndDeletes is called and the method returns False. Otherwise it
     ''' returns True unless one of the three final calls throws.
     ''' </summary>
     Public Function SauvegarderListeProduits() As Boolean
@@ -76,11 +76,12 @@ Public Class SauvegardeProduitsCalcul
 
                         Try
                             ' This submit happens before the day-range rows are staged, so a
-                            ' failure here only affects the level rows.
+                            ' failure here stops the method before they are staged.
                             produitCalculBase.SubmitChanges()
                         Catch ex As Exception
                             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                             GestionBase.DiscardInsertsAndDeletes()
+                            Return False
                         End Try
 
                         'sauvegarder les nb jours pour chaque etape de repartition
@@ -97,6 +98,7 @@ Public Class SauvegardeProduitsCalcul
                             Catch ex As Exception
                                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                                 GestionBase.DiscardInsertsAndDeletes()
+                                Return False
                             End Try
 
                             GestionApplication.EcritLog("Tableau nb jours")
@@ -117,6 +119,7 @@ Public Class SauvegardeProduitsCalcul
                             Catch ex As Exception
                                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                                 GestionBase.DiscardInsertsAndDeletes()
+                                Return False
                             End Try
                         End If
                     End If
@@ -155,6 +158,7 @@ Public Class SauvegardeProduitsCalcul
                     Catch ex As Exception
                         Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                         GestionBase.DiscardInsertsAndDeletes()
+                        Return False
                     End Try
             End Select
         Next
@@ -196,6 +200,7 @@ Public Class SauvegardeProduitsCalcul
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 GestionBase.DiscardInsertsAndDeletes()
+                Return False
             End Try
         End If
 
