@@ -74,6 +74,11 @@ Namespace Services.Connexion
                 Dim retour = client.UploadValues(_urlDownload, "POST", param)
 
                 If retour.Length > 0 Then
+                    Dim texteRetour = System.Text.Encoding.UTF8.GetString(retour)
+                    Select Case texteRetour
+                        Case "Invalid creditinals.", "Login failed.", "Invalid path.", "Invalid file name.", "File not found."
+                            Return ParseResult(texteRetour, cheminLocal, nomFichierInternet)
+                    End Select
                     ' The file is saved under the remote name inside the cheminLocal folder,
                     ' replacing any existing file of that name.
                     File.WriteAllBytes(Path.Combine(cheminLocal, nomFichierInternet), retour)
