@@ -23,7 +23,7 @@ Namespace Services.Connexion
 
         ''' <summary>
         ''' Settings are decrypted again on every call, so changes to the security section apply to
-        ''' the next transfer. A failure returns False without logging.
+        ''' the next transfer. A failure is logged and returns False.
         ''' </summary>
         Private Function RenvoieProprietes() As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
@@ -39,6 +39,7 @@ Namespace Services.Connexion
 
                 Return True
             Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return False
             End Try
         End Function

@@ -26,7 +26,7 @@ Namespace Services.Connexion
 
 
         ''' <summary>
-        ''' Settings are decrypted again on every call. A failure returns False without logging.
+        ''' Settings are decrypted again on every call. A failure is logged and returns False.
         ''' </summary>
         Private Function RenvoieProprietes() As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
@@ -42,6 +42,7 @@ Namespace Services.Connexion
 
                 Return True
             Catch ex As Exception
+                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return False
             End Try
         End Function

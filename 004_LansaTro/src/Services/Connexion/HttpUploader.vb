@@ -34,6 +34,7 @@ Namespace Services.Connexion
 
                 Return True
             Catch ex As Exception
+                System.Diagnostics.Trace.TraceError(ex.ToString())
                 Return False
             End Try
         End Function
