@@ -94,10 +94,11 @@ Namespace Services.Connexion
 
             ' HMAC first hashes keys longer than the 128-byte SHA-512 block and pads shorter ones
             ' to that size.
-            Dim myHmac As New HMACSHA512(uEncoder.GetBytes(key))
+            Using myHmac As New HMACSHA512(uEncoder.GetBytes(key))
 
-            ' The result is always 64 bytes, so HexHash returns 128 characters and Base64Hash 88.
-            Return myHmac.ComputeHash(uEncoder.GetBytes(clearText))
+                ' The result is always 64 bytes, so HexHash returns 128 characters and Base64Hash 88.
+                Return myHmac.ComputeHash(uEncoder.GetBytes(clearText))
+            End Using
         End Function
 
     End Class
