@@ -62,11 +62,11 @@ Public Class MessagesManager
                 Return Langue.francais
             Case "ENU", "ENG"
                 Return Langue.anglais
-            Case "ESP"
+            Case "ESP", "ESN"
                 Return Langue.espagnol
             Case "ITA"
                 Return Langue.italien
-            Case "TUR"
+            Case "TUR", "TRK"
                 Return Langue.turc
             Case Else
                 ' Only the exact codes above match, and every other code falls back to English.
