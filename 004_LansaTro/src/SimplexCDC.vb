@@ -97,6 +97,9 @@ Public Class SimplexCDC
 
         Dim result As Tuple(Of List(Of SimplexSnap), SimplexResult) = calculSimplex.GetResult()
         Dim prix As Single = 0
+        If result.Item2 <> SimplexResult.Found Then
+            Return Nothing
+        End If
         For i3 As Integer = 0 To listeMP.Count - 1
             ' The shares are read from the last snapshot, in the same order as listeMP.
             listeMP(i3).Coeff = result.Item1.Last.coeffs(i3)
