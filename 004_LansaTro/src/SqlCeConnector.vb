@@ -49,12 +49,15 @@ Public Class SqlCeConnector
             _cmd.CommandText = requete
             Dim dr As SqlCeDataReader
             dr = _cmd.ExecuteReader()
-            For Each r As Data.Common.DbDataRecord In dr
-                lst.Add(r)
-            Next
-            dr.Dispose()
-            dr.Close()
-            dr = Nothing
+            Try
+                For Each r As Data.Common.DbDataRecord In dr
+                    lst.Add(r)
+                Next
+            Finally
+                dr.Dispose()
+                dr.Close()
+                dr = Nothing
+            End Try
         End If
         Return lst
     End Function
