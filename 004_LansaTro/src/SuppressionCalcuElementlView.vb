@@ -268,6 +268,7 @@ Public Class SuppressionCalcuElementlView
         EnteteListeChoisi = TraitementChaines.Traduire("Calculs à supprimer", False, False, "")
         ToolTipDown = TraitementChaines.Traduire("Cliquer pour passer les calculs sélectionnés au dessus dans 'Calculs à supprimer'", False, False, "")
         ToolTipUp = TraitementChaines.Traduire("Cliquer pour repasser les calculs sélectionnés au dessous dans 'Calculs présents'", False, False, "")
+        MessagePatience = TraitementChaines.Traduire("Patience, suppression en cours...", False, False, "")
 
         TypeListeSource = SuppressionCalculEnum.Presents
         ActionSuppression = ActionSuppressionEnum.Supprimer
