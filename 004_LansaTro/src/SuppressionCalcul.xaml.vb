@@ -203,6 +203,7 @@ Public Class SuppressionCalcul
                     If Not CalculViewModel.SupprimerCalcul(calcul.Code_calcul, Declarations.CODE_TECHNICIEN_BASE, Declarations.CODE_REGION_BASE) Then
                         Mouse.OverrideCursor = Cursors.Arrow
                         FunctionsApplication.MsgBox("Impossible de supprimer ce calcul : " & calcul.Nom)
+                        listCalculsNonSupprimés.Add(calcul)
                         Mouse.OverrideCursor = Cursors.Wait
                     Else
                         calculSup = True
@@ -225,8 +226,8 @@ Public Class SuppressionCalcul
                         Me.grdVerrous.Visibility = Windows.Visibility.Visible
                         Me.grdCalcul.IsEnabled = False
                     End If
-                    ' Only calculations refused by CalculSupprimable are kept in the deletion list
-                    ' after the loop.
+                    ' Calculations refused by CalculSupprimable or whose deletion failed are kept in
+                    ' the deletion list after the loop.
                     listCalculsNonSupprimés.Add(calcul)
                     Mouse.OverrideCursor = Cursors.Wait
                 End If
