@@ -827,6 +827,11 @@ Public Class SuppressionCalcul2015
             End If
         End If
 
+        'Vider les listes des calculs choisis avant de recharger les listes complètes
+        dgCalculChoisi.ItemsSource = Nothing
+        dgCalculArchiveChoisi.ItemsSource = Nothing
+        dgCalculChoisiRecuperation.ItemsSource = Nothing
+
         'Charger toute la liste des calculs
         ChargerListeCalculs()
 
