@@ -200,7 +200,7 @@ Public Class SuppressionCalculView
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
         ' An index beyond the tabs, for example before they are added, is ignored and no event is
         ' raised. In deletion-only mode the action comes from SubViewSupression.
-        If IsNothing(ListeSubViews) OrElse ListeSubViews.Count <= IndexOngletChoisi Then
+        If Not _isSuppressionDefinitiv AndAlso (IsNothing(ListeSubViews) OrElse ListeSubViews.Count <= IndexOngletChoisi) Then
             Return
         End If
 
