@@ -748,8 +748,9 @@ Public Class ProduitViewModel
     ''' <summary>
     ''' Archives by renaming and marking Obsolete. With auto, the row is also detached from its
     ''' origin and Regional is cleared. A manual archive keeps those and sets Archivage_manuel.
+    ''' Returns False when the row could not be archived.
     ''' </summary>
-    Public Shared Sub ArchiverProduitSQL(produitAArchiver As Produit, auto As Boolean)
+    Public Shared Function ArchiverProduitSQL(produitAArchiver As Produit, auto As Boolean) As Boolean
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         Try
@@ -791,11 +792,13 @@ Public Class ProduitViewModel
             sqlText = sqlText & " and Code_user = " & produitAArchiver.Code_user
 
             Declarations.myBaseConnector.LanceRequete(sqlText)
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Shared Sub DesarchiverProduitSQL(nomProduitADesarchiver As String, codeProduit As Integer, codeUser As Integer, codeRegionUser As Integer)
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)

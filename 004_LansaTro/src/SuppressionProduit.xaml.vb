@@ -12,8 +12,8 @@ Partial Public Class SuppressionProduit
     Dim ParentPage As Param_Produit
 
     ''' <summary>
-    ''' Only the Suppression and Récupération lists are filled here. The Archivage list stays empty
-    ''' until a restore reloads it.
+    ''' The Suppression, Archivage and Récupération lists are all filled here. A restore reloads
+    ''' them.
     ''' </summary>
     Public Sub New()
         ' Cet appel est requis par le concepteur.
@@ -28,6 +28,7 @@ Partial Public Class SuppressionProduit
 
         'Charger les listes de produits
         dgProduitSuppression.ItemsSource = (New ProduitViewModel).GetListeElementsSansRegional(False)
+        dgProduitArchivage.ItemsSource = (New ProduitViewModel).GetListeElements(False, False, False, False)
         dgProduitRecuperation.ItemsSource = ChargerListeProduitsObsoletes()
 
         'message de suppression manuelle des produits de l'icownic
@@ -435,6 +436,8 @@ Partial Public Class SuppressionProduit
 
             Mouse.OverrideCursor = Cursors.Wait
             Dim listeProdNonRecuperes As String = ""
+            Dim anciensEtats As New List(Of Object())
+            Dim recupOK As Boolean = False
 
             Try
                 For Each emp As Produit In listProd
@@ -448,7 +451,8 @@ Partial Public Class SuppressionProduit
                         ' is "Orge". A later "~" wins over an earlier one.
                         Dim index As Integer = InStrRev(emp.Nom, "~")
                         If index = 0 Then
-                            Exit Sub
+                            listeProdNonRecuperes = listeProdNonRecuperes & emp.Nom & vbCrLf
+                            Continue For
                         End If
 
                         Dim nouvName As String = Left(emp.Nom, index - 1)
@@ -476,6 +480,7 @@ Partial Public Class SuppressionProduit
                             End If
                         End While
 
+                        anciensEtats.Add(New Object() {emp, emp.Nom, emp.Obsolete, emp.Transfert_manuel, emp.Date_archivage})
                         emp.Nom = nouvName
                         emp.Obsolete = False
                         emp.Transfert_manuel = False
@@ -487,11 +492,19 @@ Partial Public Class SuppressionProduit
                 Next
 
                 ' Renames are committed in a single call after the loop. An exception inside the
-                ' loop skips this call, but the Produit objects already changed keep their new
-                ' values in memory.
+                ' loop skips this call, and the Produit objects already changed get their previous
+                ' values back.
                 db.SubmitChanges()
+                recupOK = True
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                For Each ancien As Object() In anciensEtats
+                    Dim p As Produit = DirectCast(ancien(0), Produit)
+                    p.Nom = ancien(1)
+                    p.Obsolete = ancien(2)
+                    p.Transfert_manuel = ancien(3)
+                    p.Date_archivage = ancien(4)
+                Next
             End Try
 
             ' The chosen list is emptied whatever the outcome of the loop or the submit.
@@ -508,7 +521,7 @@ Partial Public Class SuppressionProduit
             If listeProdNonRecuperes <> "" Then
                 MsgBox(TraitementChaines.Traduire("Impossible de récupérer ses produits : ", False, False, "") & vbCrLf & listeProdNonRecuperes & vbCrLf, MsgBoxStyle.OkOnly, Nothing)
             End If
-            MsgBox(TraitementChaines.Traduire("Récupération effectuée !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+            If recupOK Then MsgBox(TraitementChaines.Traduire("Récupération effectuée !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
 
         End If
     End Sub
@@ -526,20 +539,22 @@ Partial Public Class SuppressionProduit
             nouvListProd = New List(Of Produit)
 
             Mouse.OverrideCursor = Cursors.Wait
+            Dim archiveOK As Boolean = False
 
             Try
                 For Each emp As Produit In listProd
                     ' Each product is archived in turn, and all changes are submitted once at the
-                    ' end. An exception stops the remaining products and skips the submit.
-                    ProduitViewModel.ArchiverProduitSQL(emp, False)
+                    ' end. A product that could not be archived stays in the chosen list.
+                    If Not ProduitViewModel.ArchiverProduitSQL(emp, False) Then nouvListProd.Add(emp)
                 Next
                 db.SubmitChanges()
+                archiveOK = (nouvListProd.Count = 0)
             Catch ex As Exception
                 ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             End Try
 
-            ' The chosen list is emptied even when archiving failed, and the message after it is
-            ' always shown.
+            ' The chosen list keeps only the products that could not be archived. The message
+            ' after it is shown only when every product was archived and submitted.
             Me.dgProduitArchivageChoisi.ItemsSource = nouvListProd
 
             Me.dgProduitRecuperation.ItemsSource = ChargerListeProduitsObsoletes()
@@ -552,7 +567,7 @@ Partial Public Class SuppressionProduit
             End If
 
             Mouse.OverrideCursor = Cursors.Arrow
-            MsgBox(TraitementChaines.Traduire("Archivage effectué!", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
+            If archiveOK Then MsgBox(TraitementChaines.Traduire("Archivage effectué!", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
 
         End If
     End Sub
