@@ -128,6 +128,16 @@ Public Class SystemeElevageViewModel
         Dim messageErreur = ""
         Dim messageErreur2 = ""
         Try
+            ' In test mode every system is checked before anything is deleted, so a system still
+            ' in use returns False with nothing removed.
+            If test Then
+                For Each sys As SystemeElevage In listeSystemes
+                    If (From listeAt In db.AtelierSystemeElevage Where listeAt.Code_systeme_elevage = sys.Code_systeme_elevage).Count > 0 _
+                        OrElse BaseRepository.SystemeElevageEleveurRepository.IsSEUtilise(sys.Code_systeme_elevage) Then
+                        Return False
+                    End If
+                Next
+            End If
             ' Each system is checked on a copy, but the tracked object sys is the one passed to
             ' DeleteOnSubmit.
             For Each sys As SystemeElevage In listeSystemes
@@ -158,6 +168,9 @@ Public Class SystemeElevageViewModel
                     If test Then Return False
                 End If
             Next sys
+            ' The system rows themselves are removed here; link and translation rows were already
+            ' submitted inside the loop.
+            db.SubmitChanges()
             ' Outside test mode the systems that can go are deleted and the refused names are
             ' listed in one message.
             If Not test Then
@@ -171,9 +184,6 @@ Public Class SystemeElevageViewModel
                 Else : MsgBox(Traduire("Suppression effectuée !", False, False, ""), MsgBoxStyle.OkOnly, Nothing)
                 End If
             End If
-            ' The system rows themselves are removed here; link and translation rows were already
-            ' submitted inside the loop.
-            db.SubmitChanges()
             Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
