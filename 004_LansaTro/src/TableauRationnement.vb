@@ -303,7 +303,7 @@ Public Class TableauRationnement
         Me.ListeProduitsReference = referenceEtape.Donnees.ListeProduitCumulee
 
         If Not IsNothing(selectionEtape.ListeNiveauCI) Then
-            If selectionEtape.ListeNiveauCI.Count > 1 Then
+            If selectionEtape.ListeNiveauCI.Count > 2 Then
                 Dim ListeProduitsSupprimer As New List(Of Integer)
                 ' This list object is the level's own product list, so the RemoveAll below also
                 ' removes those products from the level data.
@@ -421,7 +421,9 @@ Public Class TableauRationnement
 
     Private Sub SetCriteres(ByVal ligne As LigneRationnement)
         Dim rationPoids As CalculCritere = (From source In ligne.RationLigne.CriteresViewModel.ListeCalculCritere Where source.Code_critere = CodesCriteres.PoidsVif Select source).SingleOrDefault
-        rationPoids.Valeur = ligne.Poids
+        If Not IsNothing(rationPoids) Then
+            rationPoids.Valeur = ligne.Poids
+        End If
     End Sub
 
     Public Function RafraichitListeProduits() As Boolean
