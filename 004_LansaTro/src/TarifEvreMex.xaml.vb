@@ -169,10 +169,13 @@ Partial Public Class TarifEvremex
       If ViewModel.Valider Then
         ViewModel.SauvegarderTarifs()
         ucBandeauButtons.CacherBtnEnregistrer()
+      Else
+        Return False
       End If
     Catch ex As Exception
       Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
       GestionBase.DiscardInsertsAndDeletes()
+      Return False
     End Try
     Return True
   End Function
