@@ -360,7 +360,7 @@ Public Class TechnicienRepository
         Try
             ' This deletes the technician's actions for every region, not only the base region,
             ' and then rewrites them all under the base region.
-            SupprimerActionsCalcul(codeTechnicien)
+            If Not SupprimerActionsCalcul(codeTechnicien) Then Exit Sub
 
             'On parcourt chaque action calcul pour vérifier si le statut de l'action et de la prod est à activé
             'Si oui l'action est active
@@ -381,24 +381,28 @@ Public Class TechnicienRepository
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            GestionBase.DiscardInsertsAndDeletes()
         End Try
 
     End Sub
 
-    Friend Shared Sub SupprimerActionsCalcul(ByVal codeTechnicien As Integer)
+    Friend Shared Function SupprimerActionsCalcul(ByVal codeTechnicien As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         Try
-            ' All of this technician's rows are deleted and committed at once. A failure is only
-            ' logged.
+            ' All of this technician's rows are deleted and committed at once. A failure is
+            ' logged and pending inserts and deletes are discarded.
             db.ActionCalculTechnicien.DeleteAllOnSubmit(From crit In db.ActionCalculTechnicien Where crit.Code_technicien = codeTechnicien)
             db.SubmitChanges()
+            Return True
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
+            GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
 
-    End Sub
+    End Function
 
     Friend Shared Function AjouterElement(ByVal technicienSource As Technicien) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
