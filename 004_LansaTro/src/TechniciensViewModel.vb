@@ -282,7 +282,7 @@ Public Class TechniciensViewModel
             Dim current As Boolean? = Children(i).IsChecked
             If i = 0 Then
                 state = current
-            ElseIf state <> current Then
+            ElseIf Not Nullable.Equals(state, current) Then
                 state = Nothing
                 Exit For
             End If
