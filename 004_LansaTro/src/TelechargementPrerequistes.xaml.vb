@@ -37,10 +37,10 @@ Public Class TelechargementPrerequistes
             For Each serverFile In prerequisteName
                 ' Ids count from 1 in request order, so the third request gets 3.
                 Dim uniqueId As Integer = downloadsList.Count + 1
-                AsyncDownloader.DownloadFileAsync(FileManager.GetServerPath(), FileManager.GetServerArchiveFileName(ApplicationType.Caltalin),
-                                                    FileManager.GetRepTemp(), FileManager.GetServerArchiveFileName(ApplicationType.Caltalin),
+                AsyncDownloader.DownloadFileAsync(FileManager.GetServerPath(), serverFile,
+                                                    FileManager.GetRepTemp(), serverFile,
                                                     pbMAJ, ApplicationType.Caltalin,
-                                                    True, 1)
+                                                    True, uniqueId)
                 downloadsList.Add(uniqueId)
             Next
         Catch ex As Exception
