@@ -24,6 +24,7 @@ Public Class TonnageRegionalViewModel
             OnPropertyChanged("EcranEnCours")
             OnPropertyChanged("AffichageListe")
             OnPropertyChanged("AffichageFiche")
+            OnPropertyChanged("Entete")
         End Set
     End Property
 
@@ -155,7 +156,7 @@ Public Class TonnageRegionalViewModel
         End Get
     End Property
     ''' <summary>
-    ''' This property is not notified when the screen changes.
+    ''' This property is notified when the screen changes.
     ''' </summary>
     Public ReadOnly Property Entete() As String
         Get
