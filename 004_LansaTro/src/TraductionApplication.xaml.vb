@@ -45,7 +45,7 @@ Public Class TraductionApplication
         If Not TRADUCTION_OUVERTE Then
             If Dir(REP_TRADUCTION & "/TRADUCTION.SDF") = "" Then
                 MsgBox(TradSansBase("La base") & " TRADUCTION.SDF " & TradSansBase("n'existe pas !") & vbCr & TradSansBase("Contactez-nous pour savoir comment l'ajouter à votre application"), MsgBoxStyle.OkOnly, Nothing)
-                NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
+                AddHandler Loaded, Sub(s, ev) NavigationService.Navigate(GestionInterfaces.ApplicationJalveLio.RenvoiePageVide)
                 Exit Sub
             End If
         End If
@@ -213,7 +213,9 @@ Public Class TraductionApplication
                 ControleTraductionParametres = CloneListe(CType(dgTraductionParametres.ItemsSource, List(Of StructureTraductionParametres)))
             End If
         Catch ex As Exception
+            Mouse.OverrideCursor = Cursors.Arrow
             Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
+            Exit Sub
         End Try
 
 
@@ -427,7 +429,7 @@ Public Class TraductionApplication
                                                     TermeSource = ligneExcel
                                                 Else
                                                     If IndiceSeparation > 1 Then
-                                                        TermeSource = Mid(ligneExcel, IndiceSeparation - 1)
+                                                        TermeSource = Left(ligneExcel, IndiceSeparation - 1)
                                                     Else
                                                         TermeSource = ""
                                                     End If
@@ -441,7 +443,7 @@ Public Class TraductionApplication
                                                     Case "TEXTE_EN", "TEXTE_ES", "TEXTE_IT", "TEXTE_NL", "TEXTE_RU", "TEXTE_RS", "TEXTE_PL", "TEXTE_CZ", "TEXTE_TC", "TEXTE_GE", "TEXTE_SER", "TEXTE_HU"
                                                         'Ancien traduction_globale
                                                         champ = TermeSource
-                                                        VerifierTableTraduction(Right(TermeSource, 2))
+                                                        VerifierTableTraduction(Mid(TermeSource, 7))
                                                     Case Else
                                                         ligneExcel = lignesAImporter.Item(LigneTraduc)
                                                         ligneExcel = Trim(ligneExcel)
@@ -632,7 +634,7 @@ Public Class TraductionApplication
                                                     Case "TEXTE_EN", "TEXTE_ES", "TEXTE_IT", "TEXTE_NL", "TEXTE_RU", "TEXTE_RS", "TEXTE_PL", "TEXTE_CZ", "TEXTE_TC", "TEXTE_GE", "TEXTE_SER", "TEXTE_HU"
                                                         'Ancien traduction_globale
                                                         champ = TermeSource
-                                                        VerifierTableTraduction(Right(TermeSource, 2))
+                                                        VerifierTableTraduction(Mid(TermeSource, 7))
                                                     Case Else
                                                         If UCase(TermeSource) = "CODE" Then
                                                             'Nouveau traduction_global
@@ -640,7 +642,7 @@ Public Class TraductionApplication
                                                             LigneNomsChamps.Add(ligneExcel)
                                                             Dim ColLigneNom = 1
                                                             Do
-                                                                TermeSource = xlApp.Cells(colonneExcel, ColLigneNom + 1).Value.ToString
+                                                                TermeSource = xlApp.Cells(colonneExcel, ColLigneNom + 1).Value & ""
                                                                 LigneNomsChamps.Add(TermeSource)
                                                                 Select Case UCase(TermeSource)
                                                                     Case "CODE"
@@ -677,7 +679,7 @@ Public Class TraductionApplication
                                                         Dim Trouve As Boolean = False
                                                         For Each TradLigne In TradLignes
                                                             Trouve = True
-                                                            If TermeSource <> ligneExcel And UCase(TermeSource) <> UCase(TradLigne.Item(0).ToString) & "" Then
+                                                            If TermeSource <> ligneExcel And UCase(TermeSource) <> UCase(TradLigne.Item(0).ToString) & "" And TermeSource <> "" Then
                                                                 sql = "UPDATE TRADUCTION set " & champ & " = '" & Replace(Trim(TermeSource), "'", "''") & "' where texte_fr = '" & Replace(Trim(ligneExcel), "'", "''") & "'"
                                                                 myTraductionConnector.LanceRequete(sql)
                                                             End If
@@ -1139,7 +1141,7 @@ Public Class TraductionApplication
         If Left(terme, 1) = """" And Right(terme, 1) = """" Then
             TermeResultat = ""
 
-            For I = 1 To Len(terme) - 1
+            For I = 2 To Len(terme) - 1
                 Caractere = Mid(terme, I, 1)
                 CaractereAvant = Mid(terme, I + 1, 1)
                 If Caractere <> """" Or (Caractere = """" And CaractereAvant <> """") Then
