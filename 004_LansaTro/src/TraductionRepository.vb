@@ -49,7 +49,7 @@ Public Class TraductionRepository
 
                 Dim l As Traduction
 
-                l = New Traduction With {.Code = code, .Nom = Replace(nom, "'", "''"), .Nom_table = nomTable, .Nom_champ = nomChamp, .Langue = LANGUE_ABBR, .Marque = Marque}
+                l = New Traduction With {.Code = code, .Nom = nom, .Nom_table = nomTable, .Nom_champ = nomChamp, .Langue = LANGUE_ABBR, .Marque = Marque}
                 db.Traduction.InsertOnSubmit(l)
                 db.SubmitChanges()
             Else
@@ -58,7 +58,7 @@ Public Class TraductionRepository
                          Where source.Code = code And source.Nom_table = nomTable And source.Nom_champ = nomChamp And source.Langue = LANGUE_ABBR And source.Marque = Marque
                          Select source).SingleOrDefault
                 If Not IsNothing(l) Then
-                    l.Nom = Replace(nom, "'", "''")
+                    l.Nom = nom
                     db.SubmitChanges()
 
                 End If
@@ -68,7 +68,9 @@ Public Class TraductionRepository
 
 
         Catch ex As Exception
-            Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+
+            GestionBase.DiscardInsertsAndDeletes()
         End Try
 
     End Sub
