@@ -156,7 +156,7 @@ Module TraitementChaines
         ' Only one pair each of quotes, angle brackets and parentheses is peeled, in that order,
         ' and only when the pair wraps the whole remaining text. "(<Poids>)" keeps "<Poids>"
         ' because parentheses are tested last.
-        If Left(TexteEnCours, 1) = """" And Right(TexteEnCours, 1) = """" Then
+        If Len(TexteEnCours) > 1 And Left(TexteEnCours, 1) = """" And Right(TexteEnCours, 1) = """" Then
             ponctuationGauche = ponctuationGauche & """"
             ponctuationDroite = """" & ponctuationDroite
             TexteEnCours = Mid(TexteEnCours, 2, Len(TexteEnCours) - 2)
@@ -280,7 +280,7 @@ Module TraitementChaines
             adresse = Mid(adresse, InStr(adresse, "@"))
             If InStr(adresse, ".") > 0 Then
                 adresse = Mid(adresse, InStr(adresse, "."))
-                If Len(adresse) > 0 Then
+                If Len(adresse) > 1 Then
                     Return (True)
                 Else
                     Return (False)
@@ -521,7 +521,7 @@ Module TraitementChaines
                 Case "Base endommagée"
                     Select Case ancienneLangue
                         Case "ESPAGNOL"
-                            Return ("")
+                            Return ("Unable to open then database")
                         Case "ITALIEN"
                             Return ("Database danneggiato")
                         Case "ANGLAIS"
