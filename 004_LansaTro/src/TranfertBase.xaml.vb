@@ -66,8 +66,8 @@ Public Class TranfertBase
 
         ChargerListeEleveur()
         tabcrtlTransfert.Visibility = Windows.Visibility.Collapsed
-        ' Only codes of these tables are rewritten in copied rows (EstChampARemplacer); any other
-        ' code column is copied as is.
+        ' Only codes of these tables, and the fin and prec calculation codes, are rewritten in
+        ' copied rows (EstChampARemplacer); any other code column is copied as is.
         listeTablesMaitresATransferer.Add("ELEVEUR")
         listeTablesMaitresATransferer.Add("PRODUIT")
         listeTablesMaitresATransferer.Add("CALCUL")
@@ -333,7 +333,7 @@ Public Class TranfertBase
  source.Code_region_user = codeRegionTransfert
                                                                     Select source).ToList
                     dgEvremexes.ItemsSource = listeEvremexes
-                ElseIf Not chkCalculs.IsChecked Then
+                Else
                     dgEvremexes.ItemsSource = New List(Of EvremexRecette)
                 End If
             Else
@@ -535,9 +535,10 @@ Public Class TranfertBase
                 cpt += 1
                 sender.ReportProgress(cpt, TraitementChaines.Traduire("CALCUL") & vbTab & TraitementChaines.Traduire("Transfert ") & calcul.Nom)
                 ' The fin and prec calculations are copied under new codes of their own, each as a
-                ' full record with its linked tables, before the calculation that points to them.
+                ' full record with its linked tables, before the calculation that points to them,
+                ' unless they already have a correspondence.
                 If Not IsNothing(calcul.Code_calcul_fin) Or Not IsNothing(calcul.Code_calcul_prec) Then
-                    If Not IsNothing(calcul.Code_calcul_fin) Then
+                    If Not IsNothing(calcul.Code_calcul_fin) AndAlso calcul.Code_calcul_fin <> 0 AndAlso Not EstCalculDejaCorrespondu(calcul.Code_calcul_fin, calcul.Code_user, calcul.Code_region_user) Then
                         Dim codeCalFin As New Correspondance
                         codeCalFin.CodeInitial = calcul.Code_calcul_fin
                         codeCalFin.CodeTransfert = GestionDonnees.NewCode("CALCUL")
@@ -546,7 +547,7 @@ Public Class TranfertBase
                         correspondanceCalculs.Add(codeCalFin)
                         TransfererTablesLiees(codeCalFin, "CALCUL")
                     End If
-                    If Not IsNothing(calcul.Code_calcul_prec) Then
+                    If Not IsNothing(calcul.Code_calcul_prec) AndAlso calcul.Code_calcul_prec <> 0 AndAlso Not EstCalculDejaCorrespondu(calcul.Code_calcul_prec, calcul.Code_user, calcul.Code_region_user) Then
                         Dim codeCalPrec As New Correspondance
                         codeCalPrec.CodeInitial = calcul.Code_calcul_prec
                         codeCalPrec.CodeTransfert = GestionDonnees.NewCode("CALCUL")
@@ -557,13 +558,15 @@ Public Class TranfertBase
                     End If
 
                 End If
-                Dim code As New Correspondance
-                code.CodeInitial = calcul.Code_calcul
-                code.CodeTransfert = GestionDonnees.NewCode("CALCUL")
-                code.CodeUserInitial = calcul.Code_user
-                code.CodeRegionUserInitial = calcul.Code_region_user
-                correspondanceCalculs.Add(code)
-                TransfererTablesLiees(code, "CALCUL")
+                If Not EstCalculDejaCorrespondu(calcul.Code_calcul, calcul.Code_user, calcul.Code_region_user) Then
+                    Dim code As New Correspondance
+                    code.CodeInitial = calcul.Code_calcul
+                    code.CodeTransfert = GestionDonnees.NewCode("CALCUL")
+                    code.CodeUserInitial = calcul.Code_user
+                    code.CodeRegionUserInitial = calcul.Code_region_user
+                    correspondanceCalculs.Add(code)
+                    TransfererTablesLiees(code, "CALCUL")
+                End If
                 If worker.CancellationPending Then
                     e.Cancel = True
                     Exit Sub
@@ -667,7 +670,11 @@ Public Class TranfertBase
         grdPatience.Visibility = Windows.Visibility.Collapsed
         ChargerListeEleveur()
         ChargerListeTransfert()
-        MsgBox(TraitementChaines.Traduire("Transfert effectué"), MsgBoxStyle.OkOnly, Nothing)
+        If Not IsNothing(e.Error) Then
+            Logger.ErrorMessage(e.Error, System.Reflection.MethodInfo.GetCurrentMethod)
+        Else
+            MsgBox(TraitementChaines.Traduire("Transfert effectué"), MsgBoxStyle.OkOnly, Nothing)
+        End If
     End Sub
     ''' <summary>
     ''' The master row is copied first, and its linked tables only when that succeeds. Linked table
@@ -835,8 +842,9 @@ Public Class TranfertBase
                             End If
                         End If
                     End If
-                    ' A product without a correspondence keeps its source code unchanged.
-                    If code < 0 And UCase(listeColonnesBase(cpt)) = "CODE_PRODUIT" Then
+                    ' A product, fin or prec calculation code without a correspondence (0 for none)
+                    ' keeps its source code unchanged.
+                    If code < 0 And (UCase(listeColonnesBase(cpt)) = "CODE_PRODUIT" Or UCase(listeColonnesBase(cpt)) = "CODE_CALCUL_FIN" Or UCase(listeColonnesBase(cpt)) = "CODE_CALCUL_PREC") Then
                         code = CInt(listeChamps(cpt))
                     End If
                     ' An eleveur or calculation code with no correspondence is written to the log
@@ -874,9 +882,9 @@ Public Class TranfertBase
                         Else
                             'Traitement d'un champ date qui est NULL et qui indique donc une valeur inconnue
                             If RenvoiePropertyCurrentTable(nomTableLiee, listeColonnesBase(cpt), "AllowsNull") = 1 Then
-                                requeteT &= "0,"
-                            Else
                                 requeteT &= "NULL,"
+                            Else
+                                requeteT &= "0,"
                             End If
                         End If
                     Else
@@ -913,7 +921,19 @@ Public Class TranfertBase
         Return True
     End Function
 
+    Private Function EstCalculDejaCorrespondu(ByVal codeInitial As Integer, ByVal codeUser As Integer, ByVal codeRegion As Integer) As Boolean
+        For Each cle In correspondanceCalculs
+            If cle.CodeInitial = codeInitial And cle.CodeUserInitial = codeUser And cle.CodeRegionUserInitial = codeRegion Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
     Private Function EstChampARemplacer(ByVal nomChamp As String) As Boolean
+        If UCase(nomChamp) = "CODE_CALCUL_FIN" Or UCase(nomChamp) = "CODE_CALCUL_PREC" Then
+            Return True
+        End If
         For Each nomTable In listeTablesMaitresATransferer
             If UCase(nomChamp) = "CODE_" & UCase(nomTable) Then
                 Return True
