@@ -517,7 +517,7 @@ Public Class TransfertProduitModule
                             For Each composition As CompositionProduitRegional In listeCompositionProduitRegional
                                 compositionNew = New CompositionProduitRegional
                                 'Récupération du code du produit client correspondant au produit technique
-                                code_produit_regional_composant = RenvoieCode(RenvoieNom(composition.Code_produit_regional_composant, "PRODUIT_REGIONAL", "", "", "", False, True, False, ""), "PRODUIT", "", "", False, True)
+                                code_produit_regional_composant = RenvoieCode(RenvoieNom(composition.Code_produit_regional_composant, "PRODUIT_REGIONAL", "", "", "", False, True, False, ""), "PRODUIT_REGIONAL", "", "", False, True)
                                 compositionNew.Code_produit_regional_composant = code_produit_regional_composant
                                 compositionNew.Code_produit_regional_compose = codeDestination
                                 compositionNew.Code_region = CODE_REGION_BASE
@@ -742,7 +742,7 @@ Public Class TransfertProduitModule
                         If IsNothing(produit.Prix_kg) Then
                             sql &= ",Null,0"
                         Else
-                            sql &= "," & produit.Prix_kg
+                            sql &= "," & Replace(produit.Prix_kg.ToString(), ",", ".")
                             If produit.Prix_ms Then
                                 sql &= ",1"
                             Else
@@ -996,7 +996,7 @@ Public Class TransfertProduitModule
                         If IsNothing(produit.Prix_kg) Then
                             sql &= ",Prix_kg = Null"
                         Else
-                            sql = sql & ",Prix_kg = " & produit.Prix_kg
+                            sql = sql & ",Prix_kg = " & Replace(produit.Prix_kg.ToString(), ",", ".")
                         End If
                     Else
                         'Conserve le prix kg du produit de destination seul si aucune des deux bases n'est mondial
@@ -1037,7 +1037,7 @@ Public Class TransfertProduitModule
                 End If
                 ' Compose and Myriade are refreshed only from a regional source. A farmer product
                 ' sent to the regional base keeps its destination flags.
-                If source = Location.REGIONAL Then
+                If source = Location.REGIONAL And (destination = Location.REGIONAL Or destination = Location.ELEVEUR) Then
                     If produit.Compose Then
                         sql = sql & ",Compose = 1"
                     Else
@@ -1429,11 +1429,11 @@ Public Class TransfertProduitModule
                         Else
                             sql = sql & "0"
                         End If
-                        sql &= " , " & nutriment.Valeur
+                        sql &= " , " & Replace(nutriment.Valeur.ToString(), ",", ".")
                         If IsNothing(nutriment.ValeurDestination) Then
                             sql = sql & ",Null,"
                         Else
-                            sql = sql & "," & nutriment.ValeurDestination & ","
+                            sql = sql & "," & Replace(nutriment.ValeurDestination.ToString(), ",", ".") & ","
                         End If
                         If Not destination = Location.MONDIAL Then
                             sql = sql & "'" & nutriment.Gere_par & "',1)"
@@ -1455,7 +1455,7 @@ Public Class TransfertProduitModule
                         sql = "Insert into TYPE_PRIX_PRODUIT(Code_produit,Date_prix,Code_type_prix,Montant,code_user,code_region_user,Statut) values ("
                         sql &= codeDestination & " , '" & Format(CDate(typePrix.Item("Date_prix")), "yyyy/MM/dd") & "'," & typePrix.Item("Code_type_prix")
                         If Not IsDBNull(typePrix.Item("Montant")) Then
-                            sql &= "," & typePrix.Item("Montant")
+                            sql &= "," & Replace(typePrix.Item("Montant").ToString(), ",", ".")
                         Else
                             sql &= ",Null"
                         End If
