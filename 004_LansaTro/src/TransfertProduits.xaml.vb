@@ -123,6 +123,12 @@ Partial Public Class TransfertProduits
         txtProduitSource.Header = TraitementChaines.Traduire("Produits clients")
         If optRegionalRegional.IsChecked Then
             cboRegion.Visibility = Visibility.Visible
+            regionSource = cboRegion.SelectedItem
+            If IsNothing(regionSource) Then
+                dgSource.ItemsSource = Nothing
+            Else
+                dgSource.ItemsSource = ChargerListeProduitsRegionaux(regionSource.Code_region)
+            End If
             ' A disabled combo means there is exactly one other client, preselected in the
             ' constructor. With several clients, the source list waits for
             ' CboRegionSelectionChanged.
@@ -226,6 +232,7 @@ Partial Public Class TransfertProduits
     Private Sub OptChoixChanged(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles optNationalRegional.Checked, optRegionalEleveurs.Checked, optEleveursRegional.Checked, optNationalEleveurs.Checked, optMondialNational.Checked, optNationalMondial.Checked, optRegionalRegional.Checked
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         If sender.Equals(optRegionalRegional) Then
+            regionSource = cboRegion.SelectedItem
             If Not IsNothing(regionSource) Then
                 txtbTitre.Text = TraitementChaines.Traduire("Transferts des produits d'un autre client vers votre client ")
                 txtbTitre.Text = txtbTitre.Text & " (" & regionSource.Nom & " ---> " & regionDestination.Nom & ")"
@@ -233,6 +240,7 @@ Partial Public Class TransfertProduits
             Else
                 txtbTitre.Text = TraitementChaines.Traduire("Transferts des produits d'un autre client vers votre client ")
                 txtbTitre.Text = txtbTitre.Text & TraitementChaines.Traduire(" (à déterminer)")
+                dgSource.ItemsSource = Nothing
             End If
         End If
         If sender.Equals(optNationalRegional) Then
@@ -364,7 +372,9 @@ Partial Public Class TransfertProduits
         ' After Unloaded the page is gone, so there is no message and no reload.
         If cancel Then Exit Sub
 
-        If Not IsNothing(listeProduits) AndAlso listeProduits.Count > 0 Then
+        If Not IsNothing(e.Error) Then
+            Logger.ErrorMessage(e.Error, MethodBase.GetCurrentMethod())
+        ElseIf Not IsNothing(listeProduits) AndAlso listeProduits.Count > 0 Then
             FunctionsApplication.MsgBox(TraitementChaines.Traduire("Transfert effectué"))
         End If
 
