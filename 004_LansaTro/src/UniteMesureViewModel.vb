@@ -114,19 +114,19 @@ Public Class UniteMesureViewModel
                         Else
                             'Ajouter nom  dans liste_noms_critEc
                             listeNoms_critEc = listeNoms_critEc & uni.Nom & vbNewLine
-                            ' In test mode the first blocked unit returns False before any
-                            ' SubmitChanges.
-                            If test Then Return False
+                            ' In test mode the first blocked unit returns False, and the deletes
+                            ' queued so far are discarded.
+                            If test Then GestionBase.DiscardInsertsAndDeletes() : Return False
                         End If
                     Else
                         'Ajouter nom  dans liste_noms_critere
                         listeNoms_critProd = listeNoms_critProd & uni.Nom & vbNewLine
-                        If test Then Return False
+                        If test Then GestionBase.DiscardInsertsAndDeletes() : Return False
                     End If
                 Else
                     ' Ajouter nom  dans liste_noms
                     listeNoms = listeNoms & uni.Nom & vbNewLine
-                    If test Then Return False
+                    If test Then GestionBase.DiscardInsertsAndDeletes() : Return False
                 End If
             Next
             ' One submit covers every delete queued in the loop.
