@@ -43,13 +43,13 @@ Public Class DonneesEconomiquesValidationRule
         End If
 
         Dim testFloat As Single
-        ' Only a non-number marks the cell invalid. A number returns valid without changing
-        ' IsValide.
+        ' Only a non-number marks the cell invalid. A number marks the cell valid again.
         If Not Single.TryParse(value, testFloat) Then
             currentCritereCell.IsValide = False
             Return New ValidationResult(False, Traduire("Saisissez un nombre", False, False, ""))
         End If
 
+        currentCritereCell.IsValide = True
         Return ValidationResult.ValidResult
     End Function
 End Class
