@@ -95,7 +95,7 @@ Public Class VerifierMAJNationaux
                               Where source.Code_pays = CODE_PAYS_BASE).SingleOrDefault()
             If Not IsNothing(majEnCours) Then
                 ' The stored date only moves forward. An older or equal date leaves it unchanged.
-                If DateMajASauvegarder > majEnCours.Date_maj_pays_txt Then
+                If IsNothing(majEnCours.Date_maj_pays_txt) OrElse DateMajASauvegarder > majEnCours.Date_maj_pays_txt Then
                     majEnCours.Date_maj_pays_txt = DateMajASauvegarder
                 End If
             Else

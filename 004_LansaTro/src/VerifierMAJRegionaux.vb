@@ -72,7 +72,7 @@ Public Class VerifierMAJRegionaux
         Try
             Dim etatRegion = (From source In db.ParamRegion Where source.Code_region = Me.CodeRegion Select source).SingleOrDefault
             If Not IsNothing(etatRegion) Then
-                If DateMajASauvegarder > etatRegion.Date_maj_region_txt Then etatRegion.Date_maj_region_txt = DateMajASauvegarder
+                If IsNothing(etatRegion.Date_maj_region_txt) OrElse DateMajASauvegarder > etatRegion.Date_maj_region_txt Then etatRegion.Date_maj_region_txt = DateMajASauvegarder
             Else
                 etatRegion = New ParamRegion With {.Code_region = Me.CodeRegion, .Date_maj_region_txt = Me.DateMajASauvegarder}
                 db.ParamRegion.InsertOnSubmit(etatRegion)

@@ -94,7 +94,7 @@ Public Class VerifierMAJTechniciensRegionaux
             If Not IsNothing(etatRegion) Then
                 ' The stored date only moves forward. A null DateMajASauvegarder makes the
                 ' comparison false and leaves it unchanged.
-                If DateMajASauvegarder > etatRegion.Date_maj_region_tech_txt Then etatRegion.Date_maj_region_tech_txt = DateMajASauvegarder
+                If IsNothing(etatRegion.Date_maj_region_tech_txt) OrElse DateMajASauvegarder > etatRegion.Date_maj_region_tech_txt Then etatRegion.Date_maj_region_tech_txt = DateMajASauvegarder
             Else
                 ' The first save for a region creates its row.
                 etatRegion = New ParamRegion
