@@ -21,8 +21,10 @@ Public Class VerifierMAJProduitsMondiaux
             Next
             db.SubmitChanges()
 
-            ' The deletions are committed before the stored update date is reset.
-            BaseViewModel.ReinitialiserAJourDateMAJ()
+            ' The deletions are committed before the stored product update date is reset.
+            Dim baseObtenu As Base = BaseViewModel.GetElement
+            baseObtenu.Date_maj_prod_txt = New DateTime(2010, 1, 1)
+            db.SubmitChanges()
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, MethodBase.GetCurrentMethod())
         End Try
