@@ -28,6 +28,7 @@ Public Class ZoneRegionalViewModel
             MyBase.OnPropertyChanged("EcranEnCours")
             MyBase.OnPropertyChanged("AffichageListe")
             MyBase.OnPropertyChanged("AffichageFiche")
+            MyBase.OnPropertyChanged("Entete")
         End Set
     End Property
 
