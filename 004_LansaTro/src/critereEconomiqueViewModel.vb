@@ -125,7 +125,9 @@ Public Class CritereEconomiqueViewModel
                 If Not CritereEconomiqueProductionRepository.IsCritereUtilise(_critereEconomiqueEnCours.Code_critere_economique) Then
                     ' SupprimerTraduction submits at once, which also sends the deletes queued for
                     ' earlier criteria.
-                    SupprimerTraduction(_critereEconomiqueEnCours.Code_critere_economique)
+                    If Not SupprimerTraduction(_critereEconomiqueEnCours.Code_critere_economique) Then
+                        Return False
+                    End If
                     db.CritereEconomique.DeleteOnSubmit(crit)
                 Else
                     retourMsg = retourMsg & crit.Nom & vbCrLf
