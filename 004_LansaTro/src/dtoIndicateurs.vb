@@ -120,9 +120,9 @@ Public Class dtoIndicateurs
     End Sub
     Public Sub SetLaitUFL(laitUFL As Single, laitPDIN As Single, laitPDIE As Single)
         Me.LaitUFL = laitUFL
-        ' LaitUFL keeps the energy-allowed milk alone. ProductionPermise keeps the highest of the
-        ' energy, PDIE and PDIN figures. Example: 28, 30 and 26 give 30.
-        Me.ProductionPermise = Math.Max(Math.Max(laitUFL, laitPDIE), laitPDIN)
+        ' LaitUFL keeps the energy-allowed milk alone. ProductionPermise keeps the lowest of the
+        ' energy, PDIE and PDIN figures. Example: 28, 30 and 26 give 26.
+        Me.ProductionPermise = Math.Min(Math.Min(laitUFL, laitPDIE), laitPDIN)
     End Sub
     Public Sub SetGMQPermise(gmqPermise As Single)
         Me.GMQPermise = gmqPermise

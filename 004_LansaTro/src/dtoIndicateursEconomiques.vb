@@ -161,14 +161,14 @@ Public Class dtoIndicateursEconomiques
     Me.PremierePhase = PremierePhase
   End Sub
   ''' <summary>
-  ''' Parameter order is UFL, PDIN, PDIE. Callers passing PDIE second still get the same maximum but
+  ''' Parameter order is UFL, PDIN, PDIE. Callers passing PDIE second still get the same minimum but
   ''' lose the names' meaning.
   ''' </summary>
   Public Sub SetLaitUFL(laitUFL As Single, laitPDIN As Single, laitPDIE As Single)
     Me.LaitUFL = laitUFL
-    ' ProductionPermise is the highest of the three milk figures. For example, UFL 28, PDIN 30 and
-    ' PDIE 25 give 30. LaitUFL keeps the UFL value unchanged.
-    Me.ProductionPermise = Math.Max(Math.Max(laitUFL, laitPDIE), laitPDIN)
+    ' ProductionPermise is the lowest of the three milk figures. For example, UFL 28, PDIN 30 and
+    ' PDIE 25 give 25. LaitUFL keeps the UFL value unchanged.
+    Me.ProductionPermise = Math.Min(Math.Min(laitUFL, laitPDIE), laitPDIN)
   End Sub
 
   Public Sub SetGMQPermise(gmqPermise As Single)
