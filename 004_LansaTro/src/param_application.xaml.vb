@@ -258,7 +258,7 @@ Partial Public Class ParamApplication
             Else
                 cboPays.SelectedItem = PaysViewModel.GetElementByCode(1)
             End If
-            cboImprimante.SelectedItem = 1
+            cboImprimante.SelectedItem = IMPRIMANTE_GENERIQUE
             cboLangue.SelectedItem = LangueViewModel.GetElementByNom(LANGUE_TXT)
             chkOligo.IsChecked = CRISTAL_SYSTEM
             chkMyriade.IsChecked = GESTION_MELANGE_CARTE
@@ -528,7 +528,7 @@ Partial Public Class ParamApplication
                 PARAM_APPLI.Nom_application = NOM_APPLI
                 db.SubmitChanges()
             Catch exc As Exception
-                Logger.ErrorWithoutMessage(exc, System.Reflection.MethodInfo.GetCurrentMethod)
+                Logger.ErrorMessage(exc, System.Reflection.MethodInfo.GetCurrentMethod)
             End Try
         End Try
         If IsNothing(region) = False Then
@@ -554,7 +554,7 @@ Partial Public Class ParamApplication
                         For Each ligne In res
                             Dim region1 = (From reg In db.RegionTechnicien Where reg.Code_technicien = CODE_TECHNICIEN_BASE AndAlso reg.Code_region = ligne.Code_region Select reg).SingleOrDefault
                             If IsNothing(region1) = True Then
-                                db.Param.DeleteAllOnSubmit(res)
+                                db.Param.DeleteOnSubmit(ligne)
                                 db.SubmitChanges()
                             End If
                         Next
@@ -570,7 +570,7 @@ Partial Public Class ParamApplication
                     If IsNothing(res) = False AndAlso res.Count > 0 Then
                         parametreCourant.CopyFrom(res.First)
                         For Each ligne In res
-                            db.Param.DeleteAllOnSubmit(res)
+                            db.Param.DeleteOnSubmit(ligne)
                             db.SubmitChanges()
                         Next
 
@@ -779,7 +779,7 @@ Partial Public Class ParamApplication
             EcritLog("Centralisation change")
             reinitialiseEcran = True
             CENTRALISATION = chkCentralisation.IsChecked
-            PARAM_APPLI.Centralisation = CENTRALISATION
+            If IsNothing(PARAM_APPLI) = False Then PARAM_APPLI.Centralisation = CENTRALISATION
             db.SubmitChanges()
         End If
         If CRISTAL_SYSTEM <> chkOligo.IsChecked Then
@@ -791,6 +791,7 @@ Partial Public Class ParamApplication
 
         'verifie les changements de modules regionaux
         Dim listeModulesRegionaux As List(Of ModuleRegional) = ModuleRegionalViewModel.GetListeElements
+        If IsNothing(lvChoixModules.ItemsSource) = False Then
         Dim listeModulesChoisis As New List(Of Integer)
         For Each [module] In listeModulesRegionaux
             For Each ligneModule As ModuleRegionalRegion In lvChoixModules.ItemsSource
@@ -816,6 +817,7 @@ Partial Public Class ParamApplication
             If LISTE_MODULES.Contains([module].Code_module_regional) = True Then valeur = "OUI"
             WritePrivateProfileString("MODULE_REGIONAL", "MODULE" & [module].Code_module_regional, valeur, NOM_FICHIER_INI)
         Next
+        End If
 
         'change l'icone
         If ecritureIcone = True Then
@@ -874,7 +876,7 @@ Partial Public Class ParamApplication
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         If chkMyriade.IsChecked = True Then
-            If CType(txtLotMini.Text, Integer) = 0 Then
+            If CInt(Val(txtLotMini.Text)) = 0 Then
                 MsgBox(Traduire("Vous devez indiquer un minimum de livraison en mélange à la carte !"))
                 Return False
             End If
