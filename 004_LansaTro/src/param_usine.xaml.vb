@@ -388,6 +388,13 @@ Partial Public Class Param_Usine
 
         If iResult = vbYes Then
             ' L'utilisate a choisi de supprimer
+            Try
+                db.Usine.DeleteAllOnSubmit(lvUsine.SelectedItems.Cast(Of Usine)().ToList())
+                db.SubmitChanges()
+            Catch ex As Exception
+                Logger.ErrorMessage(ex, MethodInfo.GetCurrentMethod)
+                DiscardInsertsAndDeletes()
+            End Try
 
             ' Si supprimer depuis fiche , retour ecran liste
             If EcranEnCours = EtatEcran.MODIFICATION Then
