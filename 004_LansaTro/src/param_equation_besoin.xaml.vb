@@ -75,6 +75,7 @@ Partial Public Class Param_equation_besoin
         Dim nouvoelle As EquationBesoinMineral
         For Each equa As EquationBesoinMineral In listOEQBes
             Dim itm As Integer = equa.Code_nutriment
+            If Me.EquationSource.Exists(Function(x) x.Code_nutriment = itm) Then Continue For
             Dim listEquat As List(Of EquationBesoinMineral) = (From equat In db.EquationBesoinMineral Where equat.Code_production = ProductionEnCours.Code_production And equat.Code_option_calcul_mineral = OptionCalculEnCours.Code_option_calcul_mineral And equat.Code_nutriment = itm And equat.Code_phase = PhaseEnCours.Code_phase Select equat).ToList
             ' With no equation for the chosen option, a blank one is built with its keys set. It
             ' is inserted only if the user gives it an equation before saving.
