@@ -127,17 +127,10 @@ Public Class SystemeElevageViewModel
         Dim nbrElts As Integer
         Dim messageErreur = ""
         Dim messageErreur2 = ""
+        ' One transaction for the whole list: FinirTransaction rolls back whatever was not
+        ' committed, so an early return or an error leaves every system and its links as they were.
+        Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
         Try
-            ' In test mode every system is checked before anything is deleted, so a system still
-            ' in use returns False with nothing removed.
-            If test Then
-                For Each sys As SystemeElevage In listeSystemes
-                    If (From listeAt In db.AtelierSystemeElevage Where listeAt.Code_systeme_elevage = sys.Code_systeme_elevage).Count > 0 _
-                        OrElse BaseRepository.SystemeElevageEleveurRepository.IsSEUtilise(sys.Code_systeme_elevage) Then
-                        Return False
-                    End If
-                Next
-            End If
             ' Each system is checked on a copy, but the tracked object sys is the one passed to
             ' DeleteOnSubmit.
             For Each sys As SystemeElevage In listeSystemes
@@ -161,16 +154,17 @@ Public Class SystemeElevageViewModel
                         messageErreur &= sys.Nom & vbCrLf
                         ' In test mode the first system still in use stops the loop and returns
                         ' False, and no message is shown.
-                        If test Then Return False
+                        If test Then GestionBase.DiscardInsertsAndDeletes() : Return False
                     End If
                 Else
                     messageErreur2 &= sys.Nom & vbCrLf
-                    If test Then Return False
+                    If test Then GestionBase.DiscardInsertsAndDeletes() : Return False
                 End If
             Next sys
             ' The system rows themselves are removed here; link and translation rows were already
             ' submitted inside the loop.
             db.SubmitChanges()
+            db.Transaction.Commit()
             ' Outside test mode the systems that can go are deleted and the refused names are
             ' listed in one message.
             If Not test Then
@@ -189,6 +183,8 @@ Public Class SystemeElevageViewModel
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
             'annule toutes les modifs
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
         Return False
     End Function
