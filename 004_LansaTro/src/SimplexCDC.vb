@@ -106,10 +106,6 @@ Public Class SimplexCDC
             prix += listeMP(i3).Prix_kg * listeMP(i3).Coeff
         Next
 
-        If result.Item2 = SimplexResult.Found Then
-            Return listeMP
-        Else
-            Return Nothing
-        End If
+        Return listeMP
     End Function
 End Class
