@@ -120,7 +120,7 @@ Public Class BaseRegionalViewModel
             RaiseEvent ViewModelClose()
         Else
             If (ModificationApportee()) Then
-                Dim retour = System.Windows.MessageBox.Show(GestionTraduction.Traduire("Voulez-vous enregistrer les modifications apportées  ?", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), Declarations.NOM_APPLI_AFFICHAGE, System.Windows.MessageBoxButton.YesNoCancel)
+                Dim retour = System.Windows.MessageBox.Show(GestionTraduction.Traduire("Voulez-vous enregistrer les modifications apportées  ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), Declarations.NOM_APPLI_AFFICHAGE, System.Windows.MessageBoxButton.YesNoCancel)
                 If retour = System.Windows.MessageBoxResult.Yes Then
                     If Enregistrer() = True Then
                         EcranEnCours = EnumsApplication.EtatEcran.CONSULTATION_LISTE
@@ -143,7 +143,7 @@ Public Class BaseRegionalViewModel
     Friend Sub Supprimer()
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         ' ElementSelectionne must be set, because its Nom is appended to the question.
-        If (FunctionsApplication.MsgBox(GestionTraduction.Traduire("Voulez-vous supprimer l'élément sélectionné ?", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)) & vbNewLine & vbNewLine & ElementSelectionne.Nom, MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes) Then
+        If (FunctionsApplication.MsgBox(GestionTraduction.Traduire("Voulez-vous supprimer l'élément sélectionné ?", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant) & vbNewLine & vbNewLine & ElementSelectionne.Nom, MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes) Then
             If (_model.Supprmer(_elementSelectionne)) Then
                 ' The list is reloaded only when the model reports the deletion succeeded.
                 ChargerListeElements()
@@ -166,13 +166,13 @@ Public Class BaseRegionalViewModel
             ' States other than the three listed get the generic title.
             Select Case _ecranEnCours
                 Case EnumsApplication.EtatEcran.AJOUT
-                    Return GestionTraduction.Traduire("Ajout d'une base", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Ajout d'une base", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case EnumsApplication.EtatEcran.MODIFICATION
-                    Return GestionTraduction.Traduire("Modification de la base", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Modification de la base", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case EnumsApplication.EtatEcran.CONSULTATION_LISTE
-                    Return GestionTraduction.Traduire("Gestion des bases", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des bases", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case Else
-                    Return GestionTraduction.Traduire("Base", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Base", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
             End Select
         End Get
     End Property

@@ -180,7 +180,7 @@ Public Class EvremexMixRegional
         Me.Nom = Trim(UCase(SansAccents(Me.Nom)))
 
         If Me.Nom = "" Then
-            MsgBox(GestionTraduction.Traduire("Vous devez saisir un nom d'option correct !", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+            MsgBox(GestionTraduction.Traduire("Vous devez saisir un nom d'option correct !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
             Return False
         End If
 
@@ -190,12 +190,12 @@ Public Class EvremexMixRegional
             Dim code As String = RenvoieCode(Me.Nom, "EVREMEX_MIX_REGIONAL", "", "", False, True)
             ' The code is compared as text against Code_evremex_mix_regional.ToString.
             If code <> "" And code <> Me.Code_evremex_mix_regional.ToString Then
-                MsgBox(GestionTraduction.Traduire("Ce nom est déjà pris!", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(GestionTraduction.Traduire("Ce nom est déjà pris!", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                 Return False
             End If
         Else
             If RenvoieCode(Me.Nom, "EVREMEX_MIX_REGIONAL", "", "", False, True) <> "" Then
-                MsgBox(GestionTraduction.Traduire("Ce nom est déjà pris!", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(GestionTraduction.Traduire("Ce nom est déjà pris!", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                 Return False
             End If
         End If
@@ -241,7 +241,7 @@ Public Class EvremexMixRegional
             End If
 
             If Not possible Then
-                MsgBox(GestionTraduction.Traduire("Vous ne pouvez ajouter que 10 options", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(GestionTraduction.Traduire("Vous ne pouvez ajouter que 10 options", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                 Return False
             End If
             Return True

@@ -80,7 +80,7 @@ Public Class EvremexBaseRegionalModel
         If Me.ValiderSuppressionPossible(elementASupprimer) Then
             Return Evremex.Repository.EvremexRegionalBaseRepository.SupprimerBase(elementASupprimer)
         Else
-            FunctionsApplication.MsgBox(GestionTraduction.Traduire("Impossible de supprimer cette base, une formule au moins en fait partie !", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+            FunctionsApplication.MsgBox(GestionTraduction.Traduire("Impossible de supprimer cette base, une formule au moins en fait partie !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
             Return False
         End If
 

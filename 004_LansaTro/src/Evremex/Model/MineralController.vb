@@ -572,18 +572,18 @@ Public Class MineralController
                     If evremexRepository.RecetteRepository.SupprimerRecetteParID(codeParametres, codeRation) Then
                         supprime = True
                         If Not silence Then
-                            FunctionsApplication.MsgBox((GestionTraduction.Traduire("Suppression effectuée.", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))), MsgBoxStyle.OkOnly, Nothing)
+                            FunctionsApplication.MsgBox((GestionTraduction.Traduire("Suppression effectuée.", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)), MsgBoxStyle.OkOnly, Nothing)
                         End If
                     Else
-                        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Impossible de supprimer ", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                        FunctionsApplication.MsgBox(GestionTraduction.Traduire("Impossible de supprimer ", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                     End If
                 End If
             Else
                 If Not silence Then
                     If Declarations.GestionInterfaces.ApplicationJalveLio.Icownic() Then
-                        FunctionsApplication.MsgBox(GestionTraduction.TraduireIcownic("Impossible de supprimer ce minéral, ") & vbNewLine & GestionTraduction.Traduire("un calcul au moins en fait partie !", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                        FunctionsApplication.MsgBox(GestionTraduction.TraduireIcownic("Impossible de supprimer ce minéral, ") & vbNewLine & GestionTraduction.Traduire("un calcul au moins en fait partie !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                     Else
-                        FunctionsApplication.MsgBox(GestionTraduction.TraduireCaltalin("Impossible de supprimer ce EvreMex, ") & vbNewLine & GestionTraduction.Traduire("un calcul au moins en fait partie !", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio)), MsgBoxStyle.OkOnly, Nothing)
+                        FunctionsApplication.MsgBox(GestionTraduction.TraduireCaltalin("Impossible de supprimer ce EvreMex, ") & vbNewLine & GestionTraduction.Traduire("un calcul au moins en fait partie !", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant), MsgBoxStyle.OkOnly, Nothing)
                     End If
                 End If
             End If

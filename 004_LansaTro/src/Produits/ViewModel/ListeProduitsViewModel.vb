@@ -117,15 +117,15 @@ Public Class ListeProduitsViewModel
         Get
             Select Case _model.Location
                 Case EnumsApplication.Location.ELEVEUR
-                    Return GestionTraduction.Traduire("Gestion des produits éleveur", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des produits éleveur", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case EnumsApplication.Location.REGIONAL
-                    Return GestionTraduction.Traduire("Gestion des produits clients", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des produits clients", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case EnumsApplication.Location.NATIONAL
-                    Return GestionTraduction.Traduire("Gestion des produits nationaux", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des produits nationaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case EnumsApplication.Location.MONDIAL
-                    Return GestionTraduction.Traduire("Gestion des produits mondiaux", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des produits mondiaux", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
                 Case Else
-                    Return GestionTraduction.Traduire("Gestion des produits", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+                    Return GestionTraduction.Traduire("Gestion des produits", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
             End Select
         End Get
     End Property
@@ -379,8 +379,8 @@ Public Class ListeProduitsViewModel
 
         ' Headers and display flags are computed once here, in the constructors. Their properties
         ' are read-only and raise no change, so they stay fixed for the life of the screen.
-        _EnteteProduits = GestionTraduction.Traduire("Produits en cours", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
-        _EnteteProduitsArchives = GestionTraduction.Traduire("Produits archivés", False, False, "", CType(-1, EnumsApplication.CodesApplicationJalvelio))
+        _EnteteProduits = GestionTraduction.Traduire("Produits en cours", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
+        _EnteteProduitsArchives = GestionTraduction.Traduire("Produits archivés", False, False, "", EnumsApplication.CodesApplicationJalvelio.Inexistant)
         ' Archived minerals stay visible only in the Icownic build with carte optimisation active.
         ' Every other branch hides them, even when the model shows archived items.
         If _model.AfficherOptionsMineraux Then
