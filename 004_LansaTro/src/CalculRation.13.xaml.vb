@@ -1,6 +1,0 @@
-Imports System.Windows.Controls
-
-Partial Public Class CalculRation
-    Inherits Page
-
-End Class
