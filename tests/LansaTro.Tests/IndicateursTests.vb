@@ -1,7 +1,7 @@
 Imports Xunit
 
 Namespace Tests
-    ''' <summary>The milk a ration permits, as Ration.10 hands it to the economic indicators.</summary>
+    ''' <summary>The milk a ration permits, as Ration.Indicateurs hands it to the economic indicators.</summary>
     Public Class IndicateursTests
 
         <Fact>
