@@ -352,14 +352,14 @@ Module ModuleRepair
     End Sub
 
     Private Sub InitLog()
-        Dim _okok = RenvoieDossierProgramme()
+        Dim dossierProgramme = RenvoieDossierProgramme()
         Dim _path As String = "/Solvivia Innovation/Caltalin/temp"
         Dim fs As FileStream = Nothing
         Try
             Dim logpath As String = "err.txt"
-            Directory.CreateDirectory(_okok + "\" + _path)
+            Directory.CreateDirectory(dossierProgramme + "\" + _path)
             ' OpenOrCreate followed by SetLength(0) empties the log from any previous run.
-            fs = New FileStream(_okok + "\" + _path + "\" + logpath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            fs = New FileStream(dossierProgramme + "\" + _path + "\" + logpath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             fs.SetLength(0)
             Dim tl As New TextWriterTraceListener(fs)
             Trace.Listeners.Add(tl)
