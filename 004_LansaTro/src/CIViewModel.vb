@@ -188,10 +188,10 @@ Public Class CIViewModel
     ''' <summary>The protein value of the system whose nutrient code RenvoieCodeMAT gives first.</summary>
     Private Shared Function Proteine(systeme As SystemeProteiqueCalcul, code As Integer) As Single
         Select Case code
-            Case 71 : Return systeme.PDIN
-            Case 72 : Return systeme.PDIE
-            Case 137 : Return systeme.PMS
-            Case 145 : Return systeme.MAEff
+            Case CodesNutriments.PDIN : Return systeme.PDIN
+            Case CodesNutriments.PDIE : Return systeme.PDIE
+            Case CodesNutriments.PMS : Return systeme.PMS
+            Case CodesNutriments.MaEff : Return systeme.MAEff
             Case Else : Return systeme.MAT
         End Select
     End Function

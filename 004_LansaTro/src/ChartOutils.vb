@@ -98,7 +98,7 @@ Module ChartOutils
         Dim produits = etapeCalcul.Donnees.ListeProduitCumulee
         Dim totalMB = produits.Sum(Function(p) CSng(Val(p.Quantite_MB)))
         Dim classes = NouvelleLigne(TraitementChaines.Traduire("Taille des particules", False, False, ""), Brushes.Blue)
-        Dim codes = {136, 135, 134, 133}
+        Dim codes = {CodesNutriments.Tamisage4, CodesNutriments.Tamisage4_8, CodesNutriments.Tamisage8_9, CodesNutriments.Tamisage19}
         For i = 0 To codes.Length - 1
             Dim code = codes(i)
             Dim valeur = If(totalMB > 0, produits.Sum(Function(p) If(p.ListeNutrimentsProduit, New List(Of NutrimentsRationEnCours)).Where(Function(n) n.Code_nutriment = code).Sum(Function(n) n.ValeurMB) * Val(p.Quantite_MB)) / totalMB, 0)

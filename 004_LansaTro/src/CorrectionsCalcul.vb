@@ -28,20 +28,20 @@ Public Class CorrectionsCalcul
 
     ''' <summary>UFL (10) or, when the ration is counted in UFV, UFV (11).</summary>
     Public Function RenvoieCodeUFL() As Integer
-        Return If(UFL, 10, 11)
+        Return If(UFL, CodesNutriments.UFL, CodesNutriments.UFV)
     End Function
 
     ''' <summary>PDIN and PDIE (71, 72), PMS (137), MAT (73) or MA-Eff (145).</summary>
     Public Function RenvoieCodeMAT() As List(Of Integer)
         Select Case SystemeProteique
             Case SystemeProteique.PMS
-                Return New List(Of Integer) From {137}
+                Return New List(Of Integer) From {CodesNutriments.PMS}
             Case SystemeProteique.MAT
-                Return New List(Of Integer) From {73}
+                Return New List(Of Integer) From {CodesNutriments.MAT}
             Case SystemeProteique.MAEff
-                Return New List(Of Integer) From {145}
+                Return New List(Of Integer) From {CodesNutriments.MaEff}
             Case Else
-                Return New List(Of Integer) From {71, 72}
+                Return New List(Of Integer) From {CodesNutriments.PDIN, CodesNutriments.PDIE}
         End Select
     End Function
 

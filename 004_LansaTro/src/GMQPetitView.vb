@@ -21,7 +21,7 @@ Public Class GMQPetitView
         If agneaux Then
             Dim gmq As Single = indicateurs.GMQAgneau
             If gmq <= 0 Then Exit Sub
-            If ration.Code_production = 41 Then
+            If ration.Code_production = CodesProductions.BALact Then
                 Titre = Traduire("GMQ Agneaux")
                 Valeur = Traduire("de ") & Format(Math.Max(gmq - 15, 0), "0.0#") & Traduire(" à ") & Math.Round(gmq + 15, 0) & Traduire(" g/j")
             Else

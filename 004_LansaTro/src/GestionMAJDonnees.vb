@@ -78,7 +78,7 @@ Public Class GestionMAJDonnees
             For Each ancien In Directory.GetFiles(repLocal, "*.TXT")
                 File.Delete(ancien)
             Next
-            If ExtractArchive(repLocal & "\" & nomArchive, repLocal) <> 0 Then Return False
+            If ExtractArchive(repLocal & "\" & nomArchive, repLocal) <> EtatArchive.ExtractionOk Then Return False
             File.Delete(repLocal & "\" & nomArchive)
 
             Dim fichiers As New List(Of String)

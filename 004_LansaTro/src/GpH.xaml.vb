@@ -33,7 +33,7 @@ Public Class GpHView
 
     Public Sub Rafraichit(ByVal ration As Ration)
         ' No indicator for this production and breed: nothing is shown.
-        Dim indicateur = IndicateurProductionRepository.GetElement(ration.Code_production, ration.Code_race, 9, 0, -1)
+        Dim indicateur = IndicateurProductionRepository.GetElement(ration.Code_production, ration.Code_race, Declarations.CodesIndicateurs.GPH, 0, -1)
         If IsNothing(indicateur) Then Exit Sub
 
         Dim minValue As Single = Math.Round(Val(indicateur.Min), 2)

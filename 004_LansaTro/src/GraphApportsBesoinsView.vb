@@ -40,8 +40,8 @@ Public Class GraphApportsBesoinsView
         Else
             graphPDIE.Init("", corrections.RenvoieCodeMAT(1), app.SystemeProteique.GetSystemeProteiqueCalcul(1), bes.SystemeProteique.GetSystemeProteiqueAffichage(1), 0, Couleur(donnees, GraphType.PDIE, codeProduction, corrections, ration), nutriments)
         End If
-        graphP.Init("", 31, app.P, bes.P, 0, Couleur(donnees, GraphType.P, codeProduction, corrections, ration), nutriments)
-        graphCa.Init("", 33, app.Ca, bes.Ca, 0, Couleur(donnees, GraphType.Ca, codeProduction, corrections, ration), nutriments)
+        graphP.Init("", CodesNutriments.P, app.P, bes.P, 0, Couleur(donnees, GraphType.P, codeProduction, corrections, ration), nutriments)
+        graphCa.Init("", CodesNutriments.Ca, app.Ca, bes.Ca, 0, Couleur(donnees, GraphType.Ca, codeProduction, corrections, ration), nutriments)
         If bes.Lysdi = 0 Then
             graphLysdi.Cacher()
         Else

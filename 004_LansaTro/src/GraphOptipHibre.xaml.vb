@@ -26,7 +26,7 @@ Public Class GraphOptipHibre
         Dim maxX As Single = RenvoieMax(ration, Declarations.CodesIndicateurs.OptipHibreX)
         Dim maxY As Single = RenvoieMax(ration, Declarations.CodesIndicateurs.OptipHibreY)
         Dim valeurX As Single = donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.OptipHibre
-        Dim valeurY As Single = (From nutr In donnees.ListeNutrimentsEtapeEnCours Where nutr.Code_nutriment = 132 Select nutr.Valeur).SingleOrDefault
+        Dim valeurY As Single = (From nutr In donnees.ListeNutrimentsEtapeEnCours Where nutr.Code_nutriment = Declarations.CodesNutriments.NDFDig Select nutr.Valeur).SingleOrDefault
         If valeurX = 0 Or valeurX > maxX Or valeurY = 0 Or valeurY > maxY Then Return False
 
         Dim fond As String = Declarations.REP_APPLI & "/Images/Indicateurs/Fond_optiphibre_generique.png"

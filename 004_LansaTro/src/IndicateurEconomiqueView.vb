@@ -34,9 +34,9 @@ Public Class IndicateurEconomiqueView
             Dim decimales = GestionDonnees.RenvoieNbDecimalesIndicateurEconomique(code, codeProduction, phase, periode)
             Dim unite As String
             Select Case code
-                Case 9
+                Case CodesIndicateursEconomiques.Duree
                     unite = TraitementChaines.Traduire("jours", False, False, "")
-                Case 12
+                Case CodesIndicateursEconomiques.GMQBandePredit
                     unite = TraitementChaines.Traduire("g/j", False, False, "")
                 Case Else
                     unite = SYMBOLE_MONETAIRE

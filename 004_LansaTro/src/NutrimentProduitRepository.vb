@@ -131,7 +131,7 @@ Public Class NutrimentProduitRepository
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         Dim nutListe As New List(Of NutrimentProduit)
         For Each nut In listeNutriments
-            If nut.Etat.Visible = 0 AndAlso Not IsNothing(nut.Valeur) Then
+            If nut.Etat.Visible = Visibility.Visible AndAlso Not IsNothing(nut.Valeur) Then
                 Dim codeNutriment As Integer = nut.Code_nutriment
                 Dim nutSource = If(IsNothing(nutrimentsSource), Nothing, (From np In nutrimentsSource Where np.Code_nutriment = codeNutriment).SingleOrDefault)
                 nutListe.Add(New NutrimentProduit With {.Code_produit = produit.Code_produit, .Code_user = produit.Code_user, .Code_region_user = produit.Code_region_user,

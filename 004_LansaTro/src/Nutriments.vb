@@ -263,7 +263,7 @@ Public Class Nutriments
         _glFlash = (From source In listeNutriments Where source.Code_nutriment = 147 Select source.Valeur).SingleOrDefault
         _BACA = (From source In listeNutriments Where source.Code_nutriment = 34 Select source.Valeur).SingleOrDefault
         _mg = (From source In listeNutriments Where source.Code_nutriment = CodesNutriments.MG Select source.Valeur).SingleOrDefault
-        _apport3NOP = (From source In listeNutriments Where source.Code_nutriment = 157 Select source.Valeur).SingleOrDefault
+        _apport3NOP = (From source In listeNutriments Where source.Code_nutriment = EnumsApplication.CodesNutriments.NOP Select source.Valeur).SingleOrDefault
     End Sub
 
     Private _mg As Single

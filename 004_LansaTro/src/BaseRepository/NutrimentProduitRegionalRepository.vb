@@ -29,7 +29,7 @@ Public Class NutrimentProduitRegionalRepository
     Friend Shared Function RenvoieMSProduitRegional(ByVal code_produit_regional As Integer, ByVal code_region As Integer) As Single
         Dim valeurMS As Single = 100
         Try
-            Dim ms = GetListeElementsProduitRegional(code_produit_regional, code_region).LastOrDefault(Function(nutr) nutr.Code_nutriment = 1)
+            Dim ms = GetListeElementsProduitRegional(code_produit_regional, code_region).LastOrDefault(Function(nutr) nutr.Code_nutriment = CodesNutriments.MS)
             If Not IsNothing(ms) AndAlso ms.Valeur.HasValue Then valeurMS = ms.Valeur.Value
         Catch ex As Exception
             EcritLog(ex.Message)

@@ -574,10 +574,10 @@ Partial Class FormulesLIBRA
     ''' <param name="formule">Formule quittée</param>
     ''' <remarks></remarks>
     Private Shared Sub RetablirValeursBrutes(ByVal formule As TableauLibra)
-        Dim MS As Object = (From nut In formule.ListeNutriments Where nut.Code_nutriment = 1).SingleOrDefault
+        Dim MS As Object = (From nut In formule.ListeNutriments Where nut.Code_nutriment = Declarations.CodesNutriments.MS).SingleOrDefault
         If IsNothing(MS) Then Exit Sub
         For Each rowNutriment As Nutriment In formule.ListeNutriments
-            If rowNutriment.Code_nutriment <> 1 Then
+            If rowNutriment.Code_nutriment <> Declarations.CodesNutriments.MS Then
                 If Not IsNothing(rowNutriment.Valeur) AndAlso Val(MS.Valeur) <> 0 Then
                     rowNutriment.Valeur = (rowNutriment.Valeur * MS.Valeur) / 100
                 End If
