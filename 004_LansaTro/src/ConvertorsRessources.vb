@@ -3,8 +3,7 @@ Imports System.Windows.Data
 Imports System.Windows.Media
 Imports System.Globalization
 
-' Converters named by the keys of Resources/Ressources.xaml and Themes/Styles.xaml that no class
-' of the program provided.
+' Converters named by the keys of Resources/Ressources.xaml and Themes/Styles.xaml.
 
 ''' <summary>
 ''' Keys FalseToHidden and InverseToHidden: True shows the element, anything else hides it and keeps

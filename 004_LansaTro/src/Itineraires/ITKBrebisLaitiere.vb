@@ -26,7 +26,7 @@ Public Class ITKBrebisLaitiere
 
     ''' <summary>
     ''' A new row for a product of the start ration, under the base technician and region. The
-    ''' second argument is not read: what it carries is nowhere in the code.
+    ''' second argument is not read.
     ''' </summary>
     Public Sub Init(quantite As QuantiteCalcul, autre As Boolean)
         Afficher(New TransitionITK With {.Code_produit = quantite.Code_produit, .Code_user = CODE_TECHNICIEN_BASE,
