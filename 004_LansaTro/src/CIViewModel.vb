@@ -203,15 +203,15 @@ Public Class CIViewModel
     Public Sub CalculerQuantiteCumule(ligne As TableauComplementation)
         Dim niveau As Single
         Dim cumulee = DonneesLigne(ligne, niveau).ListeProduitCumulee
-        Dim q(2) As Single?
+        Dim quantitesCumulees(2) As Single?
         For i = 0 To Math.Min(ListeProduitsCI.Count, 3) - 1
             Dim code = ListeProduitsCI(i).Code_produit
             Dim entrees = cumulee.Where(Function(p) p.Code_produit = code AndAlso p.Quantite_MB.HasValue).ToList
-            If entrees.Count > 0 Then q(i) = entrees.Sum(Function(p) p.Quantite_MB.Value)
+            If entrees.Count > 0 Then quantitesCumulees(i) = entrees.Sum(Function(p) p.Quantite_MB.Value)
         Next
-        ligne.Quantite1Cumulee = q(0)
-        ligne.Quantite2Cumulee = q(1)
-        ligne.Quantite3Cumulee = q(2)
+        ligne.Quantite1Cumulee = quantitesCumulees(0)
+        ligne.Quantite2Cumulee = quantitesCumulees(1)
+        ligne.Quantite3Cumulee = quantitesCumulees(2)
     End Sub
 
 End Class

@@ -139,16 +139,16 @@ Partial Public Class EpuisetteViewModel
     Public Shared Sub SupprimerEpuisette(ByVal epuisette As Epuisette)
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
         Try
-            Dim c = epuisette.Code_epuisette, u = epuisette.Code_user, r = epuisette.Code_region_user
-            db.AlimentEpuisette.DeleteAllOnSubmit(db.AlimentEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.ParametreEpuisette.DeleteAllOnSubmit(db.ParametreEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.DonneeAnimalEpuisette.DeleteAllOnSubmit(db.DonneeAnimalEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.QuantiteProduitEpuisette.DeleteAllOnSubmit(db.QuantiteProduitEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.NutrimentProduitEpuisette.DeleteAllOnSubmit(db.NutrimentProduitEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.NutrimentEpuisette.DeleteAllOnSubmit(db.NutrimentEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.IndicateurEpuisette.DeleteAllOnSubmit(db.IndicateurEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.ActionCalculEpuisette.DeleteAllOnSubmit(db.ActionCalculEpuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
-            db.Epuisette.DeleteAllOnSubmit(db.Epuisette.Where(Function(x) x.Code_epuisette = c AndAlso x.Code_user = u AndAlso x.Code_region_user = r))
+            Dim codeEpuisette = epuisette.Code_epuisette, codeUser = epuisette.Code_user, codeRegionUser = epuisette.Code_region_user
+            db.AlimentEpuisette.DeleteAllOnSubmit(db.AlimentEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.ParametreEpuisette.DeleteAllOnSubmit(db.ParametreEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.DonneeAnimalEpuisette.DeleteAllOnSubmit(db.DonneeAnimalEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.QuantiteProduitEpuisette.DeleteAllOnSubmit(db.QuantiteProduitEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.NutrimentProduitEpuisette.DeleteAllOnSubmit(db.NutrimentProduitEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.NutrimentEpuisette.DeleteAllOnSubmit(db.NutrimentEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.IndicateurEpuisette.DeleteAllOnSubmit(db.IndicateurEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.ActionCalculEpuisette.DeleteAllOnSubmit(db.ActionCalculEpuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
+            db.Epuisette.DeleteAllOnSubmit(db.Epuisette.Where(Function(x) x.Code_epuisette = codeEpuisette AndAlso x.Code_user = codeUser AndAlso x.Code_region_user = codeRegionUser))
             db.SubmitChanges()
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())

@@ -20,7 +20,7 @@ Public Class Patch45
         Try
             ' Unlike the June step, only Obsolete = 1 is matched, with Date_archivage from 1 July
             ' 2017 up to, but not including, 15 July 2017.
-            Dim resultat As Boolean = True
+            Dim toutRecupere As Boolean = True
             Dim sql As String = "Select Code_produit, Code_user, Code_region_user, Nom, Obsolete " & _
                                 " from PRODUIT where Obsolete = 1 and Date_archivage >= '2017/07/01' and Date_archivage < '2017/07/15'"
             If sql <> "" Then
@@ -33,13 +33,13 @@ Public Class Patch45
                         ProduitViewModel.DesarchiverProduitSQL(l("Nom"), Val(l("Code_produit")), Val(l("Code_user")), Val(l("Code_region_user")))
                     Catch ex As Exception
                         Logger.ErrorMessage(ex, GetCurrentMethod())
-                        resultat = False
+                        toutRecupere = False
                     End Try
                 Next
             End If
 
 
-            Return resultat
+            Return toutRecupere
         Catch ex As Exception
             Logger.ErrorMessage(ex, GetCurrentMethod())
             Return False

@@ -34,19 +34,19 @@ Public Class PotentielColostral
     Public Sub Rafraichit(ByVal ration As Ration)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Dim donnees As DonneesCalcul = ration.EtapeEnCours.Donnees
-        Dim nom As String = Declarations.REP_APPLI + "/Images/Indicateurs/"
-        If GestionInterfaces.ApplicationJalveLio.Code_presentation = 2 Then
-            nom += "Potentiel_predistrum"
+        Dim cheminImage As String = Declarations.REP_APPLI + "/Images/Indicateurs/"
+        If GestionInterfaces.ApplicationJalveLio.Code_presentation = EnumsApplication.CodesPresentation.Syvatro Then
+            cheminImage += "Potentiel_predistrum"
         Else
-            nom += "Potentiel_colostral"
+            cheminImage += "Potentiel_colostral"
         End If
-        nom &= Val(donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.PotentielColostral) & ".jpg"
+        cheminImage &= Val(donnees.IndicateurDonneesViewModel.ListeIndicateursCalcul.PotentielColostral) & ".jpg"
 
-        If (donnees.Apports.UFL = 0 And donnees.Apports.SystemeProteique.MAT = 0) OrElse Not IO.File.Exists(nom) Then
+        If (donnees.Apports.UFL = 0 And donnees.Apports.SystemeProteique.MAT = 0) OrElse Not IO.File.Exists(cheminImage) Then
             imgPotentiel.Source = Nothing
             imgPotentiel.Visibility = Visibility.Collapsed
         Else
-            imgPotentiel.Source = New Imaging.BitmapImage(New Uri(nom, UriKind.Absolute))
+            imgPotentiel.Source = New Imaging.BitmapImage(New Uri(cheminImage, UriKind.Absolute))
             imgPotentiel.Visibility = Visibility.Visible
         End If
     End Sub

@@ -566,23 +566,23 @@ Partial Public Class ImpressionEvremex
     End Sub
 
     ''' <summary>Option slot numero in the right column (x 112 mm, 45 mm per slot from y 70, chosen); Nothing prints the heading only.</summary>
-    Friend Shared Sub ImprimerMix(p As Global.LansaTro.IImpression, mix As Mix, numero As Integer, couleur As System.Windows.Media.Color)
+    Friend Shared Sub ImprimerMix(impression As Global.LansaTro.IImpression, mix As Mix, numero As Integer, couleur As System.Windows.Media.Color)
         Dim xPos As Single = 112
         Dim yPos As Single = 70 + (numero - 1) * 45
-        p.canvas.SetRGBColorFill(couleur.R, couleur.G, couleur.B)
-        p.canvas.SetFontAndSize(p.bf_helv_bold, 10)
-        p.AddTextAligned(0, GestionTraduction.Traduire("OPTION") & " " & numero & " :", p.ConvertX(xPos), p.ConvertY(yPos + Utilities.PointsToMillimeters(10)), 0)
-        p.canvas.SetRGBColorFill(0, 0, 0)
+        impression.canvas.SetRGBColorFill(couleur.R, couleur.G, couleur.B)
+        impression.canvas.SetFontAndSize(impression.bf_helv_bold, 10)
+        impression.AddTextAligned(0, GestionTraduction.Traduire("OPTION") & " " & numero & " :", impression.ConvertX(xPos), impression.ConvertY(yPos + Utilities.PointsToMillimeters(10)), 0)
+        impression.canvas.SetRGBColorFill(0, 0, 0)
         If IsNothing(mix) Then Return
-        p.canvas.SetFontAndSize(p.bf_helv, 8)
-        p.AddTextAligned(0, mix.Nom, p.ConvertX(xPos + 2), p.ConvertY(yPos + 6 + Utilities.PointsToMillimeters(8)), 0)
+        impression.canvas.SetFontAndSize(impression.bf_helv, 8)
+        impression.AddTextAligned(0, mix.Nom, impression.ConvertX(xPos + 2), impression.ConvertY(yPos + 6 + Utilities.PointsToMillimeters(8)), 0)
         Dim chemin As String = mix.NomImage
         If Not File.Exists(chemin) Then chemin = Declarations.REP_APPLI & chemin
         If File.Exists(chemin) Then
             Dim image As Image = Image.GetInstance(New Uri(chemin, UriKind.Absolute))
-            image.ScaleToFit(p.ConvertX(60), p.ConvertX(32))
-            image.SetAbsolutePosition(p.ConvertX(xPos + 2), p.ConvertY(yPos + 9) - image.ScaledHeight)
-            p.doc.Add(image)
+            image.ScaleToFit(impression.ConvertX(60), impression.ConvertX(32))
+            image.SetAbsolutePosition(impression.ConvertX(xPos + 2), impression.ConvertY(yPos + 9) - image.ScaledHeight)
+            impression.doc.Add(image)
         End If
     End Sub
 
