@@ -18,13 +18,13 @@ Public Class ChevreLaitiereViewModel
         Dim pourcentageMB As Single
         'Calcul des variables nécessaires au calcul des CI pour chaque jour
 
-        Dim zz As Integer = 1
+        Dim emplacement As Integer = 1
         ' Twelve slots: index (period - 1) * 6 + week - 1. Preparation uses 0 to 5 and the peak
         ' uses 6 to 11.
         Do
             listeCumuleTecorOrPrecedentCIQuot.Add(0)
-            zz += 1
-        Loop While zz <= 12
+            emplacement += 1
+        Loop While emplacement <= 12
         prodTrans.PL = RenvoieValeurCritere(calculLactation.Code_niveau, calculLactation.Code_production,
                                             2, calculLactation.Code_race, calculLactation.Code_calcul, calculLactation.Code_phase)
         prodTrans.PV = RenvoieValeurCritere(calculLactation.Code_niveau, calculLactation.Code_production,

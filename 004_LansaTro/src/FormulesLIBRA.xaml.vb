@@ -126,18 +126,18 @@ Partial Public Class FormulesLIBRA
 
                                         Fin.ListeNutriments = New List(Of Nutriment)
 
-                                        Dim Test1 = From prod In ListeProduitsRegionaux _
+                                        Dim requeteProduits = From prod In ListeProduitsRegionaux _
                                                     Where prod.Code_formulation = List3(0) _
                                                     Select prod
 
-                                        Dim Test2 = Test1.ToList
+                                        Dim produitsAvecCode = requeteProduits.ToList
 
                                         ' This first status checks regional products only: 1
                                         ' when one carries the code, 2 (light coral row) when
                                         ' none does. MetAJourCouleursProd recomputes it at the
                                         ' end for the product scope in use.
                                         Statut = 1
-                                        If Test2.Count = 0 Then Statut = 2
+                                        If produitsAvecCode.Count = 0 Then Statut = 2
 
 
                                         Num += 1

@@ -7,7 +7,7 @@ Module GestionDonnees
     Public Function RenvoieCode(ByVal nom As String, nomTable As String, Optional ByVal langage As String = "", Optional marque As String = "", Optional ByVal strict As Boolean = False, Optional ByVal tolerant As Boolean = True) As String
         'Renvoie le code en table par rapport à un nom
         Dim i As Integer
-        Dim test1 As Integer 'Nombre verifications possibles
+        Dim nbVerifications As Integer 'Nombre verifications possibles
         Dim result As String = ""
         Dim trouve As Boolean
         Dim result_requete As String
@@ -56,15 +56,15 @@ Module GestionDonnees
                         End If
                     End If
                     If strict Then
-                        test1 = 1
+                        nbVerifications = 1
                     Else
-                        test1 = 4
+                        nbVerifications = 4
                     End If
 
                     i = 0
                     result = ""
                     trouve = False
-                    Do While Not trouve And i < test1
+                    Do While Not trouve And i < nbVerifications
                         i += 1
                         result_requete = "Select Code from TRADUCTION where Nom = '" & Replace(nom, "'", "''") & "' and Nom_table = '" & Replace(nomTable, "'", "''") & "'"
                         If i < 3 Then
@@ -112,7 +112,7 @@ Module GestionDonnees
     Public Function RenvoieNom(ByVal code As String, nomTable As String, Optional ByRef prenom As String = "", Optional ByVal langage As String = "", Optional marque As String = "", Optional ByVal strict As Boolean = False, Optional ByVal tolerant As Boolean = True, Optional ByVal brut As Boolean = False, Optional nomChamp As String = "") As String
         'Renvoie le nom en table par rapport à un code
         Dim i As Integer
-        Dim test1 As Integer 'Nombre verifications possibles
+        Dim nbVerifications As Integer 'Nombre verifications possibles
         Dim result As String = ""
         Dim result_requete As String
 
@@ -172,14 +172,14 @@ Module GestionDonnees
                             End If
                         End If
                         If strict Then
-                            test1 = 1
+                            nbVerifications = 1
                         Else
-                            test1 = 4
+                            nbVerifications = 4
                         End If
 
                         i = 0
                         result = ""
-                        Do While result = "" And i < test1
+                        Do While result = "" And i < nbVerifications
                             i += 1
                             result_requete = "Select Nom from TRADUCTION where " & "Code = '" & Replace(code, "'", "''") & "' and Nom_table = '" & Replace(nomTable, "'", "''") & "'"
                             result_requete += " and Nom_champ = '" & Replace(nomChamp, "'", "''") & "'"

@@ -474,12 +474,12 @@ Partial Module Impression
 
                 Dim posTop As Single
 
-                Dim toto As String
+                Dim libelleUnite As String
                 ' Threshold boundaries are inclusive of the middle band: exactly 16.5 or 17.5
                 ' gives the middle position −2.65. Above the upper limit the arrow goes to 7.22,
                 ' below the lower limit to −10.84, scaled.
                 If RationEnCours.Code_production = 20 Or RationEnCours.Code_production = 52 Then
-                    toto = "(" & Traduire("En kg d'équivalent CO2/kg GMQ") & ")"
+                    libelleUnite = "(" & Traduire("En kg d'équivalent CO2/kg GMQ") & ")"
                     If Valeur > 17.5 Then
                         posTop = 7.22 * myBouton.Ech
                     ElseIf Valeur < 16.5 Then
@@ -488,7 +488,7 @@ Partial Module Impression
                         posTop = -2.65 * myBouton.Ech
                     End If
                 Else
-                    toto = "(" & Traduire("En kg d'équivalent CO2/l lait") & ")"
+                    libelleUnite = "(" & Traduire("En kg d'équivalent CO2/l lait") & ")"
                     ' Milk productions use 0.7–1 as the middle band; all other productions use
                     ' 0.9–1.1.
                     Dim productionsLait As Declarations.CodesProductions() = {Declarations.CodesProductions.VLDL, Declarations.CodesProductions.VLML, Declarations.CodesProductions.VLFL, Declarations.CodesProductions.VLRobot}
@@ -541,10 +541,10 @@ Partial Module Impression
                 'premier
                 canvas.SetFontAndSize(bf_helv, 10 * myBouton.Ech)
                 hauteurText = PointsToMillimeters(10 * myBouton.Ech)
-                largeurText = PointsToMillimeters(canvas.GetEffectiveStringWidth(toto, True))
+                largeurText = PointsToMillimeters(canvas.GetEffectiveStringWidth(libelleUnite, True))
                 If Not IsNothing(image) Then
                     ' The unit is centred under the image.
-                    AddTextAligned(0, toto, ConvertX(myBouton.Xpos + (PointsToMillimeters(image.ScaledWidth) / 2) - (largeurText / 2)), ConvertY(myBouton.Ypos + (PointsToMillimeters(image.ScaledHeight)) + hauteurText), 0)
+                    AddTextAligned(0, libelleUnite, ConvertX(myBouton.Xpos + (PointsToMillimeters(image.ScaledWidth) / 2) - (largeurText / 2)), ConvertY(myBouton.Ypos + (PointsToMillimeters(image.ScaledHeight)) + hauteurText), 0)
                 End If
             End If
 

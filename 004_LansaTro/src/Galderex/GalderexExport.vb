@@ -30,17 +30,17 @@ Public Class GalderexExport
 
 
             If increment = 1 Then
-                Dim listToto As List(Of String) = currentText.Split(" ").ToList()
+                Dim morceaux As List(Of String) = currentText.Split(" ").ToList()
                 currentText = ""
-                For Each toto In listToto
+                For Each morceau In morceaux
 
                     ' Any space-separated token containing "xmlns" is dropped, e.g.
                     ' xmlns:xsi="..." attributes.
-                    If Not toto.Contains("xmlns") Then
+                    If Not morceau.Contains("xmlns") Then
                         If currentText = "" Then
-                            currentText &= toto
+                            currentText &= morceau
                         Else
-                            currentText &= " " & toto
+                            currentText &= " " & morceau
                         End If
                     End If
                 Next
