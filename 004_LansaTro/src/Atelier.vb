@@ -227,8 +227,8 @@ Public Class Atelier : Inherits SelectableItem
             ' When editing, a row with the same name is accepted only if it is this unit itself;
             ' when creating, any existing row with that name is a duplicate.
             If modification Then
-                Dim tempCode As String = RenvoieCode(Nom, "ATELIER")
-                If tempCode <> "" And tempCode <> Code_atelier.ToString Then
+                Dim codeExistant As String = RenvoieCode(Nom, "ATELIER")
+                If codeExistant <> "" And codeExistant <> Code_atelier.ToString Then
                     AfficherMessageErreur(TypeMessage.ERREUR_DOUBLON, "")
                     Return False
                 End If

@@ -421,8 +421,8 @@ Public Class Eleveur
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "ELEVEUR")
-        If tempCode <> "" And Not (modification And tempCode = Code_eleveur.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "ELEVEUR")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_eleveur.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -100,8 +100,8 @@ Public Class Espece
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "ESPECE")
-        If tempCode <> "" And Not (modification And tempCode = Code_espece.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "ESPECE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_espece.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

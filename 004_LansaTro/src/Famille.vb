@@ -85,8 +85,8 @@ Public Class Famille
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "FAMILLE")
-        If tempCode <> "" And Not (modification And tempCode = Code_famille.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "FAMILLE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_famille.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -115,8 +115,8 @@ Public Class Illustration
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "ILLUSTRATION")
-        If tempCode <> "" And Not (modification And tempCode = Code_illustration.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "ILLUSTRATION")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_illustration.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

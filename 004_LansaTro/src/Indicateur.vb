@@ -136,8 +136,8 @@ Public Class Indicateur
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "INDICATEUR")
-        If tempCode <> "" And Not (modification And tempCode = Code_indicateur.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "INDICATEUR")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_indicateur.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -109,8 +109,8 @@ Public Class Langue
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "LANGUE")
-        If tempCode <> "" And Not (modification And tempCode = Code_langue.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "LANGUE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_langue.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

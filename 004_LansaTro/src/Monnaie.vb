@@ -115,8 +115,8 @@ Public Class Monnaie
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "MONNAIE")
-        If tempCode <> "" And Not (modification And tempCode = Code_monnaie.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "MONNAIE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_monnaie.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

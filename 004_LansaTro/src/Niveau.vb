@@ -102,8 +102,8 @@ Public Class Niveau
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "NIVEAU")
-        If tempCode <> "" And Not (modification And tempCode = Code_niveau.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "NIVEAU")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_niveau.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -319,8 +319,8 @@ Public Class Nutriment
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "NUTRIMENT")
-        If tempCode <> "" And Not (modification And tempCode = Code_nutriment.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "NUTRIMENT")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_nutriment.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -115,8 +115,8 @@ Public Class ProduitEolia
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "PRODUIT_EOLIA")
-        If tempCode <> "" And Not (modification And tempCode = Code_produit_eolia.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "PRODUIT_EOLIA")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_produit_eolia.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -98,8 +98,8 @@ Public Class Race
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "RACE")
-        If tempCode <> "" And Not (modification And tempCode = Code_race.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "RACE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_race.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

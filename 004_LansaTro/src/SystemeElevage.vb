@@ -96,8 +96,8 @@ Public Class SystemeElevage
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "SYSTEME_ELEVAGE")
-        If tempCode <> "" And Not (modification And tempCode = Code_systeme_elevage.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "SYSTEME_ELEVAGE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_systeme_elevage.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

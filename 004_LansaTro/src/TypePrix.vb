@@ -100,8 +100,8 @@ Public Class TypePrix
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "TYPE_PRIX")
-        If tempCode <> "" And Not (modification And tempCode = Code_type_prix.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "TYPE_PRIX")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_type_prix.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

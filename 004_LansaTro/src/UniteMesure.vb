@@ -94,8 +94,8 @@ Public Class UniteMesure
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "UNITE_MESURE")
-        If tempCode <> "" And Not (modification And tempCode = Code_unite_mesure.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "UNITE_MESURE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_unite_mesure.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If

@@ -85,8 +85,8 @@ Public Class Usine
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_CHAMP_VIDE, "")
             Return False
         End If
-        Dim tempCode As String = RenvoieCode(Nom, "USINE")
-        If tempCode <> "" And Not (modification And tempCode = Code_usine.ToString) Then
+        Dim codeExistant As String = RenvoieCode(Nom, "USINE")
+        If codeExistant <> "" And Not (modification And codeExistant = Code_usine.ToString) Then
             AfficherMessageErreur(Declarations.TypeMessage.ERREUR_DOUBLON, "")
             Return False
         End If
