@@ -247,11 +247,11 @@ Public Class TechnicienModel
         If Not _technicienEnCours.Valider(Not ajout) Then Return False
         If ajout Then
             _technicienEnCours.SetCodeTechnicien()
-            _technicienEnCours.Statut = 1
+            _technicienEnCours.Statut = StatutEnregistrement.Ajoute
             _technicienSource.CopyFrom(_technicienEnCours)
             If Not TechnicienRepository.AjouterElement(_technicienSource) Then Return False
         Else
-            _technicienEnCours.Statut = 2
+            _technicienEnCours.Statut = StatutEnregistrement.AModifier
             _technicienSource.CopyFrom(_technicienEnCours)
             If Not TechnicienRepository.ModifierElement(_technicienSource) Then Return False
         End If

@@ -550,7 +550,7 @@ Public Class ProduitRegional
     ''' </summary>
     Public Function GetPrixMB() As Single
         Dim ms As Single? = (From n In Declarations.db.NutrimentProduitRegional
-                             Where n.Code_produit_regional = Me._Code_produit_regional And n.Code_region = Me._Code_region And n.Code_nutriment = 1
+                             Where n.Code_produit_regional = Me._Code_produit_regional And n.Code_region = Me._Code_region And n.Code_nutriment = Declarations.CodesNutriments.MS
                              Select n.Valeur).FirstOrDefault
         If Val(ms) = 0 Then Return Val(Me._Prix_kg)
         Return Val(Me._Prix_kg) * ms.Value / 100

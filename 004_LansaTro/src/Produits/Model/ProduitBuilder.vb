@@ -106,7 +106,7 @@ Namespace Produits.Model
                                                                 produit.Affiche,
                                                                 produit.Archivage_manuel)
 
-         Dim MS As Single = (From source In listeNutrimentsBase Where source.Code_nutriment = 1 Select source.Valeur).FirstOrDefault
+         Dim MS As Single = (From source In listeNutrimentsBase Where source.Code_nutriment = Declarations.CodesNutriments.MS Select source.Valeur).FirstOrDefault
          Dim prix As Prix = New Prix(produit.Prix_kg, produit.Prix_ms, MS, produit.Nb_decimales)
          Dim proprietesRation As New ProprietesRation(prix, GetIngestibilite(produit.Code_ingestibilite, Nothing), produit.Ingestibilite)
 

@@ -149,7 +149,7 @@ Namespace Rations.Database
         ''' </summary>
         Public Sub RafraichitQuantiteMSMB()
             If IsNothing(ListeNutrimentsProduit) Then Exit Sub
-            Dim ms = (From n In ListeNutrimentsProduit Where n.Code_nutriment = 1 Select n.Valeur).FirstOrDefault
+            Dim ms = (From n In ListeNutrimentsProduit Where n.Code_nutriment = Declarations.CodesNutriments.MS Select n.Valeur).FirstOrDefault
             If ms.HasValue AndAlso ms.Value <> 0 Then Quantite_MB = Quantite_MS * 100 / ms.Value
         End Sub
 
