@@ -44,11 +44,10 @@ Public Class VerifierMAJRegionaux
     Public Overrides Sub ForcerMaj()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
-            Dim tables = (From source In db.TableDefinition Where source.Type_table = 3 Select source.Nom).ToList
+            Dim tables = (From source In db.TableDefinition Where source.Type_table = CodesTypesTables.Regional Select source.Nom).ToList
             For Each nomTable In tables
-                Dim t = nomTable
                 db.EtatMAJ.DeleteAllOnSubmit(From etat In db.EtatMAJ
-                                             Where etat.Nom_table = t And etat.Code_user = CODE_TECHNICIEN_BASE And
+                                             Where etat.Nom_table = nomTable And etat.Code_user = CODE_TECHNICIEN_BASE And
                                                    etat.Code_region_user = Me.CodeRegion)
             Next
             db.SubmitChanges()
