@@ -43,16 +43,16 @@ Public Class TailleDesParticules
 
         ' Pixels per value unit: the largest bound or value of all classes fills the column.
         Dim echelle As Single = lignes.Max(Function(l) Math.Max(CSng(l.Item1.Max), l.Item2))
-        Dim k As Single = If(echelle > 0, HAUTEUR / echelle, 0)
+        Dim pixelsParUnite As Single = If(echelle > 0, HAUTEUR / echelle, 0)
         icColonnes.ItemsSource = lignes.Select(Function(l) New Colonne With {
             .Nom = l.Item1.IndicateurX.NomAffichage,
             .ValeurTexte = FunctionsApplication.Arrondi(l.Item2).ToString,
-            .HautMax = MARGE + (echelle - CSng(l.Item1.Max)) * k,
-            .HautMin = MARGE + (echelle - CSng(l.Item1.Min)) * k,
-            .HautBande = MARGE + (echelle - CSng(l.Item1.Max2)) * k,
-            .HauteurBande = Math.Max(0, (CSng(l.Item1.Max2) - CSng(l.Item1.Min2)) * k),
-            .HautMarque = MARGE + (echelle - l.Item2) * k - 5,
-            .HautTexte = MARGE + (echelle - l.Item2) * k - 20}).ToList()
+            .HautMax = MARGE + (echelle - CSng(l.Item1.Max)) * pixelsParUnite,
+            .HautMin = MARGE + (echelle - CSng(l.Item1.Min)) * pixelsParUnite,
+            .HautBande = MARGE + (echelle - CSng(l.Item1.Max2)) * pixelsParUnite,
+            .HauteurBande = Math.Max(0, (CSng(l.Item1.Max2) - CSng(l.Item1.Min2)) * pixelsParUnite),
+            .HautMarque = MARGE + (echelle - l.Item2) * pixelsParUnite - 5,
+            .HautTexte = MARGE + (echelle - l.Item2) * pixelsParUnite - 20}).ToList()
         Return True
     End Function
 
