@@ -41,7 +41,7 @@ Public Class UsersManager
 
     ''' <summary>
     ''' Makes the technician the application's user; premium follows his stored row. The second
-    ''' argument is not read: its meaning is nowhere in the code.
+    ''' argument is not read.
     ''' </summary>
     Public Shared Sub ValiderChangementUtilisateurApplication(technicien As Technicien, reinitialiser As Boolean)
         SetTechnicienIni(technicien)
@@ -50,8 +50,7 @@ Public Class UsersManager
     End Sub
 
     ''' <summary>
-    ''' Makes the technician the owner of the data. Only the first argument is read: what the
-    ''' others carry is nowhere in the code.
+    ''' Makes the technician the owner of the data. Only the first argument is read.
     ''' </summary>
     Public Shared Sub ValiderChangementProprietaireBase(technicien As Technicien, utilisateurUnique As Boolean, autre1 As Object, autre2 As Object, autre3 As String, autre4 As Object)
         NOM_TECHNICIEN_BASE = technicien.NomPrenom
@@ -61,7 +60,7 @@ Public Class UsersManager
 
     ''' <summary>
     ''' True when the login names a stored technician and the password is his. The third argument
-    ''' is not read: its meaning is nowhere in the code.
+    ''' is not read.
     ''' </summary>
     Public Function ChangerUtilisateur(saisieLogin As String, saisiePwd As String, proprietaire As Boolean) As Boolean
         If Trim(saisieLogin) = "" Or Trim(saisiePwd) = "" Then
