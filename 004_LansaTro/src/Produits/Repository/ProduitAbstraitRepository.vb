@@ -284,12 +284,6 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
-        ''' Récupère un snapshot de produit en se basant sur un codeProduit, un codeUser et un codeRegionUser
-        ''' </summary>
-        ''' <param name="id"></param>
-        ''' <returns></returns>
-        ''' <remarks></remarks>
-        ''' <summary>
         ''' Charge le produit complet (nutriments, types de fourrage et objectifs minéraux) du snapshot
         ''' </summary>
         Public Function GetProduit(snapshot As ProduitSnapshot) As ProduitMetier Implements IProduitRepository.GetProduit
@@ -319,6 +313,12 @@ Namespace Produits.Repository
 
         End Function
 
+        ''' <summary>
+        ''' Récupère un snapshot de produit en se basant sur un codeProduit, un codeUser et un codeRegionUser
+        ''' </summary>
+        ''' <param name="id"></param>
+        ''' <returns></returns>
+        ''' <remarks></remarks>
         Public Function GetProduitSnapshot(id As Id) As ProduitSnapshot Implements IProduitRepository.GetProduitSnapshot
 
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
