@@ -487,13 +487,4 @@ Module General
     End Function
 
 
-    ''' <summary>
-    ''' The results ExtractArchive returns.
-    ''' </summary>
-    Public Enum EtatArchive
-        ExtractionOk = 0
-        Damaged = 1
-        Occupied = 2
-    End Enum
-
 End Module

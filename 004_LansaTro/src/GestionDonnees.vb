@@ -1362,13 +1362,4 @@ Module GestionDonnees
 
     End Function
 
-    ''' <summary>
-    ''' The product tables, in the order they are walked.
-    ''' </summary>
-    Private Enum ETable
-        PRODUIT
-        PRODUIT_REGIONAL
-        PRODUIT_NATIONAL
-    End Enum
-
 End Module
