@@ -79,9 +79,9 @@ Partial Public Class Ration
         ' Only cumulated entries tagged with step 8 and with no dry-matter quantity are counted.
         ' Zero means nothing to solve, and one and two go to the matching branch. Three or more
         ' solve nothing but still reach the intake adjustment and the step restore.
-        For Each ProduitCumuleEtape7 As ProduitCalcul In EtapeEnCours.Donnees.ListeProduitCumulee
-            If ProduitCumuleEtape7.Code_etape_calcul = 8 Then
-                If IsNothing(ProduitCumuleEtape7.Quantite_MS) = True Then
+        For Each ProduitCumuleEtape8 As ProduitCalcul In EtapeEnCours.Donnees.ListeProduitCumulee
+            If ProduitCumuleEtape8.Code_etape_calcul = 8 Then
+                If IsNothing(ProduitCumuleEtape8.Quantite_MS) = True Then
                     NbProduitSansQuantite = NbProduitSansQuantite + 1
                 End If
             End If
