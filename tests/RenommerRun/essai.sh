@@ -5,7 +5,7 @@
 set -e
 ici=$(cd "$(dirname "$0")" && pwd); racine=$(cd "$ici/../.." && pwd)
 w=${1:-$(mktemp -d)}; prog=$w/programme
-dotnet build -c Release -v q -o "$w/renommer" "$racine/003_Renommer/src/Renommer.vbproj"
+dotnet build -c Release -v q -o "$w/renommer" "$racine/Renommer/src/Renommer.vbproj"
 dotnet build -c Release -v q -o "$w/serveur" "$racine/stubs/UploadServer/UploadServer.vbproj"
 for v in 1 2; do dotnet build -c Release -v q -p:Version=$v.0.0 -o "$w/caltalin$v" "$ici/Caltalin/Caltalin.vbproj"; done
 
