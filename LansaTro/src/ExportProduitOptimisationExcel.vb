@@ -195,12 +195,12 @@ Public MustInherit Class ExportProduitOptimisationExcel
 
         ' Row 1 holds the headers, so the table starts at row 2. For example, qteMP = 5 styles
         ' rows 2 to 6, columns A and B.
-        Dim St1 As Object = feuille.Range(feuille.Cells(2, 1), feuille.Cells(qteMP + 1, 2))
+        Dim plageMatieresPremieres As Object = feuille.Range(feuille.Cells(2, 1), feuille.Cells(qteMP + 1, 2))
         ' For example, qteNutriments = 12 styles rows 2 to 13, columns G to I. This must match the
         ' rows the subclass fills.
-        Dim St2 As Object = feuille.Range(feuille.Cells(2, 7), feuille.Cells(qteNutriments + 1, 9))
+        Dim plageNutriments As Object = feuille.Range(feuille.Cells(2, 7), feuille.Cells(qteNutriments + 1, 9))
 
-        Dim liste = New List(Of Object)() From {St1, St2}
+        Dim liste = New List(Of Object)() From {plageMatieresPremieres, plageNutriments}
 
         For Each c As Object In liste
             c.Style = "Table"

@@ -225,23 +225,23 @@ Public Class ProduitRegionalViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         'sauvegarde de true si le prix ms est vide
         If IsNothing(_produitRegionalEnCours.Prix_ms) Then _produitRegionalEnCours.Prix_ms = True
-        Dim var As Single
+        Dim valeurMS As Single
         If _produitRegionalEnCours.Prix_ms = True Then
             _produitRegionalEnCours.Prix_kg = Val(_produitRegionalEnCours.Prix_affichage)
         Else
-            var = 0
+            valeurMS = 0
             For Each nutr In _nutrimentsEnCours
                 If nutr.Code_nutriment = 1 Then
-                    var = Val(nutr.Valeur)
+                    valeurMS = Val(nutr.Valeur)
                     Exit For
                 End If
             Next
-            If var <> 0 Then
+            If valeurMS <> 0 Then
                 ' When the price is not on a dry-matter basis, the stored per-kg price is the
                 ' entered price divided by MS percent times 100. Example: entered 25 with MS 88
                 ' gives Prix_kg = 25 / 88 * 100 ≈ 28.41. With MS 0 or missing, Prix_kg is left
                 ' unchanged.
-                _produitRegionalEnCours.Prix_kg = ((Val(_produitRegionalEnCours.Prix_affichage) / var) * 100)
+                _produitRegionalEnCours.Prix_kg = ((Val(_produitRegionalEnCours.Prix_affichage) / valeurMS) * 100)
             End If
         End If
 
@@ -511,7 +511,7 @@ Public Class ProduitRegionalViewModel
     Public Overrides Sub ChargerPrix()
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
         _produitRegionalEnCours.Prix_affichage = 0
-        Dim var As Single
+        Dim valeurMS As Single
         'chargement de true si le prix ms est vide
         If IsNothing(_produitRegionalEnCours.Prix_ms) Then _produitRegionalEnCours.Prix_ms = True
         _produitRegionalSource.Prix_ms = _produitRegionalEnCours.Prix_ms
@@ -519,19 +519,19 @@ Public Class ProduitRegionalViewModel
             _produitRegionalEnCours.Prix_affichage = Val(_produitRegionalEnCours.Prix_kg)
         Else
             'chargement du prix au kg
-            var = 0
+            valeurMS = 0
             If Not IsNothing(_nutrimentsEnCours) Then
                 For Each nutr As NutrimentProduitRegional In _nutrimentsEnCours
                     If nutr.Code_nutriment = 1 Then
-                        If Not IsNothing(nutr.Valeur) Then var = Val(nutr.Valeur)
+                        If Not IsNothing(nutr.Valeur) Then valeurMS = Val(nutr.Valeur)
                         Exit For
                     End If
                 Next
             End If
-            If Val(_produitRegionalEnCours.Prix_kg) <> 0 And Val(var) <> 0 Then
+            If Val(_produitRegionalEnCours.Prix_kg) <> 0 And Val(valeurMS) <> 0 Then
                 ' This reverses SauvegarderPrix: displayed = Prix_kg * MS / 100, so Prix_kg 28.41
                 ' with MS 88 shows ≈ 25. If either value is 0, the display stays 0.
-                _produitRegionalEnCours.Prix_affichage = ((Val(_produitRegionalEnCours.Prix_kg) * var) / 100)
+                _produitRegionalEnCours.Prix_affichage = ((Val(_produitRegionalEnCours.Prix_kg) * valeurMS) / 100)
             End If
         End If
         _produitRegionalEnCours.Prix_kg = Val(_produitRegionalEnCours.Prix_kg)
