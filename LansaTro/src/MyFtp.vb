@@ -3,6 +3,10 @@ Imports WinSCP
 
 Public Class MyFtp
 
+    ' SFTP connects only to a server whose host key matches this fingerprint, the same key that
+    ' Services.Connexion.MyFtp checks.
+    Private Const EmpreinteCleHoteSsh As String = "ssh-rsa 2048 28:d2:61:ba:80:c6:a8:ad:bc:11:52:32:67:91:e8:73"
+
     Public Shared Function UploadFile(fileAdr As String, ftpadr As String, Optional sftp As Boolean = False, Optional test As Boolean = False) As Boolean
         Try
             Dim ftpuser, Ftppwd, ftpserver, remotepath As String
@@ -27,7 +31,7 @@ Public Class MyFtp
             With sessionOptions
                 If sftp Then
                     .Protocol = Protocol.Sftp
-                    .GiveUpSecurityAndAcceptAnySshHostKey = True
+                    .SshHostKeyFingerprint = EmpreinteCleHoteSsh
                 Else
                     .Protocol = Protocol.Ftp
                 End If
@@ -104,7 +108,7 @@ Public Class MyFtp
             With sessionOptions
                 If sftp Then
                     .Protocol = Protocol.Sftp
-                    .GiveUpSecurityAndAcceptAnySshHostKey = True
+                    .SshHostKeyFingerprint = EmpreinteCleHoteSsh
                 Else
                     .Protocol = Protocol.Ftp
                 End If
@@ -165,7 +169,7 @@ Public Class MyFtp
             With sessionOptions
                 If sftp Then
                     .Protocol = Protocol.Sftp
-                    .GiveUpSecurityAndAcceptAnySshHostKey = True
+                    .SshHostKeyFingerprint = EmpreinteCleHoteSsh
                 Else
                     .Protocol = Protocol.Ftp
                 End If
@@ -231,7 +235,7 @@ Public Class MyFtp
             With sessionOptions
                 If sftp Then
                     .Protocol = Protocol.Sftp
-                    .GiveUpSecurityAndAcceptAnySshHostKey = True
+                    .SshHostKeyFingerprint = EmpreinteCleHoteSsh
                 Else
                     .Protocol = Protocol.Ftp
                 End If
