@@ -17,7 +17,7 @@ Public Class AccountMailIcownicSolvivia
     End Property
     Public Overrides ReadOnly Property Ssl As Boolean
         Get
-            Return False
+            Return True
         End Get
     End Property
     Public Overrides ReadOnly Property Port As Integer
