@@ -90,7 +90,7 @@ Public Class GestionMail
         Dim smtpPort As Integer
         smtpPort = account.Port
 
-        Using smtpMail As New SmtpClient(smtpServeur, 587)
+        Using smtpMail As New SmtpClient(smtpServeur, smtpPort)
             Using mess As New MailMessage
 
                 smtpMail.Credentials = New Net.NetworkCredential(smtpLogin, smtpPassword)
