@@ -61,6 +61,7 @@ Public Class AbaqueCroissanceViewModel
     Public Sub SauvegarderAbaques(ByVal listeASauveragder As List(Of AbaqueCroissance), ByVal codeNiveau As Integer)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
+        Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
         Try
             Dim listeAbaque = listeASauveragder
 
@@ -68,7 +69,7 @@ Public Class AbaqueCroissanceViewModel
             Declarations.db.AbaqueCroissance.DeleteAllOnSubmit((From ac In Declarations.db.AbaqueCroissance
                   Where ac.Code_niveau = codeNiveau))
             ' The old rows of this level are removed in their own submit, before any insert is
-            ' queued.
+            ' queued, in the same transaction, so a failed save keeps the old rows.
             Declarations.db.SubmitChanges()
 
             For Each ab In listeAbaque
@@ -78,11 +79,14 @@ Public Class AbaqueCroissanceViewModel
                 Declarations.db.AbaqueCroissance.InsertOnSubmit(ab)
             Next
             Declarations.db.SubmitChanges()
+            Declarations.db.Transaction.Commit()
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
             ' Errors are logged and not rethrown, so the caller is not told that the save failed.
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
 
 
