@@ -26,8 +26,9 @@ Namespace Evremex.Repository
                                       source.Code_user = CODE_TECHNICIEN_BASE AndAlso source.Code_region_user = CODE_REGION_BASE
                                       Order By source.EvremexRecetteRegionalX.Date_creation
                                       Select source).ToList
+                    ' Mapped before the context is disposed, since it reads each regional recipe.
+                    Return DbContextToModel(parametresEleveurAtelier)
                 End Using
-                Return DbContextToModel(parametresEleveurAtelier)
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return Nothing
