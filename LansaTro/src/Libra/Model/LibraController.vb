@@ -156,6 +156,11 @@ Public Class LibraController
                                                    Select source).SingleOrDefault
                                         ajouteProduit = False
                                     End If
+                                    ' Added before the row's nutrient is read, so a row that fails
+                                    ' below leaves the formula in the list for its later rows.
+                                    If ajouteProduit Then
+                                        listeProduitsRetour.Add(newProd)
+                                    End If
                                     ' SingleOrDefault throws when two parameters share a
                                     ' formulation code. The inner Catch logs it and only that row
                                     ' is skipped.
@@ -211,9 +216,6 @@ Public Class LibraController
                                     ' so a row for a code already seen takes the colour of the
                                     ' most recently created formulation.
                                     newProd.Couleur = couleur
-                                    If ajouteProduit Then
-                                        listeProduitsRetour.Add(newProd)
-                                    End If
                                 End If
                             Catch ex As Exception
                                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
