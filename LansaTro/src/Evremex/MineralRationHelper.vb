@@ -205,8 +205,10 @@ Namespace Evremex
                     item.CopyFrom(produit)
                     item.ProduitCalculInfoX = produit.ProduitCalculInfoX
                     ' In the calculated list, the mineral entry carries the mix name and no price
-                    ' per kg.
+                    ' per kg, on its own copy of the info, so the cumulated entry keeps the price.
                     If item.Code_produit = produitAAjouter.CodeProduit Then
+                        item.ProduitCalculInfoX = New ProduitCalculInfo
+                        item.ProduitCalculInfoX.CopyFrom(produit.ProduitCalculInfoX)
                         item.ProduitCalculInfoX.Nom_produit = _mineralEvremex.Nom
                         item.ProduitCalculInfoX.Prix_kg = Nothing
                     End If
