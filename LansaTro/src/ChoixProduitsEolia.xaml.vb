@@ -65,9 +65,9 @@ Partial Public Class ChoixProduitsEolia
             listeEoliaChoisisTmp.Add(produitTmp)
         Next
 
-        ' Binds the caller's list itself, so adds and removes go into the list passed to Init. It
-        ' must be bound before loading, since the load hides the products already chosen.
-        lvProduitsChoisis.ItemsSource = listeEolia
+        ' Binds the copies, so adds and removes reach the caller only through listeResultats on
+        ' Valider. It must be bound before loading, since the load hides the products already chosen.
+        lvProduitsChoisis.ItemsSource = listeEoliaChoisisTmp
         ' Set before the load, which reads it to filter by step.
         Me.codeEtape = newEtape
 
