@@ -99,10 +99,10 @@ Public Class ComplementationBE
         collectionView.GroupDescriptions.Add(groupDescription)
         dgComposition2019.ItemsSource = collectionView
 
-        ' The row is clamped to Count - 2 first, then raised to at least 4, so the floor wins.
-        ' With 10 items, a saved row of 9 becomes 8, and no selection (-1) becomes 4.
-        numligne = Math.Min(dgComposition2019.Items.Count - 2, numligne)
+        ' The row is raised to at least 4 first, then clamped to Count - 2, so it never points
+        ' past the rows. With 10 items, a saved row of 9 becomes 8, and no selection (-1) becomes 4.
         numligne = Math.Max(4, numligne)
+        numligne = Math.Min(dgComposition2019.Items.Count - 2, numligne)
 
         If (dgComposition2019.Items.Count > 0 And dgComposition2019.Columns.Count > 0) Then
             If (numligne >= 0) Then
