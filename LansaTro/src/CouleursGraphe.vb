@@ -82,6 +82,10 @@ Public Class CouleursGraphe
                 Return Math.Round(appBes.SystemeProteique.MAT, nbDecimales)
             Case GraphType.PMS
                 Return Math.Round(appBes.SystemeProteique.PMS, nbDecimales)
+            Case GraphType.PDIN
+                Return Math.Round(appBes.SystemeProteique.PDIN, nbDecimales)
+            Case GraphType.PDIE
+                Return Math.Round(appBes.SystemeProteique.PDIE, nbDecimales)
             Case GraphType.P
                 Return Math.Round(appBes.P, nbDecimales)
             Case GraphType.Ca
