@@ -19,7 +19,7 @@ Public Class CDCOptimisation
                 If DEVELOPPEUR Then
                     ' Runs only in developer builds of the test edition. The update only sets a
                     ' flag to 1, so running it again changes nothing.
-                    For Each element In New CodesNutriments() {CodesNutriments.P, CodesNutriments.Ca, CodesNutriments.Magnesium, CodesNutriments.K, CodesNutriments.S, CodesNutriments.Cu, CodesNutriments.CuOrg, CodesNutriments.Zn, CodesNutriments.ZnOrg, CodesNutriments.Mn, CodesNutriments.MnOrg, CodesNutriments.I, CodesNutriments.Co, CodesNutriments.Se, CodesNutriments.Se, CodesNutriments.VitA, CodesNutriments.VitB1, CodesNutriments.VitD3, CodesNutriments.VitE, CodesNutriments.Na, CodesNutriments.Cl}
+                    For Each element In New CodesNutriments() {CodesNutriments.P, CodesNutriments.Ca, CodesNutriments.Magnesium, CodesNutriments.K, CodesNutriments.S, CodesNutriments.Cu, CodesNutriments.CuOrg, CodesNutriments.Zn, CodesNutriments.ZnOrg, CodesNutriments.Mn, CodesNutriments.MnOrg, CodesNutriments.I, CodesNutriments.Co, CodesNutriments.Se, CodesNutriments.SeOrg, CodesNutriments.VitA, CodesNutriments.VitB1, CodesNutriments.VitD3, CodesNutriments.VitE, CodesNutriments.Na, CodesNutriments.Cl}
                         ' CStr of the enum gives its numeric code. Any failure is caught below, so
                         ' it never reaches the caller.
                         myBaseConnector.LanceRequete("update nutriment_application_jalvelio set mineral_carte  = 1 where code_nutriment = " & CStr(element) & " and code_application_jalvelio = 2")

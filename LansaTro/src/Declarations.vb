@@ -865,11 +865,7 @@ Public Module Declarations
         'Traces métaux vitamines
         ' Ajout de Se organique le 20/10/2010
         Se = 53
-        ''' <summary>
-        ''' Se and SeOrg share the value 53. A stored 53 cannot tell them apart, and turning 53 back
-        ''' into a name may give either one.
-        ''' </summary>
-        SeOrg = 53
+        SeOrg = 123
         Cu = 51
         CuOrg = 121
         Zn = 52
