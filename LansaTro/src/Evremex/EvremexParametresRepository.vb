@@ -61,7 +61,7 @@ Public Class EvremexParametresRepository
 
     End Function
 
-    Public Shared Function AjouterFormule(ByVal formule As Integer) As Integer
+    Public Shared Function AjouterFormule(ByVal formule As String) As Integer
         EcritFunctionName(MethodInfo.GetCurrentMethod())
         Dim codeRet As Integer = 0
 
