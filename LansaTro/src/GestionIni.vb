@@ -177,7 +177,7 @@ Public Class GestionIni
                     strLettreCommande = "-I" Or strLettreCommande = "/I" Or strLettreCommande = "-D" Or strLettreCommande = "/D" Or
                     strLettreCommande = "/E" Or strLettreCommande = "-E" Or strLettreCommande = "/A" Or strLettreCommande = "-A" Or
                     strLettreCommande = "/N" Or strLettreCommande = "-N" Or strLettreCommande = "/Z" Or strLettreCommande = "-Z" Or
-                    strLettreCommande = "/V" Or strLettreCommande = "-V") Then
+                    strLettreCommande = "/V" Or strLettreCommande = "-V" Or strLettreCommande = "/T" Or strLettreCommande = "-T") Then
                     'Historique :
                     '   "/A" ==> la Connexion ADSL est Active
                     '   "/M" ==> ???? voir dans la bas se renseigner sur les adresses "Modem" inutile maintenant car on ne gère plus
