@@ -587,6 +587,7 @@ Public Class ITKViewModel
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
                 GestionBase.DiscardInsertsAndDeletes()
+                GestionBase.DiscardUpdates()
             End Try
 
         Catch ex As Exception
