@@ -73,6 +73,16 @@ Partial Public Class Param_Archivage_Automatique2019
 
             Dim Region_ As Region
             For Each Region_ In ListeRegionsSource
+                ' One entry per module, in ListeModules' order, ticked when the region has an
+                ' active row for it. A module with no row takes today's date.
+                Dim lignesRegion = ModuleRegionalViewModel.GetListeElementsByCodeRegion(Region_.Code_region)
+                Region_.ListeModules = New List(Of IModuleRegionalElement)
+                For Each oModule In ListeModules
+                    Dim ligne = lignesRegion.FirstOrDefault(Function(l) l.Code_module_regional = oModule.Code_module_regional)
+                    Dim element As New ModuleRegionalRegion With {.Code_module_regional = oModule.Code_module_regional, .Date_application = If(IsNothing(ligne), Date.Today, ligne.Date_application)}
+                    element.Etat.EstSelectionne = Not IsNothing(ligne) AndAlso Not ligne.Inactif.GetValueOrDefault()
+                    Region_.ListeModules.Add(element)
+                Next
             Next
 
             ' Clonage de la liste source
@@ -94,11 +104,11 @@ Partial Public Class Param_Archivage_Automatique2019
             Dim iCpt2 As Integer = 0
             For Each oModule In ListeModules
 
-                ' Module n binds to position n of each region's ListeAllModules, so ListeModules
-                ' must come in the same order. The third module (iCpt2 = 2) gets columns 11 and
-                ' 12, bound to ListeAllModules[2].
-                dgRegions.Columns.Add(FlexibleDGService.CreerColumn(RenvoieNom(oModule.Code_module_regional, "MODULE_REGIONAL", "", "", "", False, True, False, ""), "ListeAllModules[" & iCpt2 & "].Etat.EstSelectionne", False, True, ""))
-                dgRegions.Columns.Add(FlexibleDGService.CreerColumn(Traduire("Date application", False, False, ""), "ListeAllModules[" & iCpt2 & "].Date_application", True, False, ""))
+                ' Module n binds to position n of each region's ListeModules, filled above in the
+                ' same order. The third module (iCpt2 = 2) gets columns 11 and 12, bound to
+                ' ListeModules[2].
+                dgRegions.Columns.Add(FlexibleDGService.CreerColumn(RenvoieNom(oModule.Code_module_regional, "MODULE_REGIONAL", "", "", "", False, True, False, ""), "ListeModules[" & iCpt2 & "].Etat.EstSelectionne", False, True, ""))
+                dgRegions.Columns.Add(FlexibleDGService.CreerColumn(Traduire("Date application", False, False, ""), "ListeModules[" & iCpt2 & "].Date_application", True, False, ""))
 
                 iCpt2 += 1
 
@@ -202,14 +212,22 @@ Partial Public Class Param_Archivage_Automatique2019
                 ListeRegionsSource(index).CopyFrom(ListeRegionsEnCours(index))
             Next
 
-            ' Region changes are submitted before the ModuleRegionalRegion rows are deleted. If
-            ' the second submit fails, the region changes are already stored.
+            ' Region changes are submitted before the ModuleRegionalRegion rows are replaced. If
+            ' a later submit fails, the region changes are already stored.
             db.SubmitChanges()
 
 
             'Vidage de la Table moduleRegionalRegion
             db.ModuleRegionalRegion.DeleteAllOnSubmit(From source In db.ModuleRegionalRegion Select source)
 
+            db.SubmitChanges()
+
+            ' Réinsertion des modules cochés de chaque région
+            For Each oRegion In ListeRegionsEnCours
+                For Each oModule In oRegion.ListeModules.Where(Function(m) m.Etat.EstSelectionne)
+                    db.ModuleRegionalRegion.InsertOnSubmit(New ModuleRegionalRegion With {.Code_region = oRegion.Code_region, .Code_module_regional = oModule.Code_module_regional, .Date_application = oModule.Date_application, .Statut = 1})
+                Next
+            Next
             db.SubmitChanges()
 
         Catch ex As Exception
