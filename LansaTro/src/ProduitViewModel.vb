@@ -709,7 +709,7 @@ Public Class ProduitViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         Try
-            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set STATUT = " & StatutEnregistrement.Supprime & " where Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("UPDATE COMPOSITION_PRODUIT set STATUT = " & StatutEnregistrement.Supprime & " where (Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & ") and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Dim listeTables = {"TYPE_PRIX_PRODUIT", "NUTRIMENT_PRODUIT", "PRODUIT_TYPE_FOURRAGE", "PRODUIT_OBJECTIF_MINERAL", "PRODUIT"}
             For Each table In listeTables
                 Dim Champ As String = "Code_produit"
@@ -731,7 +731,7 @@ Public Class ProduitViewModel
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
 
         Try
-            Declarations.myBaseConnector.LanceRequete("DELETE from COMPOSITION_PRODUIT where Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & " and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
+            Declarations.myBaseConnector.LanceRequete("DELETE from COMPOSITION_PRODUIT where (Code_produit_composant = " & codeProduit & " or Code_produit_compose = " & codeProduit & ") and Code_user = " & codeUser & " and Code_region_user = " & codeRegionUser)
             Dim listeTables = {"TYPE_PRIX_PRODUIT", "NUTRIMENT_PRODUIT", "PRODUIT_TYPE_FOURRAGE", "PRODUIT_OBJECTIF_MINERAL", "PRODUIT"}
             For Each table In listeTables
                 Dim Champ As String = "Code_produit"
