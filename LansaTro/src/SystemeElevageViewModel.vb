@@ -78,9 +78,9 @@ Public Class SystemeElevageViewModel
             db.SystemeElevage.InsertOnSubmit(_systemeSource)
             Try
                 db.SubmitChanges()
-                ' Workshop links are written after the system row exists. SauvegarderAteliers
-                ' catches its own errors, so a failure there still returns True.
-                SauvegarderAteliers()
+                ' Workshop links are written after the system row exists. A failure there
+                ' returns False.
+                If Not SauvegarderAteliers() Then Return False
                 ' Only these roles store the name as a translation, keyed by the system code under
                 ' "SYSTEME_ELEVAGE".
                 If (EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR) Then
@@ -107,7 +107,7 @@ Public Class SystemeElevageViewModel
             _systemeSource.CopyFrom(_systemeEnCours)
             Try
                 db.SubmitChanges()
-                SauvegarderAteliers()
+                If Not SauvegarderAteliers() Then Return False
                 If (EST_RESPONSABLE_NATION Or ADMINISTRATEUR Or DEVELOPPEUR) Then
                     TraductionRepository.EnregistreDonneeTraduite(CType(_systemeEnCours.Code_systeme_elevage, String), _
                                     _systemeEnCours.Nom, "SYSTEME_ELEVAGE", "")
@@ -240,9 +240,10 @@ Public Class SystemeElevageViewModel
         End Try
     End Function
 
-    Public Sub SauvegarderAteliers()
+    Public Function SauvegarderAteliers() As Boolean
         'cette fonction est appelé lorsque l'utilisateur Sauvegarde le systeme d'elevage
         Logger.EcritFunctionName(MethodBase.GetCurrentMethod())
+        Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
         Try
             'en premier on supprime tout
             db.AtelierSystemeElevage.DeleteAllOnSubmit( _
@@ -256,11 +257,16 @@ Public Class SystemeElevageViewModel
                      .Statut = 1})
             Next
             db.SubmitChanges()
+            db.Transaction.Commit()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, MethodBase.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+        Finally
+            GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
-    End Sub
+        Return False
+    End Function
 
     Public Sub SupprimerAteliers()
         'cette fonction est appelé lorsque l'utilisateur supprime le systeme d'elevage
