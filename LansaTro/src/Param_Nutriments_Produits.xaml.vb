@@ -799,7 +799,7 @@ Partial Public Class Param_Nutriments_Produits
 
 
     ''' <summary>
-    ''' Writes every changed row. Returns False only if something outside EnregistrerLigne throws,
+    ''' Writes every changed row. Returns False when a row fails to save or something else throws,
     ''' which also keeps the page open in BtnFermerClick.
     ''' </summary>
     Private Function EnregistrerModifications() As Boolean
@@ -809,7 +809,7 @@ Partial Public Class Param_Nutriments_Produits
             For noProduit As Integer = 0 To listeResultatsEnCours.Count - 1
                 ' Only rows that differ from their source copy are written.
                 If LigneModifie(noProduit) Then
-                    EnregistrerLigne(noProduit)
+                    If Not EnregistrerLigne(noProduit) Then Return False
                 End If
 
             Next
@@ -846,9 +846,11 @@ Partial Public Class Param_Nutriments_Produits
     ''' </summary>
     ''' <param name="noProduit">Index de la ligne</param>
     ''' <remarks></remarks>
-    Private Sub EnregistrerLigne(noProduit As Integer)
+    Private Function EnregistrerLigne(noProduit As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod())
 
+        ' Copy of the source row, put back if a statement fails so the edits still show as unsaved.
+        Dim ligneSourceAvant As New Dictionary(Of String, Object)(CType(listeResultatsSource(noProduit), IDictionary(Of String, Object)))
         Try
 
             Dim code_produit As Integer
@@ -1006,7 +1008,7 @@ Partial Public Class Param_Nutriments_Produits
                         End If
                         ' Marks the field as saved in the source row straight away, so
                         ' LigneModifie no longer reports it and a second save does not queue it
-                        ' again.
+                        ' again. The Catch below undoes this if a statement fails.
                         CType(listeResultatsSource(noProduit), IDictionary(Of String, Object))(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Key) = CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value
                         listeNutrimentProduit.Add(nouveauNutrimentProduit)
 
@@ -1048,11 +1050,12 @@ Partial Public Class Param_Nutriments_Produits
 
                 If Not prixMs Then
 
-                    If Not IsNothing(MS) Then
+                    If Not IsNothing(MS) AndAlso MS <> 0 Then
                         ' Undoes the scaling applied at load: a shown 0.176 with MS 88 is stored
                         ' as 0.176 × 100 / 88 = 0.20. MS comes from the NutrimentMATIERE_SECHE
                         ' field read in the loop above. When the row has no such field, MS stays
-                        ' Nothing and the typed price is stored unchanged.
+                        ' Nothing, and when it is empty MS is 0 (the load skips the scaling
+                        ' too); either way the typed price is stored unchanged.
                         prixKg = (prixKg * 100) / MS
 
                     End If
@@ -1218,13 +1221,17 @@ Partial Public Class Param_Nutriments_Produits
                 End If
             End If
 
+            Return True
         Catch ex As Exception
-            ' Errors are logged and not rethrown, so EnregistrerModifications goes on with the
-            ' next row and still returns True.
-            Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
-
+            ' The error is shown and logged, the source row is put back as it was, and False
+            ' makes EnregistrerModifications stop and report the failure.
+            Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod())
+            For Each champ In ligneSourceAvant
+                CType(listeResultatsSource(noProduit), IDictionary(Of String, Object))(champ.Key) = champ.Value
+            Next
+            Return False
         End Try
-    End Sub
+    End Function
 
 
     ''' <summary>
@@ -1775,9 +1782,10 @@ Partial Public Class Param_Nutriments_Produits
 
     Private Sub ucBandeauButtons_BtnValiderClick(sender As Object, e As RoutedEventArgs) Handles ucBandeauButtons.BtnValiderClick
         ' Passes btnFermer as sender so BtnFermerClick actually leaves. After a save nothing
-        ' differs, so no prompt appears.
-        EnregistrerModifications()
-        Me.BtnFermerClick(Me.ucBandeauButtons.btnFermer, New RoutedEventArgs)
+        ' differs, so no prompt appears. A failed save keeps the page open.
+        If EnregistrerModifications() Then
+            Me.BtnFermerClick(Me.ucBandeauButtons.btnFermer, New RoutedEventArgs)
+        End If
     End Sub
 #End Region
 
