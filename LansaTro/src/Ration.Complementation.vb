@@ -79,10 +79,10 @@ Partial Public Class Ration
                 nbProdMSFI += 1
             End If
 
-            ' Runs on the previous stage's list, clearing the percentage of products whose
-            ' quantity is already set.
+            ' Clears, on the new stage's copy (same position in its list), the percentage of
+            ' products whose quantity is already set; the previous stage keeps its own.
             If Not IsNothing(produit.Quantite_MS) And Not IsNothing(produit.Pourcentage) Then
-                produit.Pourcentage = Nothing
+                EtapeEnCours.Donnees.ListeProduitCumulee(etapeTempo.Donnees.ListeProduitCumulee.IndexOf(produit)).Pourcentage = Nothing
             End If
         Next
 
@@ -110,8 +110,9 @@ Partial Public Class Ration
                 Dim valeurProteineMBTotale = (valeurMB1 * Pourcentage1 + valeurMB2 * Pourcentage2) / 100
 
                 ' Quantity of mix needed to close the shortfall, floored at 0. For example, a
-                ' shortfall of 320 at a value of 32 gives 1000, split as 600 and 400.
-                qMB1 = Math.Max((Val(etapeTempo.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMBTotale, 0)
+                ' shortfall of 320 at a value of 32 gives 1000, split as 600 and 400. A mix with
+                ' no dry-matter value (nutrient 1) cannot close the shortfall: 0.
+                qMB1 = If(valeurProteineMBTotale <> 0, Math.Max((Val(etapeTempo.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMBTotale, 0), 0)
                 produitMB1.Quantite_MB = qMB1 * Pourcentage1 / 100
                 produitMB2.Quantite_MB = qMB1 * Pourcentage2 / 100
 
@@ -128,7 +129,7 @@ Partial Public Class Ration
                 ' At most four correction passes (iter 1 to 4). Each pass adds the remaining
                 ' shortfall to the current amounts and stops once within 0.1.
                 While Math.Abs(MSFITotal - EtapeEnCours.Donnees.Besoins.MSFI) > 0.1 And iter < 5
-                    qMB1 = (Val(EtapeEnCours.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMBTotale
+                    qMB1 = If(valeurProteineMBTotale <> 0, (Val(EtapeEnCours.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMBTotale, 0)
                     produitMB1.Quantite_MB = Math.Max(Val(produitMB1.Quantite_MB) + qMB1 * Pourcentage1 / 100, 0)
                     produitMB2.Quantite_MB = Math.Max(Val(produitMB2.Quantite_MB) + qMB1 * Pourcentage2 / 100, 0)
                     RecalculApportsBesoins()
@@ -151,7 +152,8 @@ Partial Public Class Ration
                 Dim valeurProteineMB As Single = valeurProteine
 
                 ' Single product: for example, a shortfall of 50 at a value of 25 gives 200.
-                qMB1 = Math.Max((Val(etapeTempo.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMB, 0)
+                ' A product with no dry-matter value (nutrient 1) cannot close the shortfall: 0.
+                qMB1 = If(valeurProteineMB <> 0, Math.Max((Val(etapeTempo.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMB, 0), 0)
                 produitMB.Quantite_MB = qMB1
 
                 RecalculApportsBesoins()
@@ -161,7 +163,7 @@ Partial Public Class Ration
 
                 Dim iter As Integer = 1
                 While Math.Abs(MSFITotal - EtapeEnCours.Donnees.Besoins.MSFI) > 0.1 And iter < 5
-                    qMB1 = (Val(EtapeEnCours.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMB
+                    qMB1 = If(valeurProteineMB <> 0, (Val(EtapeEnCours.Donnees.Besoins.MSFI) - Val(MSFITotal)) * 100 / valeurProteineMB, 0)
                     produitMB.Quantite_MB = Math.Max(Val(produitMB.Quantite_MB) + qMB1, 0)
 
                     RecalculApportsBesoins()
