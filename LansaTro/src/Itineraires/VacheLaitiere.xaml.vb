@@ -561,8 +561,8 @@ Partial Public Class VacheLaitiere
     ''' </summary>
     Private Sub RemplirControleParametrageMAJ()
 
-        ' Taken when returning from the results. Its lactation rations are what BtnSuivantClick
-        ' compares against.
+        ' Taken when returning from the results. Its Eolia lists and its lactation and
+        ' tarissement rations are what BtnSuivantClick compares against.
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         RemplirListeContorle(Of ProduitEolia)(lvEoliaLact.ItemsSource, controleParamLactEoliaMAJ)
@@ -951,12 +951,12 @@ Partial Public Class VacheLaitiere
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
 
         ' Charge les listes Eolia
-        If Not IsNothing(controleParamLactEolia) Then
+        If Not IsNothing(controleParamLactEoliaMAJ) Then
             ' Si la liste des produits à changée ou si un produit à été supprimé (car non géré par le controle)
-            If Not EstControleEgal(Of ProduitEolia)(lvEoliaLact.ItemsSource, controleParamLactEolia) Or (lvEoliaLact.Items.Count <> optLactEfficaciteRes.GetItems.Count) Then
-                ' Init runs only when the parametrage list differs from its snapshot or its length
-                ' differs from the results list. An unchanged list leaves optLactEfficaciteRes as
-                ' it was.
+            If Not EstControleEgal(Of ProduitEolia)(lvEoliaLact.ItemsSource, controleParamLactEoliaMAJ) Or (lvEoliaLact.Items.Count <> optLactEfficaciteRes.GetItems.Count) Then
+                ' Init runs only when the parametrage list differs from the snapshot taken by
+                ' BtnPrecedentClick or its length differs from the results list. An unchanged list
+                ' leaves optLactEfficaciteRes as it was.
                 optLactEfficaciteRes.Init(lvEoliaLact.ItemsSource, CodeEtape1, NO_BLOC_LACTATION, ViewModel.ITKEnCours)
             End If
         Else
@@ -965,9 +965,9 @@ Partial Public Class VacheLaitiere
             optLactEfficaciteRes.Init(lvEoliaLact.ItemsSource, CodeEtape1, NO_BLOC_LACTATION, ViewModel.ITKEnCours)
         End If
 
-        If Not IsNothing(controleParamTarieEolia) Then
+        If Not IsNothing(controleParamTarieEoliaMAJ) Then
             ' Si la liste des produits à changée ou si un produit à été supprimé (car non géré par le controle)
-            If Not EstControleEgal(Of ProduitEolia)(lvEoliaTarie.ItemsSource, controleParamTarieEolia) Or (lvEoliaTarie.Items.Count <> optTariEfficaciteRes.GetItems.Count) Then
+            If Not EstControleEgal(Of ProduitEolia)(lvEoliaTarie.ItemsSource, controleParamTarieEoliaMAJ) Or (lvEoliaTarie.Items.Count <> optTariEfficaciteRes.GetItems.Count) Then
                 optTariEfficaciteRes.Init(lvEoliaTarie.ItemsSource, CodeEtape2, NO_BLOC_TARISSEMENT, ViewModel.ITKEnCours)
             End If
         Else
@@ -991,12 +991,12 @@ Partial Public Class VacheLaitiere
             RemplirTableauLactation()
         End If
 
-        ' The tarissement tables compare against the snapshot taken at load or save, not the one
-        ' taken by BtnPrecedentClick. A saved table is therefore kept while its ration is
+        ' Like the lactation table, the tarissement tables compare against the snapshot taken by
+        ' BtnPrecedentClick, so a table is kept, with its edited quantities, while its ration is
         ' unchanged. With no snapshot or no table yet, it is always rebuilt.
-        If Not IsNothing(controleRationTarieDeb) AndAlso Not IsNothing(dgTariDebut.ItemsSource) Then
+        If Not IsNothing(controleRationTarieDebMAJ) AndAlso Not IsNothing(dgTariDebut.ItemsSource) Then
             ' Si la ration a changé
-            If Not EstClassEgal(cbRationTarissementDebut.SelectedItem, controleRationTarieDeb) Then
+            If Not EstClassEgal(cbRationTarissementDebut.SelectedItem, controleRationTarieDebMAJ) Then
                 ' Calcul et completion du tableau
                 RemplirTableauTarieDebut()
             End If
@@ -1004,8 +1004,8 @@ Partial Public Class VacheLaitiere
             RemplirTableauTarieDebut()
         End If
 
-        If Not IsNothing(controleRationTarieFin) AndAlso Not IsNothing(dgTariFin.ItemsSource) Then
-            If Not EstClassEgal(cbRationTarissementFin.SelectedItem, controleRationTarieFin) Then
+        If Not IsNothing(controleRationTarieFinMAJ) AndAlso Not IsNothing(dgTariFin.ItemsSource) Then
+            If Not EstClassEgal(cbRationTarissementFin.SelectedItem, controleRationTarieFinMAJ) Then
                 ' Calcul et remplissage du tableau
                 RemplirTableauTarieFin()
             End If
