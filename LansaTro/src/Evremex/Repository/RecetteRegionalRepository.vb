@@ -323,16 +323,16 @@ Namespace Evremex.Repository
                         sourceCM.Code_evremex_recette_regional = source.Code_evremex_recette_regional AndAlso
                         sourceCM.Code_user = CODE_TECHNICIEN_BASE AndAlso sourceCM.Code_region_user = CODE_REGION_BASE
                         Select source).ToList
+                    'Filtrage sur le code_formule tout en sachant que la clé unique est composée de la clé primaire (formule/code recette recette_regional) + Base + Conditionnement
+                    Dim existingRecettesFinal As New List(Of EvremexRecetteParametres)
+                    ' Keeps only recipes whose regional row has the same formula as the candidate.
+                    For Each existingRecette As EvremexRecetteParametres In existingRecettes
+                        If existingRecette.EvremexRecetteRegionalX.Code_evremex_formule_regional = evremexRecetteX.Combinaison.Formule.CodeFormule Then
+                            existingRecettesFinal.Add(existingRecette)
+                        End If
+                    Next
+                    Return existingRecettesFinal
                 End Using
-                'Filtrage sur le code_formule tout en sachant que la clé unique est composée de la clé primaire (formule/code recette recette_regional) + Base + Conditionnement
-                Dim existingRecettesFinal As New List(Of EvremexRecetteParametres)
-                ' Keeps only recipes whose regional row has the same formula as the candidate.
-                For Each existingRecette As EvremexRecetteParametres In existingRecettes
-                    If existingRecette.EvremexRecetteRegionalX.Code_evremex_formule_regional = evremexRecetteX.Combinaison.Formule.CodeFormule Then
-                        existingRecettesFinal.Add(existingRecette)
-                    End If
-                Next
-                Return existingRecettesFinal
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Return Nothing
