@@ -147,7 +147,8 @@ Public MustInherit Class IImpression
         Dim nomFichier As String = REP_TEMP & fileName & ".pdf"
 
         ' Tries name.pdf, then name1.pdf, name2.pdf and so on until one opens. This handles a file
-        ' that is locked, for example one still open in a viewer.
+        ' that is locked, for example one still open in a viewer; any other failure, such as a
+        ' missing folder, is raised to the caller.
         While Not fichierOk
             Try
                 If cpt = 0 Then
@@ -159,6 +160,7 @@ Public MustInherit Class IImpression
                 f = New FileStream(nomFichier, FileMode.Create)
                 fichierOk = True
             Catch ex As Exception
+                If Not File.Exists(nomFichier) Then Throw
                 fichierOk = False
                 cpt += 1
             End Try

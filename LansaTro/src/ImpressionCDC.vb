@@ -48,8 +48,9 @@ Public Class ImpressionCDC
         Dim ok As Boolean = False
         Dim compteur As Integer = 0
         Me.nomFichierPDFLocal = REP_TEMP & Me._produitEnCours.GetNom() & ".pdf"
-        ' There is no attempt limit. The loop exits only once a FileStream opens, trying file.pdf,
-        ' then file1.pdf, file2.pdf and so on.
+        ' Tries file.pdf, then file1.pdf, file2.pdf and so on until a FileStream opens. Only an
+        ' existing file that cannot be overwritten moves on to the next name; any other failure,
+        ' such as a missing folder, is raised to the caller.
         While Not ok
             Try
                 If compteur = 0 Then
@@ -61,6 +62,7 @@ Public Class ImpressionCDC
                 End If
                 ok = True
             Catch ex As Exception
+                If Not File.Exists(If(compteur = 0, REP_TEMP & "file.pdf", REP_TEMP & "file" & compteur & ".pdf")) Then Throw
                 ok = False
                 compteur += 1
             End Try
