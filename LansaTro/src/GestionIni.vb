@@ -251,13 +251,17 @@ Public Class GestionIni
                                         Else
                                             If Left(Param_ligne_commande, 5) = "/TEST" Then
                                                 intIndiceLongLigneCommande = 6
+                                                ParamBoolOK = True
                                             Else
                                                 If Mid(strLettreCommande, 2) = "Z" Then
                                                     ADMINISTRATEUR = False
+                                                    ParamBoolOK = True
+                                                    intIndiceLongLigneCommande = 3
                                                 Else
                                                     If Left(Param_ligne_commande, 8) = "/VERBEUX" Then
                                                         VERBEUX = True
                                                         intIndiceLongLigneCommande = 9
+                                                        ParamBoolOK = True
                                                     Else
                                                         Param_ligne_commande = ""
                                                     End If
