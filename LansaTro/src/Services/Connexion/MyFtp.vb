@@ -333,8 +333,8 @@ Namespace Services.Connexion
                 If Not IsNothing(_parametresProxy) Then
                     .AddRawSettings("FtpProxyLogonType", "7")
                     .AddRawSettings("ProxyHost", _parametresProxy.HoteProxy)
-                    .AddRawSettings("ProxyUsername", _parametresProxy.HoteProxy)
-                    .AddRawSettings("ProxyPassword", _parametresProxy.HoteProxy)
+                    .AddRawSettings("ProxyUsername", _parametresProxy.IdProxy)
+                    .AddRawSettings("ProxyPassword", _parametresProxy.PwdProxy)
 
                 End If
             End With
