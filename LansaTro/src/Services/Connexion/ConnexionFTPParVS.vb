@@ -114,7 +114,7 @@ Public Class ConnexionFTPParVS
             Return True
         Catch ex As Exception
         End Try
-        Return True
+        Return False
     End Function
 
     Public Function GetList(ByVal sousDossierInternet As String, ByVal extension As String) As System.Collections.Generic.List(Of BaseInfo) Implements IConnexion.GetList
