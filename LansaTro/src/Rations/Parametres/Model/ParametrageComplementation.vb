@@ -270,10 +270,10 @@ Public Class ParametrageComplementation
         infoSource.Niveau_minimum_complementation = Min
     End Sub
 
-    Friend Sub SauvegarderParametresComplementation(rationASauvegarder As Ration)
+    Friend Function SauvegarderParametresComplementation(rationASauvegarder As Ration) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
-        ' Each call inserts a new row.
-        ParametresComplementationRepository.AjouterComplementationRation(Me, rationASauvegarder)
-    End Sub
+        ' Each call inserts a new row. False when the save failed.
+        Return ParametresComplementationRepository.AjouterComplementationRation(Me, rationASauvegarder)
+    End Function
 End Class
 End Namespace

@@ -7,10 +7,9 @@ Public Class ParametresComplementationRepository
 
     ''' <summary>
     ''' This always inserts a new row, keyed by the ration's calculation, user and region codes. The
-    ''' levels and the step are narrowed to Single. Any failure is logged and swallowed, so the
-    ''' caller cannot tell that the save failed.
+    ''' levels and the step are narrowed to Single. Any failure is logged and False is returned.
     ''' </summary>
-    Friend Shared Sub AjouterComplementationRation(parametrage As ParametrageComplementation, rationASauvegarder As Ration)
+    Friend Shared Function AjouterComplementationRation(parametrage As ParametrageComplementation, rationASauvegarder As Ration) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
         Try
@@ -19,10 +18,12 @@ Public Class ParametresComplementationRepository
                 db.CalculComplementation.InsertOnSubmit(toAdd)
                 db.SubmitChanges()
             End Using
+            Return True
         Catch ex As Exception
             Logger.ErrorWithoutMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Shared Function ChargerParametres(codeCalcul As Int32, codeUser As Int32, codeRegionUser As Int32) As CalculComplementation
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)

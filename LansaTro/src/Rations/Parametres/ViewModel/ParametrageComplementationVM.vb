@@ -241,10 +241,10 @@ Public Class ParametrageComplementationVM
         OnPropertyChanged("CodeMaxSelectionne")
     End Sub
 
-    Friend Sub SauvegarderParametresComplementation(rationASauvegarder As Ration)
+    Friend Function SauvegarderParametresComplementation(rationASauvegarder As Ration) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
-        _model.SauvegarderParametresComplementation(rationASauvegarder)
+        Return _model.SauvegarderParametresComplementation(rationASauvegarder)
 
-    End Sub
+    End Function
 End Class
 End Namespace
