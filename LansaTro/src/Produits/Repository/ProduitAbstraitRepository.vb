@@ -657,7 +657,7 @@ Namespace Produits.Repository
                             .Code_gamme_mineral = produit.MineralProprietes?.GammeMineral?.CodeElement,
                             .Code_ingestibilite = produit.ProprietesRation?.Ingestibilite?.Code,
                             .Code_marque = produit.ProduitPropriete?.Marque?.CodeElement,
-                            .Code_produit_empliement = produit.MineralProprietes.CodeProduitEmpilement,
+                            .Code_produit_empliement = produit.MineralProprietes?.CodeProduitEmpilement,
                             .Code_produit_orig = produit.Origine?.CodeProduit?.CodeElement,
                             .Code_technicien = produit.CodeUser,
                             .Conseil_incorporation = produit.MineralProprietes?.MineralALaCarte?.ConseilIncorporation,
@@ -755,7 +755,7 @@ Namespace Produits.Repository
                         .Code_gamme_mineral = produit.MineralProprietes?.GammeMineral?.CodeElement
                         .Code_ingestibilite = produit.ProprietesRation?.Ingestibilite?.Code
                         .Code_marque = produit.ProduitPropriete?.Marque?.CodeElement
-                        .Code_produit_empliement = produit.MineralProprietes.CodeProduitEmpilement
+                        .Code_produit_empliement = produit.MineralProprietes?.CodeProduitEmpilement
                         .Code_produit_orig = produit.Origine?.CodeProduit?.CodeElement
                         .Conseil_incorporation = produit.MineralProprietes?.MineralALaCarte?.ConseilIncorporation
                         .Contraint = produit.MineralProprietes?.MineralALaCarte?.Contraint
