@@ -355,8 +355,8 @@ Public Class ListeProduitsViewModel
 
     Private Sub MettreAJoursParamBoutons()
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-        ' This reads _archive before ChargerListeElements recomputes it from the flags.
-        BoutonsViewModel.Obsolete = _archive
+        ' Set from the new list's flags, as ChargerListeElements has not yet recomputed _archive.
+        BoutonsViewModel.Obsolete = _produitsArchives Or _minerauxArchives
         ChargerListeElements()
     End Sub
 
