@@ -127,7 +127,7 @@ Public Class CalculBesoinsBuilder
         calculBesoins.PremierePhase = PremierePhase
         Return Me
     End Function
-    Public Function SetPConc(pConc As Boolean) As CalculBesoinsBuilder
+    Public Function SetPConc(pConc As Single) As CalculBesoinsBuilder
         calculBesoins.pConc = pConc
         Return Me
     End Function
