@@ -214,7 +214,7 @@ Public Class ProductionPermiseIcownic
 
         Dim res As New CalculCritere
         '*******************************************************************************
-        If rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 53 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 Then
+        If rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 53 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 OrElse rationEnCours.Code_production = 51 Then
             'PL
             res = rationEnCours.CriteresViewModel.ListeCalculCritere.Where(Function(crec) crec.Code_critere = CalculCritere.eCodeCritere.Production_Permise_PL).Select(Function(crec) crec).SingleOrDefault
 
@@ -239,7 +239,7 @@ Public Class ProductionPermiseIcownic
 
         Dim res As Single
         '*******************************************************************************
-        If rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 53 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 Then
+        If rationEnCours.Code_production = 2 OrElse rationEnCours.Code_production = 3 OrElse rationEnCours.Code_production = 4 OrElse rationEnCours.Code_production = 6 OrElse rationEnCours.Code_production = 7 OrElse rationEnCours.Code_production = 8 OrElse rationEnCours.Code_production = 53 OrElse rationEnCours.Code_production = 10 OrElse rationEnCours.Code_production = 11 OrElse rationEnCours.Code_production = 12 OrElse rationEnCours.Code_production = 56 OrElse rationEnCours.Code_production = 51 Then
             'PL
             res = rationEnCours.CriteresViewModel.criteresProduction.PLRationDeBase
 
