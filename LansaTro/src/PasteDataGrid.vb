@@ -92,6 +92,10 @@ Public Class PasteDataGrid
         Mouse.OverrideCursor = Cursors.Arrow
     End Sub
 
+    Private Sub PasteDataGridLoaded(ByVal sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        If Not Me.CommandBindings.Contains(binding) Then Me.CommandBindings.Add(binding)
+    End Sub
+
     Private Sub PasteDataGridUnloaded(ByVal sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
         Me.CommandBindings.Remove(binding)
         Me.CommandBindings.Clear()
