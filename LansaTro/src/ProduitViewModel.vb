@@ -682,8 +682,8 @@ Public Class ProduitViewModel
 
     Private Shared Function EstProduitUtiliseComposition(codeProd As Integer, codeUserProduit As Integer, codeRegionProduit As Integer) As Boolean
         Dim sqlText As String
-        ' Only rows where this product is Code_produit_compose are looked at.
-        sqlText = "SELECT * from COMPOSITION_PRODUIT where Code_produit_compose = " & codeProd
+        ' Only rows where this product is Code_produit_composant are looked at.
+        sqlText = "SELECT * from COMPOSITION_PRODUIT where Code_produit_composant = " & codeProd
         sqlText = sqlText & " and Code_user = " & codeUserProduit & " and Code_region_user = " & codeRegionProduit
         If Declarations.myBaseConnector.IsLigneExists(sqlText) Then
             Return True

@@ -1176,7 +1176,7 @@ Namespace Produits.Repository
 
             Dim requete As String
 
-            requete = "SELECT * from COMPOSITION_PRODUIT where Code_produit_compose = " & codeProd
+            requete = "SELECT * from COMPOSITION_PRODUIT where Code_produit_composant = " & codeProd
             requete = requete & " and Code_user = " & codeUserProduit & " and Code_region_user = " & codeRegionProduit
             If myBaseConnector.IsLigneExists(requete) Then
                 Return True
