@@ -933,7 +933,7 @@ Public Class ProduitViewModel
                                             End If
 
                                         Next
-                                        For Each ligne In etape.Donnees.ListeProduitCumulee
+                                        For Each ligne In niveauCI.Donnees.ListeProduitCumulee
                                             If ligne.Code_produit = _produitEnCours.Code_produit Then
                                                 ligne.ProduitCalculInfoX.Prix_kg = produitRationEnCours.ProduitCalculInfoX.Prix_kg
                                                 ligne.ProduitCalculInfoX.Prix_ms = produitRationEnCours.ProduitCalculInfoX.Prix_ms
