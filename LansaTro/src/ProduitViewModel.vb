@@ -2226,7 +2226,7 @@ Public Class ProduitViewModel
                         ' / 50 * 100 = 40.
                         Dim quantite As Single = (evremex.Posologie - quantiteRegionaux) * produitRegional.Coeff / evremex.Posologie * 100
                         For Each produitRegional2 In evremex.ListeAllProduits
-                            If produitRegional2.Etat.EstSelectionne Then
+                            If produitRegional2.Etat.EstSelectionne AndAlso produitRegional2.Code_produit_regional = produitRegional.Code_produit_regional Then
                                 quantite += 100 * (produitRegional2.Quantite / evremex.Posologie)
                             End If
                         Next
