@@ -151,18 +151,18 @@ Namespace Produits.View
         End Sub
 
         ''' <summary>
-        ''' The checkbox binding is OneWay, so the state is written here, on the grid's selected
+        ''' The checkbox binding is OneWay, so the state is written here, on the clicked row's
         ''' product.
         ''' </summary>
         Private Sub ClickChkProduit(sender As Object, e As RoutedEventArgs)
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
             Dim isChecked As Boolean
             isChecked = sender.IsChecked
-            If Not IsNothing(dgSource.SelectedItem) Then
+            If Not IsNothing(sender.DataContext) Then
                 If isChecked Then
-                    dgSource.SelectedItem.Etat.EstSelectionne = True
+                    sender.DataContext.Etat.EstSelectionne = True
                 Else
-                    dgSource.SelectedItem.Etat.EstSelectionne = False
+                    sender.DataContext.Etat.EstSelectionne = False
                 End If
             End If
 
