@@ -205,6 +205,10 @@ Partial Public Class Param_Nutriments_Produits
 
         dgNutriment.Columns.Clear()
         dgNutriment.ItemsSource = Nothing
+        ' Loaded fires again when the page is shown again, so the lists are rebuilt from empty.
+        listeCodesNutriments = Nothing
+        listeResultatsEnCours = Nothing
+        listeResultatsSource = Nothing
 
         dgNutriment.Columns.Add(CreerColumn(TraitementChaines.Traduire("Nom du produit", False, False, ""), "Nom_produit", TypeColonneNutriments.Nom))
 
