@@ -944,14 +944,15 @@ Partial Public Class Param_Nutriments_Produits
                     GesCom = CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value
 
                 ElseIf libelle = "PrixKg" Then
-                    prixKg = CSng(Val(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value))
+                    prixKg = CSng(Val(Replace(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value, ",", ".")))
                 ElseIf libelle = "PrixMs" Then
                     prixMs = CBool(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value)
                 ElseIf libelle.Contains("Nutriment") Then
 
-                    ' Keeps the dry matter value for the price conversion after the loop.
-                    If libelle = "NutrimentMATIERE_SECHE" Then
-                        MS = CSng(Val(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value))
+                    ' Keeps the dry matter value for the price conversion after the loop. Dry
+                    ' matter is found by its code, as at load, since the key is the translated name.
+                    If libelle = "Nutriment" & (From c In listeCodesNutriments Where c.Code_nutriment = CodesNutriments.MS Select c.Nom_nutriment).FirstOrDefault Then
+                        MS = CSng(Val(Replace(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value, ",", ".")))
                     End If
 
                     Dim nouveauNutrimentProduit
@@ -999,7 +1000,7 @@ Partial Public Class Param_Nutriments_Produits
 
                         Else
 
-                            nouveauNutrimentProduit.Valeur_precedente = Val(CType(listeResultatsSource(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value)
+                            nouveauNutrimentProduit.Valeur_precedente = Val(Replace(CType(listeResultatsSource(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value, ",", "."))
 
                         End If
 
@@ -1007,7 +1008,7 @@ Partial Public Class Param_Nutriments_Produits
                         If CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value = "" Then
                             nouveauNutrimentProduit.Valeur = Nothing
                         Else
-                            nouveauNutrimentProduit.Valeur = Val(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value)
+                            nouveauNutrimentProduit.Valeur = Val(Replace(CType(listeResultatsEnCours(noProduit), IDictionary(Of String, Object)).ElementAt(index).Value, ",", "."))
 
                         End If
                         ' Marks the field as saved in the source row straight away, so
@@ -1056,8 +1057,8 @@ Partial Public Class Param_Nutriments_Produits
 
                     If Not IsNothing(MS) AndAlso MS <> 0 Then
                         ' Undoes the scaling applied at load: a shown 0.176 with MS 88 is stored
-                        ' as 0.176 × 100 / 88 = 0.20. MS comes from the NutrimentMATIERE_SECHE
-                        ' field read in the loop above. When the row has no such field, MS stays
+                        ' as 0.176 × 100 / 88 = 0.20. MS comes from the dry matter field read
+                        ' in the loop above. When the row has no such field, MS stays
                         ' Nothing, and when it is empty MS is 0 (the load skips the scaling
                         ' too); either way the typed price is stored unchanged.
                         prixKg = (prixKg * 100) / MS
@@ -1066,7 +1067,7 @@ Partial Public Class Param_Nutriments_Produits
                 End If
 
                 Dim requete As String = "UPDATE PRODUIT" & tableApp
-                requete &= " set Prix_kg = " & prixKg & ", "
+                requete &= " set Prix_kg = " & Replace(prixKg.ToString(), ",", ".") & ", "
                 requete &= "Prix_ms = "
                 If prixMs Then
                     requete &= "1"
@@ -1152,7 +1153,7 @@ Partial Public Class Param_Nutriments_Produits
 
                     ' Valeur_precedente is always Null on insert. The level columns added above
                     ' get their owner codes and a per-level Gere_par letter.
-                    requeteNutriment &= ") Values (" & code_produit & "," & nutrimentAEnregistrer.Code_nutriment & "," & nutrimentAEnregistrer.Valeur & ",Null,"
+                    requeteNutriment &= ") Values (" & code_produit & "," & nutrimentAEnregistrer.Code_nutriment & "," & Replace(nutrimentAEnregistrer.Valeur.ToString(), ",", ".") & ",Null,"
                     If nutrimentAEnregistrer.Ms Then
                         requeteNutriment &= "1," & 1
                     Else
@@ -1176,7 +1177,7 @@ Partial Public Class Param_Nutriments_Produits
                     myBaseConnector.LanceRequete(requeteNutriment)
 
                 Else
-                    Dim requeteNutriment As String = "Update NUTRIMENT_PRODUIT" & tableApp & " set Valeur = " & nutrimentAEnregistrer.Valeur & ",Valeur_precedente = " & nutrimentAEnregistrer.Valeur_precedente & ",Statut = " & 2
+                    Dim requeteNutriment As String = "Update NUTRIMENT_PRODUIT" & tableApp & " set Valeur = " & Replace(nutrimentAEnregistrer.Valeur.ToString(), ",", ".") & ",Valeur_precedente = " & Replace(nutrimentAEnregistrer.Valeur_precedente.ToString(), ",", ".") & ",Statut = " & 2
 
                     Select Case _quelProduit
 
