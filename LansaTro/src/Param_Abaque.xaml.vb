@@ -159,6 +159,7 @@ Partial Public Class Param_Abaque
     Private Sub Opt2AnsClick(sender As Object, e As RoutedEventArgs) Handles opt2ans.Click
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
+        If Not ModificationsEnregistreesOuAbandonnees() Then Exit Sub
         ' The "2 ans" option uses code 22 for both loading and saving.
         CodeNiveau = 22
         ChargerListeAbaques()
@@ -167,10 +168,28 @@ Partial Public Class Param_Abaque
     Private Sub Opt3AnsClick(sender As Object, e As RoutedEventArgs) Handles opt3ans.Click
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
+        If Not ModificationsEnregistreesOuAbandonnees() Then Exit Sub
         ' The "3 ans" option uses code 23 for both loading and saving.
         CodeNiveau = 23
         ChargerListeAbaques()
     End Sub
+
+    ''' <summary>
+    ''' Asks, as on closing, whether to save the edits of the curve shown before another one is
+    ''' loaded. Cancel puts the option back on the curve shown and returns False.
+    ''' </summary>
+    Private Function ModificationsEnregistreesOuAbandonnees() As Boolean
+        If modificationApporte Then
+            Dim reponse As Integer = FunctionsApplication.MsgBox(TraitementChaines.Traduire("Voulez-vous enregistrer les modifications apportées  ?", False, False, ""), vbYesNoCancel, Nothing)
+            If reponse = vbYes Then
+                Return EnregistrerModifications()
+            ElseIf reponse = vbCancel Then
+                If CodeNiveau = 23 Then opt3ans.IsChecked = True Else opt2ans.IsChecked = True
+                Return False
+            End If
+        End If
+        Return True
+    End Function
 
     Private Sub BtnReinitClick(sender As Object, e As RoutedEventArgs) Handles btnReinit.Click
         Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
