@@ -52,7 +52,8 @@ Public Class PasteDataGrid
                         For c = 0 To CType(CType(Me.Items(i + r), IDictionary(Of String, Object)), IDictionary(Of String, Object)).Count - 1
                             Dim strColonne = CType(CType(Me.Items(i + r), IDictionary(Of String, Object)), IDictionary(Of String, Object)).ElementAt(c).Key
 
-                            If strColonne.Contains("Nutriment") Or strColonne.Contains("Prix") Or strColonne = "Code_gescom" Then
+                            ' Keys left once the row's cells run out keep their values.
+                            If col < arrColumns.Length AndAlso (strColonne.Contains("Nutriment") Or strColonne.Contains("Prix") Or strColonne = "Code_gescom") Then
                                 If strColonne.Contains("Nutriment") Then
                                     'si nutriment supplementaire, alors on ecrit si IsReadOnly = "False"
 
@@ -71,9 +72,6 @@ Public Class PasteDataGrid
                                 Else
                                     CType(Me.Items(i + r), IDictionary(Of String, Object))(CType(CType(Me.Items(i + r), IDictionary(Of String, Object)), IDictionary(Of String, Object)).ElementAt(c).Key) = arrColumns(col)
                                 End If
-                                ' A row with fewer cells than matching keys throws here. Rows
-                                ' written before that keep their values, and RowPasted is not
-                                ' raised.
                                 col = col + 1
                             End If
                         Next
