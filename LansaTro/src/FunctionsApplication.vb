@@ -1031,6 +1031,7 @@ Module FunctionsApplication
             secteurVert = CInt(38 * ratio_ajust)
             secteurOrange = CInt(20 * ratio_ajust)
             restant = CInt((180 - 2 * (secteurVert + secteurOrange)) * ratio_ajust)
+            secteurVert1 = CInt(38 * ratio_ajust)
 
 
         Else
