@@ -161,12 +161,11 @@ Public Class LibraController
                                     If ajouteProduit Then
                                         listeProduitsRetour.Add(newProd)
                                     End If
-                                    ' SingleOrDefault throws when two parameters share a
-                                    ' formulation code. The inner Catch logs it and only that row
-                                    ' is skipped.
+                                    ' When two parameters share a formulation code, the first by
+                                    ' display order is used.
                                     Dim paramNutriment As ParametresNutriment = (From nut As ParametresNutriment In listeElementsParamAChercher
                                                                                                       Where nut.Code_formulation = listeElements(indexCodeNutriment)
-                                                                                                      Select nut).OrderBy(Function(nut) nut.Ordre_affichage).SingleOrDefault
+                                                                                                      Select nut).OrderBy(Function(nut) nut.Ordre_affichage).FirstOrDefault
 
                                     Dim nouveauNutriment As New Nutriment
                                     ' Colour 2 marks a nutrient with no usable parameter. It gets
@@ -271,7 +270,7 @@ Public Class LibraController
                 For Each valCaract In recette.ValCaracts
                     Dim paramNutriment As ParametresNutriment = (From nut As ParametresNutriment In listeElementsParamAChercher
                                                                                       Where nut.Code_formulation = valCaract.Code
-                                                                                      Select nut).OrderBy(Function(nut) nut.Ordre_affichage).SingleOrDefault
+                                                                                      Select nut).OrderBy(Function(nut) nut.Ordre_affichage).FirstOrDefault
                     Dim nouveauNutriment As New Nutriment
                     If IsNothing(paramNutriment) OrElse IsNothing(paramNutriment.NutrimentX) Then
                         nouveauNutriment.Couleur = 2
