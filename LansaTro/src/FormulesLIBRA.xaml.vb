@@ -172,6 +172,7 @@ Partial Public Class FormulesLIBRA
                                     If IsNothing(parametreNutriment) OrElse IsNothing(parametreNutriment.NutrimentX) Then
                                         Nutr.Couleur = 2
                                         Nutr.Nom = List3(2)
+                                        Fin.ListeNutriments.Add(Nutr)
                                     Else
                                         Nutr.CopyFrom(parametreNutriment.NutrimentX)
                                         If IsNothing(parametreNutriment.Code_formulation) Then
@@ -201,10 +202,8 @@ Partial Public Class FormulesLIBRA
                                             End If
 
                                         End If
-                                        ' Only nutrients whose code maps to a formulation
-                                        ' element with a nutrient are added. A line with an
-                                        ' unknown code gets Couleur 2 and a name but is not
-                                        ' kept.
+                                        ' A line with an unknown code is added above with
+                                        ' Couleur 2 and code 0, which the transfer skips.
                                         Fin.ListeNutriments.Add(Nutr)
 
                                         If Not ListeCodeNutriment.Contains(Nutr.Code_nutriment) Then

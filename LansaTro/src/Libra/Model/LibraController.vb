@@ -169,8 +169,8 @@ Public Class LibraController
 
                                     Dim nouveauNutriment As New Nutriment
                                     ' Colour 2 marks a nutrient with no usable parameter. It gets
-                                    ' a name from the file but is not added to ListeNutriments,
-                                    ' because the Add is only reached in the matched branch.
+                                    ' a name from the file and is listed with code 0, which the
+                                    ' transfer skips.
                                     If IsNothing(paramNutriment) OrElse IsNothing(paramNutriment.NutrimentX) Then
                                         nouveauNutriment.Couleur = 2
                                         If _dospf Then
@@ -178,6 +178,7 @@ Public Class LibraController
                                         Else
                                             nouveauNutriment.Nom = listeElements(indexCodeNutriment)
                                         End If
+                                        newProd.ListeNutriments.Add(nouveauNutriment)
 
                                     Else
                                         nouveauNutriment.CopyFrom(paramNutriment.NutrimentX)
@@ -282,6 +283,7 @@ Public Class LibraController
                                 Exit For
                             End If
                         Next
+                        newProd.ListeNutriments.Add(nouveauNutriment)
 
                     Else
                         nouveauNutriment.CopyFrom(paramNutriment.NutrimentX)
