@@ -300,9 +300,13 @@ Public Class LibraController
                         Else
                             nouveauNutriment.Couleur = 1
                         End If
-                        ' This always multiplies, with no zero-coefficient fallback. A value of
-                        ' 3.2 with a coefficient that Val reads as 0 gives 0.
-                        nouveauNutriment.Valeur = valCaract.kkj * Val(paramNutriment.Coeff_formulation)
+                        ' As in the tab import, a coefficient that Val reads as 0 keeps the file
+                        ' value unchanged.
+                        If (Val(paramNutriment.Coeff_formulation) = 0) Then
+                            nouveauNutriment.Valeur = valCaract.kkj
+                        Else
+                            nouveauNutriment.Valeur = valCaract.kkj * Val(paramNutriment.Coeff_formulation)
+                        End If
                         newProd.ListeNutriments.Add(nouveauNutriment)
                         If Not listeCodeNutriments.Contains(nouveauNutriment.Code_nutriment) Then
                             listeCodeNutriments.Add(nouveauNutriment.Code_nutriment)
