@@ -102,16 +102,19 @@ Namespace Evremex.Repository
                     dbContext.SubmitChanges()
                     'Insert de toutes les lignes existantes dans evremexRecetteRegionalMix
                     'Insert du détail bol
-                    For Each _mixEnCours As Mix In mineralEvremex.Combinaison.Mixes
-                        Dim evremexRecetteRegionalMix As New EvremexRecetteRegionalMix With {
-                            .Code_application_jalvelio = Declarations.GestionInterfaces.ApplicationJalveLio.Code_application,
-                            .Code_evremex_recette_regional = mineralEvremex.CodeRecette,
-                            .Code_evremex_mix_regional = _mixEnCours.Code,
-                            .Code_user = CODE_TECHNICIEN_BASE,
-                            .Code_region_user = CODE_REGION_BASE,
-                            .Statut = StatutEnregistrement.Ajoute}
-                        dbContext.EvremexRecetteRegionalMix.InsertOnSubmit(evremexRecetteRegionalMix)
-                    Next
+                    ' As in AjouterElement, a Nothing Mixes list leaves the recipe without mixes.
+                    If (Not IsNothing(mineralEvremex.Combinaison.Mixes)) Then
+                        For Each _mixEnCours As Mix In mineralEvremex.Combinaison.Mixes
+                            Dim evremexRecetteRegionalMix As New EvremexRecetteRegionalMix With {
+                                .Code_application_jalvelio = Declarations.GestionInterfaces.ApplicationJalveLio.Code_application,
+                                .Code_evremex_recette_regional = mineralEvremex.CodeRecette,
+                                .Code_evremex_mix_regional = _mixEnCours.Code,
+                                .Code_user = CODE_TECHNICIEN_BASE,
+                                .Code_region_user = CODE_REGION_BASE,
+                                .Statut = StatutEnregistrement.Ajoute}
+                            dbContext.EvremexRecetteRegionalMix.InsertOnSubmit(evremexRecetteRegionalMix)
+                        Next
+                    End If
 
 
                     dbContext.SubmitChanges()
