@@ -280,9 +280,16 @@ Public Class NutrimentsMondialRepository
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             Using db = New EvremexDataContext()
-                ' The delete runs in its own context and commits at once. If the later
-                ' SubmitChanges fails, the old rows are already removed and False is returned.
-                If Not SupprimerNutriments(mineralEvremex.CodeParametre) Then Return False
+                ' The delete and the inserts below share one transaction, so a failed insert
+                ' keeps the old rows and False is returned.
+                db.Connection.Open()
+                db.Transaction = db.Connection.BeginTransaction()
+                db.EvremexRecetteparametresNutriment.DeleteAllOnSubmit(From source In db.EvremexRecetteparametresNutriment
+                           Where source.Code_evremex_recette_parametres = mineralEvremex.CodeParametre _
+                           And source.Code_user = CODE_TECHNICIEN_BASE _
+                           And source.Code_region_user = CODE_REGION_BASE
+                           Select source)
+                db.SubmitChanges()
 
                 For Each nutriment In mineralEvremex.Combinaison.ListeNutriments
                     ' Only nutrients with a value are stored. A nutrient left empty has no row
@@ -301,6 +308,7 @@ Public Class NutrimentsMondialRepository
 
                 'enregistre la liste totale des données
                 db.SubmitChanges()
+                db.Transaction.Commit()
                 Return True
             End Using
         Catch ex As Exception

@@ -281,10 +281,16 @@ Namespace Evremex.Repository
             Logger.EcritFunctionName(MethodBase.GetCurrentMethod)
             Try
                 Using db As New EvremexDataContext
-                    ' The delete runs in its own context and is committed before these inserts are
-                    ' queued. If the submit below fails, the recipe is left with none of its
-                    ' nutrient rows.
-                    If Not SupprimerNutriments(mineralEvremex.CodeParametre) Then Return False
+                    ' The delete and the inserts below share one transaction, so a failed submit
+                    ' keeps the recipe's old nutrient rows.
+                    db.Connection.Open()
+                    db.Transaction = db.Connection.BeginTransaction()
+                    db.EvremexRecetteparametresNutriment.DeleteAllOnSubmit(From source In db.EvremexRecetteparametresNutriment
+                                                                           Where source.Code_evremex_recette_parametres = mineralEvremex.CodeParametre _
+                                                                               And source.Code_user = Declarations.CODE_TECHNICIEN_BASE _
+                                                                               And source.Code_region_user = Declarations.CODE_REGION_BASE
+                                                                           Select source)
+                    db.SubmitChanges()
                     For Each nutriment In mineralEvremex.Combinaison.ListeNutriments
                         ' Only nutrients with a value are written. A value cleared by the user
                         ' leaves no row once the earlier delete has run.
@@ -301,6 +307,7 @@ Namespace Evremex.Repository
                         End If
                     Next
                     db.SubmitChanges()
+                    db.Transaction.Commit()
 
                 End Using
                 Return True

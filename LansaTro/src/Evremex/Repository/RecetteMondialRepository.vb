@@ -485,25 +485,33 @@ Implements IRecetteRepository
     ''' Sauvegarde les nutriments.
     ''' </summary>
     ''' <param name="_parametresRecetteEnCours">Parametre récupérés des ingrédients sélectionées.</param>
+    ''' <returns>False when the save failed.</returns>
     ''' <remarks></remarks>
-    Public Shared Sub SauvegarderNutriments(_parametresRecetteEnCours As MineralEvremex)
+    Public Shared Function SauvegarderNutriments(_parametresRecetteEnCours As MineralEvremex) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
             ' Stored nutrients are removed first so that saving replaces the list instead of
             ' adding to it. This runs even when ListeNutriments is Nothing, so a Nothing list
             ' leaves the recette with no nutrients.
-            SupprimerNutriments(_parametresRecetteEnCours)
-
             Dim listNutriments As New List(Of EvremexRecetteParametresNutriment)
 
-            ' No nutrient list means nothing to insert after the clearing above.
+            ' No nutrient list means the stored nutrients are only cleared.
             If IsNothing(_parametresRecetteEnCours.Combinaison.ListeNutriments) Then
-                Return
+                Return SupprimerNutriments(_parametresRecetteEnCours)
             End If
 
-            ' The deletion above was submitted in its own context; if this insert fails, the
-            ' nutrients stay deleted.
+            ' The deletion and the inserts share one transaction, so a failed insert keeps the
+            ' old nutrients.
             Using db As New EvremexDataContext
+                db.Connection.Open()
+                db.Transaction = db.Connection.BeginTransaction()
+                db.EvremexRecetteparametresNutriment.DeleteAllOnSubmit((From el In db.EvremexRecetteparametresNutriment _
+                                                                  Where el.Code_evremex_recette_parametres = _parametresRecetteEnCours.CodeParametre _
+                                                                  And el.Code_user = CODE_TECHNICIEN_BASE _
+                                                                  And el.Code_region_user = CODE_REGION_BASE _
+                                                                  ))
+                db.SubmitChanges()
+
                 For Each source In _parametresRecetteEnCours.Combinaison.ListeNutriments
                     Dim nutrimentParamsX = New EvremexRecetteParametresNutriment _
                                                     With {
@@ -520,13 +528,15 @@ Implements IRecetteRepository
                     db.EvremexRecetteparametresNutriment.InsertOnSubmit(nutrimentParamsX)
                 Next
                 db.SubmitChanges()
+                db.Transaction.Commit()
             End Using
+            Return True
         Catch ex As Exception
-            ' Errors are logged only; callers are not told that the save failed.
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         End Try
-    End Sub
+    End Function
 
     Private Function DbContextToModel(dbContext As EvremexRecetteParametres) As RecetteSnapshot
         Dim recette As RecetteSnapshot

@@ -395,16 +395,21 @@ Namespace Evremex.Repository
 
         ''' <summary>
         ''' Nutrients are replaced, not merged. All existing rows for CodeParametre are deleted
-        ''' first, in their own context and commit, and then the current list is inserted. The
-        ''' insertion runs whatever SupprimerNutriments returns. A Nothing list just clears the
-        ''' nutrients. Errors are logged and never reported to the caller.
+        ''' and the current list is inserted in one transaction, so a failed insert keeps the old
+        ''' rows. A Nothing list just clears the nutrients. False means the save failed.
         ''' </summary>
-        Public Shared Sub SauvegarderNutriments(_parametresRecetteEnCours As MineralEvremex)
+        Public Shared Function SauvegarderNutriments(_parametresRecetteEnCours As MineralEvremex) As Boolean
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
             Try
-                SupprimerNutriments(_parametresRecetteEnCours)
                 If (Not IsNothing(_parametresRecetteEnCours.Combinaison.ListeNutriments)) Then
                     Using dbContext As New EvremexDataContext
+                        dbContext.Connection.Open()
+                        dbContext.Transaction = dbContext.Connection.BeginTransaction()
+                        'Suppression des nutriments existants
+                        dbContext.EvremexRecetteparametresNutriment.DeleteAllOnSubmit(From el As EvremexRecetteParametresNutriment In dbContext.EvremexRecetteparametresNutriment
+                                                                         Where el.Code_evremex_recette_parametres = _parametresRecetteEnCours.CodeParametre AndAlso
+                                                                         el.Code_user = CODE_TECHNICIEN_BASE AndAlso el.Code_region_user = CODE_REGION_BASE)
+                        dbContext.SubmitChanges()
                         'Insertion des nutriments                
                         For Each _nutrimentEnCours As Model.Nutriment In _parametresRecetteEnCours.Combinaison.ListeNutriments
                             Dim evremexRecetteParametresNutriment As New EvremexRecetteParametresNutriment With {
@@ -417,13 +422,18 @@ Namespace Evremex.Repository
                             dbContext.EvremexRecetteparametresNutriment.InsertOnSubmit(evremexRecetteParametresNutriment)
                         Next
                         dbContext.SubmitChanges()
+                        dbContext.Transaction.Commit()
                     End Using
+                Else
+                    Return SupprimerNutriments(_parametresRecetteEnCours)
                 End If
+                Return True
             Catch ex As Exception
                 Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 GestionBase.DiscardInsertsAndDeletes()
+                Return False
             End Try
-        End Sub
+        End Function
 
         ' Evremexes
         Private Function DbContextToModel(dbContext As EvremexRecetteParametres) As RecetteSnapshot
