@@ -823,10 +823,18 @@ Namespace Produits.Repository
             Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
             Try
-                ' On supprime les liaisons entre le produit et les nutriments déjà présents dans la base
-                If Not Me.SupprimerNutriments(produit.CodeProduit) Then Return False
-
                 Using maBase As New Database.ProduitDbContext
+                    ' The old links are deleted in the same transaction as the inserts below, so a
+                    ' failed insert keeps them.
+                    maBase.Connection.Open()
+                    maBase.Transaction = maBase.Connection.BeginTransaction()
+
+                    ' On supprime les liaisons entre le produit et les nutriments déjà présents dans la base
+                    maBase.NutrimentProduit.DeleteAllOnSubmit(From source In maBase.NutrimentProduit
+                                                              Where source.Code_produit = produit.CodeProduit.CodeElement AndAlso
+                                                              source.Code_user = produit.CodeProduit.CodeUser AndAlso
+                                                              source.Code_region_user = produit.CodeProduit.CodeRegion)
+                    maBase.SubmitChanges()
 
                     ' Pour chaque valeur de la collection de nutriment de l'objet produit on enregistre dans la base
                     For Each nutriment In produit.ListeNutriments
@@ -849,6 +857,7 @@ Namespace Produits.Repository
                     Next
 
                     maBase.SubmitChanges()
+                    maBase.Transaction.Commit()
                 End Using
 
                 Return True

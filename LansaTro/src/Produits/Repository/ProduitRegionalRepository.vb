@@ -530,8 +530,8 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
-        ''' Existing nutrients are deleted and committed before the new ones are inserted. If the
-        ''' insert then fails, the product is left with no nutrient rows.
+        ''' Existing nutrients are deleted in the same transaction as the inserts of the new ones,
+        ''' so a failed insert keeps them.
         ''' </summary>
         Private Function SauvegarderNutriments(produit As ProduitMetier) As Boolean
 
@@ -539,10 +539,15 @@ Namespace Produits.Repository
 
             Try
 
-                'On supprime tous les nutriments liés au code produit avant de les insérer, pas de risque de doublons dans la BDD
-                If Not SupprimerNutriments(produit.CodeProduit) Then Return False
-
                 Using bdd As New Database.ProduitDbContext
+                    bdd.Connection.Open()
+                    bdd.Transaction = bdd.Connection.BeginTransaction()
+
+                    'On supprime tous les nutriments liés au code produit avant de les insérer, pas de risque de doublons dans la BDD
+                    bdd.NutrimentProduitRegional.DeleteAllOnSubmit(From source In bdd.NutrimentProduitRegional
+                                                                   Where source.Code_produit_regional = produit.CodeProduit.CodeElement And source.Code_region = produit.CodeProduit.CodeRegion
+                                                                   Select source)
+                    bdd.SubmitChanges()
 
                     For Each source In produit.ListeNutriments
 
@@ -567,8 +572,9 @@ Namespace Produits.Repository
 
                     Next
 
-                    ' All nutrient inserts are committed together in this one SubmitChanges.
+                    ' All nutrient inserts are committed together with the delete.
                     bdd.SubmitChanges()
+                    bdd.Transaction.Commit()
 
                 End Using
 
