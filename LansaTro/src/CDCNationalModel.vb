@@ -48,7 +48,7 @@ Public Class CDCNationalModel
                 If Not BaseRepository.CDCNationalRepository.AjouterCDC(_elementSource) Then Return False
             Else
                 ' Modification
-                BaseRepository.CDCNationalRepository.ModifierCDC(_elementSource)
+                If Not BaseRepository.CDCNationalRepository.ModifierCDC(_elementSource) Then Return False
             End If
             ' The productions and nutrients are keyed on _elementSource.Code_evremex_CDC, so
             ' they are saved only after the CDC row itself is written.

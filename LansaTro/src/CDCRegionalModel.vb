@@ -46,7 +46,7 @@ Public Class CDCRegionalModel
                 If Not BaseRepository.CDCRegionalRepository.AjouterCDC(_elementSource) Then Return False
             Else
                 ' Modification
-                BaseRepository.CDCRegionalRepository.ModifierCDC(_elementSource)
+                If Not BaseRepository.CDCRegionalRepository.ModifierCDC(_elementSource) Then Return False
             End If
             ' The productions, products and nutrients are keyed on the source's code, so they are
             ' saved only after the CDC row is written.

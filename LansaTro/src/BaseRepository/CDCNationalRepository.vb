@@ -26,22 +26,25 @@ Namespace BaseRepository
 
         ''' <summary>
         ''' SubmitChanges saves every pending change in the shared context, not only elementSource.
-        ''' Errors are logged and swallowed, so callers get no failure signal.
+        ''' Returns False on failure, after dropping the failed update from the shared context.
         ''' </summary>
-        Friend Shared Sub ModifierCDC(ByVal elementSource As EvremexCDCNational)
+        Friend Shared Function ModifierCDC(ByVal elementSource As EvremexCDCNational) As Boolean
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)
 
             Try
                 ' Updates set Statut to 2, while inserts use 1.
                 elementSource.Statut = CByte(2)
                 db.SubmitChanges()
+                Return True
 
             Catch ex As Exception
                 Call Logger.ErrorMessage(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+                GestionBase.DiscardUpdates()
                 Call GestionApplication.EnvoieLog(False, False)
+                Return False
             End Try
 
-        End Sub
+        End Function
 
         Friend Shared Function AjouterCDC(ByVal elementSource As EvremexCDCNational) As Boolean
             Call Logger.EcritFunctionName(System.Reflection.MethodInfo.GetCurrentMethod)

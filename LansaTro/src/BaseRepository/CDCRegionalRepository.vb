@@ -25,7 +25,7 @@ Public Class CDCRegionalRepository
         End Try
     End Function
 
-    Friend Shared Sub ModifierCDC(elementSource As EvremexCDCRegional)
+    Friend Shared Function ModifierCDC(elementSource As EvremexCDCRegional) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
         Try
 
@@ -34,13 +34,16 @@ Public Class CDCRegionalRepository
             ' SubmitChanges on the shared context sends every pending change, so edits already
             ' made to elementSource are saved along with the status.
             db.SubmitChanges()
+            Return True
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod())
-            ' Errors are swallowed after logging, so the caller is not told whether the update was
-            ' saved.
+            ' The failed update is dropped from the shared context so a later submit does not
+            ' send it again.
+            GestionBase.DiscardUpdates()
             EnvoieLog(False, False)
+            Return False
         End Try
-    End Sub
+    End Function
 
     Friend Shared Function GetListeCDCParProduction(ByVal code_production As Integer?) As List(Of EvremexCDCRegional)
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod())
