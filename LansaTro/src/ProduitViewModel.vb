@@ -1470,9 +1470,9 @@ Public Class ProduitViewModel
 
             Next
             For Each elt In RationEnCours.ListeNutrimentsEnCours
-                ' An entry with an MB value but no MS value gets one: MB 3.5 with MS 35 gives 3.5
-                ' * 100 / 35 = 10.
-                If Val(elt.ValeurMS) = 0 And Not Val(elt.ValeurMB) = 0 And Not elt.Ms Then
+                ' An entry of this product with an MB value but no MS value gets one: MB 3.5 with
+                ' MS 35 gives 3.5 * 100 / 35 = 10.
+                If elt.Code_produit = _produitEnCours.Code_produit And Val(elt.ValeurMS) = 0 And Not Val(elt.ValeurMB) = 0 And Not elt.Ms Then
                     elt.ValeurMS = If(nutrimentMS <> 0, Val(elt.ValeurMB) * 100 / nutrimentMS, 0)
                     elt.ValeurMSProduit = nutrimentMS
                 End If
