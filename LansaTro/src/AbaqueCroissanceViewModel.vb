@@ -58,7 +58,7 @@ Public Class AbaqueCroissanceViewModel
     End Sub
 
     'Permet d'enregistrer les abaques saisis avec niveau et production.
-    Public Sub SauvegarderAbaques(ByVal listeASauveragder As List(Of AbaqueCroissance), ByVal codeNiveau As Integer)
+    Public Function SauvegarderAbaques(ByVal listeASauveragder As List(Of AbaqueCroissance), ByVal codeNiveau As Integer) As Boolean
         Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
 
         Dim connexionOuverteIci As Boolean = GestionBase.DebuterTransaction()
@@ -80,17 +80,19 @@ Public Class AbaqueCroissanceViewModel
             Next
             Declarations.db.SubmitChanges()
             Declarations.db.Transaction.Commit()
+            Return True
 
         Catch ex As Exception
             Logger.ErrorMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
-            ' Errors are logged and not rethrown, so the caller is not told that the save failed.
+            ' Errors are logged and the caller is told that the save failed.
             GestionBase.DiscardInsertsAndDeletes()
+            Return False
         Finally
             GestionBase.FinirTransaction(connexionOuverteIci)
         End Try
 
 
-    End Sub
+    End Function
 
 
     'Permet de vider la table AbaqueCroissance et d'initialiser les valeurs par défaut.

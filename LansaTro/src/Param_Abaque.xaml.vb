@@ -76,12 +76,11 @@ Partial Public Class Param_Abaque
 
         ' Saves the rows currently bound to the grid under the curve code selected at the time of
         ' saving.
-        ViewModel.SauvegarderAbaques(dgAbaque.ItemsSource.Cast(Of AbaqueCroissance).ToList(), CodeNiveau)
+        If Not ViewModel.SauvegarderAbaques(dgAbaque.ItemsSource.Cast(Of AbaqueCroissance).ToList(), CodeNiveau) Then Return False
 
         Call ucBandeauButtons.CacherBtnEnregistrer()
         modificationApporte = False
-        ' Every path that completes returns True; an exception from the save is not caught here
-        ' and reaches the caller.
+        ' A failed save returns False above and keeps the page open with its edits.
         Return True
     End Function
 
