@@ -1003,38 +1003,6 @@ Namespace Produits.Repository
         End Function
 
         ''' <summary>
-        ''' Supprime toute la liste des nutriments pour le codeProduit indiqué
-        ''' </summary>
-        ''' <param name="codeProduit"></param>
-        ''' <returns></returns>
-        ''' <remarks></remarks>
-        Private Function SupprimerNutriments(codeProduit As Id) As Boolean
-
-            Logger.EcritFunctionName(System.Reflection.MethodBase.GetCurrentMethod)
-
-            Try
-                Using maBase As New Database.ProduitDbContext
-                    Dim listeNutriments As List(Of Database.NutrimentProduit)
-
-                    listeNutriments = (From source In maBase.NutrimentProduit
-                                       Where source.Code_produit = codeProduit.CodeElement AndAlso
-                                       source.Code_user = codeProduit.CodeUser AndAlso
-                                       source.Code_region_user = codeProduit.CodeRegion
-                                       Select source).ToList
-
-                    maBase.NutrimentProduit.DeleteAllOnSubmit(listeNutriments)
-                    maBase.SubmitChanges()
-                End Using
-
-                Return True
-            Catch ex As Exception
-                Logger.ErrorWithoutMessage(ex, System.Reflection.MethodBase.GetCurrentMethod)
-                Return False
-            End Try
-
-        End Function
-
-        ''' <summary>
         ''' Supprime toute la liste des TypeMineraux pour le codeProduit indiqué
         ''' </summary>
         ''' <param name="codeProduit"></param>
