@@ -1,5 +1,5 @@
 Partial Public Class ProduitCommun
-    Inherits LinqCommun
+    Inherits SelectableItem
 
 
 End Class
